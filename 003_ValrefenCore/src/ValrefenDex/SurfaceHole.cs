@@ -1,0 +1,13 @@
+using System.Collections.Generic;
+using System.Linq;
+using Valrefen.Core;
+
+namespace Valrefen.Core.ValrefenDex {
+    public class SurfaceHole {
+        public List<Vertex> Vertices { get; set; }
+
+        public Polygon3 ToPolygon3() {
+            return new Polygon3(Vertices.Select(x => x.Position()), TextureCoordinates: Vertices.Select(x => x.TextureCoordinate()), AutoComplete: true);
+        }
+    }
+}

@@ -1,0 +1,13 @@
+namespace Valrefen.Helios
+{
+    public enum CalculationControlState
+    {
+        None,
+        InProgress,
+        Paused,
+        Canceled,
+        CompleteWithoutExport,
+        Complete,
+        Final
+    }
+}

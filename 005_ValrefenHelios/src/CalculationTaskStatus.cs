@@ -1,0 +1,12 @@
+namespace Valrefen.Helios
+{
+    public enum CalculationTaskStatus
+    {
+        None,
+        Started,
+        Completed,
+        Stopped,
+        Closed,
+        CompletedWithoutExport
+    }
+}

@@ -1,0 +1,8 @@
+namespace Valrefen.Helios
+{
+    public enum HR_Boolean
+    {
+        False = 0,
+        True = 1
+    }
+}

@@ -1,0 +1,9 @@
+namespace Valrefen.Helios
+{
+    public enum HR_FogType
+    {
+        NoFog = 0,
+        Fog = 1,
+        Haze = 2
+    }
+}

@@ -1,0 +1,9 @@
+namespace Valrefen.Helios
+{
+    public enum HeliosSettingsType
+    {
+        DaylightingForm,
+        WeatherSiteManagerForm,
+        WeatherStationManagerForm
+    }
+}

@@ -1,0 +1,8 @@
+namespace Valrefen.Helios
+{
+    public enum RotationMode
+    {
+        ThreeAxis = 0,
+        FourAxis = 1
+    }
+}

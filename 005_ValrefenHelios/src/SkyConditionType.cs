@@ -1,0 +1,8 @@
+namespace Valrefen.Helios
+{
+    public enum SkyConditionType
+    {
+        General = 0,
+        PerezAllWeather = 1
+    }
+}

@@ -1,0 +1,121 @@
+using Autodesk.Revit.DB;
+using Valrefen.Core;
+using System.Collections.Generic;
+using System.Linq;
+using System.Runtime.Versioning;
+
+namespace Valrefen.Revit;
+
+/// <summary>
+/// This builds calculation solids from extrusion definitions using lazily cached shells, regions
+/// and a union solid. The caches are never cleared, so they reflect the first read.
+/// </summary>
+[SupportedOSPlatform("windows")]
+internal class ExtrusionCalculationSolidCreator
+{
+    public Autodesk.Revit.DB.Document Document;
+
+    public Transform3 Transform { get; private set; }
+    public double BoundaryBuffer { get; private set; }
+    public double LowerBuffer { get; private set; }
+    public double UpperBuffer { get; private set; }
+    public List<ExtrusionDefinition> Definitions { get; private set; }
+
+    private Solid _CalculationSolid;
+    public Solid CalculationSolid
+    {
+        get
+        {
+            if (_CalculationSolid is null)
+            {
+                CreateSolids();
+            }
+            return _CalculationSolid;
+        }
+    }
+
+    private Solid _OutsideShell;
+    public Solid OutsideShell
+    {
+        get
+        {
+            if (_OutsideShell is null)
+            {
+                // The outer shell uses the full BoundaryBuffer with a thickness of half of it;
+                // CenterShell uses an offset of 0 with the same thickness.
+                _OutsideShell = Document.CreateBufferedShell(Definitions, BoundaryBuffer, BoundaryBuffer * 0.5, Transform, new SolidOptions(Document.GetOrCreateClippingSolidMaterialId(), Document.GetClippingSolidGraphicsStyleId()));
+            }
+            return _OutsideShell;
+        }
+    }
+
+    private Solid _CenterShell;
+    public Solid CenterShell
+    {
+        get
+        {
+            if (_CenterShell is null)
+            {
+                _CenterShell = Document.CreateBufferedShell(Definitions, 0, BoundaryBuffer * 0.5, Transform, new SolidOptions(Document.GetOrCreateClippingSolidMaterialId(), Document.GetClippingSolidGraphicsStyleId()));
+            }
+            return _CenterShell;
+        }
+    }
+
+    private Region3 _CalculationRegion;
+    public Region3 CalculationRegion
+    {
+        get
+        {
+            if (_CalculationRegion is null)
+            {
+                _CalculationRegion = Region3.Merge(Definitions.Select(d => d.Region), false);
+            }
+            return _CalculationRegion;
+        }
+    }
+
+    private Region3 _BufferedCalculationRegion;
+    public Region3 BufferedCalculationRegion
+    {
+        get
+        {
+            if (_BufferedCalculationRegion is null)
+            {
+                // This is a negative half buffer, so the merged region shrinks by
+                // BoundaryBuffer/2; a buffer of 1.0 insets it by 0.5.
+                var offsetRegion = CalculationRegion.Region2D.Buffer2D(-BoundaryBuffer / 2);
+                _BufferedCalculationRegion = offsetRegion.Transform(CalculationRegion.Transform2D.Inverse);
+            }
+            return _BufferedCalculationRegion;
+        }
+    }
+
+    public ExtrusionCalculationSolidCreator(Autodesk.Revit.DB.Document doc, IEnumerable<ExtrusionDefinition> extrusions, double BoundaryBuffer, double lowerBuffer, double upperBuffer, Transform3 transform)
+    {
+        this.Document = doc;
+        this.Definitions = extrusions.ToList();
+        this.Transform = transform;
+        this.BoundaryBuffer = BoundaryBuffer;
+        this.LowerBuffer = lowerBuffer;
+        this.UpperBuffer = upperBuffer;
+    }
+
+    private void CreateSolids()
+    {
+        var solids = Definitions.Select(d => Document.CreateBufferedSolid(d, BoundaryBuffer, UpperBuffer, LowerBuffer, Transform, new SolidOptions(Document.GetOrCreateClippingSolidMaterialId(), Document.GetClippingSolidGraphicsStyleId()))).WhereNotNullValrefen();
+        // Null solids from failed definitions are dropped before the union. CreateSolids runs
+        // again on each access while the union result is null.
+        _CalculationSolid = Document.UnionSolids(solids);
+    }
+
+    /// <summary>
+    /// This is not cached and does not touch the shared cache; it rebuilds from the definitions
+    /// with the given transform on every call.
+    /// </summary>
+    internal Solid GetTransformedCalculationSolid(Transform3 transform)
+    {
+        var solids = Definitions.Select(d => Document.CreateBufferedSolid(d, BoundaryBuffer, UpperBuffer, LowerBuffer, transform, new SolidOptions(Document.GetOrCreateClippingSolidMaterialId(), Document.GetClippingSolidGraphicsStyleId()))).WhereNotNullValrefen();
+        return Document.UnionSolids(solids.ToList());
+    }
+}

@@ -1,0 +1,54 @@
+Partial Class ColorChooserForm
+    Inherits Valrefen.Utilities.ValrefenForm(Of ColorChooserFormSettings)
+
+    Friend WithEvents btnCancel As System.Windows.Forms.Button
+    Friend WithEvents btnOK As System.Windows.Forms.Button
+    Friend WithEvents TabControlSRE As System.Windows.Forms.TabControl
+    Friend WithEvents TabPageRecentSRE As System.Windows.Forms.TabPage
+    Friend WithEvents lblRecentSREHSL As System.Windows.Forms.Label
+    Friend WithEvents lblRecentSRERGB As System.Windows.Forms.Label
+    Friend WithEvents grdRecentSRE As DevExpress.XtraGrid.GridControl
+    Friend WithEvents RecentViewSRE As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colRecentSREColor As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colRecentSREReflectance As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colRecentSREDescription As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents TabPageFavoritesSRE As System.Windows.Forms.TabPage
+    Friend WithEvents lblFavoritesSREHSL As System.Windows.Forms.Label
+    Friend WithEvents lblFavoritesSRERGB As System.Windows.Forms.Label
+    Friend WithEvents grdFavoritesSRE As DevExpress.XtraGrid.GridControl
+    Friend WithEvents FavoritesViewSRE As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colFavoritesSREColor As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colFavoritesSREReflectance As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colFavoritesSREDescription As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents btnDeleteFavoriteSRE As System.Windows.Forms.Button
+    Friend WithEvents btnAddFavoriteSRE As System.Windows.Forms.Button
+    Friend WithEvents TabPageCommonSRE As System.Windows.Forms.TabPage
+    Friend WithEvents lblCommonSREHSL As System.Windows.Forms.Label
+    Friend WithEvents lblCommonSRERGB As System.Windows.Forms.Label
+    Friend WithEvents grdCommonSRE As DevExpress.XtraGrid.GridControl
+    Friend WithEvents CommonViewSRE As DevExpress.XtraGrid.Views.Grid.GridView
+    Friend WithEvents colCommonSREColor As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCommonSREReflectance As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents colCommonSREDescription As DevExpress.XtraGrid.Columns.GridColumn
+    Friend WithEvents lnklblTabs As System.Windows.Forms.LinkLabel
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents Label12 As System.Windows.Forms.Label
+    Friend WithEvents picWarningHighSaturation As System.Windows.Forms.PictureBox
+    Friend WithEvents pnlIapcLow As System.Windows.Forms.Panel
+    Friend WithEvents pnlIapcLowMid As System.Windows.Forms.Panel
+    Friend WithEvents pnlIapcTypical As System.Windows.Forms.Panel
+    Friend WithEvents pnlIapcMidHigh As System.Windows.Forms.Panel
+    Friend WithEvents pnlIapcHigh As System.Windows.Forms.Panel
+    Friend WithEvents pnlIancLow As System.Windows.Forms.Panel
+    Friend WithEvents pnlIancLowMid As System.Windows.Forms.Panel
+    Friend WithEvents pnlIancTypical As System.Windows.Forms.Panel
+    Friend WithEvents pnlIancMidHigh As System.Windows.Forms.Panel
+    Friend WithEvents pnlIancHigh As System.Windows.Forms.Panel
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents Label8 As System.Windows.Forms.Label
+    Friend WithEvents pnlPreviousColor As System.Windows.Forms.Panel
+    Friend WithEvents pnlSelectedColor As System.Windows.Forms.Panel
+    Friend WithEvents spnLuminance As System.Windows.Forms.NumericUpDown
+    Friend WithEvents spnSaturation As System.Windows.Forms.NumericUpDown
+End Class

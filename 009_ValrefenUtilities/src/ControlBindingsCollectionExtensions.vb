@@ -1,0 +1,43 @@
+Imports System.Linq.Expressions
+Imports System.Windows.Forms
+Imports System.Reflection
+
+Public Module ControlBindingsCollectionExtensions
+
+    ''' <summary>
+    ''' Both lambdas must be plain member access, such as Function(t As TextBox) t.Text.
+    ''' Anything else makes GetMemberInfo return Nothing, and reading .Name then throws
+    ''' NullReferenceException.
+    ''' </summary>
+    <System.Runtime.CompilerServices.Extension> _
+    Public Sub Add(Of TObjectA, TPropertyA, TObjectB, TPropertyB)(
+              bindings As ControlBindingsCollection, propertyNameExpression As Expression(Of Func(Of TObjectA, TPropertyA)),
+              dataSource As [Object], dataMemberExpression As Expression(Of Func(Of TObjectB, TPropertyB)),
+              Optional dataSourceUpdateMode As DataSourceUpdateMode = DataSourceUpdateMode.OnValidation,
+              Optional FormatString As String = Nothing)
+        Dim propertyName As String = GetMemberInfo(Of TObjectA, TPropertyA)(propertyNameExpression).Name
+        ' Only the last member name is kept, so x.A.B binds to "B", not "A.B".
+        Dim dataMember As String = GetMemberInfo(Of TObjectB, TPropertyB)(dataMemberExpression).Name
+
+        Dim b As New Binding(propertyName, dataSource, dataMember)
+        ' FormattingEnabled is turned on only when a format string is given.
+        If Not String.IsNullOrEmpty(FormatString) Then
+            b.FormattingEnabled = True
+            b.FormatString = FormatString
+        End If
+        b.DataSourceUpdateMode = dataSourceUpdateMode
+        bindings.Add(b)
+    End Sub
+
+    ''' <summary>
+    ''' This returns Nothing instead of throwing when the body is not a member access.
+    ''' </summary>
+    Public Function GetMemberInfo(Of TObject, TProperty)(expression As Expression(Of Func(Of TObject, TProperty))) As MemberInfo
+        Dim memberExpression As MemberExpression = TryCast(expression.Body, MemberExpression)
+        If memberExpression Is Nothing Then
+            Return Nothing
+        End If
+
+        Return memberExpression.Member
+    End Function
+End Module
