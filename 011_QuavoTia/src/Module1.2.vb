@@ -3,10 +3,11 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Partial Module Module1
 
-    Public gsnVertAngles() As Single,
-            gsnHorAngles() As Single
+    Public gsnVertAngles() As Single
     Private _cachedVertAngles() As Single
     Private _cachedCandela(,) As Double
+    Private _cachedHorCount, _cachedVertCount As Short
+    Private _cachedFactor As Single
     Public Function gfnCalcTargetLum(ByRef PtX As Double, ByRef PtY As Double, ByRef PtZ As Double, ByRef ObsX As Double, ByRef ObsY As Double, ByRef ObsZ As Double, ByRef TargetSize As Single, ByRef TargetReflect As Single, ByRef CandelaValue As Double) As Single
         Dim nnnn As Single,
             ClipAngleRad As Single, CorrLumZ As Double,

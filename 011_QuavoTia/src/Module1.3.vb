@@ -3,7 +3,6 @@ Option Explicit On
 
 Imports System.Math
 Partial Module Module1
-    Public Const PiValue As Double = 3.141592654#
 
     Public Sub gsbTemplateGrid(ByRef Direction As Short, ByRef Distance As Single, ByRef Extents As Short, ByRef NoPtsTb As Integer, ByRef NoPtsLr As Integer, ByRef PtX(,) As Double, ByRef PtY(,) As Double, ByRef PtZ(,) As Double, ByRef MtrOrient(,) As Single, ByRef MtrTilt(,) As Single, ByRef GridOrient As Single, ByRef GridTilt As Single, ByRef GridSpcLr As Single, ByRef GridSpcTb As Single, ByRef GridStatic As Boolean, ByRef GridWidth As Double, ByRef GridHeight As Double, ByRef GridZ As Double, ByRef GridOffsetX As Double, ByVal GridOffsetY As Double)
         Dim GridPointSet As Short
@@ -442,7 +441,7 @@ Partial Module Module1
             SpcCriteriaX = ObsX * 2
             ' ObsX is reset so the Y walk starts from the origin.
             ObsX = 0
-            LumObsY = 0.01
+            ObsY = 0.01
             LumObsZ = 1
             'iterate movement of observer away from point on y axis
             'until set 50% of direct flux at the point)

@@ -53,7 +53,7 @@ Partial Module Module1
         Dim I As Integer
         Dim x1, LumCount As Long
         Dim IId As Integer
-        Dim DistX(), DistY(), DistZ() As Double, Vangle() As Single
+        Dim DistX(), DistY(), DistZ() As Double, VangleDeg() As Single
         Dim Distx1, DistY1, DistZ1 As Double
         Dim hAngle, vAngle As Single
         'Calc Variables
@@ -147,7 +147,7 @@ Partial Module Module1
         Next I
         'Now calc total candelas and store data
         z = VertI * CandCount
-        ReDim DistX(z), DistY(z), DistZ(z), Vangle(z)
+        ReDim DistX(z), DistY(z), DistZ(z), VangleDeg(z)
         ' Preserve keeps what the caller already put in NewCandlePW, so contributions are added
         ' onto it.
         ReDim Preserve NewCandlePW(z)
@@ -160,7 +160,7 @@ Partial Module Module1
                 vAngle = Vertical(J)
                 ' This keeps the angle in degrees for the cut-off test, before the conversion to
                 ' radians below.
-                Vangle(IId) = vAngle
+                VangleDeg(IId) = vAngle
                 ' Angles of ±90 are nudged to ±89.99 because the tangent there is infinite.
                 If ConvertType = 1 Then '
                     'Convert
@@ -228,11 +228,11 @@ Partial Module Module1
                 DistY1 = DistY(IId)
                 DistZ1 = DistZ(IId)
                 ' Points beyond this luminaire's cut-off angle get no contribution from it.
-                If Vangle(IId) <= CutOffAngle(x1) Then
+                If VangleDeg(IId) <= CutOffAngle(x1) Then
                     If DistZ1 = 0 Then
                         AimVert = 0
                         AimLat = 0
-                    ElseIf DistZ1 = 2 Then
+                    ElseIf DistZ1 = TestDistance * 2 Then
                         AimVert = 0
                         AimLat = 180
                     Else

@@ -16,6 +16,10 @@ Partial Module Module1
     ''' ginPhotoType takes these values, and gsbConvertPhotoFile sets it after converting.
     ''' </summary>
     Public Const agiTypeB As Short = 2
+    ''' <summary>Photometric types as the utilities class names them: flood photometry is Type B.</summary>
+    Public Enum ePhotoType As Short
+        C_PHOTOFLOOD = agiTypeB
+    End Enum
 
 #End Region
 

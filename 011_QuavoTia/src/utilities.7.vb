@@ -454,10 +454,10 @@ Exitstatement:
                     For I = 1 To NumHorAngles
                         ' Reverses the kept angles and mirrors them about 270 degrees. Example:
                         ' kept angles 0 to 180 become 90 to 270, with the last angle read placed
-                        ' first.
+                        ' first, and its candela with it.
                         HorAngles(I) = 270.0 - HoldHorAngles(NumHorAngles + 1 - I)
                         For J = 1 To NumVertAngles
-                            Candela(I, J) = Candela2(I, J)
+                            Candela(I, J) = Candela2(NumHorAngles + 1 - I, J)
                         Next J
                     Next I
                 Case Else
