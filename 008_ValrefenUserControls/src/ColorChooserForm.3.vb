@@ -399,6 +399,32 @@ Partial Public Class ColorChooserForm
         Me.Cursor = Cursors.Default
     End Sub
 
+    ''' <summary>
+    ''' A press on the wheel, grey scale bar or saturation/luminance box picks the colour under
+    ''' it; the repaint hands the point to the wheel, which starts the drag there.
+    ''' </summary>
+    Private Sub ColorChooserForm_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
+        If e.Button = MouseButtons.Left Then
+            selectedPoint = e.Location
+            Me.Cursor = ChangeCursor(e.Location)
+            changeType = ColorChooserChangeMode.MouseMove
+            Me.Invalidate()
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Shows the hand over the areas that pick a colour, and while the left button is held
+    ''' there, keeps feeding the pointer to the wheel.
+    ''' </summary>
+    Private Sub ColorChooserForm_MouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseMove
+        Me.Cursor = ChangeCursor(e.Location)
+        If e.Button = MouseButtons.Left AndAlso dragingMouse Then
+            selectedPoint = e.Location
+            changeType = ColorChooserChangeMode.MouseMove
+            Me.Invalidate()
+        End If
+    End Sub
+
 #End Region
 
 #Region "RGB input elements"
@@ -684,7 +710,7 @@ Partial Public Class ColorChooserForm
     ''' </summary>
     Private Sub ColorChooserForm_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
         Select Case changeType
-            Case ColorChooserChangeMode.MouseLocation
+            Case ColorChooserChangeMode.MouseMove
                 If dragingMouse Then
                     myColorWheel.Draw(e.Graphics, selectedPoint, RGB, CurrentColorChooserMode)
                 Else

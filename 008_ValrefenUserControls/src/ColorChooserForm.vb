@@ -99,12 +99,6 @@ Imports System.ComponentModel
 
 #Region " Properties "
 
-    ''' <summary>
-    ''' Transmittance starts at 0D and TransmittanceIsLocked starts False unless a caller sets them.
-    ''' </summary>
-    Public Property Transmittance As Decimal
-    Public Property TransmittanceIsLocked As Boolean
-
 #Region " Color Chooser Mode "
 
     ''' <summary>
@@ -132,11 +126,6 @@ Imports System.ComponentModel
 #End Region ' Color Chooser Mode
 
 #Region " Maximum Size Of Recent List "
-
-    ''' <summary>
-    ''' This property starts at 0 unless a caller sets it.
-    ''' </summary>
-    Public Property MaxSizeOfRecentList As Int32
 
 #End Region ' Maximum Size Of Recent List
 

@@ -196,25 +196,25 @@ Partial Public Class ColorWheel
     ''' </summary>
     Private Sub SetColorChooserMode(ByVal mode As ColorChooserMode)
         Select Case mode
-            Case Valrefen.UserControls.ColorChooserMode.SimpleColorChooser
+            Case Valrefen.UserControls.ColorChooserMode.Standard
                 ShowReflectance = False
                 ShowSRE = False
                 ShowTransparency = False
                 ShowFavorites = False
                 ShowColorPalette = True
-            Case Valrefen.UserControls.ColorChooserMode.Palette
+            Case Valrefen.UserControls.ColorChooserMode.StandardWithFavorites
                 ShowReflectance = False
                 ShowSRE = False
                 ShowTransparency = False
                 ShowFavorites = True
                 ShowColorPalette = True
-            Case Valrefen.UserControls.ColorChooserMode.ReflectanceAttenuation
+            Case Valrefen.UserControls.ColorChooserMode.Reflectance
                 ShowReflectance = True
                 ShowSRE = False
                 ShowTransparency = False
                 ShowFavorites = True
                 ShowColorPalette = False
-            Case Valrefen.UserControls.ColorChooserMode.SelectiveReflectance
+            Case Valrefen.UserControls.ColorChooserMode.SpectralRadiantEmittance
                 ShowReflectance = False
                 ShowSRE = True
                 ShowTransparency = False
@@ -947,10 +947,11 @@ Partial Public Class ColorWheel
         Dim currentColor As Integer
         ' 1536 entries, one per boundary point. Entry i maps to hue byte i*239\1536, so 768
         ' maps to 119.
-        GetColors = New Color(ColorCount - 1) {}
+        Dim colors = New Color(ColorCount - 1) {}
         For currentColor = 0 To 6 * 256 - 1
-            GetColors(currentColor) = ValrefenColor.PrimaryColor(CByte((currentColor * 239) \ (6 * 256)), CByte(239), CByte(239))
+            colors(currentColor) = ValrefenColor.PrimaryColor(CByte((currentColor * 239) \ (6 * 256)), CByte(239), CByte(239))
         Next
+        Return colors
     End Function
 
     ' Returns the location of a point in the color region at a given angle
@@ -965,11 +966,12 @@ Partial Public Class ColorWheel
     ' Returns an array of all points in the color region around the full circle
     Private Shared Function GetPoints(ByVal radius As Double, ByVal centerPoint As Point) As Point()
         Dim currentDegree As Integer
-        GetPoints = New Point(ColorCount - 1) {}
+        Dim points = New Point(ColorCount - 1) {}
         For currentDegree = 0 To ColorCount - 1
             ' Each step is 360/1536, about 0.234 degrees.
-            GetPoints(currentDegree) = GetPoint((CDbl(currentDegree * 360) / (6 * 256)), radius, centerPoint)
+            points(currentDegree) = GetPoint((CDbl(currentDegree * 360) / (6 * 256)), radius, centerPoint)
         Next
+        Return points
     End Function
 
     ' returns a value from 0 to 8 depending on the location 

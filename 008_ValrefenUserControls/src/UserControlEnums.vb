@@ -126,4 +126,8 @@ Public Enum ColorChooserMouseState
     ClickOnGrayScale
     DragInGrayScale
     ClickOnReflectanceLockBox
+    MouseDown
+    ReleaseOutsideRegion
+    DoubleClickInColor
+    CalculateTransmittance
 End Enum

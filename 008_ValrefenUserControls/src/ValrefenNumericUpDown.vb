@@ -13,7 +13,7 @@ Partial Public Class ValrefenNumericUpDown : Inherits NumericUpDownCorrectReadOn
         Dim tmpNewIncrement As Double
 
         Select Case Mode
-            Case ValrefenNumericUpDownMode.Cyclic
+            Case ValrefenNumericUpDownMode.Wrap
                 ' Wraps only at exactly Minimum; otherwise the base class steps and clamps.
                 If Me.Value = Me.Minimum Then
                     Me.Value = Me.Maximum
@@ -48,7 +48,7 @@ Partial Public Class ValrefenNumericUpDown : Inherits NumericUpDownCorrectReadOn
         Dim tmpNewIncrement As Double
 
         Select Case Mode
-            Case ValrefenNumericUpDownMode.Cyclic
+            Case ValrefenNumericUpDownMode.Wrap
                 If Value = Maximum Then
                     Value = Minimum
                 Else

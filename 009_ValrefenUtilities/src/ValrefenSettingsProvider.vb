@@ -105,7 +105,7 @@ Public Class ValrefenSettingsProvider(Of T As New)
         Dim valrefenSerializer As New Serialization.ValrefenDataContractSerializer(Of T)()
         Dim newestSettings As T
 
-        Dim path As String = Me._Info.Item(version)
+        Dim path As String = Me._Info.PreviousVersionSettingsPath(version)
         ' Only the given version and the one before it are tried. If neither file exists, Nothing
         ' is returned and nothing is saved.
         If version IsNot Nothing AndAlso IO.File.Exists(path) Then
@@ -114,7 +114,7 @@ Public Class ValrefenSettingsProvider(Of T As New)
         Else
             'Otherwise, load the next older.
             Dim nextVersion As Version = Me._Info.GetPreviousVersion(version)
-            Dim nextPath As String = Me._Info.Item(nextVersion)
+            Dim nextPath As String = Me._Info.PreviousVersionSettingsPath(nextVersion)
             If nextVersion IsNot Nothing AndAlso IO.File.Exists(nextPath) Then
                 newestSettings = valrefenSerializer.LoadFile(nextPath).DataObject
             Else

@@ -247,9 +247,9 @@ Public Class ValrefenSettingsProviderInfo
                 ' for any folder in there with a number in it.
                 ' we also don't care about older versions, so look only
                 ' for newer version numbers.
-                If verDir.ToString.Contains(".") Then
+                If verDir.Name.Contains(".") Then
                     Try
-                        newVer = New Version(verDir.ToString)
+                        newVer = New Version(verDir.Name)
                         ' The match must be strictly below startVersion, so the current version's
                         ' own folder is never chosen. Example: folders 1.0, 1.2 and 2.0 with start
                         ' 1.5 give 1.2. Unset parts compare lowest, so 1.2 sorts below 1.2.0.0.

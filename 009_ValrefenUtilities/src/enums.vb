@@ -1,4 +1,4 @@
-Public Enum UnitsSystem
+﻿Public Enum UnitsSystem
 	None
 	Imperial
 	Metric
@@ -86,6 +86,20 @@ End Enum
 	Irradiance
 	Celsius
 	Fahrenheit
+	' Older names still used by ValrefenUnits, NumericExtensions and the weather forms.
+	Inch = Inches
+	Foot = Feet
+	Mile = Miles
+	Millimiter = Millimeters
+	Centimeter = Centimeters
+	Meter = Meters
+	Kilometer = Kilometers
+	Degree = Degrees
+	Radian = Radians
+	Footcandle = Footcandles
+	CandelaPerSquareMeter = Luminance
+	Terrabytes = Terabytes
+	Distance = Miles
 End Enum
 
 ''' <summary>

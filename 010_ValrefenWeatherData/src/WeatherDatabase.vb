@@ -765,11 +765,11 @@ Partial Public Class WeatherDatabase
                 msg.AddLine("Replace {0}", vbTab & station2.Name)
                 msg.AddLine("With {0}", vbTab & station.Name)
                 overwrite = MessageBox.Show(msg, "Overwrite Weather Station", MessageBoxButtons.YesNo) = DialogResult.Yes
-            Case WeatherStationOverwriteMode.AlwaysOverwrite
+            Case WeatherStationOverwriteMode.Always
                 overwrite = True
-            Case WeatherStationOverwriteMode.NeverOverwrite
+            Case WeatherStationOverwriteMode.Never
                 overwrite = False
-            Case WeatherStationOverwriteMode.SmartOverwrite
+            Case WeatherStationOverwriteMode.OnlyIfNewer
                 'Overwrite station if Weather Station is a newer version of an old one.
                 Dim tmyRegex As New Regex("TMY\d*")
                 ' Takes the first "TMY" plus any digits that follow it, or an empty string when
@@ -1483,11 +1483,11 @@ Partial Public Class WeatherDatabase
                             Return station
                         End If
 
-                        ' These minute counts come from the Hour and Minute of the records, which
-                        ' are read from DateHour and DateMinute, not from SearchIndex.
+                        ' The records' minute counts come from their SearchIndex, the 0 to 23 hour that the
+                        ' searches above compare; DateHour holds the file's 1 to 24 hour.
                         Dim sampleIndex As Integer = sample.Hour * 60 + sample.Minute
-                        Dim prevIndex As Integer = stationBefore.WeatherData(0).Hour * 60 + stationBefore.WeatherData(0).Minute
-                        Dim currentIndex As Integer = stationAfter.WeatherData(0).Hour * 60 + stationAfter.WeatherData(0).Minute
+                        Dim prevIndex As Integer = CInt(stationBefore.WeatherData(0).SearchIndex * 60)
+                        Dim currentIndex As Integer = CInt(stationAfter.WeatherData(0).SearchIndex * 60)
                         ' stationBefore holds the later record and stationAfter the earlier one,
                         ' so the denominator is positive and ipolRatio is zero or negative. With
                         ' sampleIndex 630, prevIndex 660 and currentIndex 600, ipolRatio is (630 −
@@ -1661,6 +1661,23 @@ Partial Public Class WeatherDatabase
 
         Return False
 
+    End Function
+
+    ''' <summary>
+    ''' The stored station nearest to the site (haversine distance), without its weather data, or
+    ''' Nothing when no station can be read.
+    ''' </summary>
+    Public Function GetClosestStation(ByVal site As WeatherSite) As WeatherStation
+        Dim stations As List(Of WeatherStation) = GetStations()
+        If stations Is Nothing OrElse site Is Nothing Then Return Nothing
+        ' DistanceFromSite measures against the shared Site, which is given back afterwards.
+        Dim previousSite As WeatherSite = WeatherStation.Site
+        WeatherStation.Site = site
+        Try
+            Return stations.OrderBy(Function(station) station.DistanceFromSite).FirstOrDefault()
+        Finally
+            WeatherStation.Site = previousSite
+        End Try
     End Function
 
     Public Function GetClosestStation(ByVal latitude As Double, ByVal longitude As Double) As WeatherStation

@@ -137,6 +137,16 @@ Public Class WeatherSite
     ''' <summary>
     ''' List controls show items through ToString, so sites appear by name.
     ''' </summary>
+    Public Sub New(ByVal site As WeatherSite)
+        Me.Index = site.Index
+        Me.Name = site.Name
+        Me.Latitude = site.Latitude
+        Me.Longitude = site.Longitude
+        Me.WeatherStationIndex = site.WeatherStationIndex
+        Me.WeatherStationName = site.WeatherStationName
+        Me.IsValid = site.IsValid
+    End Sub
+
     Public Overrides Function ToString() As String
         Return Name
     End Function

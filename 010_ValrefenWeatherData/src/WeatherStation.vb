@@ -211,9 +211,9 @@ Namespace Valrefen.WeatherData
                 ' mile value, so the two figures agree.
                 Dim d As Double = DistanceFromSite
                 Return String.Format("{0} mi ({1} km)",
-                                     d.ToNumericString(DisplayPrecisionMode.Fixed, 2),
+                                     d.ToNumericString(DisplayPrecisionMode.FixedDecimals, 2),
                                      ValrefenUnitConversion.ToKilometers(d, ValrefenUnitType.Miles).ToNumericString(
-                                         DisplayPrecisionMode.Fixed, 2))
+                                         DisplayPrecisionMode.FixedDecimals, 2))
             End Get
         End Property
 
@@ -221,6 +221,18 @@ Namespace Valrefen.WeatherData
         '''     Gets or sets the weather data associated with this station.
         ''' </summary>
         Public Property WeatherData As New List(Of WeatherData)
+
+        ''' <summary>
+        '''     Gets the records usable for daylighting (ValidData = 1), in the order of the year:
+        '''     month, day, hour and minute.
+        ''' </summary>
+        Public ReadOnly Property ValidOrderedDaylightingWeatherData As List(Of WeatherData)
+            Get
+                Return WeatherData.Where(Function(record) record.ValidData = 1).
+                    OrderBy(Function(record) record.Month).ThenBy(Function(record) record.Day).
+                    ThenBy(Function(record) record.Hour).ThenBy(Function(record) record.Minute).ToList()
+            End Get
+        End Property
 
         ''' <summary>
         '''     Gets or sets the number of records in the <see cref="WeatherData"/> collection.

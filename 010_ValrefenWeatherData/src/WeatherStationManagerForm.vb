@@ -169,9 +169,9 @@ Public Class WeatherStationManagerForm
 
             e.DisplayText = String.Format( _
                 "{0} mi{1}({2} km)", _
-                miles.ToNumericString(DisplayPrecisionMode.Digits, 2), _
+                miles.ToNumericString(DisplayPrecisionMode.SignificantFigures, 2), _
                 vbCrLf, _
-                ValrefenUnitConversion.ToKilometers(miles, ValrefenUnitType.Distance).ToNumericString(DisplayPrecisionMode.Digits, 2))
+                ValrefenUnitConversion.ToKilometers(miles, ValrefenUnitType.Distance).ToNumericString(DisplayPrecisionMode.SignificantFigures, 2))
         End If
     End Sub
 

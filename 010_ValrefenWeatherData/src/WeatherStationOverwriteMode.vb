@@ -7,5 +7,6 @@ Public Enum WeatherStationOverwriteMode
     Always
     Never
     OnlyIfNewer
+    Prompt
 End Enum
 End Namespace

@@ -442,6 +442,12 @@ namespace DevExpress.XtraGrid.Views.Base
             return GridControl.InvalidRowHandle;
         }
 
+        public int LocateByValue(int startRowHandle, GridColumn column, object value)
+        {
+            for (int h = Math.Max(startRowHandle, 0); h < rows.Count; h++) if (Equals(GetRowCellValue(h, column.FieldName), value)) return h;
+            return GridControl.InvalidRowHandle;
+        }
+
         public override void RefreshData()
         {
             if (Grid is null || Updating || layingOut) return;
