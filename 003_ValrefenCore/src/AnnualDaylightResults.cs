@@ -592,7 +592,7 @@ namespace Valrefen.Core
             // A series with no temporal result passes null to the map creator.
             var results = TemporalResults(metric).FindResults(series).SingleOrDefaultIfMultiple();
 
-            return SpatialMapCreator.CreateSpatialMap(definition, series, results, targetPointSeparation: 4);
+            return SpatialMapCreator.CreateSpatialMap(definition, series, results, triangulationFactor: 4);
         }
 
         /// <summary>
@@ -641,7 +641,7 @@ namespace Valrefen.Core
         {
             var result = Data.GetResults(series, metric)[sampleIndex];
 
-            return SpatialMapCreator.CreateSpatialMap(definition, series, result, targetPointSeparation: 4);
+            return SpatialMapCreator.CreateSpatialMap(definition, series, result, triangulationFactor: 4);
         }
 
         #endregion Public Maps

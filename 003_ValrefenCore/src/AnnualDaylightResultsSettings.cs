@@ -54,7 +54,7 @@ public class AnnualDaylightResultsSettings : IEquatable<AnnualDaylightResultsSet
     /// built with WithFactoryDefault(true), so FactoryDefault is part of their equality and hash.
     /// </summary>
     public static AnnualDaylightResultsSettings AlwaysOccupied { get; } =
-        new(
+        new AnnualDaylightResultsSettings(
             "3CE4E55E-F66D-4FE7-8961-A2C22669FC44",
             "<Always Occupied>",
             AnnualDaylightMetricSettings.IES_LM_83_2012,
@@ -62,7 +62,7 @@ public class AnnualDaylightResultsSettings : IEquatable<AnnualDaylightResultsSet
         ).WithFactoryDefault(true);
 
     public static AnnualDaylightResultsSettings CommonOffice { get; } =
-        new(
+        new AnnualDaylightResultsSettings(
             "F83EECE0-0F34-4FA5-94B6-64D442FB36E3",
             "<Common Office>",
             AnnualDaylightMetricSettings.IES_LM_83_2012,
@@ -70,7 +70,7 @@ public class AnnualDaylightResultsSettings : IEquatable<AnnualDaylightResultsSet
         ).WithFactoryDefault(true);
 
     public static AnnualDaylightResultsSettings IES_LM_83_2012 { get; } =
-        new(
+        new AnnualDaylightResultsSettings(
             "B69DEA93-BFA2-415A-93B5-A261B665718A",
             "<IES LM-83-2012>",
             AnnualDaylightMetricSettings.IES_LM_83_2012,
@@ -78,7 +78,7 @@ public class AnnualDaylightResultsSettings : IEquatable<AnnualDaylightResultsSet
         ).WithFactoryDefault(true);
 
     public static AnnualDaylightResultsSettings PSBP_2015 { get; } =
-        new(
+        new AnnualDaylightResultsSettings(
             "4F5AE26B-B145-4BC8-803D-193539F92D52",
             "<PSBP 2015>",
             AnnualDaylightMetricSettings.PSBP_2015,
@@ -90,7 +90,7 @@ public class AnnualDaylightResultsSettings : IEquatable<AnnualDaylightResultsSet
     /// settings.
     /// </summary>
     public static AnnualDaylightResultsSettings LEED_V4_EQC7_OPTION1_55 { get; } =
-        new(
+        new AnnualDaylightResultsSettings(
             "1C415842-860E-44D4-80D6-DE74EADAB67B",
             "<LEED v4 EQc7 Option 1 (55%, 10%)>",
             AnnualDaylightMetricSettings.LEED_V4_EQC7_OPTION1_55,
@@ -98,7 +98,7 @@ public class AnnualDaylightResultsSettings : IEquatable<AnnualDaylightResultsSet
         ).WithFactoryDefault(true);
 
     public static AnnualDaylightResultsSettings LEED_V4_EQC7_OPTION1_75 { get; } =
-        new(
+        new AnnualDaylightResultsSettings(
             "A85AE845-CAEE-4890-A646-FFEA7191CE8A",
             "<LEED v4 EQc7 Option 1 (75%, 10%)>",
             AnnualDaylightMetricSettings.LEED_V4_EQC7_OPTION1_75,
@@ -106,7 +106,7 @@ public class AnnualDaylightResultsSettings : IEquatable<AnnualDaylightResultsSet
         ).WithFactoryDefault(true);
 
     public static AnnualDaylightResultsSettings LEED_V4_EQC7_OPTION1_90 { get; } =
-        new(
+        new AnnualDaylightResultsSettings(
             "980E6F00-8223-4B40-B105-E596ABB8354D",
             "<LEED v4 EQc7 Option 1 (90%, 10%)>",
             AnnualDaylightMetricSettings.LEED_V4_EQC7_OPTION1_90,

@@ -2,7 +2,7 @@ using System;
 using System.IO;
 using System.Reflection;
 
-public static class AssemblyData
+internal static class AssemblyData
 {
 		private static Assembly _Assembly;
 		public static Assembly Assembly {

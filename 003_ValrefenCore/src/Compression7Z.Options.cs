@@ -17,6 +17,7 @@ public static partial class Compression7Z
 		Ultra,
 		FastNonSolid,
 		NormalNonSolid,
-		UltraNonSolid
+		UltraNonSolid,
+		ArithmeticCoder
 	}
 }

@@ -38,7 +38,7 @@ public static partial class Compression7Z
 		}
 	}
 
-	public static byte[] Compress(FileInfo file, Options options)
+	public static byte[] Compress(FileInfo file, Options options = Options.Default)
 	{
 		using (var input = file.OpenRead())
 		{

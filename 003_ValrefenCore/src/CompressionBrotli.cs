@@ -4,6 +4,7 @@ using System;
 using System.Diagnostics.CodeAnalysis;
 using System.IO;
 using System.IO.Compression;
+using BrotliStream = BrotliSharpLib.BrotliStream;
 using System.Text;
 
 [ExcludeFromCodeCoverage]

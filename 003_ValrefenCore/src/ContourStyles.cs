@@ -113,7 +113,7 @@ public class ContourStyles : IEquatable<ContourStyles>
         {
             return null;
         }
-        var contourSettings = fixedColorScheme ? ValueColorMap.ContoursFixedColorScheme(values, opacity: 0d) : ValueColorMap.ContoursInterpolatedColorScheme(values, Color4.InterpolationMode.HslLong, opacity: 0d);
+        var contourSettings = fixedColorScheme ? ValueColorMap.ContoursFixedColorScheme(values, transparency: 0d) : ValueColorMap.ContoursInterpolatedColorScheme(values, Color4.InterpolationMode.HslLong, transparency: 0d);
         return new(ContourSettings.CreateContourSettings(contourSettings), smartColorScheme: 1, isolineVisible: true, spatialMapVisible: false);
     }
 

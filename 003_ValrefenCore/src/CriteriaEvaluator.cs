@@ -1,5 +1,5 @@
 using System.Linq;
-using static Valrefen.Core.CalcPoints;
+using Valrefen.Core.CalcPoints;
 
 namespace Valrefen.Core
 {

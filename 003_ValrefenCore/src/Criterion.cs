@@ -44,6 +44,8 @@ namespace Valrefen.Core
       /// </summary>
       public Criterion()
          : this(0, CriterionMode.Target, StatisticType.None, Metric.None, Units.None, 0, VarianceMode.None) { }
+      public Criterion(double targetValue, CriterionMode mode, StatisticType statistic, Metric metric, Units targetValueUnits)
+         : this(targetValue, mode, statistic, metric, targetValueUnits, 0, VarianceMode.None) { }
       public Criterion(double targetValue, CriterionMode mode, StatisticType statistic, Metric metric, Units targetValueUnits, double allowedVariance, VarianceMode varianceMode)
          : this(targetValue, mode, statistic, metric, targetValueUnits, DisplayPrecisionMode.None, 0, allowedVariance, varianceMode, CriterionOperator.None) { }
       public Criterion(double targetValue, CriterionMode mode, StatisticType statistic, Metric metric, Units targetValueUnits, DisplayPrecisionMode precisionMode, int precision, double allowedVariance, VarianceMode varianceMode, CriterionOperator Operator, IEnumerable<Criterion>? children = null)

@@ -7,8 +7,9 @@ using System.Runtime.Serialization;
 using System.Threading;
 using System.Threading.Tasks;
 using Valrefen.Core.CalcPoints;
+using Valrefen.Core.Extensions;
 using Valrefen.Core.Photometry;
-using ValrefenProfiler;
+using static Valrefen.Core.ValrefenProfiler;
 
 namespace Valrefen.Core
 {

@@ -327,7 +327,10 @@ namespace Valrefen.Core.CalcPoints
 
         // CCT
         CylindricalIlluminance = InterreflectedPhotosyntheticPhotonFluxDensity << 1,
-        CylindricalIlluminanceToIlluminance = CylindricalIlluminance << 1
+        CylindricalIlluminanceToIlluminance = CylindricalIlluminance << 1,
+
+        // User-defined values
+        Custom = CylindricalIlluminanceToIlluminance << 1
     }
 
     public enum ObserverMode
@@ -382,7 +385,8 @@ namespace Valrefen.Core.CalcPoints
     {
         PerLane,
         PerRoadway,
-        Specified
+        Specified,
+        PerLaneCenter
     }
 
     public enum AcrossRoadwayPointsSpacingPerLaneMode
@@ -424,7 +428,10 @@ namespace Valrefen.Core.CalcPoints
 
 namespace Valrefen.Core.NetTopologySuiteUtilities
 {
-    using GeoAPI.Geometries;
+    using IPolygon = global::NetTopologySuite.Geometries.Polygon;
+    using ILineString = global::NetTopologySuite.Geometries.LineString;
+    using IMultiPolygon = global::NetTopologySuite.Geometries.MultiPolygon;
+    using IMultiLineString = global::NetTopologySuite.Geometries.MultiLineString;
 
     /// <summary>
     /// These internal interfaces expose the NetTopologySuite geometry behind an object, in the
@@ -1300,7 +1307,17 @@ namespace Valrefen.Core.Photometry
         Type3           = 3,
         Type4           = 4,
         Type5           = 5,
-        Type5Square     = 6
+        Type5Square     = 6,
+
+        /// <summary>
+        /// Throw that is the same to the front and back, as from a Bilateral file.
+        /// </summary>
+        SymmetricalType4 = 7,
+
+        /// <summary>
+        /// Round or square distribution, as from an Axial or Quadrilateral file.
+        /// </summary>
+        SymmetricalType5 = 8
     }
 
     /// <summary>
@@ -1467,7 +1484,8 @@ namespace Valrefen.Core
         /// Imperial (1) and Metric (2) use the same numbers as UnitsType.Feet and UnitsType.Meters.
         /// </summary>
         Imperial = 1,
-        Metric = 2
+        Metric = 2,
+        Noncustomary = 3
     }
 
 }

@@ -1,7 +1,4 @@
-using QuavoTia5.Geometry;
-using QuavoTia5.Core;
 using System.Linq;
-using STPCheckClient.Core;
 using System.ComponentModel;
 
 namespace Valrefen.Core

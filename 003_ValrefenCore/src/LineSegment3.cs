@@ -2,16 +2,6 @@ using CommunityToolkit.Mvvm.DependencyInjection;
 using Valrefen.Core.Extensions;
 using Valrefen.Core.DataContractCaching;
 using Valrefen.Core.OsgbExtensions;
-using QuavoTia5.Core;
-using QuavoTia5.Core.CalcPoints;
-using QuavoTia5.Geometry;
-using QuavoTia5.Geometry.DataContractCaching;
-using QuavoTia5.Geometry.Extensions;
-using QuavoTia5.Geometry.Base.GeneralExtensions;
-using QuavoTia5.Geometry.Regions;
-using STPCheckClient.CheckSharedDataStructures.Geometry;
-using STPCheckClient.Core;
-using STPCheckClient.Core.Miscellaneous;
 using System;
 using System.ComponentModel;
 using System.Linq;
@@ -209,6 +199,8 @@ namespace Valrefen.Core
                     }
             }
         }
+
+        public LineSegment3 PointLineDistanceSegment(Vector3 point) => PointLineDistanceSegment(point, LineSegment3.LineMode.Segment);
 
         public LineSegment3 PointLineDistanceSegment(Vector3 point, LineSegment3.LineMode mode)
         {

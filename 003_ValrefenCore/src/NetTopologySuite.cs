@@ -1,8 +1,15 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using GeoAPI.Geometries;
-using GeoAPI.Operation.Buffer;
+using IGeometryCollection = NetTopologySuite.Geometries.GeometryCollection;
+using IGeometry = NetTopologySuite.Geometries.Geometry;
+using IPolygon = NetTopologySuite.Geometries.Polygon;
+using ILineString = NetTopologySuite.Geometries.LineString;
+using ILinearRing = NetTopologySuite.Geometries.LinearRing;
+using IMultiPolygon = NetTopologySuite.Geometries.MultiPolygon;
+using IMultiLineString = NetTopologySuite.Geometries.MultiLineString;
+using IPoint = NetTopologySuite.Geometries.Point;
+using IBufferParameters = NetTopologySuite.Operation.Buffer.BufferParameters;
 using Valrefen.Core.NetTopologySuiteUtilities;
 using NetTopologySuite.Algorithm;
 using NetTopologySuite.Densify;
@@ -395,7 +402,7 @@ internal static class NetTopologySuite
         for (int i = 0; i <= nodeCount; i++)
         {
             var node = lineString.Nodes.CircularItem(i);
-            c[i] = new Coordinate(node.X, node.Y, node.Z);
+            c[i] = new CoordinateZ(node.X, node.Y, node.Z);
         }
 
         return c;

@@ -964,7 +964,7 @@ namespace Valrefen.Core
         #region Culture invariant conversion
 
         /// <summary> Converts the double value to a culture invariant string. </summary>
-        public static string ToInvariantString(this double value, string format)
+        public static string ToInvariantString(this double value, string format = null)
         {
             // The invariant culture keeps "." as the decimal separator whatever the machine
             // settings, so the text reads back the same anywhere.
@@ -972,7 +972,7 @@ namespace Valrefen.Core
         }
 
         /// <summary> Converts the integer value to a culture invariant string. </summary>
-        public static string ToInvariantString(this int value, string format)
+        public static string ToInvariantString(this int value, string format = null)
         {
             return value.ToString(format, CultureInfo.InvariantCulture);
         }

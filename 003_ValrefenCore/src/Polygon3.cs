@@ -4,7 +4,8 @@ using System.Collections.Immutable;
 using System.ComponentModel;
 using System.Linq;
 using System.Runtime.Serialization;
-using GeoAPI.Geometries;
+using IPolygon = NetTopologySuite.Geometries.Polygon;
+using ILineString = NetTopologySuite.Geometries.LineString;
 using JetBrains.Annotations;
 using Valrefen.Core.NetTopologySuiteUtilities;
 using Math = System.Math;
@@ -51,7 +52,7 @@ namespace Valrefen.Core
         {
         }
 
-        public Polygon3(IEnumerable<Vector3> nodes, IEnumerable<double> values, IEnumerable<Vector2> textureCoordinates, IEnumerable<Color4> colors, bool validateNodes)
+        public Polygon3(IEnumerable<Vector3> nodes, IEnumerable<double> values = null, IEnumerable<Vector2> textureCoordinates = null, IEnumerable<Color4> colors = null, bool validateNodes = true)
         {
             // With validation, repeated nodes are dropped, along with their values, texture
             // coordinates and colours. Without it, the inputs are kept as given.

@@ -65,8 +65,8 @@ namespace Valrefen.Core
         private Region3 _Boundaries = null;
         private Region3 _Openings = null;
         private Region3 _Region2D = null;
-        private GeoAPI.Geometries.IMultiPolygon _MultiPolygon = null;
-        private GeoAPI.Geometries.IMultiLineString _MultiLineString = null;
+        private global::NetTopologySuite.Geometries.MultiPolygon _MultiPolygon = null;
+        private global::NetTopologySuite.Geometries.MultiLineString _MultiLineString = null;
         private bool? _IsAxisAlignedBox2 = null;
         private int? _hashCodeCache = null;
 
@@ -467,11 +467,11 @@ namespace Valrefen.Core
 
 		#region INtsMultiPolygon and INtsMultiLineString
 
-		GeoAPI.Geometries.IMultiPolygon NetTopologySuiteUtilities.INtsMultiPolygon.MultiPolygon
+		global::NetTopologySuite.Geometries.MultiPolygon NetTopologySuiteUtilities.INtsMultiPolygon.MultiPolygon
         {
             get { return MultiPolygon; }
         }
-        private GeoAPI.Geometries.IMultiPolygon MultiPolygon
+        private global::NetTopologySuite.Geometries.MultiPolygon MultiPolygon
         {
             get
             {
@@ -481,12 +481,12 @@ namespace Valrefen.Core
             }
         }
 
-        GeoAPI.Geometries.IMultiLineString NetTopologySuiteUtilities.INtsMultiLineString.MultiLineString
+        global::NetTopologySuite.Geometries.MultiLineString NetTopologySuiteUtilities.INtsMultiLineString.MultiLineString
         {
             get { return MultiLineString; }
         }
 
-        private GeoAPI.Geometries.IMultiLineString MultiLineString
+        private global::NetTopologySuite.Geometries.MultiLineString MultiLineString
         {
             get
             {
@@ -1323,10 +1323,10 @@ namespace Valrefen.Core
 
         public static Region3 TestSquareWithSquareHole()
         {
-            var outer = Polygon3.CreateRectangle(width: 4.0, height: 4.0);
+            var outer = Polygon3.CreateRectangle(length: 4.0, width: 4.0);
             // The inner rectangle is reversed so it winds opposite to the outer one, as an
             // opening.
-            var inner = Polygon3.CreateRectangle(width: 2.0, height: 2.0).Reverse();
+            var inner = Polygon3.CreateRectangle(length: 2.0, width: 2.0).Reverse();
 
             return new Region3(new Surface3(new[] { outer, inner }));
         }

@@ -1,17 +1,6 @@
 using Valrefen.Core.Extensions;
 using Valrefen.Core.DataContractCaching;
 using Valrefen.Core.OsgbExtensions;
-using QuavoTia5.Core;
-using QuavoTia5.Geometry;
-using QuavoTia5.Geometry.DataContractCaching;
-using QuavoTia5.Geometry.Extensions;
-using QuavoTia5.Geometry.Base.GeneralExtensions;
-using QuavoTia5.Geometry.Regions;
-using STPCheckClient.CheckSharedDataStructures.Geometry;
-using STPCheckClient.CheckSharedDataStructures.RegionLayouts.GeometricAccessRegions;
-using STPCheckClient.CheckSharedDataStructures.RegionLayouts.RectangularLayouts;
-using STPCheckClient.Core;
-using STPCheckClient.Core.Miscellaneous;
 using System;
 using System.Collections.Generic;
 using System.Collections.Immutable;

@@ -59,8 +59,14 @@ namespace Valrefen.Core
                 Indices = new List<int>();
             }
 
+            public Builder(bool optimizeNodes, bool valuesEnabled)
+            { Initialize(optimizeNodes, valuesEnabled, false, false); }
+
             public void AddTriangleNode(Vector3 node)
             { AddTriangleNode(node, 0.0, null, null); }
+
+            public void AddTriangleNode(Vector3 node, double value)
+            { AddTriangleNode(node, value, null, null); }
 
             /// <summary>
             /// The value, texture coordinate and colour are stored only when their list was enabled

@@ -6,7 +6,6 @@ using Valrefen.Core;
 using MoreLinq;
 using System;
 using TriangleNet.Meshing;
-using TriangleNet.Topology;
 using TriangleNet.Geometry;
 using System.ComponentModel;
 using TriangleNet.Smoothing;

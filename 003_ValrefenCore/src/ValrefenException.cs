@@ -2,8 +2,6 @@ using System;
 using System.IO;
 using System.Reflection;
 using System.Runtime.Serialization;
-using QuavoTia5;
-using L5Sys;
 using Valrefen.Core.Serialization;
 
 namespace Valrefen.Core

@@ -198,7 +198,7 @@ namespace Valrefen.Core
         /// <summary>
         /// Returns the next lowest multiple 10 of the magnitude of the passed value.
         /// </summary>
-        public static double FloorMagnitude(double x)
+        public static double FloorMagnitude(this double x)
         {
             return (x != 0.0d ? Math.Pow(10, Math.Floor(Math.Log10(x))) : 0.0d);
         }
@@ -206,7 +206,7 @@ namespace Valrefen.Core
         /// <summary>
         /// Returns the smallest multiple that is not less than the passed value.
         /// </summary>
-        public static double CeilingNearest(double value, double multiple)
+        public static double CeilingNearest(this double value, double multiple)
         {
             return multiple != 0.0d ? Math.Ceiling(value / multiple) * multiple : 0.0d;
         }
@@ -307,7 +307,7 @@ namespace Valrefen.Core
         /// <summary>
         /// Returns a euro-type multiple ceiling of the value.
         /// </summary>
-        public static double CeilingNearestEuro(double value)
+        public static double CeilingNearestEuro(this double value)
         {
             // Steps 1, 2, 5, 10 of the decade, strictly above value. For example, 200 gives 500,
             // not 200.
@@ -435,8 +435,8 @@ namespace Valrefen.Core
                 return false;
             }
 
-            // IgnoreCase makes parameter names match regardless of case.
-            Expression e = new Expression(expression, EvaluateOptions.IgnoreCase | EvaluateOptions.RoundAwayFromZero);
+            // IgnoreCaseAtBuiltInFunctions makes function names match regardless of case.
+            Expression e = new Expression(expression, ExpressionOptions.IgnoreCaseAtBuiltInFunctions | ExpressionOptions.RoundAwayFromZero);
 
             if (parameters != null)
             {

@@ -193,8 +193,8 @@ namespace Valrefen.Core.AreaEstimator {
             Vector2 spacing = ValidatedPointSpacing / 2;
             var luminaireSymmetries = PoleArrangementSymmetry(Source, Layout.PoleArrangement, Layout.LuminaireRotation, Layout.LuminaireTilt);
             return new LuminaireTemplate(
-                luminaire: Luminaire, symmetry: luminaireSymmetries, luminaireHeight: height,
-                resolution: Layout.MinimumIlluminance / 100, pointSpacing: spacing, pointOrigin: Vector2.Origin);
+                luminaire: Luminaire, symmetry: luminaireSymmetries, height: height,
+                minimumIlluminance: Layout.MinimumIlluminance / 100, pointSpacing: spacing, pointOrigin: Vector2.Origin);
         }
 
         public AxisAlignedBoundingBox3 SolutionSpaceBox {
@@ -346,7 +346,7 @@ namespace Valrefen.Core.AreaEstimator {
 
             // Calculation
             return new DirectLightingCalculation(calculationKey, luminaires, calcPointsDefinition, calcPointsSeries, null,
-                null, calculationOptions: Options.CalculationOptions, tracingOptions: Options.IntersectorOptions);
+                null, options: Options.CalculationOptions, intersectorOptions: Options.IntersectorOptions);
         }
 
         private ImmutableArray<LuminaireInstance> CreateLuminaires(PoleLayout layout, Vector2 spacing, double height, double rotation) {
@@ -893,7 +893,7 @@ namespace Valrefen.Core.AreaEstimator {
             }
             // DistinctBy keeps the first node for each key, so the ranking order above decides
             // which one remains.
-            return results.DistinctBy(r => r.Key).ToImmutableArray();
+            return MoreEnumerable.DistinctBy(results, r => r.Key).ToImmutableArray();
         }
 
         private bool IsLocalMaximum(ContourFinder<Result> node, IReadOnlyList<ContourFinder<Result>> validNodes) {
@@ -1223,18 +1223,18 @@ namespace Valrefen.Core.AreaEstimator {
 
             // The template covers the full rectangle, so no symmetry reduction or propagation is
             // applied here.
-            var series = new SeriesGroup(new Series("Region_0", calculationKey, Metric.DirectIlluminance, positions, MeterAiming.Uniform, Vector3.UnitZ));
-            var results = new ResultGroup(new SeriesResult(values, calculationKey, "Region_0", calculationKey, Metric.DirectIlluminance));
+            var series = new SeriesGroup(new[] { new Series("Region_0", calculationKey, Metric.DirectIlluminance, positions, MeterAiming.Uniform, Vector3.UnitZ) });
+            var results = new ResultGroup(new[] { new SeriesResult(values, calculationKey, "Region_0", calculationKey, Metric.DirectIlluminance) });
 
             var geometry = new SimpleGeometry(new Region3(new Surface3(Polygon3.CreateRectangle(size.X, size.Y, Vector3.Origin))));
             var options = new RegionOptions(definitionSpacing, new MeterAimingOptions(MeterAimingMode.HorizontalUp));
             var regionOptions = new SimpleOptions(options.WithOrigin(template.PointOrigin.ToVector3(0)).WithCenterPoints(false).WithIncludePointsOnBoundaries(true));
             var definition = new SimpleDefinition(calculationKey, calculationKey, null, Metric.DirectIlluminance, geometry, regionOptions);
 
-            var definitions = new DefinitionGroup(definition);
+            var definitions = new DefinitionGroup(new[] { definition });
 
             var calculation = new DirectLightingCalculation(calculationKey, luminaires, definitions, series, null,
-                null, calculationOptions: Options.CalculationOptions, tracingOptions: Options.IntersectorOptions);
+                null, options: Options.CalculationOptions, intersectorOptions: Options.IntersectorOptions);
             calculation = calculation.WithCalcPointsResults(results);
             return new Result(key, CalculationType.Full, calculation, this);
         }

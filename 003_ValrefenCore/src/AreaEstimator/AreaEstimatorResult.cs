@@ -94,7 +94,7 @@ public class AreaEstimatorResult
         get
         {
             var transforms = from ls in AreaEstimator
-                    .CreatePoleArrangement(Result.Estimator.Source, Result.Estimator.Layout.PoleArrangement, Result.Estimator.Layout.LuminaireOffset)
+                    .CreatePoleArrangement(Result.Estimator.Source, Result.Estimator.Layout.PoleArrangement, Result.Estimator.Layout.LuminaireOffset, Result.Estimator.Source.LuminousShapeSize, Result.Estimator.Layout.LuminaireRotation, Result.Estimator.Layout.LuminaireTilt)
                     .Sources
                 select ls.Transform;
 
@@ -249,7 +249,7 @@ public class AreaEstimatorResult
                             .Where(v => v > minimum)
                             .Append(minimum)
                             .Select(v => ValrefenUnitConversion.ConvertUnits(v, Result.Estimator.Layout.IlluminanceDisplayUnits, Units.Footcandles))
-                            .OrderBy(v => v)));
+                            .OrderBy(v => v), 0d));
 
             return defaultCs.WithContourSettings(newContourSettings.ToImmutableArray());
         }

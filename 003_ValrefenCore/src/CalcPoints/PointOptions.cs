@@ -3,7 +3,6 @@ using System.ComponentModel;
 using System.Runtime.Serialization;
 using System.Collections.Immutable;
 using MoreLinq;
-using VALREFEN.Tools;
 
 namespace Valrefen.Core.CalcPoints
 {

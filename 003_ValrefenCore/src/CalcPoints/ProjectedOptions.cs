@@ -5,7 +5,6 @@ using System.Linq;
 using System.Runtime.Serialization;
 using System.Collections.Immutable;
 using MoreLinq;
-using VALREFEN.Tools;
 
 namespace Valrefen.Core.CalcPoints
 {

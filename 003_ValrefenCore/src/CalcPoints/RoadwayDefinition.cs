@@ -138,7 +138,7 @@ namespace Valrefen.Core.CalcPoints
                 case AcrossRoadwayPointsSpacingMode.PerLaneCenter:
                     switch (options.PerLaneMode)
                     {
-                        case AcrossRoadwayPointsSpacingPerLaneMode.PerLuminaireCycle: return CalculateSpacingDistances(distance, options.PerLaneDynamicSpacingOptions);
+                        case AcrossRoadwayPointsSpacingPerLaneMode.Dynamic: return CalculateSpacingDistances(distance, options.PerLaneDynamicSpacingOptions);
                         case AcrossRoadwayPointsSpacingPerLaneMode.Specified: return CalculateSpacingDistances(distance, options.PerLaneStaticSpacingOptions);
                         default: return new List<double>();
                     }

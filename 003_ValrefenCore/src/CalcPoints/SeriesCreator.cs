@@ -167,7 +167,7 @@ namespace Valrefen.Core.CalcPoints
         }
         private static void CreateLinePositionsAndDirections(IEnumerable<LineString3> lines, LineOptions options, ref List<Vector3> positions, ref List<Vector3> directions, ref List<Vector3> orientations)
         {
-            if (options.SpecifiedValuesMode == LineEvaluationMode.EqualSpacing)
+            if (options.SpecifiedValuesMode == LineEvaluationMode.None)
             {
                 CreateLinePositionsAndDirections(lines, options.CenterPointsWithinSegments, options.PointSpacing, options.MeterAiming.Mode, ref positions, ref directions, ref orientations);
             }

@@ -1,4 +1,7 @@
-using GeoAPI.Geometries;
+using IPolygon = NetTopologySuite.Geometries.Polygon;
+using ILineString = NetTopologySuite.Geometries.LineString;
+using IMultiPolygon = NetTopologySuite.Geometries.MultiPolygon;
+using IMultiLineString = NetTopologySuite.Geometries.MultiLineString;
 using NetTopologySuite.Geometries;
 
 namespace Valrefen.Core.NetTopologySuiteUtilities
@@ -9,7 +12,7 @@ namespace Valrefen.Core.NetTopologySuiteUtilities
         /// Turns an intersection matrix into a flat set of relationship flags; the predicates that
         /// depend on dimension are given the dimensions inferred from each geometry's type.
         /// </summary>
-        internal static GeometrySpatialRelationship<TypeA, TypeB> ToGeometrySpatialRelationship<TypeA, TypeB>(this GeoAPI.Geometries.IntersectionMatrix relationship, TypeA geometryA, TypeB geometryB)
+        internal static GeometrySpatialRelationship<TypeA, TypeB> ToGeometrySpatialRelationship<TypeA, TypeB>(this IntersectionMatrix relationship, TypeA geometryA, TypeB geometryB)
         {
             var dimensionA = GetDimensionFromGeometry(geometryA);
             var dimensionB = GetDimensionFromGeometry(geometryB);
@@ -17,16 +20,16 @@ namespace Valrefen.Core.NetTopologySuiteUtilities
             return new GeometrySpatialRelationship<TypeA, TypeB>(
                 geometryA,
                 geometryB,
-                isEqualTopologically: relationship.IsEquals(dimensionA, dimensionB),
-                isDisjoint: relationship.IsDisjoint(),
-                isIntersecting: relationship.IsIntersects(),
-                isTouching: relationship.IsTouches(dimensionA, dimensionB),
-                isCrossing: relationship.IsCrosses(dimensionA, dimensionB),
-                isWithin: relationship.IsWithin(),
-                contains: relationship.IsContains(),
-                isOverlapping: relationship.IsOverlaps(dimensionA, dimensionB),
-                covers: relationship.IsCovers(),
-                isCoveredBy: relationship.IsCoveredBy());
+                relationship.IsEquals(dimensionA, dimensionB),
+                relationship.IsDisjoint(),
+                relationship.IsIntersects(),
+                relationship.IsTouches(dimensionA, dimensionB),
+                relationship.IsCrosses(dimensionA, dimensionB),
+                relationship.IsWithin(),
+                relationship.IsContains(),
+                relationship.IsOverlaps(dimensionA, dimensionB),
+                relationship.IsCovers(),
+                relationship.IsCoveredBy());
         }
 
         /// <summary>

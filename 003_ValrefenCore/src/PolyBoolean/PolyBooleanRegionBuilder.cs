@@ -14,6 +14,10 @@ namespace Valrefen.Core.PolyBoolean
         private PolyBooleanPolygon Polygon;
         private PolyBooleanContour Contour;
 
+        public PolyBooleanRegionBuilder()
+        {
+        }
+
         public PolyBooleanRegionBuilder(PolyBooleanFactory factory1)
         {
             Factory = factory1;

@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using IGeometryCollection = NetTopologySuite.Geometries.GeometryCollection;
 
 namespace Valrefen.Core.TestCore
 {

@@ -11,7 +11,7 @@ namespace Valrefen.Core.ValrefenDex {
         public Surface3 ToSurface3() {
             List<Polygon3> surfaces = new List<Polygon3>();
             // The outer boundary always goes first, then any holes; Vertices must not be null.
-            surfaces.Add(new Polygon3(Vertices.Select(x => x.Position()), TextureCoordinates:Vertices.Select(x => x.TextureCoordinate()), AutoComplete:true));
+            surfaces.Add(new Polygon3(Vertices.Select(x => x.Position()), values: null, textureCoordinates: Vertices.Select(x => x.TextureCoordinate()), colors: null, validateNodes: true));
             if (Holes is not null) {
                 surfaces.AddRange(Holes.Select(x => x.ToPolygon3()));
             }

@@ -7,7 +7,7 @@ namespace Valrefen.Core.ValrefenDex {
         public List<Vertex> Vertices { get; set; }
 
         public Polygon3 ToPolygon3() {
-            return new Polygon3(Vertices.Select(x => x.Position()), TextureCoordinates: Vertices.Select(x => x.TextureCoordinate()), AutoComplete: true);
+            return new Polygon3(Vertices.Select(x => x.Position()), values: null, textureCoordinates: Vertices.Select(x => x.TextureCoordinate()), colors: null, validateNodes: true);
         }
     }
 }

@@ -227,7 +227,7 @@ public class ZonalCavityMethod : IEquatable<ZonalCavityMethod>
         switch (Criterion.Metric)
         {
             //-- Simple --//
-            case Metric.LuminousFlux:
+            case Metric.Illuminance:
             {
                 // This is the lumen method: N = target * area / (lumens per luminaire * proration
                 // * light loss factor * CU). A CU of 0 makes the result infinite.
@@ -240,10 +240,10 @@ public class ZonalCavityMethod : IEquatable<ZonalCavityMethod>
                 return Photometry is null ? 0 : targetValueConverted * Area / Source.InputWatts;
             }
 
-            case Metric.AverageWorkplaneIlluminance:
+            case Metric.Quantity:
             {
-                // For illuminance the target itself is passed on. It is not a luminaire count, so
-                // RectangularLayout reads it together with Criterion.Mode.
+                // A luminaire count target is passed on as it is; RectangularLayout reads it
+                // together with Criterion.Mode.
                 return targetValueConverted;
             }
             //-- Unsupported --//

@@ -19,9 +19,9 @@ using Valrefen.Core.Mathematics;
 using Valrefen.Core.Utilities;
 using Newtonsoft.Json;
 using Newtonsoft.Json.Bson;
-using Region3 = Valrefen.Core.Geometry.Mesh.Region3;
-using Surface3 = Valrefen.Core.Geometry.Mesh.Surface3;
-using Vector3 = Valrefen.Core.Geometry.Mesh.Vector3;
+using Region3 = Valrefen.Core.Region3;
+using Surface3 = Valrefen.Core.Surface3;
+using Vector3 = Valrefen.Core.Vector3;
 using Valrefen.Core.CalcPoints;
 
 namespace Valrefen.Core.Obsolete.CalcPoints;
@@ -865,15 +865,13 @@ public class PlanarCalcPointGrid : ICalcPointsEntity, ICalcPointsUV
     {
         return Metric switch
         {
-            Metric.HorizontalIlluminance => CreateCalcPoints<IlluminanceCalcPoint>(),
+            Metric.Illuminance => CreateCalcPoints<IlluminanceCalcPoint>(),
             Metric.VerticalIlluminance or
             Metric.SemicylindricalIlluminance or
             Metric.HemisphericalIlluminance or
             Metric.SurroundIlluminance or
-            Metric.ScalarIlluminance or
             Metric.InterreflectedIlluminance or
             Metric.Exitance or
-            Metric.Luminance or
             Metric.LuminanceDiffuse or
             Metric.UnifiedGlareRating or
             Metric.DaylightFactor or

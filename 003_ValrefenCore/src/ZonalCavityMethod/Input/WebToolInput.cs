@@ -12,6 +12,7 @@ using System.Xml;
 
 namespace Valrefen.Core.ZonalCavityMethod.Input {
     using Legacy;
+    using Units = Valrefen.Core.Units;
     [ImmutableObject(true)]
     [DataContract(Namespace = "")]
     public class WebToolInput : IEquatable<WebToolInput> {
@@ -55,18 +56,18 @@ namespace Valrefen.Core.ZonalCavityMethod.Input {
             const Units displayUnitsPowerDensity = Units.WattsPerSquareFoot;
             Units displayUnitsDistance = z.Units_Dimensions.ParseEnumOrDefault(displayUnitsDefaultDistance);
             Units displayUnitsIlluminance = z.Units_Illuminance.ParseEnumOrDefault(displayUnitsDefaultIlluminance);
-            Units displayUnitsPowerDensityDistance = displayUnitsDistance == Units.Feet ? Units.WattsPerSquareFootFoot : Units.WattsPerSquareMeterMeter;
+            Units displayUnitsPowerDensityDistance = displayUnitsDistance == Units.Feet ? Units.WattsPerSquareFoot : Units.WattsPerSquareMeter;
             _CalculateFileName = input.IES_Files.CalculateFileName;
             _Photometry = input.IES_Files.IES_File.Select(x => CreatePhotometricFile(x, baseUrl)).ToImmutableArray();
             _LightLossFactor = input.FlashIndoor.Zone.LightLossFactor.ToDouble();
             RectangularLayoutInfo numberOfLuminaires = new RectangularLayoutInfo(
-                numberOfLuminaires: new Vector2(
+                new Vector2(
                     z.Layout_R.Constrained.ToBoolean() ? z.Layout_R.Text.ToDouble() : 0.0,
                     z.Layout_C.Constrained.ToBoolean() ? z.Layout_C.Text.ToDouble() : 0.0),
-                spacingBetweenLuminaires: new Vector2(
+                new Vector2(
                     (z.Spacing_R.Constrained.ToBoolean() ? ValrefenUnitConversion.ConvertUnits(z.Spacing_R.Text.ToDouble(), displayUnitsDistance, displayUnitsDefaultDistance) : 0.0),
                     (z.Spacing_C.Constrained.ToBoolean() ? ValrefenUnitConversion.ConvertUnits(z.Spacing_C.Text.ToDouble(), displayUnitsDistance, displayUnitsDefaultDistance) : 0.0)),
-                spacingFromWallToFirstLuminaire: new Vector2(
+                new Vector2(
                     (z.WallSpacing_R.Constrained.ToBoolean() ? ValrefenUnitConversion.ConvertUnits(z.WallSpacing_R.Text.ToDouble(), displayUnitsDistance, displayUnitsDefaultDistance) : 0.0),
                     (z.WallSpacing_C.Constrained.ToBoolean() ? ValrefenUnitConversion.ConvertUnits(z.WallSpacing_C.Text.ToDouble(), displayUnitsDistance, displayUnitsDefaultDistance) : 0.0)));
             Criterion criterion = InitializeCriterion(
@@ -76,27 +77,27 @@ namespace Valrefen.Core.ZonalCavityMethod.Input {
                 displayUnitsPowerDensity,
                 displayUnitsPowerDensityDistance);
             _Zone = new ZonalCavityMethod(
-                source: null,
-                photometry: null,
-                roomDimensions: new Vector3(
+                null,
+                null,
+                new Vector3(
                     z.RoomLength.ToDouble().ConvertUnits(displayUnitsDistance, displayUnitsDefaultDistance),
                     z.RoomWidth.ToDouble().ConvertUnits(displayUnitsDistance, displayUnitsDefaultDistance),
                     z.RoomHeight.ToDouble().ConvertUnits(displayUnitsDistance, displayUnitsDefaultDistance)),
-                workPlaneHeight: z.WorkplaneHeight.ToDouble().ConvertUnits(displayUnitsDistance, displayUnitsDefaultDistance),
-                suspensionLength: z.SuspensionLength.ToDouble().ConvertUnits(displayUnitsDistance, displayUnitsDefaultDistance),
-                reflectanceCeiling: z.Reflectance_Ceiling.ToDouble(),
-                reflectanceWalls: z.Reflectance_Walls.ToDouble(),
-                reflectanceFloor: z.Reflectance_Floor.ToDouble(),
-                gridSpacing: new Vector2(
+                z.WorkplaneHeight.ToDouble().ConvertUnits(displayUnitsDistance, displayUnitsDefaultDistance),
+                z.SuspensionLength.ToDouble().ConvertUnits(displayUnitsDistance, displayUnitsDefaultDistance),
+                z.Reflectance_Ceiling.ToDouble(),
+                z.Reflectance_Walls.ToDouble(),
+                z.Reflectance_Floor.ToDouble(),
+                new Vector2(
                     z.CeilingGridSpacing_R.ToDouble().ConvertUnits(displayUnitsDistance, displayUnitsDefaultDistance),
                     z.CeilingGridSpacing_C.ToDouble().ConvertUnits(displayUnitsDistance, displayUnitsDefaultDistance)),
-                gridApplied: z.CeilingGrid_Apply.ToBoolean(),
-                gridCenters: z.CeilingGrid_Center.ToBoolean(),
-                continuous_R: z.Continuous_R.ToBoolean(),
-                continuous_C: z.Continuous_C.ToBoolean(),
-                rotation: z.Luminaire_Rotation.ToDouble(),
-                criterion: criterion,
-                layoutInfo: numberOfLuminaires);
+                z.CeilingGrid_Apply.ToBoolean(),
+                z.CeilingGrid_Center.ToBoolean(),
+                z.Continuous_R.ToBoolean(),
+                z.Continuous_C.ToBoolean(),
+                z.Luminaire_Rotation.ToDouble(),
+                criterion,
+                numberOfLuminaires);
             _Colors = InitializeColors(input.FlashIndoor.Colors);
             _DistanceDisplayUnits = input.FlashIndoor.Zone.Units_Dimensions;
             _IlluminanceDisplayUnits = input.FlashIndoor.Zone.Units_Illuminance;

@@ -1,0 +1,15 @@
+namespace Valrefen.Core;
+
+public enum AlignHorizontal
+{
+    Left,
+    Center,
+    Right
+}
+
+public enum AlignVertical
+{
+    Top,
+    Middle,
+    Bottom
+}
