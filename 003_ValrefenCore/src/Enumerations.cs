@@ -199,7 +199,10 @@ namespace Valrefen.Core.CalcPoints
 
         // Photosynthesis
         PhotosyntheticPhotonFluxDensityFactor,
-        PhotosyntheticPhotonFluxDensityDescription
+        PhotosyntheticPhotonFluxDensityDescription,
+
+        // Helios meters: use only the first sensor of each point
+        FirstSensorOnly
     }
 
     /// <summary>
@@ -330,7 +333,17 @@ namespace Valrefen.Core.CalcPoints
         CylindricalIlluminanceToIlluminance = CylindricalIlluminance << 1,
 
         // User-defined values
-        Custom = CylindricalIlluminanceToIlluminance << 1
+        Custom = CylindricalIlluminanceToIlluminance << 1,
+
+        // Renderer (Helios) components and summary metrics
+        CylindricalDirect = Custom << 1,
+        CylindricalInterreflected = CylindricalDirect << 1,
+        SphericalIlluminance = CylindricalInterreflected << 1,
+        SumIlluminance = SphericalIlluminance << 1,
+        HeliosPhi = SumIlluminance << 1,
+        LuminanceLevelIndex = HeliosPhi << 1,
+        AccumulatedExitance = LuminanceLevelIndex << 1,
+        DaylightExitanceRatio = AccumulatedExitance << 1
     }
 
     public enum ObserverMode

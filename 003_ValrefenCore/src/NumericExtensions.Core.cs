@@ -86,6 +86,9 @@ namespace Valrefen.Core
             return Math.Min(Math.Max(value, min), max);
         }
 
+        /// <summary> Bounds the specified angle in degrees to 0 through 360. </summary>
+        public static double BoundAngleDegrees(this double value) => value.BoundAngleDegrees(0, 360);
+
         /// <summary> Bounds the specified angle in degrees to within the specified range. </summary>
         public static double BoundAngleDegrees(this double value, double min, double max, double foldAngle = 360.0)
         {

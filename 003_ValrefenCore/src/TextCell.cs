@@ -42,6 +42,12 @@ public class TextCell
         Transform = transform;
     }
 
+    public TextCell(string text, string textStyleId, Transform3 transform, AlignVertical verticalAlignment)
+        : this(text, textStyleId, transform)
+    {
+        VerticalAlignment = verticalAlignment;
+    }
+
     public TextCell(string text, string textStyleId, Transform3 transform, AlignVertical verticalAlignment, AlignHorizontal horizontalAlignment)
     {
         Text = text;

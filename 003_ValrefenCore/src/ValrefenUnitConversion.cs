@@ -486,6 +486,15 @@ namespace Valrefen.Core
         #region ToFeet
 
         /// <summary>
+        /// Converts units of meters to units of feet.
+        /// </summary>
+        public static double ToFeet(
+            this double value)
+        {
+            return value * ValrefenUnitConversionFactors.MetersToFeet;
+        }
+
+        /// <summary>
         /// Converts a value from the given units to units
         /// of Feet.
         /// </summary>

@@ -25,6 +25,21 @@ public class InfraTests
     }
 
     [Fact]
+    public void SettingsProviderLoadsSavedSettingsAndSavingNullRemovesThem()
+    {
+        var path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".xml");
+        var provider = new ValrefenSettingsProvider<SimpleDefinition>(new ValrefenSettingsProviderInfo(path) { ProductVersion = new Version(1, 0) });
+        Assert.Null(provider.LoadIfAvailable(Mode.Automatic));
+
+        provider.Save(new SimpleDefinition("Defaults", "1", new[] { "Layer" }, Metric.Illuminance, null, null), Mode.JsonDotNetJson);
+        Assert.Equal("Defaults", provider.LoadIfAvailable(Mode.Automatic).Name);
+
+        provider.Save(null, Mode.JsonDotNetJson);
+        Assert.False(File.Exists(path));
+        Assert.Null(provider.LoadIfAvailable(Mode.Automatic));
+    }
+
+    [Fact]
     public void CompressionRoundTripsText()
     {
         var text = string.Concat(Enumerable.Repeat("Illuminance 500 lx; ", 200));

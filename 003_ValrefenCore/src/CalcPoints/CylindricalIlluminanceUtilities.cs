@@ -14,7 +14,7 @@ namespace Valrefen.Core.CalcPoints
 		/// Each input direction yields CylindricalResolution vectors perpendicular to it, 4 by
 		/// default. The selection is lazy, so the resolution is read when the result is enumerated.
 		/// </summary>
-		public static IEnumerable<IEnumerable<Vector3>> MeasurementDirections(IEnumerable<Vector3> Directions)
+		public static IEnumerable<IEnumerable<Vector3>> MeasurementDirections(this IEnumerable<Vector3> Directions)
 		{
 			return Directions.Select(
 				x => x.CreatePerpendicularVectors(CylindricalResolution, false)

@@ -29,6 +29,11 @@ namespace Valrefen.Core.CalcPoints
         {
         }
 
+        public SimpleOptions(RegionOptions regionOptions, LineOptions lineOptions)
+            : this(regionOptions, lineOptions, null)
+        {
+        }
+
         public SimpleOptions(
             RegionOptions? regionOptions,
             LineOptions? lineOptions,

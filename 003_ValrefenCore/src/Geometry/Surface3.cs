@@ -228,6 +228,8 @@ namespace Valrefen.Core
 
         public IEnumerable<LineString3> ToLineStrings() => _Polygons.Select(p => p.ToLineString(_MaterialId));
 
+        public IEnumerable<LineString3> ToLineStrings(string id) => _Polygons.Select(p => p.ToLineString(id));
+
         #endregion
 
         #region Static methods

@@ -25,6 +25,23 @@ public static class StringExtensions
         return double.TryParse(text, NumberStyles.Float, CultureInfo.InvariantCulture, out var number) && number != 0;
     }
 
+    /// <summary>
+    /// Writes the text to the file, replacing it; false when the file can't be written.
+    /// </summary>
+    public static bool WriteToFile(this string text, string path)
+    {
+        try
+        {
+            File.WriteAllText(path, text);
+            return true;
+        }
+        catch (Exception ex)
+        {
+            ex.Log("WriteToFile: " + path);
+            return false;
+        }
+    }
+
     public static T ParseEnumOrDefault<T>(this string text, T defaultValue) where T : struct, Enum
     {
         return Enum.TryParse<T>(text?.Trim(), true, out var result) ? result : defaultValue;
@@ -217,11 +234,11 @@ public static class EnumExtensions
         });
     }
 
-    public static T SetEnumFlag<T>(this T value, T flag, bool set) where T : struct, Enum
+    public static T SetEnumFlag<T>(this T value, T flag, bool bIsOn = true) where T : struct, Enum
     {
         var bits = Convert.ToUInt64(value);
         var flagBits = Convert.ToUInt64(flag);
-        return (T)Enum.ToObject(typeof(T), set ? bits | flagBits : bits & ~flagBits);
+        return (T)Enum.ToObject(typeof(T), bIsOn ? bits | flagBits : bits & ~flagBits);
     }
 
     public static T SetEnumFlags<T>(this IEnumerable<T> flags) where T : struct, Enum
@@ -352,6 +369,10 @@ public static class NumberExtensions
     public static bool IsEven(this int value) => value % 2 == 0;
 
     public static bool IsOdd(this int value) => !value.IsEven();
+
+    public static bool ToBoolean(this int value) => value != 0;
+
+    public static int ToInteger(this bool value) => value ? 1 : 0;
 
     public static int ToInt(this double value) => Convert.ToInt32(value);
 

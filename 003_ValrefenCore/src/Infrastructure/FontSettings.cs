@@ -31,6 +31,8 @@ public class FontSettings : IEquatable<FontSettings>
     public double Size => _Size;
     public FontStyle Style => _Style;
     public GraphicsUnit Unit => _Unit;
+    public byte GdiCharSet => _GdiCharSet;
+    public bool GdiVerticalFont => _GdiVerticalFont;
 
     public FontSettings WithSize(double value)
     {

@@ -15,7 +15,7 @@ public static class PathUtilities
         return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), Globals.CompanyNameId, productName);
     }
 
-    public static string ReplaceInvalidFileNameCharacters(string fileName, string replacement)
+    public static string ReplaceInvalidFileNameCharacters(this string fileName, string replacement)
     {
         return string.Join(replacement, fileName.Split(Path.GetInvalidFileNameChars()));
     }

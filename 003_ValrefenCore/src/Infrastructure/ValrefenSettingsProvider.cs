@@ -28,11 +28,16 @@ public class ValrefenSettingsProvider<T> where T : new()
         return settings;
     }
 
-    private static T LoadSettings(string path)
+    /// <summary>
+    /// The stored settings, or default when none are stored; nothing is created or saved.
+    /// </summary>
+    public T LoadIfAvailable(Mode mode) => LoadSettings(Info.SettingsPath, mode);
+
+    private static T LoadSettings(string path, Mode mode = Mode.Automatic)
     {
         try
         {
-            return path is not null && File.Exists(path) ? new ValrefenDataContractSerializer<T>().LoadFile(path).DataObject : default;
+            return path is not null && File.Exists(path) ? new ValrefenDataContractSerializer<T> { DeserializationMode = mode }.LoadFile(path).DataObject : default;
         }
         catch
         {
@@ -40,11 +45,21 @@ public class ValrefenSettingsProvider<T> where T : new()
         }
     }
 
-    public void Save(T settings)
+    public void Save(T settings) => Save(settings, Mode.DataContractSerializerXml);
+
+    /// <summary>
+    /// Saves in the given serialization mode; null removes the stored settings.
+    /// </summary>
+    public void Save(T settings, Mode mode)
     {
+        if (settings is null)
+        {
+            if (File.Exists(Info.SettingsPath)) File.Delete(Info.SettingsPath);
+            return;
+        }
         var folder = Path.GetDirectoryName(Info.SettingsPath);
         if (!string.IsNullOrEmpty(folder)) Directory.CreateDirectory(folder);
-        new ValrefenDataContractSerializer<T>().SaveFile(Info.ProductVersion, settings, Info.SettingsPath);
+        new ValrefenDataContractSerializer<T> { SerializationMode = mode }.SaveFile(Info.ProductVersion, settings, Info.SettingsPath);
     }
 
     public T ResetToDefaults()

@@ -100,6 +100,8 @@ namespace Valrefen.Core.CalcPoints
 
         [DataMember] public int Count { get; private set; }
 
+        public bool IsEmpty() => Count == 0;
+
         [DataMember] public double Average { get; private set; }
 
         [DataMember] public double Minimum { get; private set; }
