@@ -2,15 +2,10 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Linq;
-using System.Windows;
+using System.Drawing;
+using System.Drawing.Drawing2D;
 using Valrefen.Core;
 using Microsoft.VisualBasic;
-
-using WMediaEx = System.Windows.Media;
-using WPoint = System.Windows.Point;
-using WSize = System.Windows.Size;
-using WRect = System.Windows.Rect;
-using WLine = System.Windows.Media.PolyLineSegment;
 
 namespace Valrefen.Graphics
 {
@@ -23,7 +18,7 @@ namespace Valrefen.Graphics
         ushort _Glyph;
         bool _CharacterExistsInFont;
         AxisAlignedBoundingBox3 _BoundingBox;
-        WMediaEx.Geometry _Outline;
+        GraphicsPath _Outline;
         Region3 _Geometry;
         System.Drawing.Bitmap _SignedDistanceField;
 
@@ -111,10 +106,10 @@ namespace Valrefen.Graphics
             {
                 if (_BoundingBox == null)
                 {
-                    WRect box = Outline.Bounds;
+                    RectangleF box = Outline.GetBounds();
                     // An empty outline, such as a space, gets a zero-size box at the origin so
                     // IsEmpty reports true.
-                    if (box == WRect.Empty)
+                    if (box.IsEmpty)
                     {
                         _BoundingBox = new AxisAlignedBoundingBox3(Vector3.Origin, Vector3.Origin);
                     }
@@ -133,7 +128,7 @@ namespace Valrefen.Graphics
             get { return BoundingBox.Extents.Magnitude() <= 0; }
         }
 
-        public WMediaEx.Geometry Outline
+        public GraphicsPath Outline
         {
             get
             {
@@ -168,19 +163,19 @@ namespace Valrefen.Graphics
             List<Surface3> outputSurfaces = new List<Surface3>();
             List<Polygon3> surface = null;
 
-            WMediaEx.PathGeometry pg = Outline.GetFlattenedPathGeometry(0.001, WMediaEx.ToleranceType.Relative);
+            GraphicsPath pg = (GraphicsPath)Outline.Clone();
+            pg.Flatten(null, 0.001f);
+            GraphicsPathIterator figures = new GraphicsPathIterator(pg);
 
-            foreach (WMediaEx.PathFigure figure in pg.Figures)
+            for (int figure = 0; figure < figures.SubpathCount; figure++)
             {
-                foreach (WMediaEx.PathSegment segment in figure.Segments)
                 {
-                    if (segment is WMediaEx.PolyLineSegment pls)
+                    if (figures.NextSubpath(out int start, out int end, out bool closed) > 0)
                     {
                         List<Vector3> newVectors = new List<Vector3>();
-                        // Y is negated to turn WPF's downward y axis upward, and the point order
-                        // is reversed so the winding stays consistent after the flip.
-                        newVectors.AddRange(pls.Points.Select(p => new Vector3(p.X, -p.Y, 0)).Reverse());
-                        newVectors.Add(new Vector3(figure.StartPoint.X, -figure.StartPoint.Y, 0));
+                        // Y is negated to turn the outline's downward y axis upward, and the point
+                        // order is reversed so the winding stays consistent after the flip.
+                        newVectors.AddRange(pg.PathPoints.Skip(start).Take(end - start + 1).Select(p => new Vector3(p.X, -p.Y, 0)).Reverse());
 
                         //Create
                         Polygon3 polygon = new Polygon3(newVectors);

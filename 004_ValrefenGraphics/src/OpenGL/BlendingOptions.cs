@@ -62,7 +62,7 @@ public class BlendingOptions
         if (this.Enabled)
         {
             GL.Enable(EnableCap.Blend);
-            GL.BlendFunc(this.SourceFactor, this.DestinationFactor);
+            GL.BlendFunc((BlendingFactorSrc)this.SourceFactor, (BlendingFactorDest)this.DestinationFactor);
             // The equation is only set when it differs from default, so the shorter constructors
             // keep whatever equation GL already has.
             if (this.Equation != default)

@@ -94,7 +94,7 @@ public class CalcPointsAndContoursRenderer
             .Where(r => (r.SeriesId ?? "") == (series.Id ?? ""))
             .Where(r => this.Metrics == default || (
             this.Metrics.HasFlag(r.Metric) ||
-            (this.Metrics.HasFlag(Metric.IlluminanceCylindric) && r.Metric == Metric.Illuminance))
+            (this.Metrics.HasFlag(Metric.CylindricalIlluminance) && r.Metric == Metric.Illuminance))
             )
             .Where(r => this.Layers.IsNullOrEmptyValrefen() || this.Layers.Contains(r.LayerId))
             ;
@@ -166,11 +166,11 @@ public class CalcPointsAndContoursRenderer
         // Cylindrical metrics get several measurement directions per point, and semi-cylindrical
         // also prepends the aiming direction. Every other metric gets a one-element list holding
         // the point's own direction.
-        if (singleMetric.HasFlag(Metric.EmissionCylindrical))
+        if (singleMetric.HasFlag(Metric.CylindricalIlluminance))
         {
             directions = CylindricalIlluminanceUtilities.MeasurementDirections(series.Directions()).Select(x => x.Select(y => y.Transform(this.Transform, true, false)));
         }
-        else if(singleMetric.HasFlag(Metric.IlluminanceSemiCylindrical))
+        else if(singleMetric.HasFlag(Metric.SemicylindricalIlluminance))
         {
             directions = CylindricalIlluminanceUtilities.MeasurementDirections(series.Directions()).Select(x => x.Select(y => y.Transform(this.Transform, true, false)).Prepend(series.AimingDirection));
         }
@@ -220,11 +220,11 @@ public class CalcPointsAndContoursRenderer
         {
             if (this.Style.SpatialMapVisible)
             {
-                this.DrawSpatialMap(spatialMap, contourStyle, [clippingRegion].WhereNotNullValrefen());
+                this.DrawSpatialMap(spatialMap, contourStyle, new[] { clippingRegion }.WhereNotNullValrefen());
             }
             if (this.Style.IsolinesVisible)
             {
-                this.DrawIsolines(definition, series, result, spatialMap, contourStyle, [clippingRegion].WhereNotNullValrefen().ToImmutableArray());
+                this.DrawIsolines(definition, series, result, spatialMap, contourStyle, new[] { clippingRegion }.WhereNotNullValrefen().ToImmutableArray());
             }
         }
     }
@@ -232,7 +232,7 @@ public class CalcPointsAndContoursRenderer
     {
         if (!contourStyle.IsValidForSpatialMaps) { return; }
         var name = "Spatial Map Surface";
-        var surfaceStyle = new SurfaceStyle(SurfaceStyle.Visiblity.DrawFront, SurfaceStyle.Visiblity.All);
+        var surfaceStyle = new SurfaceStyle(SurfaceStyle.Visiblity.Front, SurfaceStyle.Visiblity.FrontAndBack);
         this.Renderer.AddSurfaceMaterial(name, surfaceStyle);
         var colorMap = contourStyle.CreateColorMap(contourStyle.SpatialMapOpacity);
         var spatialMapMeshes = spatialMap.AllItems().OfType<TriangleMesh3>();
@@ -279,7 +279,7 @@ public class CalcPointsAndContoursRenderer
                 {
                     // A fresh Guid gives each batch a distinct name.
                     var name = $"Isolines {Guid.NewGuid()}";
-                    var style = new LineStyle(color, contourStyle.LineWidth, LinePattern.Solid);
+                    var style = new LineStyle(color, contourStyle.LineWidth, LinePattern.Continuous);
                     this.Renderer.AddLines(lines, name, style);
                 }
             }
@@ -310,7 +310,7 @@ public class CalcPointsAndContoursRenderer
                     var items = this.GetLabels(value, positions);
                     var name = $"Isolines Labels {Guid.NewGuid()}";
                     var style = this.Style.TextStyle.WithFont(this.Style.TextStyle.Font.WithSize(textSize))
-                        .WithColor(color).WithMode(TextMode.Halo);
+                        .WithColor(color).WithMode(TextMode.DoubleSided);
                     this.Renderer.AddText(items, name, style);
                 }
             }
@@ -319,9 +319,9 @@ public class CalcPointsAndContoursRenderer
     IEnumerable<TextCell> GetLabels(double value, IEnumerable<Vector3> positions)
     {
         // Labels show three digits after the decimal point.
-        var text = value.ToNumericString(DisplayPrecisionMode.DigitsAfterDecimal, 3);
+        var text = value.ToNumericString(DisplayPrecisionMode.FixedDecimals, 3);
         return positions.Select(p =>
-        new TextCell(text, Transform3.CreateTranslation(p).PostMultiply(this.Style.Transform), AlignVertical.Center, AlignHorizontal.Left));
+        new TextCell(text, Transform3.CreateTranslation(p).PostMultiply(this.Style.Transform), AlignVertical.Middle, AlignHorizontal.Left));
     }
 
     SurfaceGeometry3 GetSpatialMap(Definition definition, Series series, SeriesResult result)
@@ -380,10 +380,10 @@ public class CalcPointsAndContoursRenderer
         this.DrawOrigin(origin, radius);
         //// Draw the lines.
         var lines = LineString3.MendLineStrings([.. definition.Geometry.Lines]);
-        this.Renderer.AddLines(lines.TransformValreFen(this.Transform),
+        this.Renderer.AddLines(lines.TransformValrefen(this.Transform),
             "CalcPointsDefinitionRenderer_LineStyle",
             this.Style.LineStyle);
-        this.Renderer.AddLines(definition.Options.LineOptions?.CreateOffsetLines(lines).TransformValreFen(this.Transform),
+        this.Renderer.AddLines(definition.Options.LineOptions?.CreateOffsetLines(lines).TransformValrefen(this.Transform),
             "CalcPointsDefinitionRenderer_LineOffsetStyle",
             this.Style.LineOffsetStyle);
     }
@@ -392,10 +392,10 @@ public class CalcPointsAndContoursRenderer
         if (definition == null) { return; }
         foreach (var l in definition.Roadway.Lanes)
         {
-            this.Renderer.AddLines(new LineString3[] { l.Geometry.RightLine, l.Geometry.LeftLine }.TransformValreFen(this.Transform),
-                "LaneEdges", new LineStyle(new Color4(0, 0, 0, 1), 1, LinePattern.Dotted3, 64));
-            this.Renderer.AddLines(new LineString3[] { l.Geometry.StartCap, l.Geometry.EndCap }.TransformValreFen(this.Transform),
-                "LaneCaps", new LineStyle(new Color4(0, 0, 0, 1), 1, LinePattern.CenterLine));
+            this.Renderer.AddLines(new LineString3[] { l.Geometry.RightLine, l.Geometry.LeftLine }.TransformValrefen(this.Transform),
+                "LaneEdges", new LineStyle(new Color4(0, 0, 0, 1), 1, LinePattern.Dot, 64));
+            this.Renderer.AddLines(new LineString3[] { l.Geometry.StartCap, l.Geometry.EndCap }.TransformValrefen(this.Transform),
+                "LaneCaps", new LineStyle(new Color4(0, 0, 0, 1), 1, LinePattern.DashDot));
             // The arrow lies along the first centerline segment. It ends at P1 and starts one lane
             // width back.
             var s = l.Geometry.CenterLine.Segments.First();
@@ -424,7 +424,7 @@ public class CalcPointsAndContoursRenderer
             var pTemp = Polygon3.CreateArrow(ls, ls.Length, size / 2, 0);
             lines.Add(pTemp.ToLineString());
         }
-        lines = lines.TransformValreFen(this.Transform).ToList();
+        lines = lines.TransformValrefen(this.Transform).ToList();
         this.Renderer.AddLines(lines);
         if (rd != null)
         {
@@ -432,7 +432,7 @@ public class CalcPointsAndContoursRenderer
             var lsNear = rd.Roadway.Geometry.StartCap.NearestPoints(observer.Position);
             var v = new LineString3([observer.Position, lsNear.P2]);
             v = v.Transform(this.Transform);
-            this.Renderer.AddLines(v, "ObserverLineOfSight", new LineStyle(new Color4(0, 0, 0, 1), 1, LinePattern.CenterLine));
+            this.Renderer.AddLines(v, "ObserverLineOfSight", new LineStyle(new Color4(0, 0, 0, 1), 1, LinePattern.DashDot));
         }
     }
     void DrawOrigin(Vector3 origin, double? radius)
@@ -448,7 +448,7 @@ public class CalcPointsAndContoursRenderer
         // Translating to the origin and combining with Transform makes the marker follow the same
         // transform as the regions.
         t = t.PreMultiply(this.Transform);
-        lines = lines.TransformValreFen(t).ToList();
+        lines = lines.TransformValrefen(t).ToList();
         this.Renderer.AddLines(lines, "CalcPointsDefinitionRenderer_ModifiedRegionStyle", this.Style.RegionOffsetStyle.EdgeStyle);
     }
 

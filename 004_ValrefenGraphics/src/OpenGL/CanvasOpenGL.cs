@@ -179,7 +179,8 @@ namespace Valrefen.Graphics.OpenGL
 
         public bool HardwareAccelerated()
         {
-            return Context.HardwareAccelerated(DeviceContextHandle());
+            // The device context and its pixel format are WGL's, so other platforms report false.
+            return OpenTK.Configuration.RunningOnWindows && Context.HardwareAccelerated(DeviceContextHandle());
         }
 
         public new void MakeCurrent()

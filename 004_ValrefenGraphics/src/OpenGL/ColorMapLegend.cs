@@ -25,7 +25,7 @@ namespace Valrefen.Graphics.OpenGL
         {
             // Falls back to two-digit significant precision; with no map only the text lines are
             // drawn.
-            return CreateOverlay(textLines, textStyle, null, DisplayPrecisionMode.Significant, 2, equalSpacing, backgroundColor);
+            return CreateOverlay(textLines, textStyle, null, DisplayPrecisionMode.SignificantFigures, 2, equalSpacing, backgroundColor);
         }
 
         /// <summary>
@@ -168,7 +168,7 @@ namespace Valrefen.Graphics.OpenGL
                 var scale = new Region3(squares);
 
                 drawable.AddSurfaces(scale, "Scale",
-                    new SurfaceStyle(SurfaceStyle.Visiblity.Visible, SurfaceStyle.Visiblity.Hidden));
+                    new SurfaceStyle(SurfaceStyle.Visiblity.Front, SurfaceStyle.Visiblity.None));
             }
 
             // Put in the text lines.

@@ -1,5 +1,4 @@
 using Valrefen.Core;
-using Valrefen.Graphics.OpenGL.DrawCommands;
 using OpenTK.Graphics.OpenGL;
 
 namespace Valrefen.Graphics.OpenGL

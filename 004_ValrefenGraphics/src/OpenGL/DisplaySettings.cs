@@ -85,7 +85,7 @@ namespace Valrefen.Graphics.OpenGL
             get { return _lengthUnits; }
             set { SetProperty(ref _lengthUnits, value); }
         }
-        private Core.Units _lengthUnits = Core.Units.Kilometer;
+        private Core.Units _lengthUnits = Core.Units.Kilometers;
 
         [DataMember]
         public double PolygonOffsetFactor

@@ -4,7 +4,6 @@ using Valrefen.Core;
 using System;
 using System.Collections.Generic;
 using System.Runtime.Versioning;
-using Valrefen.Graphics.OpenGL.DrawCommands;
 using OpenTK;
 using OpenTK.Graphics;
 using OpenTK.Graphics.OpenGL;

@@ -10,7 +10,6 @@ using BufferTarget = OpenTK.Graphics.OpenGL.BufferTarget;
 using ErrorCode = OpenTK.Graphics.OpenGL.ErrorCode;
 using FramebufferErrorCode = OpenTK.Graphics.OpenGL.FramebufferErrorCode;
 using GenerateMipmapTarget = OpenTK.Graphics.OpenGL.GenerateMipmapTarget;
-using GetFramebufferParameter = OpenTK.Graphics.OpenGL.GetFramebufferParameter;
 using GL = OpenTK.Graphics.OpenGL.GL;
 using Image = System.Drawing.Image;
 using PixelFormat = OpenTK.Graphics.OpenGL.PixelFormat;
@@ -25,7 +24,7 @@ namespace Valrefen.Graphics.OpenGL
     /// Wraps one OpenGL framebuffer object together with the render buffers and textures attached
     /// to it. The constructor issues GL calls, so a GL context must be current.
     /// </summary>
-    [System.Runtime.Versioning.SupportedOSPlatform(nameof(OperatingSystem.Windows))]
+    [System.Runtime.Versioning.SupportedOSPlatform("windows")]
     public class FrameBufferInfo
     {
         private int _Id;

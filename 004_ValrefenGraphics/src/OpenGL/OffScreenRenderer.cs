@@ -6,7 +6,7 @@ namespace Valrefen.Graphics.OpenGL
     /// Renders a ViewRenderer into a bitmap through a canvas. A canvas created by the parameterless
     /// constructor is owned and disposed here; a canvas passed in is left to the caller.
     /// </summary>
-    [System.Runtime.Versioning.SupportedOSPlatform(nameof(OperatingSystem.Windows))]
+    [System.Runtime.Versioning.SupportedOSPlatform("windows")]
     public class OffScreenRenderer : IDisposable
     {
         #region " Fields and Constructors "

@@ -220,7 +220,7 @@ namespace Valrefen.Graphics.OpenGL
             GL.SamplerParameter(sampler, SamplerParameterName.TextureMinFilter, (int)TextureMinFilter.Linear);
             GL.SamplerParameter(sampler, SamplerParameterName.TextureMagFilter, (int)TextureMagFilter.Linear);
 
-            ret[TextureSamplingMode.ClampXY_MinLinear_MagLinear] = sampler;
+            ret[TextureSamplingMode.Normal] = sampler;
 
 			// Sampling mode 1
 			sampler = GL.GenSampler();
@@ -229,7 +229,7 @@ namespace Valrefen.Graphics.OpenGL
             GL.SamplerParameter(sampler, SamplerParameterName.TextureMinFilter, (int)TextureMinFilter.Linear);
             GL.SamplerParameter(sampler, SamplerParameterName.TextureMagFilter, (int)TextureMagFilter.Linear);
 
-            ret[TextureSamplingMode.RepeatXY_MinLinear_MagLinear] = sampler;
+            ret[TextureSamplingMode.Repeat] = sampler;
 
 			// Sampling mode 2
 			sampler = GL.GenSampler();
@@ -238,7 +238,7 @@ namespace Valrefen.Graphics.OpenGL
             GL.SamplerParameter(sampler, SamplerParameterName.TextureMinFilter, (int)TextureMinFilter.Linear);
             GL.SamplerParameter(sampler, SamplerParameterName.TextureMagFilter, (int)TextureMagFilter.Linear);
 
-            ret[TextureSamplingMode.MirroredRepeatXY_MinLinear_MagLinear] = sampler;
+            ret[TextureSamplingMode.RepeatMirrored] = sampler;
 			
 			return ret;
 		}

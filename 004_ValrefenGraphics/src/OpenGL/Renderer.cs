@@ -71,7 +71,7 @@ namespace Valrefen.Graphics.OpenGL
         {
             return Settings;
         }
-        RenderContextSettings IRenderNode.RenderContextSettings(RenderContextSettings.Mode mode)
+        RenderContextSettings IRenderNode.get_RenderContextSettings(RenderContextSettings.Mode mode)
         {
             return SettingsInternal(mode);
         }
@@ -83,7 +83,7 @@ namespace Valrefen.Graphics.OpenGL
             {
                 if (_Settings == null)
                 {
-                    _Settings = Parent.RenderContextSettings(SettingsMode);
+                    _Settings = Parent.get_RenderContextSettings(SettingsMode);
                 }
                 return _Settings; 
             }
@@ -952,11 +952,11 @@ namespace Valrefen.Graphics.OpenGL
             bool billboarding = false;
             switch (style.Style.Mode)
             {
-                case TextMode.Planar:
+                case TextMode.SingleSided:
                     GL.Enable(EnableCap.CullFace);
                     GL.CullFace(CullFaceMode.Back);
                     break;
-                case TextMode.Dual:
+                case TextMode.DoubleSided:
                     GL.Disable(EnableCap.CullFace);
                     break;
                 case TextMode.Billboard:
@@ -1111,19 +1111,19 @@ namespace Valrefen.Graphics.OpenGL
                     GL.BindTexture(TextureTarget.Texture2D, group.SurfaceStyle.Textures.First().TextureId);
                     switch (group.SurfaceStyle.Style.Texture.SamplingMode)
                     {
-                        case TextureSamplingMode.None:
+                        case TextureSamplingMode.Normal:
                             {
                                 GL.TexParameter(TextureTarget.Texture2D, TextureParameterName.TextureWrapS, (int)TextureWrapMode.Clamp);
                                 GL.TexParameter(TextureTarget.Texture2D, TextureParameterName.TextureWrapT, (int)TextureWrapMode.Clamp);
                             }
                             break;
-                        case TextureSamplingMode.Repeating:
+                        case TextureSamplingMode.Repeat:
                             {
                                 GL.TexParameter(TextureTarget.Texture2D, TextureParameterName.TextureWrapS, (int)TextureWrapMode.Repeat);
                                 GL.TexParameter(TextureTarget.Texture2D, TextureParameterName.TextureWrapT, (int)TextureWrapMode.Repeat);
                             }
                             break;
-                        case TextureSamplingMode.Mirroring:
+                        case TextureSamplingMode.RepeatMirrored:
                             {
                                 GL.TexParameter(TextureTarget.Texture2D, TextureParameterName.TextureWrapS, (int)TextureWrapMode.MirroredRepeat);
                                 GL.TexParameter(TextureTarget.Texture2D, TextureParameterName.TextureWrapT, (int)TextureWrapMode.MirroredRepeat);
@@ -1904,7 +1904,7 @@ namespace Valrefen.Graphics.OpenGL
                 GL.TexParameter(TextureTarget.Texture2D, TextureParameterName.TextureMagFilter, (int)TextureMagFilter.Linear);
                 GL.TexParameter(TextureTarget.Texture2D, TextureParameterName.TextureMinFilter, (int)TextureMinFilter.Linear);
                 // Only planar text is culled; dual and billboard text render both faces.
-                if (group.TextStyle.Style.Mode == TextMode.Planar)
+                if (group.TextStyle.Style.Mode == TextMode.SingleSided)
                 {
                     
                     GL.Enable(EnableCap.CullFace);
@@ -2261,7 +2261,7 @@ namespace Valrefen.Graphics.OpenGL
             }
             catch (Exception ex)
             {
-                ex.Log(ExceptionMode.ThrowException, "Could not clean up renderer resources.");
+                ex.Log(ExceptionMode.Log, "Could not clean up renderer resources.");
             }
         }
         void DeleteBuffers()

@@ -457,10 +457,10 @@ namespace Valrefen.Graphics.OpenGL
                     new Vector2(1, 0),
                     new Vector2(1, 1),
                     new Vector2(0, 1) };
-            var surface = new Surface3(new Polygon3(vertices, texturePoints: texturePoints), "Texture");
+            var surface = new Surface3(new Polygon3(vertices, textureCoordinates: texturePoints), "Texture");
             fullScreenTextureRenderer.AddSurfaces(surface);
 
-            var style = new SurfaceStyle(new TextureOptions(textureId, TextureSamplingMode.Linear));
+            var style = new SurfaceStyle(new TextureOptions(textureId, TextureSamplingMode.Normal));
             fullScreenTextureRenderer.AddSurfaceMaterial("Texture", style);
 
             return fullScreenTextureRenderer;
@@ -549,7 +549,7 @@ namespace Valrefen.Graphics.OpenGL
             double axesTextDistance = 1;
 
             var vertical = AlignVertical.Middle;
-            var horizontal = AlignHorizontal.Middle;
+            var horizontal = AlignHorizontal.Center;
             if (CanvasOpenGL.LegacyOpenGL)
             {
                 axesIcon.AddText(new TextCell("X", xLineStyleName, Transform3.CreateTranslation(Vector3.UnitX * axesTextDistance), vertical, horizontal));
@@ -571,9 +571,9 @@ namespace Valrefen.Graphics.OpenGL
             }
 
             float fontSize = 0.5f;
-            axesIcon.AddTextStyle(xLineStyleName, new TextStyle(new FontSettings("Consolas", fontSize), cxStyle, TextMode.Text));
-            axesIcon.AddTextStyle(yLineStyleName, new TextStyle(new FontSettings("Consolas", fontSize), cyStyle, TextMode.Text));
-            axesIcon.AddTextStyle(zLineStyleName, new TextStyle(new FontSettings("Consolas", fontSize), czStyle, TextMode.Text));
+            axesIcon.AddTextStyle(xLineStyleName, new TextStyle(new FontSettings("Consolas", fontSize), cxStyle, TextMode.SingleSided));
+            axesIcon.AddTextStyle(yLineStyleName, new TextStyle(new FontSettings("Consolas", fontSize), cyStyle, TextMode.SingleSided));
+            axesIcon.AddTextStyle(zLineStyleName, new TextStyle(new FontSettings("Consolas", fontSize), czStyle, TextMode.SingleSided));
 
             return axesIcon;
         }
@@ -607,7 +607,7 @@ namespace Valrefen.Graphics.OpenGL
                 case AlignHorizontal.Left:
                     left = 0;
                     break;
-                case AlignHorizontal.Middle:
+                case AlignHorizontal.Center:
                     left = (Viewport.Size.X - viewableWith) / 2;
                     break;
                 case AlignHorizontal.Right:
@@ -675,7 +675,7 @@ namespace Valrefen.Graphics.OpenGL
                     // multiplied by rx.
                     translationX = 1 - (boundingBox.Extents.X / (maximum.X - minimum.X));
                     break;
-                case AlignHorizontal.Middle:
+                case AlignHorizontal.Center:
                     break;
                 case AlignHorizontal.Right:
                     translationX = (boundingBox.Extents.X / (maximum.X - minimum.X)) - 1;

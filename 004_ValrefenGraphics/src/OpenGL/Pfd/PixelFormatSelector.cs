@@ -65,7 +65,7 @@ namespace Valrefen.Graphics.OpenGL.Pfd
 			int bestmatch = PixelFormatDescriptorWrapper.DescribePixelFormat(hdc, choosenId, n, ref wpfd);
 
 			// Zero from either call means no usable format, so selection stops with an exception.
-			if (choosenId == nint.Zero || bestmatch == 0)
+			if (choosenId == IntPtr.Zero || bestmatch == 0)
 			{
 				throw new System.InvalidOperationException("No valid OpenGL pixel formats found.");
 			}
@@ -74,7 +74,7 @@ namespace Valrefen.Graphics.OpenGL.Pfd
 			for (int i = 1; i <= bestmatch; i++)
 			{
 				//// A return value of zero indicates an error; to get extended error information, call GetLastError.
-				int newValue = PixelFormatDescriptorWrapper.DescribePixelFormat(hdc, i, n, ref wpfd);
+				int newValue = PixelFormatDescriptorWrapper.DescribePixelFormat(hdc, (IntPtr)i, n, ref wpfd);
 				double newWheigt = WeightPixelFormat(wpfd);
 				if (newWheigt > choosenPfd_weight)
 				{

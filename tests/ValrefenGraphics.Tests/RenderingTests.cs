@@ -1,0 +1,74 @@
+using System.Drawing;
+using Valrefen.Core;
+using Valrefen.Graphics.OpenGL;
+using Xunit;
+
+namespace ValrefenGraphics.Tests;
+
+/// <summary>
+/// Drawing through a hidden canvas under Xvfb with Mesa. The GLSL files of the modern GL path
+/// aren't in the repo, so the canvas draws with the legacy path, as the viewer sets it.
+/// </summary>
+public class RenderingTests
+{
+    public RenderingTests()
+    {
+        CanvasOpenGL.LegacyOpenGL = true;
+    }
+
+    private static ViewRenderer CreateView(Renderer renderer)
+    {
+        var view = new ViewRenderer
+        {
+            Renderer = renderer,
+            Viewport = new Viewport(0, 0, 200, 100),
+            Viewpoint = new Viewpoint(new Camera(new Vector3(0, 0, 10), Vector3.Origin, Vector3.UnitY), 2),
+        };
+        view.DisplaySettings.BackgroundColor = new Color4(1, 1, 1, 1);
+        view.DisplaySettings.GradientBackgroundEnabled = false;
+        view.DisplaySettings.AxesIconVisible = false;
+        return view;
+    }
+
+    private static Bitmap Render(ViewRenderer view)
+    {
+        using var offScreen = new OffScreenRenderer();
+        return offScreen.GenerateImage(view, new Size(200, 100));
+    }
+
+    [Fact]
+    public void OffScreenImageShowsEachSurfaceInItsColourWhereItIs()
+    {
+        var renderer = new Renderer("Scene");
+        renderer.AddSurfaces(new Surface3(Polygon3.CreateRectangle(2, 2, new Vector3(-2, 0, 0))), "Red", new SurfaceStyle(new Color4(1, 0, 0, 1)));
+        renderer.AddSurfaces(new Surface3(Polygon3.CreateRectangle(2, 2, new Vector3(2, 0, 0))), "Blue", new SurfaceStyle(new Color4(0, 0, 1, 1)));
+
+        using Bitmap image = Render(CreateView(renderer));
+
+        Assert.Equal(new Size(200, 100), image.Size);
+        Color left = image.GetPixel(76, 50), middle = image.GetPixel(100, 50), right = image.GetPixel(124, 50);
+        Assert.True(left.R > 200 && left.G < 60 && left.B < 60, $"left square {left}");
+        Assert.True(right.B > 200 && right.R < 60 && right.G < 60, $"right square {right}");
+        Assert.True(middle.R > 240 && middle.G > 240 && middle.B > 240, $"background {middle}");
+    }
+
+    [Fact]
+    public void ColourMapLegendRunsFromTheLowColourToTheHighColourUnderItsLabels()
+    {
+        var map = new ValueColorMap([0, 50, 100], [new Color4(1, 0, 0, 1), new Color4(0, 1, 0, 1), new Color4(0, 0, 1, 1)]);
+        Overlay legend = ColorMapLegend.CreateOverlay(["Illuminance (lx)"], new TextStyle(new FontSettings("DejaVu Sans", 1)), map,
+            DisplayPrecisionMode.SignificantFigures, 2, true, new Color4(1, 1, 1, 1));
+        ViewRenderer view = CreateView(null);
+        view.AddOverlay(legend);
+
+        using Bitmap image = Render(view);
+
+        int Column(Func<Color, bool> test) => Enumerable.Range(0, 200).Where(x => Enumerable.Range(0, 100).Any(y => test(image.GetPixel(x, y)))).DefaultIfEmpty(-1).First();
+        int red = Column(c => c.R > 200 && c.G < 80 && c.B < 80);
+        int green = Column(c => c.G > 200 && c.R < 80 && c.B < 80);
+        int blue = Column(c => c.B > 200 && c.R < 80 && c.G < 80);
+        Assert.True(red >= 0 && red < green && green < blue, $"red {red}, green {green}, blue {blue}");
+        bool labels = Enumerable.Range(0, 200).Any(x => Enumerable.Range(0, 100).Any(y => image.GetPixel(x, y).GetBrightness() < 0.3f));
+        Assert.True(labels, "no dark label pixels");
+    }
+}
