@@ -1,0 +1,52 @@
+''' <summary>
+''' The Valrefen.UserControls help button: it shows the help topic of the ValrefenForm it is on.
+''' </summary>
+Public Class ValrefenHelpButton
+    Inherits Valrefen.UserControls.ValrefenHelpButton
+End Class
+
+''' <summary>
+''' The Valrefen.UserControls combo box, which moves the focus on once an item is chosen.
+''' </summary>
+Public Class ValrefenComboBox
+    Inherits Valrefen.UserControls.ValrefenComboBox
+End Class
+
+''' <summary>
+''' The Valrefen.UserControls labelled combo box; DpiAware scales its label and value widths by
+''' the screen's DPI factor.
+''' </summary>
+Public Class ValrefenLabelComboBox
+    Inherits Valrefen.UserControls.ValrefenLabelComboBox
+
+    Private Scaled As Boolean
+
+    Public Property DpiAware As Boolean
+
+    Protected Overrides Sub OnHandleCreated(e As EventArgs)
+        MyBase.OnHandleCreated(e)
+        If Not DpiAware OrElse Scaled Then Return
+        Dim factor = ControlExtensions.CalculateDpiFactor(Me)
+        If factor = 1.0F Then Return
+        Scaled = True
+        LabelWidth = CInt(LabelWidth * factor)
+        ValueWidth = CInt(ValueWidth * factor)
+    End Sub
+End Class
+
+''' <summary>
+''' A labelled combo box on a tool strip or menu.
+''' </summary>
+Public Class ValrefenToolStripComboBox
+    Inherits ToolStripControlHost
+
+    Public Sub New()
+        MyBase.New(New ValrefenLabelComboBox())
+    End Sub
+
+    Public ReadOnly Property ComboBox As ValrefenLabelComboBox
+        Get
+            Return DirectCast(Control, ValrefenLabelComboBox)
+        End Get
+    End Property
+End Class
