@@ -59,7 +59,7 @@ public class ValrefenSettingsProvider<T> where T : new()
         }
         var folder = Path.GetDirectoryName(Info.SettingsPath);
         if (!string.IsNullOrEmpty(folder)) Directory.CreateDirectory(folder);
-        new ValrefenDataContractSerializer<T> { SerializationMode = mode }.SaveFile(Info.ProductVersion, settings, Info.SettingsPath);
+        new ValrefenDataContractSerializer<T> { SerializationMode = mode }.SaveFile(Info.ProductVersion ?? new Version(), settings, Info.SettingsPath);
     }
 
     public T ResetToDefaults()
