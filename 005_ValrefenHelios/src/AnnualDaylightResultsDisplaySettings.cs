@@ -34,11 +34,11 @@ public class AnnualDaylightResultsDisplaySettings : IEquatable<AnnualDaylightRes
     [DataMember(Name = "RenderingSettings")]
     DisplayParameters _RenderingSettings = new();
     [DataMember(Name = "Viewpoint")]
-    Viewpoint _Viewpoint = new(DefaultView.Southeast);
+    Viewpoint _Viewpoint = new(DefaultView.SouthEast);
     [DataMember(Name = "ViewerDisplaySettings")]
     DisplaySettings _ViewerDisplaySettings = new() { BackgroundColor = HeliosStandalone.DefaultBackgroundColor };
     [DataMember(Name = "TemporalMapType")]
-    DaylightTemporalMapType _TemporalMapType = DaylightTemporalMapType.AnnualGridLine;
+    DaylightTemporalMapType _TemporalMapType = DaylightTemporalMapType.AverageHourly;
     [DataMember(Name = "IlluminanceUnits")]
     Units _IlluminanceUnits = Units.Lux;
     [DataMember(Name = "DaylightSavingTime")]

@@ -25,6 +25,7 @@ namespace Valrefen.Helios
     public enum CalculationProgressState
     {
         // General
+        NotStarted = -2,
         WaitingForUserInteraction = -1,
         None = 0,
 

@@ -16,7 +16,7 @@ public class DisplayInfo
     
     /// <summary>
     /// Settings and viewpoint stay null here, while view type and navigation mode fall back to
-    /// DefaultEarthView and RotatePan through the chained constructors.
+    /// AboveSouthWest and Rotate through the chained constructors.
     /// </summary>
     public DisplayInfo(DisplayParameters displayParameters)
         : this(displayParameters, null, null)
@@ -24,10 +24,10 @@ public class DisplayInfo
         
     }
     /// <summary>
-    /// Callers that give no view type or navigation mode get DefaultEarthView and RotatePan.
+    /// Callers that give no view type or navigation mode get AboveSouthWest and Rotate.
     /// </summary>
     public DisplayInfo(DisplayParameters displayParameters, DisplaySettings displaySettings, Viewpoint viewpoint)
-        : this(displayParameters, displaySettings, viewpoint, DefaultView.DefaultEarthView, NavigationMode.RotatePan)
+        : this(displayParameters, displaySettings, viewpoint, DefaultView.AboveSouthWest, NavigationMode.Rotate)
     {
         
         
@@ -62,7 +62,7 @@ public class DisplayInfo
     public void Save(string filePath)
     {
         var serializer = new ValrefenDataContractSerializer<DisplayInfo>();
-        serializer.SerializationMode = Mode.Valrefen;
+        serializer.SerializationMode = Mode.Automatic;
         // The cast gives null a type so the call binds to the overload taking an
         // ValrefenEncryption. The assembly version is passed along with this object.
         serializer.SaveFile(AssemblyData.AssemblyVersion, this, filePath, (ValrefenEncryption)null);

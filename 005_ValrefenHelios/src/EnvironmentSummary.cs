@@ -18,15 +18,15 @@ public class EnvironmentSummary
     {
         Extents = environment.Extents;
         // Rounds the extents to four places so the read-only view shows stable values.
-        Extents.Round(DisplayPrecisionMode.DecimalMS, 4);
-        Luminance.InteriorMinimum = double.Round(1, 4);
-        Luminance.InteriorMaximum = double.Round(1, 4);
-        Luminance.ExteriorMinimum = double.Round(1, 4);
-        Luminance.ExteriorMaximum = double.Round(1, 4);
-        Illuminance.InteriorMinimum = double.Round(1, 4);
-        Illuminance.InteriorMaximum = double.Round(1, 4);
-        Illuminance.ExteriorMinimum = double.Round(1, 4);
-        Illuminance.ExteriorMaximum = double.Round(1, 4);
+        Extents = Extents.Round(4);
+        Luminance.InteriorMinimum = Math.Round(environment.Luminance.InteriorMinimum, 4);
+        Luminance.InteriorMaximum = Math.Round(environment.Luminance.InteriorMaximum, 4);
+        Luminance.ExteriorMinimum = Math.Round(environment.Luminance.ExteriorMinimum, 4);
+        Luminance.ExteriorMaximum = Math.Round(environment.Luminance.ExteriorMaximum, 4);
+        Illuminance.InteriorMinimum = Math.Round(environment.Illuminance.InteriorMinimum, 4);
+        Illuminance.InteriorMaximum = Math.Round(environment.Illuminance.InteriorMaximum, 4);
+        Illuminance.ExteriorMinimum = Math.Round(environment.Illuminance.ExteriorMinimum, 4);
+        Illuminance.ExteriorMaximum = Math.Round(environment.Illuminance.ExteriorMaximum, 4);
         LuminaireCount = environment.LuminaireCount;
         SurfaceCount = environment.SurfaceCount;
         PatchCount = environment.PatchCount;

@@ -79,7 +79,7 @@ namespace Valrefen.Helios
         /// <param name="lengthsForEachDimension">The lengths of the items in each dimension.  (Something like int[100,200],
         /// the two dimensions in the array would be 100 and 200, respectively.)</param>
         /// <returns>Created safe array.</returns>
-        public static IntPtr CreateEmptySafeArray<T>(Int32[] lengthsForEachDimension)
+        public static IntPtr CreateEmptySafeArray<T>(params Int32[] lengthsForEachDimension)
         {
             // T must be Int32, Single or Double; any other type throws ArgumentException before
             // anything is allocated.

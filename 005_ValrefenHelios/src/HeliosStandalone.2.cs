@@ -79,7 +79,7 @@ namespace Valrefen.Helios
                         break;
                     }
 
-                    case Metric.HelGlareRating:
+                    case Metric.UnifiedGlareRating:
                     {
                         results.Add(CalculateUnifiedGlareRating(series));
                         break;
@@ -114,7 +114,7 @@ namespace Valrefen.Helios
                         break;
                     }
 
-                    case Metric.CylindricalIlluminanceToIlluminanceMappingCoefficient:
+                    case Metric.CylindricalIlluminanceToIlluminance:
                     {
                         var cylindricalIlluminance = previousResults.Where(result => result.Metric is Metric.CylindricalIlluminance).FirstOrDefault();
                         var horizontalIlluminance = previousResults.Where(result => result.Metric is Metric.Illuminance).FirstOrDefault();
@@ -138,11 +138,11 @@ namespace Valrefen.Helios
             {
                 yield return Metric.Exitance;
                 yield return Metric.LuminanceDiffuse;
-                yield return Metric.HelGlareRating;
+                yield return Metric.UnifiedGlareRating;
                 yield return Metric.DaylightFactor;
                 yield return Metric.PhotosyntheticPhotonFluxDensity;
                 yield return Metric.CylindricalIlluminance;
-                yield return Metric.CylindricalIlluminanceToIlluminanceMappingCoefficient;
+                yield return Metric.CylindricalIlluminanceToIlluminance;
             }
         }
 
@@ -156,7 +156,7 @@ namespace Valrefen.Helios
 
             switch (metric)
             {
-                case Metric.HelGlareRating:
+                case Metric.UnifiedGlareRating:
                 {
                     // Glare rating is only allowed for electric-only, non-horticulture setups.
                     return !Daylighting.DaylightEnabled && !HorticultureEnviornment;
@@ -176,11 +176,11 @@ namespace Valrefen.Helios
                         switch (condition)
                         {
                             case HR_DaylightSkyCondition.Overcast:
-                            case HR_DaylightSkyCondition.CIE103:
-                            case HR_DaylightSkyCondition.CIE104:
-                            case HR_DaylightSkyCondition.CIE105:
-                            case HR_DaylightSkyCondition.CIE106:
-                            case HR_DaylightSkyCondition.CIE107:
+                            case HR_DaylightSkyCondition.CieGeneralSky03:
+                            case HR_DaylightSkyCondition.CieGeneralSky04:
+                            case HR_DaylightSkyCondition.CieGeneralSky05:
+                            case HR_DaylightSkyCondition.CieGeneralSky06:
+                            case HR_DaylightSkyCondition.CieGeneralSky07:
                                 return true; // Allowed for CIE overcast skyes only.
                         }
                     }
@@ -207,7 +207,7 @@ namespace Valrefen.Helios
         {
             // The parameter is stored as a string; when it is missing, "False" is used, which
             // makes the calculation direct-only.
-            bool daylightExterior = Conversions.ToBoolean(parameters.GetValueOrDefaultValrefen(CalculationParameter.ExteriorDaylight, "False"));
+            bool daylightExterior = Conversions.ToBoolean(parameters.GetValueOrDefaultValrefen(CalculationParameter.DaylightExterior, "False"));
             if (CalculateCalcPointsMultiThreaded)
             {
                 return CalculateIlluminanceMultiThreaded(series, daylightExterior, totalMetric, directMetric, interreflectedMetric);
@@ -229,11 +229,11 @@ namespace Valrefen.Helios
             for (int pointIndex = 0, loopTo = series.CalcPointsCount - 1; pointIndex <= loopTo; pointIndex++)
             {
                 Vector3 position = series.Positions[pointIndex].Transform(this.Environment.Transform);
-                Vector3 direction = series.Directions(pointIndex).Transform(this.Environment.Transform, inverse: true, scale: false);
+                Vector3 direction = series.Directions(pointIndex).Transform(this.Environment.Transform, true, false);
 
                 // directValue is passed by ref and overwritten on each call, so it must be read
                 // right after the call for the same point.
-                calcValue = Helios.HeliosWrapper.CalculateIlluminance(position, direction, ref directValue, onlyDirect: !daylightExterior);
+                calcValue = Helios.HeliosWrapper.CalculateIlluminance(position, direction, ref directValue, interior: !daylightExterior);
                 totalValues.Add(calcValue);
                 directValues.Add(directValue);
 
@@ -272,7 +272,7 @@ namespace Valrefen.Helios
 
                 // The batch call writes into the safe arrays. It has to finish before the arrays
                 // are converted and before the finally block destroys them.
-                if (Helios.HeliosWrapper.CalculateIlluminance(pPositions, pDirections, pIlluminance, pDirect, onlyDirect: !daylightExterior))
+                if (Helios.HeliosWrapper.CalculateIlluminance(pPositions, pDirections, pIlluminance, pDirect, interior: !daylightExterior))
                 {
                     WaitForMultithreadedCalcPointsCalculationToComplete(series.CalcPointsCount, totalMetric);
 
@@ -311,7 +311,7 @@ namespace Valrefen.Helios
             for (int pointIndex = 0, loopTo = series.CalcPointsCount - 1; pointIndex <= loopTo; pointIndex++)
             {
                 Vector3 position = series.Positions[pointIndex].Transform(Environment.Transform);
-                Vector3 direction = series.Directions(pointIndex).Transform(Environment.Transform, inverse: true, scale: false);
+                Vector3 direction = series.Directions(pointIndex).Transform(Environment.Transform, true, false);
 
                 Vector3 pointOnSurface = null;
                 // The meter sits ExitanceMeterOffsetDistance along the point direction and looks
@@ -385,7 +385,7 @@ namespace Valrefen.Helios
             for (int pointIndex = 0, loopTo = series.CalcPointsCount - 1; pointIndex <= loopTo; pointIndex++)
             {
                 var position = series.Positions[pointIndex].Transform(Environment.Transform);
-                var direction = series.Directions(pointIndex).Transform(Environment.Transform, inverse: true, scale: false);
+                var direction = series.Directions(pointIndex).Transform(Environment.Transform, true, false);
 
                 var value = Helios.HeliosWrapper.CalculateUnifiedGlareRating(position, direction, false);
                 values.Add(value);
@@ -396,7 +396,7 @@ namespace Valrefen.Helios
                 }
             }
             // Minimum value of ten.
-            return new SeriesResult(values.Select(v => Math.Max(10, v)), Metric.HelGlareRating.ToString(), series.Id, Metric.HelGlareRating);
+            return new SeriesResult(values.Select(v => Math.Max(10, v)), Metric.UnifiedGlareRating.ToString(), series.Id, Metric.UnifiedGlareRating);
         }
 
         private SeriesResult CalculateUnifiedGlareRatingMultiThreaded(Series series)
@@ -410,12 +410,12 @@ namespace Valrefen.Helios
                 pPositions = CreatePositionsSafeArray(series);
                 // Unlike the illuminance batch, the directions are built for the glare
                 // calculation.
-                pDirections = CreateDirectionsSafeArray(series, forGlareCalculation: true);
+                pDirections = CreateDirectionsSafeArray(series, TwoDimensional: true);
                 pValues = CreateValuesSafeArray(series.CalcPointsCount);
 
                 if (Helios.HeliosWrapper.CalculateUnifiedGlareRating(pPositions, pDirections, pValues, false))
                 {
-                    WaitForMultithreadedCalcPointsCalculationToComplete(series.CalcPointsCount, Metric.HelGlareRating);
+                    WaitForMultithreadedCalcPointsCalculationToComplete(series.CalcPointsCount, Metric.UnifiedGlareRating);
 
                     if (Calculation.CalcPointsCanceled)
                     {
@@ -425,7 +425,7 @@ namespace Valrefen.Helios
 
                 var values = HeliosSafeArray.ConvertToManagedArrayDouble1d(pValues);
                 // Glare values below 10 are raised to 10, the same as in the single-threaded path.
-                return new SeriesResult(values.Select(v => Math.Max(10, v)), Metric.HelGlareRating.ToString(), series.Id, Metric.HelGlareRating);
+                return new SeriesResult(values.Select(v => Math.Max(10, v)), Metric.UnifiedGlareRating.ToString(), series.Id, Metric.UnifiedGlareRating);
             }
             finally
             {
@@ -459,7 +459,7 @@ namespace Valrefen.Helios
 
             for (int pointIndex = 0, loopTo = series.CalcPointsCount - 1; pointIndex <= loopTo; pointIndex++)
             {
-                var value = Helios.HeliosWrapper.CalculateDaylightFactor(series.Positions[pointIndex].Transform(Environment.Transform), onlyDirect: !daylightExterior, scale: false);
+                var value = Helios.HeliosWrapper.CalculateDaylightFactor(series.Positions[pointIndex].Transform(Environment.Transform), interior: !daylightExterior, considerTransitionSurfacesAsOpenings: false);
                 values.Add(value);
                 CalcValuesCalculated(1, true);
                 if (Calculation.CalcPointsCanceled)
@@ -480,7 +480,7 @@ namespace Valrefen.Helios
                 pPositions = CreatePositionsSafeArray(series);
                 pValues = CreateValuesSafeArray(series.CalcPointsCount);
 
-                if (Helios.HeliosWrapper.CalculateDaylightFactor(pPositions, pValues, onlyDirect: !daylightExterior, scale: false))
+                if (Helios.HeliosWrapper.CalculateDaylightFactor(pPositions, pValues, interior: !daylightExterior, considerTransitionSurfacesAsOpenings: false))
                 {
                     WaitForMultithreadedCalcPointsCalculationToComplete(series.CalcPointsCount, Metric.DaylightFactor);
 
@@ -515,7 +515,7 @@ namespace Valrefen.Helios
             foreach (var seriesItem in cylindricalIlluminanceSeries)
             {
                 // Carry out the calculation to the Illuminance Series
-                var illuminanceResults = CalculateIlluminance(seriesItem, parameters, Metric.CylindricalIlluminance, Metric.Undefined, Metric.Undefined);
+                var illuminanceResults = CalculateIlluminance(seriesItem, parameters, Metric.CylindricalIlluminance, Metric.None, Metric.None);
 
                 // Add the total illuminance result to our collection.
                 cylindricalIlluminance.Add(illuminanceResults.First());
@@ -565,7 +565,7 @@ namespace Valrefen.Helios
             // Zip stops at the shorter list. A horizontal value of zero gives infinity or NaN. For
             // example, 150 cylindrical over 300 horizontal gives 0.5.
             return new SeriesResult(cylindricalIlluminanceValues.Zip(horizontalIlluminanceValues, (x, y) => x / y).ToImmutableArray(), 
-                Metric.CylindricalIlluminanceToIlluminanceMappingCoefficient.ToString(), series.Id, Metric.CylindricalIlluminanceToIlluminanceMappingCoefficient);
+                Metric.CylindricalIlluminanceToIlluminance.ToString(), series.Id, Metric.CylindricalIlluminanceToIlluminance);
                 
         }
     }

@@ -26,7 +26,7 @@ public partial class HeliosStandalone
             Calculation.ProgressState = CalculationProgressState.CalcPointsCalculating;
             ProgressUpdateTimer.Start();
             var elementResults = new Dictionary<string, ImmutableDictionary<Metric, ImmutableArray<SeriesResult>>>();
-            var samples = AnnualWeatherData.Select((WeatherData w) => w.DaylightingSample).ToImmutableArray();
+            var samples = AnnualWeatherData.Select((Valrefen.WeatherData.WeatherData w) => w.DaylightingSample).ToImmutableArray();
             List<Vector3> positions = AnnualDaylightCalcPointsSeries.Series.SelectMany((Series s) => s.Positions).ToList();
             Calculation.CalcPointsCount = positions.Count;
             Calculation.CalcValuesCount = positions.Count * Enumerable.Count(samples);
@@ -113,9 +113,9 @@ public partial class HeliosStandalone
                             fiberOpticIlluminances.Add(fiberOptic);
                             interiorIlluminances.Add(interior);
                         }
-                        SeriesResult exteriorResult = new SeriesResult(exteriorIlluminances, ((object)daylightSample).ToString(), series.Id, series.DefinitionId, CalculationId, CalcPointsLayerId, Metric.ExteriorIlluminance, utcNow);
-                        SeriesResult fiberOpticResult = new SeriesResult(fiberOpticIlluminances, ((object)daylightSample).ToString(), series.Id, series.DefinitionId, CalculationId, CalcPointsLayerId, Metric.FiberOpticIlluminance, utcNow);
-                        SeriesResult interiorResult = new SeriesResult(interiorIlluminances, ((object)daylightSample).ToString(), series.Id, series.DefinitionId, CalculationId, CalcPointsLayerId, Metric.InteriorIlluminance, utcNow);
+                        SeriesResult exteriorResult = new SeriesResult(exteriorIlluminances, ((object)daylightSample).ToString(), series.Id, series.DefinitionId, CalculationId, CalcPointsLayerId, Metric.Illuminance, utcNow);
+                        SeriesResult fiberOpticResult = new SeriesResult(fiberOpticIlluminances, ((object)daylightSample).ToString(), series.Id, series.DefinitionId, CalculationId, CalcPointsLayerId, Metric.DirectIlluminance, utcNow);
+                        SeriesResult interiorResult = new SeriesResult(interiorIlluminances, ((object)daylightSample).ToString(), series.Id, series.DefinitionId, CalculationId, CalcPointsLayerId, Metric.InterreflectedIlluminance, utcNow);
                         exteriorResults.Add(exteriorResult);
                         fiberOpticResults.Add(fiberOpticResult);
                         interiorResults.Add(interiorResult);
@@ -125,18 +125,18 @@ public partial class HeliosStandalone
                     positionOffset += Enumerable.Count(series.Positions);
                     var metricResults = new Dictionary<Metric, ImmutableArray<SeriesResult>>
                     {
-                        [Metric.ExteriorIlluminance] = exteriorResults.ToImmutableArray(),
-                        [Metric.FiberOpticIlluminance] = fiberOpticResults.ToImmutableArray(),
-                        [Metric.InteriorIlluminance] = interiorResults.ToImmutableArray()
+                        [Metric.Illuminance] = exteriorResults.ToImmutableArray(),
+                        [Metric.DirectIlluminance] = fiberOpticResults.ToImmutableArray(),
+                        [Metric.InterreflectedIlluminance] = interiorResults.ToImmutableArray()
                     };
                     elementResults[series.DefinitionSeriesKey] = metricResults.ToImmutableDictionary();
                 }
                 // Progress counts one value per meter per sample, using only the exterior metric
                 // so the three metrics are not counted three times.
                 Calculation.CalcValuesCalculated = elementResults.Values.SelectMany((ImmutableDictionary<Metric, ImmutableArray<SeriesResult>> seriesResults) => seriesResults.Values.SelectMany((ImmutableArray<SeriesResult> r) => r))
-                    .Where((SeriesResult r) => r.Metric == Metric.ExteriorIlluminance)
+                    .Where((SeriesResult r) => r.Metric == Metric.Illuminance)
                     .Sum((SeriesResult r) => Enumerable.Count(r.Values));
-                Enumerable.Select(invalidSampleIndices, (int s) => samples[s]).ForEachValrefen(delegate
+                Enumerable.Select(invalidSampleIndices, (int s) => samples[s]).ForEachValrefen(delegate (DaylightSample sample)
                 {
                 });
                 // The native arrays are released every pass, before the cancel check, so a
@@ -184,9 +184,9 @@ public partial class HeliosStandalone
         // null marks a sample not yet calculated.
         if (AnnualDaylightVirtualMeterResults == null)
         {
-            var samples = AnnualWeatherData.Select((WeatherData w) => w.DaylightingSample).ToImmutableArray();
+            var samples = AnnualWeatherData.Select((Valrefen.WeatherData.WeatherData w) => w.DaylightingSample).ToImmutableArray();
             var elementResults = new Dictionary<string, ImmutableDictionary<Metric, ImmutableArray<SeriesResult>>>();
-            Series[] seriesArray = AnnualDaylightCalcPointsSeries.Series;
+            var seriesArray = AnnualDaylightCalcPointsSeries.Series;
             foreach (Series series in seriesArray)
             {
                 // The same null-filled array is shared by both metrics; results are replaced
@@ -194,8 +194,8 @@ public partial class HeliosStandalone
                 var emptyResults = new SeriesResult[Enumerable.Count(samples)];
                 var metricResults = new Dictionary<Metric, ImmutableArray<SeriesResult>>
                 {
-                    [Metric.ExteriorIlluminance] = emptyResults.ToImmutableArray(),
-                    [Metric.FiberOpticIlluminance] = emptyResults.ToImmutableArray()
+                    [Metric.Illuminance] = emptyResults.ToImmutableArray(),
+                    [Metric.DirectIlluminance] = emptyResults.ToImmutableArray()
                 };
                 elementResults[series.DefinitionSeriesKey] = metricResults.ToImmutableDictionary();
             }
@@ -205,7 +205,7 @@ public partial class HeliosStandalone
         int index = AnnualDaylightVirtualMeterResults.SampleIndexLookup.GetValueOrDefaultValrefen(sample, -1);
         // Calculation runs only when at least one series still has no exterior result for this
         // sample.
-        if (index >= 0 && !AnnualDaylightVirtualMeterResults.Results.All((KeyValuePair<string, ImmutableDictionary<Metric, ImmutableArray<SeriesResult>>> r) => r.Value[Metric.ExteriorIlluminance][index] != null))
+        if (index >= 0 && !AnnualDaylightVirtualMeterResults.Results.All((KeyValuePair<string, ImmutableDictionary<Metric, ImmutableArray<SeriesResult>>> r) => r.Value[Metric.Illuminance][index] != null))
         {
             CalculateCalcPoints();
             Calculation.ProgressState = CalculationProgressState.Complete;
@@ -218,13 +218,13 @@ public partial class HeliosStandalone
                     Series series = AnnualDaylightCalcPointsSeries.Series[j];
                     // Each list keeps one entry per series in series order; a missing or
                     // duplicated metric adds null so positions stay aligned.
-                    SeriesResult exteriorResult = CalcPointsResults.FindResults(series).SingleOrDefaultIfMultiple((SeriesResult r) => r.Metric == Metric.ExteriorIlluminance);
-                    SeriesResult fiberOpticResult = CalcPointsResults.FindResults(series).SingleOrDefaultIfMultiple((SeriesResult r) => r.Metric == Metric.FiberOpticIlluminance);
+                    SeriesResult exteriorResult = CalcPointsResults.FindResults(series).SingleOrDefaultIfMultiple((SeriesResult r) => r.Metric == Metric.Illuminance);
+                    SeriesResult fiberOpticResult = CalcPointsResults.FindResults(series).SingleOrDefaultIfMultiple((SeriesResult r) => r.Metric == Metric.DirectIlluminance);
                     exteriorResults.Add(exteriorResult);
                     fiberOpticResults.Add(fiberOpticResult);
                 }
-                AnnualDaylightVirtualMeterResults = AnnualDaylightVirtualMeterResults.WithResults(sample, Metric.ExteriorIlluminance, exteriorResults);
-                AnnualDaylightVirtualMeterResults = AnnualDaylightVirtualMeterResults.WithResults(sample, Metric.FiberOpticIlluminance, fiberOpticResults);
+                AnnualDaylightVirtualMeterResults = AnnualDaylightVirtualMeterResults.WithResults(sample, Metric.Illuminance, exteriorResults);
+                AnnualDaylightVirtualMeterResults = AnnualDaylightVirtualMeterResults.WithResults(sample, Metric.DirectIlluminance, fiberOpticResults);
             }
         }
     }

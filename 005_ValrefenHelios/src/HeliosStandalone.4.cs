@@ -1,6 +1,5 @@
 using Valrefen.Core;
 using Valrefen.Core.CalcPoints;
-using Valrefen.Core.CalcPoints.Deprecated;
 using Valrefen.Graphics;
 using Valrefen.Graphics.OpenGL;
 using Valrefen.Helios.Helios;
@@ -13,7 +12,6 @@ using System.Linq;
 using System.Runtime.Versioning;
 using System.Threading;
 using System.Windows.Forms;
-using Window = Valrefen.Graphics.OpenGL.Window;
 
 namespace Valrefen.Helios
 {
@@ -61,7 +59,7 @@ namespace Valrefen.Helios
             {
                 complete = HeliosWrapper.IsMeterCalculationComplete(ref pointsCalculated);
 
-                if (metric == Metric.Cylindrical)
+                if (metric == Metric.CylindricalIlluminance)
                 {
                     // Each cylindrical point is reported as CylindricalResolution meter samples,
                     // so dividing turns the sample count into a point count. Integer division
@@ -228,7 +226,7 @@ namespace Valrefen.Helios
                     case HR_DisplayComponent.Composite:
                         return metric == Metric.Exitance;
                     case HR_DisplayComponent.Interreflected:
-                        return metric == Metric.Interreflected;
+                        return metric == Metric.InterreflectedIlluminance;
                     case HR_DisplayComponent.Direct:
                         return metric == Metric.DirectIlluminance;
                     default:

@@ -7,7 +7,7 @@ using System.IO;
 using System.Linq;
 using Valrefen.Core;
 using Valrefen.Core.CalcPoints;
-using Valrefen.Core.Constants;
+using CalcPoints = Valrefen.Core.CalcPoints;
 using Valrefen.Core.Serialization;
 using Valrefen.Graphics.OpenGL;
 using Valrefen.Helios.DisplayData;
@@ -73,9 +73,8 @@ namespace Valrefen.Helios
                 {
                     DisplayData.DisplayData displayData = new DisplayData.DisplayData();
                     displayData.Parse(tempFile);
-                    // The visibility mask is every flag except ExcludeFrontFace, so front faces
-                    // stay visible.
-                    display.Renderer.AddSurfaces(displayData.Polygons.Select(x => new Surface3(x)), "Helios Display Data", new SurfaceStyle(visibility: ~Surface3.Visibility.ExcludeFrontFace));
+                    // Only the front faces are filled, so front faces stay visible.
+                    display.Renderer.AddSurfaces(displayData.Polygons.Select(x => new Surface3(x)), "Helios Display Data", new SurfaceStyle(new Color4(1, 1, 1), SurfaceStyle.Visiblity.Front));
                 }
             }
             if (display.CalcPointsMetric != CalcPoints.Metric.None)
@@ -94,7 +93,7 @@ namespace Valrefen.Helios
                     // Annual daylight meter results are shown only for horizontal illuminance with
                     // annual daylight on and a sample chosen. Every other case draws the regular
                     // calc-point results.
-                    if (display.CalcPoints && Daylighting.DaylightEnabled && Daylighting.AnnualDaylightEnabled && AnnualDaylightSample != null && display.CalcPointsMetric == CalcPoints.Metric.HorizontalIlluminance)
+                    if (display.CalcPoints && Daylighting.DaylightEnabled && Daylighting.AnnualDaylightEnabled && AnnualDaylightSample != null && display.CalcPointsMetric == CalcPoints.Metric.Illuminance)
                     {
                         // Null entries for the chosen sample are dropped, so the result group
                         // holds only meters that have a value at that sample.
@@ -225,7 +224,7 @@ namespace Valrefen.Helios
             string printStr = "";
             // The summary is always written in English units with plain Avg/Min and Max/Min
             // ratios, whatever the display settings.
-            DumpStatSummary_AGI_Format(ResultsList, Units.English, Environment.Name, out printStr, invertRatios: false, "");
+            DumpStatSummary_AGI_Format(ResultsList, Units.Footcandles, Environment.Name, out printStr, invertRatios: false, "");
             printStr = "Version:\t" + productVersion + System.Environment.NewLine +
                        "Total Calc Time:\t" + Calculation.CalculationTimes.Total + System.Environment.NewLine +
                        printStr;
@@ -252,7 +251,7 @@ namespace Valrefen.Helios
                 string ratioStr;
                 switch (stat.Metric)
                 {
-                    case Metric.HorizontalIlluminance:
+                    case Metric.Illuminance:
                         retStr += "" + stat.Metric + " (" + stat.Metric.DisplayUnits(illuminanceUnits).Abbreviation() + ")";
                         PrintStr += labelsLine + "" + stat.Metric + " (" + stat.Metric.DisplayUnits(illuminanceUnits).Abbreviation() + ")";
                         break;
@@ -278,7 +277,7 @@ namespace Valrefen.Helios
                         PrintStr += System.Environment.NewLine + roadwayStandardName;
                         break;
                     case Metric.HeliosPhi:
-                        if (illuminanceUnits == Units.English)
+                        if (illuminanceUnits == Units.Footcandles)
                         {
                             retStr += "" + stat.Metric + " (" + stat.Metric.DisplayUnits(illuminanceUnits).Abbreviation() + ")";
                             PrintStr += labelsLine + "" + stat.Metric + " (" + stat.Metric.DisplayUnits(illuminanceUnits).Abbreviation() + ")";
@@ -295,7 +294,7 @@ namespace Valrefen.Helios
                         retStr += System.Environment.NewLine + roadwayStandardName;
                         PrintStr += System.Environment.NewLine + roadwayStandardName;
                         break;
-                    case Metric.IndirectIlluminance:
+                    case Metric.InterreflectedIlluminance:
                         retStr += "" + stat.Metric;
                         PrintStr += labelsLine + "" + stat.Metric;
                         retStr += System.Environment.NewLine + roadwayStandardName;
@@ -319,7 +318,7 @@ namespace Valrefen.Helios
                         retStr += "" + stat.Metric;
                         PrintStr += labelsLine + "" + stat.Metric;
                         break;
-                    case Metric.Luminance:
+                    case Metric.LuminanceDiffuse:
                         retStr += "" + stat.Metric + System.Environment.NewLine;
                         PrintStr += labelsLine + "" + stat.Metric + System.Environment.NewLine;
                         break;

@@ -216,7 +216,7 @@ public partial class HeliosStandalone
 				times[0, index] = sample.TimeValue(TimeType.DayOfYear);
 				// The engine takes 1-based hours, the reverse of the minus one applied when
 				// records are read back.
-				times[1, index] = sample.TimeValue(TimeType.Hour) + 1;
+				times[1, index] = sample.TimeValue(TimeType.HourOfDay) + 1;
 				times[2, index] = 31;
 				values[0, index] = (float)record.DewPointTemperature;
 				values[1, index] = (float)record.DiffuseHorizontalIrradiance;
@@ -559,7 +559,7 @@ public partial class HeliosStandalone
 
 		var serializer = new ValrefenDataContractSerializer<ResultGroup>
 		{
-			SerializationMode = Mode.XML | Mode.Gzip,
+			SerializationMode = Mode.DataContractSerializerXml,
 		};
 		// An override lets results be saved under a different file name without changing the
 		// loaded one.

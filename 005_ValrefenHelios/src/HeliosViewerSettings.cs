@@ -57,11 +57,11 @@ using Valrefen.UI;
     /// properties take no default from here, and a member absent from the stream leaves the enum at
     /// its zero value.
     /// </summary>
-    [DataMember] public Units IlluminanceDisplayUnits { get; set; } = Units.FootCandles;
+    [DataMember] public Units IlluminanceDisplayUnits { get; set; } = Units.Footcandles;
 
-    [DataMember] public Units LengthDisplayUnits { get; set; } = Units.US_Ft;
+    [DataMember] public Units LengthDisplayUnits { get; set; } = Units.Feet;
 
-    [DataMember] public Units PowerDensityDisplayUnits { get; set; } = Units.FtW_2;
+    [DataMember] public Units PowerDensityDisplayUnits { get; set; } = Units.WattsPerSquareFoot;
     #endregion
 
     #region Database File Path Settings

@@ -31,29 +31,29 @@ namespace Valrefen.Helios
         public LuminaireLayoutAssistantCriteria(Metric calculationMetric) : this(
             type: LuminaireLayoutAssistantCriterionType.LuminaireCount,
             primary: new(
-                value: 0,
-                criterionMode: CriterionMode.None,
-                statisticType: StatisticType.Avg,
+                0,
+                CriterionMode.None,
+                StatisticType.Average,
                 calculationMetric,
-                units: Units.Footcandles,
-                variance: 0,
-                varianceMode: VarianceMode.Percentage),
+                Units.Footcandles,
+                0,
+                VarianceMode.RelativeInclusive),
             luminaireCount: new(
-                value: 0,
-                criterionMode: CriterionMode.Minimum,
-                statisticType: StatisticType.Count,
-                calculationMetric: Metric.Quantity,
-                units: Units.EA,
-                variance: 0,
-                varianceMode: VarianceMode.Percentage),
+                0,
+                CriterionMode.MinimumInclusive,
+                StatisticType.Count,
+                Metric.Quantity,
+                Units.Unitless,
+                0,
+                VarianceMode.RelativeInclusive),
             lightingPowerDensity: new(
-                value: 0,
-                criterionMode: CriterionMode.Maximum,
-                statisticType: StatisticType.Max,
-                calculationMetric: Metric.LightingPowerDensity,
-                units: Units.WattsPerSqFt,
-                variance: 0,
-                varianceMode: VarianceMode.Percentage))
+                0,
+                CriterionMode.MaximumInclusive,
+                StatisticType.Maximum,
+                Metric.LightingPowerDensity,
+                Units.WattsPerSquareFoot,
+                0,
+                VarianceMode.RelativeInclusive))
         {
 
         }

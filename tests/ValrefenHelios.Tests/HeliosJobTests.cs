@@ -1,0 +1,172 @@
+using System;
+using System.Diagnostics;
+using System.Drawing;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using Valrefen.Core;
+using Valrefen.Core.CalcPoints;
+using Valrefen.Helios;
+using Valrefen.WeatherData;
+using Xunit;
+
+namespace ValrefenHelios.Tests
+{
+    /// <summary>
+    /// The jobs, through HeliosStandalone and HeliosWorld with the renderer stand-in (stubs/Helios).
+    /// </summary>
+    public class HeliosJobTests : IDisposable
+    {
+        private readonly string Folder = Path.Combine(Path.GetTempPath(), "HeliosJobTests." + Guid.NewGuid().ToString("N"));
+
+        public HeliosJobTests() => Directory.CreateDirectory(Folder);
+
+        public void Dispose() => Directory.Delete(Folder, true);
+
+        /// <summary>
+        /// A world of one luminaire entity, written as the engine's input files; returns the .env.
+        /// </summary>
+        private string WriteWorld()
+        {
+            var world = new HeliosWorld { Name = "Room" };
+            var luminaire = new HeliosEntity { GroupId = "Troffer", IsLuminaire = true, FileData = "ENTITY Troffer" };
+            luminaire.SourceColorFactors.Add(new Color4(1, 0.5, 0.25));
+            luminaire.SetTransform(new Vector3(1, 1, 1), new Vector3(0, 0, 90), new Vector3(2, 3, 2.5));
+            world.Entities.Add(luminaire);
+            world.Materials["Wall"] = new HeliosMaterial { Index = 1, Name = "Wall" };
+            Assert.True(world.WriteWorldFiles(Path.Combine(Folder, "Room.wld")));
+            return Path.Combine(Folder, "Room.env");
+        }
+
+        private static void WaitFor(Func<bool> done)
+        {
+            var watch = Stopwatch.StartNew();
+            while (!done() && watch.Elapsed < TimeSpan.FromSeconds(20))
+                Thread.Sleep(20);
+            Assert.True(done());
+        }
+
+        private HeliosStandalone CalculateWorld()
+        {
+            var helios = new HeliosStandalone { EnableOpenGL = false };
+            Assert.True(helios.OpenOrLoadEnvironment(WriteWorld(), true));
+            helios.Calculate();
+            WaitFor(() => helios.Calculation.ControlState == CalculationControlState.Complete);
+            return helios;
+        }
+
+        [Fact]
+        public void WorldFilesAreWrittenAndReadBack()
+        {
+            var env = WriteWorld();
+            Assert.Equal("Room.wld", File.ReadAllText(env).Trim());
+            var world = HeliosWorld.ParseFile(Path.ChangeExtension(env, ".wld"));
+            var entity = Assert.Single(world.Entities);
+            Assert.Equal("Troffer_0.ent", entity.FileName);
+            Assert.Equal(new Vector3(2, 3, 2.5), entity.Translation);
+            Assert.True(entity.IsLuminaire);
+            Assert.True(File.Exists(Path.Combine(Folder, "Troffer_0.ent")));
+            Assert.Contains("Wall", File.ReadAllText(Path.Combine(Folder, "Materials.att")));
+        }
+
+        [Fact]
+        public void EnvironmentIsCalculatedToTheStoppingCriterion()
+        {
+            var helios = CalculateWorld();
+            Assert.Equal(CalculationProgressState.Complete, helios.Calculation.ProgressState);
+            Assert.True(helios.Calculation.RadiosityStepCount > 0);
+            Assert.True(helios.Calculation.LightAbsorbedInterior >= 1 - helios.Radiosity.LightAbsorbed.InteriorStoppingCriterion);
+            Assert.Equal(new Vector3(10, 10, 3), helios.EnvironmentStatistics.Maximum);
+            helios.CloseEnvironment();
+        }
+
+        [Fact]
+        public void SolvedEnvironmentIsSavedAndRestored()
+        {
+            var helios = CalculateWorld();
+            helios.CalculationSettings.Radiosity.LightAbsorbed.Accuracy = LightAbsorbedAccuracy.High;
+            helios.SaveCalculationSettings();
+            var steps = helios.Calculation.RadiosityStepCount;
+            var rsf = Path.Combine(Folder, "Room.rsf");
+            Assert.True(helios.SaveEnvironment(rsf));
+            helios.CloseEnvironment();
+
+            var restored = new HeliosStandalone { EnableOpenGL = false };
+            Assert.True(restored.OpenOrLoadEnvironment(rsf, true));
+            Assert.Equal(CalculationProgressState.Complete, restored.Calculation.ProgressState);
+            Assert.Equal(steps, restored.Calculation.RadiosityStepCount);
+            Assert.Equal("Room", restored.EnvironmentName);
+            Assert.Equal(0.01, restored.Radiosity.LightAbsorbed.InteriorStoppingCriterion, 6);
+            restored.CloseEnvironment();
+        }
+
+        [Theory]
+        [InlineData(false)]
+        [InlineData(true)]
+        public void CalcPointResultsMapToTheirPoints(bool multiThreaded)
+        {
+            var helios = new HeliosStandalone { EnableOpenGL = false, CalculateCalcPointsMultiThreaded = multiThreaded };
+            Assert.True(helios.OpenOrLoadEnvironment(WriteWorld(), false));
+            helios.CalcPointsDefinitions = new DefinitionGroup(new[] { new SimpleDefinition("Floor", "d1", null, Metric.Illuminance, null, null) });
+            var positions = new[] { new Vector3(1, 1, 0), new Vector3(2, 1, 0), new Vector3(3, 1, 0) };
+            var directions = new[] { Vector3.UnitZ, -Vector3.UnitZ, Vector3.UnitZ };
+            helios.CalcPointsSeries = new SeriesGroup(new[] { new Series("s1", "d1", Metric.Illuminance, positions, directions) });
+
+            helios.CalculateCalcPoints();
+
+            double[] Values(Metric metric) => helios.CalcPointsResults.Results.Single(r => r.Metric == metric).Values.ToArray();
+            Assert.Equal(new double[] { 110, 10, 110 }, Values(Metric.Illuminance));
+            Assert.Equal(new double[] { 100, 0, 100 }, Values(Metric.DirectIlluminance));
+            Assert.Equal(new double[] { 10, 10, 10 }, Values(Metric.InterreflectedIlluminance));
+            Assert.All(helios.CalcPointsResults.Results, r => Assert.Equal("d1", r.DefinitionId));
+            Assert.Equal(3, helios.Calculation.CalcValuesCalculated);
+            helios.CloseEnvironment();
+        }
+
+        [Fact]
+        public void AnnualDaylightMetersTakeEachWeatherRecord()
+        {
+            var helios = new HeliosStandalone { EnableOpenGL = false };
+            Assert.True(helios.OpenOrLoadEnvironment(WriteWorld(), false));
+            var station = new WeatherStation { Index = 7 };
+            station.WeatherData.Add(new WeatherData { Year = 2023, Month = 6, Day = 21, Hour = 12, ValidData = 1, DiffuseHorizontalIrradiance = 100, DirectNormalIrradiance = 500 });
+            station.WeatherData.Add(new WeatherData { Year = 2023, Month = 12, Day = 21, Hour = 12, ValidData = 1, DiffuseHorizontalIrradiance = 50 });
+            helios.Daylighting.DaylightEnabled = true;
+            helios.Daylighting.AnnualDaylightEnabled = true;
+            helios.Daylighting.AnnualDaylightMeterFixedSize = true;
+            helios.Daylighting.PerezWeatherStation = station;
+            helios.CalcPointsDefinitions = new DefinitionGroup(new[] { new SimpleDefinition("Floor", "d1", null, Metric.Illuminance, null, null) });
+            var series = new Series("s1", "d1", Metric.Illuminance, new[] { new Vector3(1, 1, 0.8), new Vector3(2, 1, 0.8) }, new[] { Vector3.UnitZ, Vector3.UnitZ });
+            helios.CalcPointsSeries = new SeriesGroup(new[] { series });
+
+            helios.Calculate();
+            WaitFor(() => helios.Calculation.ControlState == CalculationControlState.Complete);
+
+            // The stand-in's interior share is 2 % of the diffuse irradiance at 110 lm/W.
+            var results = helios.AnnualDaylightElementMeterResults;
+            Assert.Equal(2, results.Samples.Length);
+            var interior = results.Results[series.DefinitionSeriesKey][Metric.InterreflectedIlluminance];
+            Assert.Equal(new[] { 220.0, 220.0 }, interior[0].Values.Select(v => Math.Round(v, 6)));
+            Assert.Equal(new[] { 110.0, 110.0 }, interior[1].Values.Select(v => Math.Round(v, 6)));
+            helios.CloseEnvironment();
+        }
+
+        [Fact]
+        public void RaytraceFillsTheImageAndSavesItAsHdr()
+        {
+            var helios = CalculateWorld();
+            helios.Raytracing.Width = 40;
+            helios.Raytracing.Height = 30;
+            bool complete = false;
+            helios.RaytraceComplete += () => complete = true;
+            var result = helios.StartRaytrace(new Viewport(0, 0, 40, 30), new Viewpoint(), new Color4(0, 0, 0));
+            WaitFor(() => complete);
+            Assert.Equal(new Size(40, 30), result.ImageSize);
+            Assert.NotEqual(result.RgbImage.GetPixel(0, 0), result.RgbImage.GetPixel(0, 29));
+            var hdr = Path.Combine(Folder, "Room.hdr");
+            Assert.True(result.SaveHdrImage(hdr));
+            Assert.StartsWith("#?RADIANCE", File.ReadAllText(hdr));
+            helios.CloseEnvironment();
+        }
+    }
+}
