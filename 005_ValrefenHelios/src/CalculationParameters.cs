@@ -31,6 +31,15 @@ namespace Valrefen.Helios
         [DataMember] public CalculationProgressState ProgressState { get; set; }
         [DataMember] public CalculationControlState ControlState { get; set; }
 
+        // What the viewer's commands may do in the current state.
+        private bool Running => ControlState == CalculationControlState.InProgress || ControlState == CalculationControlState.Paused;
+        public bool CalculateAllowed => !Running;
+        public bool PauseResumeAllowed => Running;
+        public bool NextCalculationStepAllowed => ControlState == CalculationControlState.Paused;
+        public bool CancelAllowed => Running;
+        public bool RaytraceAllowed => ProgressState == CalculationProgressState.Complete;
+        public bool ChangeSettingsAllowed => !Running;
+
         public bool CalculationCanceled { get; set; }
         public bool CalcPointsCanceled { get; set; }
 

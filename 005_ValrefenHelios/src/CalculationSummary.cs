@@ -10,6 +10,10 @@ namespace Valrefen.Helios
     [TypeConverter(typeof(SerializableExpandableObjectConverter))]
     public class CalculationSummary
     {
+        public CalculationSummary()
+        {
+        }
+
         public CalculationSummary(CalculationParameters calculation, EnvironmentStatistics environment)
         {
             Radiosity = new RadiositySummary(calculation);

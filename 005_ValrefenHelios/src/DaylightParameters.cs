@@ -378,6 +378,12 @@ namespace Valrefen.Helios
         private bool _SolarDiscAboveHorizon;
         public bool SolarDiscAboveHorizon { get => _SolarDiscAboveHorizon; set => SetProperty(ref _SolarDiscAboveHorizon, value); }
 
+        /// <summary>The site a daylight result was calculated for, as stamped on calculation points.</summary>
+        public string DaylightingSiteStamp => Site == null ? null : $"{Site.Name} ({Site.LatitudeText}, {Site.LongitudeText})";
+
+        /// <summary>The date, time and sky a daylight result was calculated for, as stamped on calculation points.</summary>
+        public string DaylightingConditionStamp => $"{SpecifiedDateTime:g}, {CalculateSkyCondition}";
+
         public override string ToString() => "";
 
         [OnDeserializing]

@@ -164,7 +164,7 @@ namespace Valrefen.Helios
         public bool IlluminanceMode
         {
             get => _IlluminanceMode;
-            set { if (SetProperty(ref _IlluminanceMode, value)) OnPropertyChanged(nameof(LuminanceMode)); }
+            set { if (SetProperty(ref _IlluminanceMode, value)) { OnPropertyChanged(nameof(LuminanceMode)); UpdateMaximum(); } }
         }
 
         public bool LuminanceMode { get => !IlluminanceMode; set => IlluminanceMode = !value; }
@@ -183,6 +183,48 @@ namespace Valrefen.Helios
         public double ExteriorMaximumLuminance { get; set; }
         public double InteriorMaximumIlluminance { get; set; }
         public double ExteriorMaximumIlluminance { get; set; }
+
+        // Which maximum the false colours span, per quantity: the environment's own range
+        // (ApplyMaximumMode.None), its interior or exterior maximum, or a custom value.
+        [DataMember] private ApplyMaximumMode _IlluminanceMaximumMode;
+        [DataMember] private ApplyMaximumMode _LuminanceMaximumMode;
+
+        private double _CustomMaximumIlluminance;
+        [DataMember] public double CustomMaximumIlluminance { get => _CustomMaximumIlluminance; set { if (SetProperty(ref _CustomMaximumIlluminance, value)) UpdateMaximum(); } }
+
+        private double _CustomMaximumLuminance;
+        [DataMember] public double CustomMaximumLuminance { get => _CustomMaximumLuminance; set { if (SetProperty(ref _CustomMaximumLuminance, value)) UpdateMaximum(); } }
+
+        public bool ApplyDefaultMaximumIlluminance { get => _IlluminanceMaximumMode == ApplyMaximumMode.None; set { if (value) SetMaximumMode(ref _IlluminanceMaximumMode, ApplyMaximumMode.None); } }
+        public bool ApplyInteriorMaximumIlluminance { get => _IlluminanceMaximumMode == ApplyMaximumMode.Interior; set { if (value) SetMaximumMode(ref _IlluminanceMaximumMode, ApplyMaximumMode.Interior); } }
+        public bool ApplyExteriorMaximumIlluminance { get => _IlluminanceMaximumMode == ApplyMaximumMode.Exterior; set { if (value) SetMaximumMode(ref _IlluminanceMaximumMode, ApplyMaximumMode.Exterior); } }
+        public bool ApplyCustomMaximumIlluminance { get => _IlluminanceMaximumMode == ApplyMaximumMode.Custom; set { if (value) SetMaximumMode(ref _IlluminanceMaximumMode, ApplyMaximumMode.Custom); } }
+        public bool ApplyDefaultMaximumLuminance { get => _LuminanceMaximumMode == ApplyMaximumMode.None; set { if (value) SetMaximumMode(ref _LuminanceMaximumMode, ApplyMaximumMode.None); } }
+        public bool ApplyInteriorMaximumLuminance { get => _LuminanceMaximumMode == ApplyMaximumMode.Interior; set { if (value) SetMaximumMode(ref _LuminanceMaximumMode, ApplyMaximumMode.Interior); } }
+        public bool ApplyExteriorMaximumLuminance { get => _LuminanceMaximumMode == ApplyMaximumMode.Exterior; set { if (value) SetMaximumMode(ref _LuminanceMaximumMode, ApplyMaximumMode.Exterior); } }
+        public bool ApplyCustomMaximumLuminance { get => _LuminanceMaximumMode == ApplyMaximumMode.Custom; set { if (value) SetMaximumMode(ref _LuminanceMaximumMode, ApplyMaximumMode.Custom); } }
+
+        private void SetMaximumMode(ref ApplyMaximumMode field, ApplyMaximumMode mode)
+        {
+            field = mode;
+            foreach (var name in new[] { nameof(ApplyDefaultMaximumIlluminance), nameof(ApplyInteriorMaximumIlluminance), nameof(ApplyExteriorMaximumIlluminance), nameof(ApplyCustomMaximumIlluminance), nameof(ApplyDefaultMaximumLuminance), nameof(ApplyInteriorMaximumLuminance), nameof(ApplyExteriorMaximumLuminance), nameof(ApplyCustomMaximumLuminance) })
+                OnPropertyChanged(name);
+            UpdateMaximum();
+        }
+
+        /// <summary>
+        /// Applies the chosen maximum of the quantity shown; with the default range the engine
+        /// keeps its own.
+        /// </summary>
+        private void UpdateMaximum()
+        {
+            var mode = IlluminanceMode ? _IlluminanceMaximumMode : _LuminanceMaximumMode;
+            ApplyMaximum = mode != ApplyMaximumMode.None;
+            if (IlluminanceMode)
+                MaximumIlluminance = mode == ApplyMaximumMode.Custom ? CustomMaximumIlluminance : mode == ApplyMaximumMode.Interior ? InteriorMaximumIlluminance : mode == ApplyMaximumMode.Exterior ? ExteriorMaximumIlluminance : MaximumIlluminance;
+            else
+                MaximumLuminance = mode == ApplyMaximumMode.Custom ? CustomMaximumLuminance : mode == ApplyMaximumMode.Interior ? InteriorMaximumLuminance : mode == ApplyMaximumMode.Exterior ? ExteriorMaximumLuminance : MaximumLuminance;
+        }
 
         public double RangeMinimum => 0;
         public double RangeMaximum => IlluminanceMode ? MaximumIlluminance : MaximumLuminance;

@@ -40,6 +40,17 @@ namespace Valrefen.Helios
         public double ExteriorMinimum { get; set; }
         public double ExteriorMaximum { get; set; }
 
+        /// <summary>
+        /// Converts the values, held in lux, to the given illuminance units.
+        /// </summary>
+        public void SetIlluminanceUnits(Units units)
+        {
+            InteriorMinimum = InteriorMinimum.ConvertUnits(Units.Lux, units);
+            InteriorMaximum = InteriorMaximum.ConvertUnits(Units.Lux, units);
+            ExteriorMinimum = ExteriorMinimum.ConvertUnits(Units.Lux, units);
+            ExteriorMaximum = ExteriorMaximum.ConvertUnits(Units.Lux, units);
+        }
+
         public override string ToString() => "";
     }
 }

@@ -8,6 +8,8 @@ namespace Valrefen.Helios
     [TypeConverter(typeof(EnumLocalizationConverter))]
     public enum HR_DaylightSkyCondition
     {
+        /// <summary>No sky condition set</summary>
+        NotApplicable = -1,
         /// <summary>Daylight Kit Clear Sky</summary>
         Clear = 0,
         /// <summary>Daylight Kit Intermediate Sky</summary>

@@ -26,7 +26,10 @@ public partial class HeliosStandalone
     public const string CalcPointsResultsFileName = "CalcPointsResults.pts";
     public const string CalculationSummaryFileName = "CalculationSummary.settings";
     public const string ResultsSummaryFileName = "ResultsSummary.txt";
-    private const Mode CalculationSummarySerializationMode = Mode.DataContractSerializerXml;
+    /// <summary>
+    /// How the calculation summary file is written.
+    /// </summary>
+    public Mode CalculationSummarySerializationMode { get; set; } = Mode.DataContractSerializerXml;
 
     public HeliosStandalone()
         : this(null, null, null)
@@ -91,6 +94,15 @@ public partial class HeliosStandalone
     public bool EnvironmentInitialized { get; private set; }
 
     public string HeliosVersion => Helios.HeliosWrapper.Version;
+    public string HeliosFilePath => Helios.HeliosWrapper.HeliosFilePath;
+    /// <summary>
+    /// Opens environments with the engine's debug log, written beside the environment.
+    /// </summary>
+    public bool DebugMode { get; set; }
+    /// <summary>
+    /// The task written beside the environment (its .task file); null when there is none.
+    /// </summary>
+    public CalculationTask Task { get; private set; }
     public bool AnnualDaylightCapable => Helios.HeliosWrapper.AnnualDaylightCapable();
 
     /// <summary>
@@ -236,13 +248,15 @@ public partial class HeliosStandalone
         {
             EnvironmentOpening?.Invoke();
             Calculation.ProgressState = CalculationProgressState.EnvironmentLoading;
-            if (!Helios.HeliosWrapper.OpenRenderer(filepath))
+            if (!(DebugMode ? Helios.HeliosWrapper.OpenRenderer(filepath, Path.ChangeExtension(filepath, ".log")) : Helios.HeliosWrapper.OpenRenderer(filepath)))
                 return false;
             SetRadiosityParameters();
             Calculation.ProgressState = CalculationProgressState.NotStarted;
         }
 
         EnvironmentInitialized = true;
+        var taskFilePath = Path.ChangeExtension(filepath, ".task");
+        Task = File.Exists(taskFilePath) ? new ValrefenDataContractSerializer<CalculationTask>().LoadFile(taskFilePath)?.DataObject : null;
         GetEnvironmentParameters();
         if (!solved)
             SetDaylightParameters();
@@ -300,11 +314,24 @@ public partial class HeliosStandalone
         return true;
     }
 
+    /// <summary>
+    /// Registers a display, so contour styles and redraws reach it.
+    /// </summary>
+    public void AddDisplay(DisplayParameters display) => Displays.Add(display);
+
     public void DisplayEnvironment(DisplayParameters display)
     {
         Displays.Add(display);
         DisplayEnvironmentInternal(display);
-        UpdateDisplayViewer?.Invoke(display);
+    }
+
+    /// <summary>
+    /// Asks the viewers to redraw every display, after the engine's solution changed.
+    /// </summary>
+    private void UpdateDisplayViewers()
+    {
+        foreach (var display in Displays.ToList())
+            UpdateDisplayViewer?.Invoke(display);
     }
 
     /// <summary>
@@ -345,12 +372,13 @@ public partial class HeliosStandalone
 
     public void WriteCalculationTaskUpdateFile()
     {
-        var task = new CalculationTask(CalculationId, CalcPointsLayerId, ParentProductVersion?.ToString(), EnvironmentFilePath, ResultsOutputFolder ?? EnvironmentFolderPath)
+        var task = Task ?? new CalculationTask(CalculationId, CalcPointsLayerId, ParentProductVersion?.ToString(), EnvironmentFilePath, ResultsOutputFolder ?? EnvironmentFolderPath);
+        task.Calculation = Calculation;
+        if (Task == null)
         {
-            Calculation = Calculation
-        };
-        task.Start();
-        task.End(Calculation.ControlState == CalculationControlState.Complete);
+            task.Start();
+            task.End(Calculation.ControlState == CalculationControlState.Complete);
+        }
         new ValrefenDataContractSerializer<CalculationTask>().SaveFile(AssemblyData.AssemblyVersion, task, task.TaskUpdateFilePath);
     }
 
@@ -479,6 +507,7 @@ public partial class HeliosStandalone
         {
             LastRadiosityStepCount = steps;
             CalculationStep?.Invoke();
+            UpdateDisplayViewers();
             if (CalculationStepRequested)
             {
                 CalculationStepRequested = false;
@@ -533,8 +562,11 @@ public partial class HeliosStandalone
             return;
         }
         Calculation.ProgressState = CalculationProgressState.Complete;
-        Calculation.ControlState = AutoFinalize && SaveEnvironment() ? CalculationControlState.Final : CalculationControlState.Complete;
+        if (AutoFinalize)
+            SaveEnvironment();
+        Calculation.ControlState = CalculationControlState.Complete;
         CalculationComplete?.Invoke();
+        UpdateDisplayViewers();
     }
 
     /// <summary>

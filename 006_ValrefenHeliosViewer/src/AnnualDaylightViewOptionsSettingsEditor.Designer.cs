@@ -70,8 +70,8 @@ namespace Valrefen.HeliosViewer
             // 
             txtIndex.Anchor = global::System.Windows.Forms.AnchorStyles.Top | global::System.Windows.Forms.AnchorStyles.Right;
             txtIndex.BackColor = global::System.Drawing.Color.Transparent;
-            txtIndex.BoundingMode = global::Valrefen.Core.ValueBoundingMode.Restrict;
-            txtIndex.DisplayUnits = global::Valrefen.Core.Units.GenericUnitless;
+            txtIndex.BoundingMode = global::Valrefen.Core.ValueBoundingMode.MinAndMaxInclusive;
+            txtIndex.DisplayUnits = global::Valrefen.Core.Units.Unitless;
             txtIndex.DisplayValue = 0.0;
             txtIndex.DisplayValueIncrement = 1.0;
             txtIndex.Expression = null;
@@ -106,7 +106,7 @@ namespace Valrefen.HeliosViewer
             txtIndex.Value = 0.0;
             txtIndex.ValueBold = false;
             txtIndex.ValueMode = global::Valrefen.UI.NumericTextboxValueMode.GenericText;
-            txtIndex.ValueUnits = global::Valrefen.Core.Units.GenericUnitless;
+            txtIndex.ValueUnits = global::Valrefen.Core.Units.Unitless;
             txtIndex.ValueUpdateDelayInterval = 1000;
             txtIndex.ValueUpdateMode = global::Valrefen.UI.ValueUpdateMode.Textbox_LostFocus_Changed;
             txtIndex.ValueVisible = true;

@@ -1,5 +1,4 @@
 using Valrefen.Helios;
-using Valrefen.Helios.Configuration;
 using Valrefen.WeatherData;
 using System;
 using System.Collections.Generic; using System.Linq; using System.Threading;
@@ -540,15 +539,15 @@ namespace Valrefen.HeliosViewer
                 // becomes Cancelled, which makes the start filter refuse this row from now on.
                 // Then the task is ended and its file saved.
                 _rowStateManager.UpdateStateAndProgress(row, "Cancelled", "✗ Calculation cancelled by user");
-                    row.Task.Calculation.ControlState = CalculationControlState.Cancelled;
-                    row.Task.EndWithStatus(CalculationTaskStatus.Cancelled);
+                    row.Task.Calculation.ControlState = CalculationControlState.Canceled;
+                    row.Task.EndWithStatus(CalculationTaskStatus.Stopped);
                     _taskManagementService.SaveTaskFile(row.Task);
                     this.RefreshUI();
             }, null);
             } else {
                 _rowStateManager.UpdateStateAndProgress(row, "Cancelled", "✗ Calculation cancelled by user");
-                    row.Task.Calculation.ControlState = CalculationControlState.Cancelled;
-                    row.Task.EndWithStatus(CalculationTaskStatus.Cancelled);
+                    row.Task.Calculation.ControlState = CalculationControlState.Canceled;
+                    row.Task.EndWithStatus(CalculationTaskStatus.Stopped);
                     _taskManagementService.SaveTaskFile(row.Task);
                     this.RefreshUI();
             }
@@ -695,13 +694,13 @@ namespace Valrefen.HeliosViewer
                         var controlState = task.Calculation.ControlState;
 
                         // Check if calculation is already completed
-                        if (controlState == CalculationControlState.Completed ||
-                            controlState == CalculationControlState.CompletedWithoutExport)
+                        if (controlState == CalculationControlState.Complete ||
+                            controlState == CalculationControlState.CompleteWithoutExport)
                         {
                             alreadyCompleted.Add(row);
                         }
                         // Check if calculation was cancelled
-                        else if (controlState == CalculationControlState.Cancelled)
+                        else if (controlState == CalculationControlState.Canceled)
                         {
                             cancelledCalculations.Add(row);
                         }
@@ -781,12 +780,12 @@ namespace Valrefen.HeliosViewer
                         var controlState = task.Calculation.ControlState;
 
                         // Check if calculation is already exported (Completed)
-                        if (controlState == CalculationControlState.Completed )
+                        if (controlState == CalculationControlState.Complete )
                         {
                             alreadyExported.Add(row);
                         }
                         // Check if calculation is completed but not exported (can be exported)
-                        else if ( controlState == CalculationControlState.CompletedWithoutExport)
+                        else if ( controlState == CalculationControlState.CompleteWithoutExport)
                         {
                             exportableRows.Add(row);
                         }
@@ -873,7 +872,7 @@ namespace Valrefen.HeliosViewer
                     {
                         var task = row.Task;
                         return task?.Calculation != null && 
-                               task.Calculation.ControlState == CalculationControlState.CompletedWithoutExport;
+                               task.Calculation.ControlState == CalculationControlState.CompleteWithoutExport;
                     }
                     catch
                     {

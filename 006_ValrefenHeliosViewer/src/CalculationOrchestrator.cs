@@ -176,17 +176,16 @@ namespace Valrefen.HeliosViewer
                 // Generate instance ID first so we can pass it to the child process
                 var instanceId = Guid.NewGuid().ToString();
                 
-                // autoExport is always passed as true. The user's export choice travels in
-                // exportAfterCalculated and decides which completion event comes back.
+                // autoSave is always passed as true. The user's export choice travels in
+                // autoFinalize and decides which completion event comes back.
                 var args = Globals.HeliosViewerLaunchArguments.CreateForHiddenCalculation(
                     nextRow.FilePath,
-                    autoCalculate: true,
-                    autoExport: true,
-                    onlyCalculate: true,
-                    exportAfterCalculated: _autoExport,
-                    useSplash: true,
-                    notifyCompletion: "http://localhost:9877",
-                    instanceId: instanceId);
+                    autoCalc: true,
+                    autoSave: true,
+                    autoFinalize: _autoExport,
+                    progressCommunicationEnabled: true,
+                    progressCommunicationUrl: "http://localhost:9877",
+                    progressInstanceId: instanceId);
 
                 // Launch calculation
                 int processId = 0;

@@ -3,7 +3,6 @@ using System.Net;
 using System.Runtime.Versioning;
 using System.Text;
 using Valrefen.Core;
-using Valrefen.Core.Logging;
 using System.Collections.Concurrent;
 
 namespace Valrefen.HeliosViewer

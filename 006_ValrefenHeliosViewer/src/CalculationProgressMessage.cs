@@ -1,3 +1,5 @@
+using Valrefen.Core.CalcPoints;
+
 namespace Valrefen.HeliosViewer
 {
     /// <summary>

@@ -16,14 +16,14 @@ namespace Valrefen.HeliosViewer
         {
             return state switch
             {
-                CalculationProgressState.NotInitialized => "Ready",
-                CalculationProgressState.Waiting => "Waiting",
-                CalculationProgressState.UpgradingEnvironment => "Upgrading Environment",
-                CalculationProgressState.LoadingEnvironment => "Loading Environment",
+                CalculationProgressState.NotStarted => "Ready",
+                CalculationProgressState.WaitingForUserInteraction => "Waiting",
+                CalculationProgressState.EnvironmentUpgrading => "Upgrading Environment",
+                CalculationProgressState.EnvironmentLoading => "Loading Environment",
                 CalculationProgressState.EnvironmentLoaded => "Environment Loaded",
-                CalculationProgressState.LoadingCalcPoints => "Loading Calc Points",
+                CalculationProgressState.CalcPointsLoading => "Loading Calc Points",
                 CalculationProgressState.CalcPointsLoaded => "Calc Points Loaded",
-                CalculationProgressState.Initializing => "Initializing",
+                CalculationProgressState.InitializingCalculation => "Initializing",
                 CalculationProgressState.DirectSunlight => "Direct Sunlight",
                 CalculationProgressState.DirectElectric => "Direct Electric",
                 CalculationProgressState.DirectSkylight => "Direct Skylight",
@@ -31,10 +31,10 @@ namespace Valrefen.HeliosViewer
                 CalculationProgressState.DaylightTransition => "Daylight Transition",
                 CalculationProgressState.RadiosityElectric => "Radiosity Electric",
                 CalculationProgressState.RadiosityInterior => "Radiosity Interior",
-                CalculationProgressState.ComputingPoints => "Calculating Points",
-                CalculationProgressState.UpdatingPoints => "Updating Points",
-                CalculationProgressState.SavingPoints => "Saving Points",
-                CalculationProgressState.PointsSaved => "Points Saved",
+                CalculationProgressState.CalcPointsCalculating => "Calculating Points",
+                CalculationProgressState.CalcPointsUpdating => "Updating Points",
+                CalculationProgressState.CalcPointSaving => "Saving Points",
+                CalculationProgressState.CalcPointSaved => "Points Saved",
                 CalculationProgressState.Complete => "Complete",
                 _ => "Unknown",
             };
@@ -48,8 +48,8 @@ namespace Valrefen.HeliosViewer
         {
             return status switch
             {
-                CalculationTaskStatus.NotStarted => "Not Started",
-                CalculationTaskStatus.InProgress => "In Progress",
+                CalculationTaskStatus.None => "Not Started",
+                CalculationTaskStatus.Started => "In Progress",
                 CalculationTaskStatus.Completed => "Completed",
                 CalculationTaskStatus.CompletedWithoutExport => "Completed without export",
                 CalculationTaskStatus.Stopped => "Stopped",
@@ -66,12 +66,12 @@ namespace Valrefen.HeliosViewer
         {
             return status switch
             {
-                CalculationControlState.NotStarted => "Not Started",
+                CalculationControlState.None => "Not Started",
                 CalculationControlState.InProgress => "In Progress",
                 CalculationControlState.Paused => "Paused",
-                CalculationControlState.Completed => "Completed",
-                CalculationControlState.CompletedWithoutExport => "Completed without export",
-                CalculationControlState.Closed => "Closed",
+                CalculationControlState.Complete => "Completed",
+                CalculationControlState.CompleteWithoutExport => "Completed without export",
+                CalculationControlState.Final => "Closed",
                 CalculationControlState.Canceled => "Canceled",
                 _ => "Unknown",
             };

@@ -74,8 +74,8 @@ namespace Valrefen.HeliosViewer
 
         public ValrefenHelpTopicProvider StationFormHelpTopicProvider { get; set; }
 
-        private ValrefenSettingsProviderInfo StationFormSettings = Globals.GetSettingsProviderInfo(HeliosSettingsType.WeatherStationForm);
-        private ValrefenSettingsProviderInfo SiteFormSettings = Globals.GetSettingsProviderInfo(HeliosSettingsType.WeatherSiteForm);
+        private ValrefenSettingsProviderInfo StationFormSettings = Valrefen.Helios.Globals.Globals.GetSettingsProviderInfo(HeliosSettingsType.WeatherStationManagerForm);
+        private ValrefenSettingsProviderInfo SiteFormSettings = Valrefen.Helios.Globals.Globals.GetSettingsProviderInfo(HeliosSettingsType.WeatherSiteManagerForm);
 
         /// <summary>
         /// A collection of weather sites that have been specified outside of the SimLux Weather Database.
@@ -295,7 +295,7 @@ namespace Valrefen.HeliosViewer
         {
             if (!WeatherDatabaseIsAvailable(true))
                 return;
-            using (var form = new WeatherSiteManagerForm(WeatherDb, SiteFormSettings, SiteFormHelpTopicProvider))
+            using (var form = new WeatherSiteManagerForm(WeatherDb, SettingsConversion.ToUtilities(SiteFormSettings), SiteFormHelpTopicProvider))
             {
                 form.SelectedSite = new WeatherSite(Daylighting.Site);
                 form.StationFormHelpTopicProvider = StationFormHelpTopicProvider;
@@ -334,7 +334,7 @@ namespace Valrefen.HeliosViewer
         {
             if (!WeatherDatabaseIsAvailable(true))
                 return;
-            using (var form = new WeatherStationManagerForm(WeatherDb, StationFormSettings, StationFormHelpTopicProvider))
+            using (var form = new WeatherStationManagerForm(WeatherDb, SettingsConversion.ToUtilities(StationFormSettings), StationFormHelpTopicProvider))
             {
                 WeatherStation.Site = Daylighting.Site;
                 if (Daylighting.PerezWeatherStation is object)
@@ -795,7 +795,7 @@ namespace Valrefen.HeliosViewer
             // 
             txtTrueNorth.BackColor = Color.Transparent;
             txtTrueNorth.BoundingMode = ValueBoundingMode.Angle;
-            txtTrueNorth.DisplayUnits = Valrefen.Core.Units.Angle;
+            txtTrueNorth.DisplayUnits = Valrefen.Core.Units.Degrees;
             txtTrueNorth.DisplayValue = 0d;
             txtTrueNorth.DisplayValueIncrement = 0d;
             txtTrueNorth.Expression = null;
@@ -816,7 +816,7 @@ namespace Valrefen.HeliosViewer
             txtTrueNorth.Name = "txtTrueNorth";
             txtTrueNorth.Parameters = (Dictionary<string, double>)resources.GetObject("txtTrueNorth.Parameters");
             txtTrueNorth.Precision = 2;
-            txtTrueNorth.PrecisionMode = DisplayPrecisionMode.Decimals;
+            txtTrueNorth.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
             txtTrueNorth.ReadOnly = false;
             txtTrueNorth.ShowText = true;
             txtTrueNorth.Size = new Size(200, 21);
@@ -829,7 +829,7 @@ namespace Valrefen.HeliosViewer
             txtTrueNorth.Value = 0d;
             txtTrueNorth.ValueBold = false;
             txtTrueNorth.ValueMode = NumericTextboxValueMode.DisplayValue;
-            txtTrueNorth.ValueUnits = Valrefen.Core.Units.Angle;
+            txtTrueNorth.ValueUnits = Valrefen.Core.Units.Degrees;
             txtTrueNorth.ValueUpdateDelayInterval = 1000;
             txtTrueNorth.ValueUpdateMode = ValueUpdateMode.OnChange;
             txtTrueNorth.ValueVisible = true;
@@ -931,7 +931,7 @@ namespace Valrefen.HeliosViewer
             // 
             txtAzimuthAngle.BackColor = Color.Transparent;
             txtAzimuthAngle.BoundingMode = ValueBoundingMode.Angle;
-            txtAzimuthAngle.DisplayUnits = Valrefen.Core.Units.Angle;
+            txtAzimuthAngle.DisplayUnits = Valrefen.Core.Units.Degrees;
             txtAzimuthAngle.DisplayValue = 0d;
             txtAzimuthAngle.DisplayValueIncrement = 0d;
             txtAzimuthAngle.Expression = null;
@@ -952,7 +952,7 @@ namespace Valrefen.HeliosViewer
             txtAzimuthAngle.Name = "txtAzimuthAngle";
             txtAzimuthAngle.Parameters = (Dictionary<string, double>)resources.GetObject("txtAzimuthAngle.Parameters");
             txtAzimuthAngle.Precision = 2;
-            txtAzimuthAngle.PrecisionMode = DisplayPrecisionMode.Decimals;
+            txtAzimuthAngle.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
             txtAzimuthAngle.ReadOnly = true;
             txtAzimuthAngle.ShowText = true;
             txtAzimuthAngle.Size = new Size(210, 21);
@@ -965,7 +965,7 @@ namespace Valrefen.HeliosViewer
             txtAzimuthAngle.Value = 0d;
             txtAzimuthAngle.ValueBold = false;
             txtAzimuthAngle.ValueMode = NumericTextboxValueMode.DisplayValue;
-            txtAzimuthAngle.ValueUnits = Valrefen.Core.Units.Angle;
+            txtAzimuthAngle.ValueUnits = Valrefen.Core.Units.Degrees;
             txtAzimuthAngle.ValueUpdateDelayInterval = 1000;
             txtAzimuthAngle.ValueUpdateMode = ValueUpdateMode.OnChange;
             txtAzimuthAngle.ValueVisible = true;
@@ -977,7 +977,7 @@ namespace Valrefen.HeliosViewer
             // 
             txtAltitudeAngle.BackColor = Color.Transparent;
             txtAltitudeAngle.BoundingMode = ValueBoundingMode.Angle;
-            txtAltitudeAngle.DisplayUnits = Valrefen.Core.Units.Angle;
+            txtAltitudeAngle.DisplayUnits = Valrefen.Core.Units.Degrees;
             txtAltitudeAngle.DisplayValue = 0d;
             txtAltitudeAngle.DisplayValueIncrement = 0d;
             txtAltitudeAngle.Expression = null;
@@ -998,7 +998,7 @@ namespace Valrefen.HeliosViewer
             txtAltitudeAngle.Name = "txtAltitudeAngle";
             txtAltitudeAngle.Parameters = (Dictionary<string, double>)resources.GetObject("txtAltitudeAngle.Parameters");
             txtAltitudeAngle.Precision = 2;
-            txtAltitudeAngle.PrecisionMode = DisplayPrecisionMode.Decimals;
+            txtAltitudeAngle.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
             txtAltitudeAngle.ReadOnly = true;
             txtAltitudeAngle.ShowText = true;
             txtAltitudeAngle.Size = new Size(210, 21);
@@ -1011,7 +1011,7 @@ namespace Valrefen.HeliosViewer
             txtAltitudeAngle.Value = 0d;
             txtAltitudeAngle.ValueBold = false;
             txtAltitudeAngle.ValueMode = NumericTextboxValueMode.DisplayValue;
-            txtAltitudeAngle.ValueUnits = Valrefen.Core.Units.Angle;
+            txtAltitudeAngle.ValueUnits = Valrefen.Core.Units.Degrees;
             txtAltitudeAngle.ValueUpdateDelayInterval = 1000;
             txtAltitudeAngle.ValueUpdateMode = ValueUpdateMode.OnChange;
             txtAltitudeAngle.ValueVisible = true;
@@ -1159,7 +1159,7 @@ namespace Valrefen.HeliosViewer
             // 
             txtDiffuseHorizontalIlluminance.BackColor = Color.Transparent;
             txtDiffuseHorizontalIlluminance.BoundingMode = ValueBoundingMode.None;
-            txtDiffuseHorizontalIlluminance.DisplayUnits = Valrefen.Core.Units.Luminance;
+            txtDiffuseHorizontalIlluminance.DisplayUnits = Valrefen.Core.Units.CandelaPerSquareMeter;
             txtDiffuseHorizontalIlluminance.DisplayValue = 0d;
             txtDiffuseHorizontalIlluminance.DisplayValueIncrement = 0d;
             txtDiffuseHorizontalIlluminance.Expression = null;
@@ -1180,7 +1180,7 @@ namespace Valrefen.HeliosViewer
             txtDiffuseHorizontalIlluminance.Name = "txtDiffuseHorizontalIlluminance";
             txtDiffuseHorizontalIlluminance.Parameters = (Dictionary<string, double>)resources.GetObject("txtDiffuseHorizontalIlluminance.Parameters");
             txtDiffuseHorizontalIlluminance.Precision = 2;
-            txtDiffuseHorizontalIlluminance.PrecisionMode = DisplayPrecisionMode.Decimals;
+            txtDiffuseHorizontalIlluminance.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
             txtDiffuseHorizontalIlluminance.ReadOnly = true;
             txtDiffuseHorizontalIlluminance.ShowText = true;
             txtDiffuseHorizontalIlluminance.Size = new Size(110, 21);
@@ -1193,7 +1193,7 @@ namespace Valrefen.HeliosViewer
             txtDiffuseHorizontalIlluminance.Value = 0d;
             txtDiffuseHorizontalIlluminance.ValueBold = false;
             txtDiffuseHorizontalIlluminance.ValueMode = NumericTextboxValueMode.DisplayValue;
-            txtDiffuseHorizontalIlluminance.ValueUnits = Valrefen.Core.Units.Illuminance;
+            txtDiffuseHorizontalIlluminance.ValueUnits = Valrefen.Core.Units.Lux;
             txtDiffuseHorizontalIlluminance.ValueUpdateDelayInterval = 1000;
             txtDiffuseHorizontalIlluminance.ValueUpdateMode = ValueUpdateMode.OnChange;
             txtDiffuseHorizontalIlluminance.ValueVisible = true;
@@ -1205,7 +1205,7 @@ namespace Valrefen.HeliosViewer
             // 
             txtDewPointTemperature.BackColor = Color.Transparent;
             txtDewPointTemperature.BoundingMode = ValueBoundingMode.None;
-            txtDewPointTemperature.DisplayUnits = Valrefen.Core.Units.Temperature;
+            txtDewPointTemperature.DisplayUnits = Valrefen.Core.Units.Celsius;
             txtDewPointTemperature.DisplayValue = 0d;
             txtDewPointTemperature.DisplayValueIncrement = 0d;
             txtDewPointTemperature.Expression = null;
@@ -1226,7 +1226,7 @@ namespace Valrefen.HeliosViewer
             txtDewPointTemperature.Name = "txtDewPointTemperature";
             txtDewPointTemperature.Parameters = (Dictionary<string, double>)resources.GetObject("txtDewPointTemperature.Parameters");
             txtDewPointTemperature.Precision = 2;
-            txtDewPointTemperature.PrecisionMode = DisplayPrecisionMode.Decimals;
+            txtDewPointTemperature.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
             txtDewPointTemperature.ReadOnly = true;
             txtDewPointTemperature.ShowText = true;
             txtDewPointTemperature.Size = new Size(237, 21);
@@ -1239,7 +1239,7 @@ namespace Valrefen.HeliosViewer
             txtDewPointTemperature.Value = 0d;
             txtDewPointTemperature.ValueBold = false;
             txtDewPointTemperature.ValueMode = NumericTextboxValueMode.DisplayValue;
-            txtDewPointTemperature.ValueUnits = Valrefen.Core.Units.Temperature;
+            txtDewPointTemperature.ValueUnits = Valrefen.Core.Units.Celsius;
             txtDewPointTemperature.ValueUpdateDelayInterval = 1000;
             txtDewPointTemperature.ValueUpdateMode = ValueUpdateMode.OnChange;
             txtDewPointTemperature.ValueVisible = true;
@@ -1250,7 +1250,7 @@ namespace Valrefen.HeliosViewer
             // 
             txtDirectNormalIlluminance.BackColor = Color.Transparent;
             txtDirectNormalIlluminance.BoundingMode = ValueBoundingMode.None;
-            txtDirectNormalIlluminance.DisplayUnits = Valrefen.Core.Units.Luminance;
+            txtDirectNormalIlluminance.DisplayUnits = Valrefen.Core.Units.CandelaPerSquareMeter;
             txtDirectNormalIlluminance.DisplayValue = 0d;
             txtDirectNormalIlluminance.DisplayValueIncrement = 0d;
             txtDirectNormalIlluminance.Expression = null;
@@ -1271,7 +1271,7 @@ namespace Valrefen.HeliosViewer
             txtDirectNormalIlluminance.Name = "txtDirectNormalIlluminance";
             txtDirectNormalIlluminance.Parameters = (Dictionary<string, double>)resources.GetObject("txtDirectNormalIlluminance.Parameters");
             txtDirectNormalIlluminance.Precision = 2;
-            txtDirectNormalIlluminance.PrecisionMode = DisplayPrecisionMode.Decimals;
+            txtDirectNormalIlluminance.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
             txtDirectNormalIlluminance.ReadOnly = true;
             txtDirectNormalIlluminance.ShowText = true;
             txtDirectNormalIlluminance.Size = new Size(110, 21);
@@ -1284,7 +1284,7 @@ namespace Valrefen.HeliosViewer
             txtDirectNormalIlluminance.Value = 0d;
             txtDirectNormalIlluminance.ValueBold = false;
             txtDirectNormalIlluminance.ValueMode = NumericTextboxValueMode.DisplayValue;
-            txtDirectNormalIlluminance.ValueUnits = Valrefen.Core.Units.Illuminance;
+            txtDirectNormalIlluminance.ValueUnits = Valrefen.Core.Units.Lux;
             txtDirectNormalIlluminance.ValueUpdateDelayInterval = 1000;
             txtDirectNormalIlluminance.ValueUpdateMode = ValueUpdateMode.OnChange;
             txtDirectNormalIlluminance.ValueVisible = true;
@@ -1296,7 +1296,7 @@ namespace Valrefen.HeliosViewer
             // 
             txtDiffuseHorizontalIrradiance.BackColor = Color.Transparent;
             txtDiffuseHorizontalIrradiance.BoundingMode = ValueBoundingMode.None;
-            txtDiffuseHorizontalIrradiance.DisplayUnits = Valrefen.Core.Units.Irradiance;
+            txtDiffuseHorizontalIrradiance.DisplayUnits = Valrefen.Core.Units.WattsPerSquareMeter;
             txtDiffuseHorizontalIrradiance.DisplayValue = 0d;
             txtDiffuseHorizontalIrradiance.DisplayValueIncrement = 0d;
             txtDiffuseHorizontalIrradiance.Expression = null;
@@ -1317,7 +1317,7 @@ namespace Valrefen.HeliosViewer
             txtDiffuseHorizontalIrradiance.Name = "txtDiffuseHorizontalIrradiance";
             txtDiffuseHorizontalIrradiance.Parameters = (Dictionary<string, double>)resources.GetObject("txtDiffuseHorizontalIrradiance.Parameters");
             txtDiffuseHorizontalIrradiance.Precision = 2;
-            txtDiffuseHorizontalIrradiance.PrecisionMode = DisplayPrecisionMode.Decimals;
+            txtDiffuseHorizontalIrradiance.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
             txtDiffuseHorizontalIrradiance.ReadOnly = true;
             txtDiffuseHorizontalIrradiance.ShowText = true;
             txtDiffuseHorizontalIrradiance.Size = new Size(237, 21);
@@ -1330,7 +1330,7 @@ namespace Valrefen.HeliosViewer
             txtDiffuseHorizontalIrradiance.Value = 0d;
             txtDiffuseHorizontalIrradiance.ValueBold = false;
             txtDiffuseHorizontalIrradiance.ValueMode = NumericTextboxValueMode.DisplayValue;
-            txtDiffuseHorizontalIrradiance.ValueUnits = Valrefen.Core.Units.Irradiance;
+            txtDiffuseHorizontalIrradiance.ValueUnits = Valrefen.Core.Units.WattsPerSquareMeter;
             txtDiffuseHorizontalIrradiance.ValueUpdateDelayInterval = 1000;
             txtDiffuseHorizontalIrradiance.ValueUpdateMode = ValueUpdateMode.OnChange;
             txtDiffuseHorizontalIrradiance.ValueVisible = true;
@@ -1341,7 +1341,7 @@ namespace Valrefen.HeliosViewer
             // 
             txtDirectNormalIrradiance.BackColor = Color.Transparent;
             txtDirectNormalIrradiance.BoundingMode = ValueBoundingMode.None;
-            txtDirectNormalIrradiance.DisplayUnits = Valrefen.Core.Units.Irradiance;
+            txtDirectNormalIrradiance.DisplayUnits = Valrefen.Core.Units.WattsPerSquareMeter;
             txtDirectNormalIrradiance.DisplayValue = 0d;
             txtDirectNormalIrradiance.DisplayValueIncrement = 0d;
             txtDirectNormalIrradiance.Expression = null;
@@ -1362,7 +1362,7 @@ namespace Valrefen.HeliosViewer
             txtDirectNormalIrradiance.Name = "txtDirectNormalIrradiance";
             txtDirectNormalIrradiance.Parameters = (Dictionary<string, double>)resources.GetObject("txtDirectNormalIrradiance.Parameters");
             txtDirectNormalIrradiance.Precision = 2;
-            txtDirectNormalIrradiance.PrecisionMode = DisplayPrecisionMode.Decimals;
+            txtDirectNormalIrradiance.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
             txtDirectNormalIrradiance.ReadOnly = true;
             txtDirectNormalIrradiance.ShowText = true;
             txtDirectNormalIrradiance.Size = new Size(237, 21);
@@ -1375,7 +1375,7 @@ namespace Valrefen.HeliosViewer
             txtDirectNormalIrradiance.Value = 0d;
             txtDirectNormalIrradiance.ValueBold = false;
             txtDirectNormalIrradiance.ValueMode = NumericTextboxValueMode.DisplayValue;
-            txtDirectNormalIrradiance.ValueUnits = Valrefen.Core.Units.Irradiance;
+            txtDirectNormalIrradiance.ValueUnits = Valrefen.Core.Units.WattsPerSquareMeter;
             txtDirectNormalIrradiance.ValueUpdateDelayInterval = 1000;
             txtDirectNormalIrradiance.ValueUpdateMode = ValueUpdateMode.OnChange;
             txtDirectNormalIrradiance.ValueVisible = true;
@@ -1576,7 +1576,7 @@ namespace Valrefen.HeliosViewer
             // 
             txtAnnualDaylightMeterRadius.BackColor = Color.Transparent;
             txtAnnualDaylightMeterRadius.BoundingMode = ValueBoundingMode.None;
-            txtAnnualDaylightMeterRadius.DisplayUnits = Valrefen.Core.Units.Length;
+            txtAnnualDaylightMeterRadius.DisplayUnits = Valrefen.Core.Units.Meters;
             txtAnnualDaylightMeterRadius.DisplayValue = 0.123456789d;
             txtAnnualDaylightMeterRadius.DisplayValueIncrement = 0d;
             txtAnnualDaylightMeterRadius.Expression = null;
@@ -1597,7 +1597,7 @@ namespace Valrefen.HeliosViewer
             txtAnnualDaylightMeterRadius.Name = "txtAnnualDaylightMeterRadius";
             txtAnnualDaylightMeterRadius.Parameters = (Dictionary<string, double>)resources.GetObject("txtAnnualDaylightMeterRadius.Parameters");
             txtAnnualDaylightMeterRadius.Precision = 2;
-            txtAnnualDaylightMeterRadius.PrecisionMode = DisplayPrecisionMode.Decimals;
+            txtAnnualDaylightMeterRadius.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
             txtAnnualDaylightMeterRadius.ReadOnly = false;
             txtAnnualDaylightMeterRadius.ShowText = true;
             txtAnnualDaylightMeterRadius.Size = new Size(270, 21);
@@ -1610,7 +1610,7 @@ namespace Valrefen.HeliosViewer
             txtAnnualDaylightMeterRadius.Value = 0.123456789d;
             txtAnnualDaylightMeterRadius.ValueBold = false;
             txtAnnualDaylightMeterRadius.ValueMode = NumericTextboxValueMode.DisplayValue;
-            txtAnnualDaylightMeterRadius.ValueUnits = Valrefen.Core.Units.Length;
+            txtAnnualDaylightMeterRadius.ValueUnits = Valrefen.Core.Units.Meters;
             txtAnnualDaylightMeterRadius.ValueUpdateDelayInterval = 1000;
             txtAnnualDaylightMeterRadius.ValueUpdateMode = ValueUpdateMode.OnChange;
             txtAnnualDaylightMeterRadius.ValueVisible = true;

@@ -686,7 +686,7 @@ public sealed class Globals
     /// <summary>
     /// Output delegate for Inactive License
     /// </summary>
-    private static void ShowInvalidLicenseMessage()
+    internal static void ShowInvalidLicenseMessage()
     {
         var licenseInvalidLabel = new TaskDialogLabel("Invalid License", $"{ProgramMode} cannot be used without a valid license.");
         var licenseInfoLabel = new TaskDialogLabel("License Information", License is null ? "None" : License.ProductNameFullVersion);
@@ -795,6 +795,11 @@ public sealed class Globals
                     if (filePath.IsNullOrEmpty())
                     {
                         filePath = CommandFilePath;
+                    }
+
+                    using (var form = new AnnualDaylightForm(Helios, filePath, HeliosViewerSettings))
+                    {
+                        _ = form.ShowDialog();
                     }
 
                     break;
@@ -967,7 +972,7 @@ public sealed class Globals
         // Standard calculation
         Helios.Calculate();
 
-        while (Helios.Calculation.ProgressState != CalculationProgressState.Calculated)
+        while (Helios.Calculation.ProgressState != CalculationProgressState.Complete)
         {
             Application.DoEvents();
         }
@@ -980,7 +985,7 @@ public sealed class Globals
     {
         try
         {
-            var fileSystemCleanup = new ValrefenCleanUpFiles(FileSystem.UserLocalTemporaryFolder.FullName, true, ValrefenCleanUpFiles.CleanUpFilesMode.ByAccessTime, TimeSpan.FromDays(30d));
+            var fileSystemCleanup = new ValrefenCleanUpFiles(FileSystem.UserLocalTemporaryFolder.FullName, true, ValrefenCleanUpFiles.CleanUpFilesMode.Automatic, TimeSpan.FromDays(30d));
             fileSystemCleanup.PerformCleanup();
         }
         catch (Exception ex)
@@ -1163,10 +1168,7 @@ public sealed class Globals
 
             // Configure process
             startInfo.FileName = HeliosViewerExePath;
-            foreach (var commandLineArg in commandLineArgs)
-            {
-                startInfo.ArgumentList.Add(commandLineArg);
-            }
+            startInfo.Arguments = string.Join(" ", commandLineArgs.Select(commandLineArg => $"\"{commandLineArg}\""));
             startInfo.UseShellExecute = true;
             startInfo.WorkingDirectory = Path.GetDirectoryName(HeliosViewerExePath);
 

@@ -333,7 +333,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 		}
 		// The presenter, form settings and grid setup exist only at runtime, so the designer can
 		// still open the form without a project or a settings path.
-		if (!((Control)this).DesignMode && LicenseManager.UsageMode != LicenseUsageMode.Designtime)
+		if (!DesignMode && LicenseManager.UsageMode != LicenseUsageMode.Designtime)
 		{
 			InitializeMVP(batchCalculationGroups, heliosViewerSettingsPath);
 			ConfigureForm(heliosViewerSettings);
@@ -876,28 +876,28 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 			// checked here.
 			switch (heliosCalculationBatchRow.Task.Calculation.ControlState)
 			{
-			case CalculationControlState.Completed:
+			case CalculationControlState.Complete:
 				((RowStyleEventArgs)e).HighPriority = true;
 				((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.CompleteBackground;
 				((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.CompleteForeground;
 				return;
-			case CalculationControlState.CompleteWithoutSave:
+			case CalculationControlState.CompleteWithoutExport:
 				((RowStyleEventArgs)e).HighPriority = true;
 				((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.CompleteWithoutExportBackground;
 				((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.CompleteWithoutExportForeground;
 				return;
-			case CalculationControlState.Failed:
+			case CalculationControlState.Canceled:
 				((RowStyleEventArgs)e).HighPriority = true;
 				((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.FailedBackground;
 				((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.FailedForeground;
 				return;
 			// A cancelling row uses the in-progress colours.
-			case CalculationControlState.Cancelling:
+			case CalculationControlState.InProgress:
 				((RowStyleEventArgs)e).HighPriority = true;
 				((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.InProgressBackground;
 				((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.InProgressForeground;
 				return;
-			case CalculationControlState.Ready:
+			case CalculationControlState.None:
 				((RowStyleEventArgs)e).HighPriority = true;
 				((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.ReadyBackground;
 				((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.ReadyForeground;
@@ -1247,7 +1247,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 				{
 					// This runs for every row that has a task, whatever state that task is in,
 					// including completed ones.
-					heliosCalculationBatchRow.Task.EndWithStatus(CalculationTaskStatus.Cancel);
+					heliosCalculationBatchRow.Task.EndWithStatus(CalculationTaskStatus.Stopped);
 					// The task is persisted to its own TaskUpdateFilePath so that other processes
 					// reading that file see the cancelled status.
 					new ValrefenDataContractSerializer<CalculationTask>().SaveFile(AssemblyData.AssemblyVersion, heliosCalculationBatchRow.Task, heliosCalculationBatchRow.Task.TaskUpdateFilePath);

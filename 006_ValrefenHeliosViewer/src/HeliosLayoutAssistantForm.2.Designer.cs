@@ -22,13 +22,13 @@ public partial class HeliosLayoutAssistantForm : Valrefen.UI.ValrefenForm
         public Core.Units IlluminationDisplayUnits { get; private set; }
         public Core.Units IlluminationValueUnits { get; private set; }
         public Core.Units PowerDensityDisplayUnits { get; private set; }
-        public Core.Units PowerDensityValueUnits { get; private set; } = Core.Units.WattPerSquareMeter;
+        public Core.Units PowerDensityValueUnits { get; private set; } = Core.Units.WattsPerSquareMeter;
 
         public Core.DisplayPrecisionMode IlluminanceDisplayPrecisionMode { get; private set; }
         public int IlluminanceDisplayPrecision { get; private set; }
         public string IlluminanceAverageText => $"{Core.ValrefenUnitConversion.ConvertUnits(Result.Result, IlluminationValueUnits, IlluminationDisplayUnits).ToNumericString(IlluminanceDisplayPrecisionMode, IlluminanceDisplayPrecision)} {IlluminationDisplayUnits.Abbreviation()}";
         public string LuminaireCountText => Result.LuminaireCount.ToNumericString();
-        public string LightingPowerDensityText => $"{Core.ValrefenUnitConversion.ConvertUnits(Result.LightingPowerDensity, PowerDensityValueUnits, PowerDensityDisplayUnits).ToNumericString(Core.DisplayPrecisionMode.ThreeSignificantFigures)} {PowerDensityDisplayUnits.Abbreviation()}";
+        public string LightingPowerDensityText => $"{Core.ValrefenUnitConversion.ConvertUnits(Result.LightingPowerDensity, PowerDensityValueUnits, PowerDensityDisplayUnits).ToNumericString(Core.DisplayPrecisionMode.SignificantFigures, 3)} {PowerDensityDisplayUnits.Abbreviation()}";
         public string IlluminanceMinimumText => $"{Core.ValrefenUnitConversion.ConvertUnits(Result.Statistics.Minimum, IlluminationValueUnits, IlluminationDisplayUnits).ToNumericString(IlluminanceDisplayPrecisionMode, IlluminanceDisplayPrecision)} {IlluminationDisplayUnits.Abbreviation()}";
         public string IlluminanceMaximumText => $"{Core.ValrefenUnitConversion.ConvertUnits(Result.Statistics.Maximum, IlluminationValueUnits, IlluminationDisplayUnits).ToNumericString(IlluminanceDisplayPrecisionMode, IlluminanceDisplayPrecision)} {IlluminationDisplayUnits.Abbreviation()}";
         public string IlluminanceAvgMinRatioText => Result.Statistics.AverageToMinimumRatio.ToNumericString(IlluminanceDisplayPrecisionMode, IlluminanceDisplayPrecision + 1);

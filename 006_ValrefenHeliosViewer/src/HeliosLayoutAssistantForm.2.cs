@@ -13,7 +13,6 @@ using Valrefen.Graphics;
 using Valrefen.Graphics.OpenGL;
 using Valrefen.Helios;
 using Valrefen.UI;
-using Valrefen.UI.WindowManagement;
 using Valrefen.WeatherData;
 using Microsoft.VisualBasic;
 using static Valrefen.Graphics.MiscellaneousExtensions;
@@ -163,9 +162,9 @@ namespace Valrefen.HeliosViewer
             // Confidence is a ratio converted to a whole percent for the progress bar. For
             // example, 0.874 becomes 87.4, which Convert.ToInt32 rounds to 87. A missing estimate
             // shows 0.
-            prgConfidence0.Position = Convert.ToInt32(ValrefenUnitConversion.ConvertUnits(estimate0?.EstimationConfidence ?? 0d, Units.Ratio, Units.Percent));
-            prgConfidence1.Position = Convert.ToInt32(ValrefenUnitConversion.ConvertUnits(estimate1?.EstimationConfidence ?? 0d, Units.Ratio, Units.Percent));
-            prgConfidence2.Position = Convert.ToInt32(ValrefenUnitConversion.ConvertUnits(estimate2?.EstimationConfidence ?? 0d, Units.Ratio, Units.Percent));
+            prgConfidence0.Position = Convert.ToInt32(ValrefenUnitConversion.ConvertUnits(estimate0?.EstimationConfidence ?? 0d, Units.Fraction, Units.Percent));
+            prgConfidence1.Position = Convert.ToInt32(ValrefenUnitConversion.ConvertUnits(estimate1?.EstimationConfidence ?? 0d, Units.Fraction, Units.Percent));
+            prgConfidence2.Position = Convert.ToInt32(ValrefenUnitConversion.ConvertUnits(estimate2?.EstimationConfidence ?? 0d, Units.Fraction, Units.Percent));
 
             // Selected
             chkCalculatedLayout.Checked = Assistant.SelectedResult is not null && calculated == Assistant.SelectedResult;

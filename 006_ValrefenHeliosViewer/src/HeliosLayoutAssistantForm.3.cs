@@ -1,7 +1,5 @@
 using Valrefen.Core;
 using Valrefen.Helios;
-using Valrefen.Helios.Extensions;
-using Valrefen.Helios.Resources;
 using Valrefen.UI;
 using Valrefen.WeatherData;
 using Microsoft.VisualBasic;
@@ -26,7 +24,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         var _file = Path.ChangeExtension(EnvironmentFilePath, ".layoutassistant");
         var _serializer = new Core.Serialization.ValrefenDataContractSerializer<LuminaireLayoutAssistant>()
         {
-            SerializationMode = Core.Serialization.Mode.XmlLzma
+            SerializationMode = Core.Serialization.Mode.DataContractSerializerXml
         };
         _serializer.SaveFile(AssemblyData.AssemblyVersion, Assistant, _file, null);
 

@@ -306,8 +306,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtCountY
         // 
         this.txtCountY.BackColor = System.Drawing.Color.Transparent;
-        this.txtCountY.BoundingMode = ValueBoundingMode.Bounded;
-        this.txtCountY.DisplayUnits = Core.Units.Unknown;
+        this.txtCountY.BoundingMode = ValueBoundingMode.MinAndMaxInclusive;
+        this.txtCountY.DisplayUnits = Core.Units.None;
         this.txtCountY.DisplayValue = 0.0;
         this.txtCountY.DisplayValueIncrement = 0.0;
         this.txtCountY.DpiAware = true;
@@ -329,7 +329,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtCountY.Name = "txtCountY";
         this.txtCountY.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtCountY.Parameters")));
         this.txtCountY.Precision = 0;
-        this.txtCountY.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtCountY.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtCountY.ReadOnly = false;
         this.txtCountY.ShowText = true;
         this.txtCountY.Size = new System.Drawing.Size(80, 20);
@@ -342,7 +342,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtCountY.Value = 0.0;
         this.txtCountY.ValueBold = false;
         this.txtCountY.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtCountY.ValueUnits = Core.Units.Unknown;
+        this.txtCountY.ValueUnits = Core.Units.None;
         this.txtCountY.ValueUpdateDelayInterval = 750;
         this.txtCountY.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtCountY.ValueVisible = true;
@@ -352,8 +352,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtCountX
         // 
         this.txtCountX.BackColor = System.Drawing.Color.Transparent;
-        this.txtCountX.BoundingMode = ValueBoundingMode.Bounded;
-        this.txtCountX.DisplayUnits = Core.Units.Unknown;
+        this.txtCountX.BoundingMode = ValueBoundingMode.MinAndMaxInclusive;
+        this.txtCountX.DisplayUnits = Core.Units.None;
         this.txtCountX.DisplayValue = 0.0;
         this.txtCountX.DisplayValueIncrement = 0.0;
         this.txtCountX.DpiAware = true;
@@ -375,7 +375,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtCountX.Name = "txtCountX";
         this.txtCountX.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtCountX.Parameters")));
         this.txtCountX.Precision = 0;
-        this.txtCountX.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtCountX.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtCountX.ReadOnly = false;
         this.txtCountX.ShowText = true;
         this.txtCountX.Size = new System.Drawing.Size(150, 20);
@@ -388,7 +388,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtCountX.Value = 0.0;
         this.txtCountX.ValueBold = false;
         this.txtCountX.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtCountX.ValueUnits = Core.Units.Unknown;
+        this.txtCountX.ValueUnits = Core.Units.None;
         this.txtCountX.ValueUpdateDelayInterval = 750;
         this.txtCountX.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtCountX.ValueVisible = true;
@@ -398,8 +398,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtSpacingY
         // 
         this.txtSpacingY.BackColor = System.Drawing.Color.Transparent;
-        this.txtSpacingY.BoundingMode = ValueBoundingMode.Bounded;
-        this.txtSpacingY.DisplayUnits = Core.Units.SpacingMeter;
+        this.txtSpacingY.BoundingMode = ValueBoundingMode.MinAndMaxInclusive;
+        this.txtSpacingY.DisplayUnits = Core.Units.Meters;
         this.txtSpacingY.DisplayValue = 0.0;
         this.txtSpacingY.DisplayValueIncrement = 0.0;
         this.txtSpacingY.DpiAware = true;
@@ -421,7 +421,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtSpacingY.Name = "txtSpacingY";
         this.txtSpacingY.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtSpacingY.Parameters")));
         this.txtSpacingY.Precision = 2;
-        this.txtSpacingY.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtSpacingY.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtSpacingY.ReadOnly = false;
         this.txtSpacingY.ShowText = true;
         this.txtSpacingY.Size = new System.Drawing.Size(80, 20);
@@ -434,7 +434,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtSpacingY.Value = 0.0;
         this.txtSpacingY.ValueBold = false;
         this.txtSpacingY.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtSpacingY.ValueUnits = Core.Units.SpacingMeter;
+        this.txtSpacingY.ValueUnits = Core.Units.Meters;
         this.txtSpacingY.ValueUpdateDelayInterval = 750;
         this.txtSpacingY.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtSpacingY.ValueVisible = true;
@@ -444,8 +444,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtSpacingX
         // 
         this.txtSpacingX.BackColor = System.Drawing.Color.Transparent;
-        this.txtSpacingX.BoundingMode = ValueBoundingMode.Bounded;
-        this.txtSpacingX.DisplayUnits = Core.Units.SpacingMeter;
+        this.txtSpacingX.BoundingMode = ValueBoundingMode.MinAndMaxInclusive;
+        this.txtSpacingX.DisplayUnits = Core.Units.Meters;
         this.txtSpacingX.DisplayValue = 0.0;
         this.txtSpacingX.DisplayValueIncrement = 0.0;
         this.txtSpacingX.DpiAware = true;
@@ -467,7 +467,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtSpacingX.Name = "txtSpacingX";
         this.txtSpacingX.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtSpacingX.Parameters")));
         this.txtSpacingX.Precision = 2;
-        this.txtSpacingX.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtSpacingX.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtSpacingX.ReadOnly = false;
         this.txtSpacingX.ShowText = true;
         this.txtSpacingX.Size = new System.Drawing.Size(150, 20);
@@ -480,7 +480,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtSpacingX.Value = 0.0;
         this.txtSpacingX.ValueBold = false;
         this.txtSpacingX.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtSpacingX.ValueUnits = Core.Units.SpacingMeter;
+        this.txtSpacingX.ValueUnits = Core.Units.Meters;
         this.txtSpacingX.ValueUpdateDelayInterval = 750;
         this.txtSpacingX.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtSpacingX.ValueVisible = true;
@@ -490,8 +490,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtCalculatedLightingPowerDensity
         // 
         this.txtCalculatedLightingPowerDensity.BackColor = System.Drawing.Color.Transparent;
-        this.txtCalculatedLightingPowerDensity.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtCalculatedLightingPowerDensity.DisplayUnits = Core.Units.LPD;
+        this.txtCalculatedLightingPowerDensity.BoundingMode = ValueBoundingMode.None;
+        this.txtCalculatedLightingPowerDensity.DisplayUnits = Core.Units.WattsPerSquareMeter;
         this.txtCalculatedLightingPowerDensity.DisplayValue = 0.0;
         this.txtCalculatedLightingPowerDensity.DisplayValueIncrement = 0.0;
         this.txtCalculatedLightingPowerDensity.DpiAware = true;
@@ -513,7 +513,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtCalculatedLightingPowerDensity.Name = "txtCalculatedLightingPowerDensity";
         this.txtCalculatedLightingPowerDensity.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtCalculatedLightingPowerDensity.Parameters")));
         this.txtCalculatedLightingPowerDensity.Precision = 2;
-        this.txtCalculatedLightingPowerDensity.PrecisionMode = DisplayPrecisionMode.Absolute;
+        this.txtCalculatedLightingPowerDensity.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
         this.txtCalculatedLightingPowerDensity.ReadOnly = true;
         this.txtCalculatedLightingPowerDensity.ShowText = true;
         this.txtCalculatedLightingPowerDensity.Size = new System.Drawing.Size(50, 20);
@@ -526,7 +526,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtCalculatedLightingPowerDensity.Value = 0.0;
         this.txtCalculatedLightingPowerDensity.ValueBold = false;
         this.txtCalculatedLightingPowerDensity.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtCalculatedLightingPowerDensity.ValueUnits = Core.Units.LPD;
+        this.txtCalculatedLightingPowerDensity.ValueUnits = Core.Units.WattsPerSquareMeter;
         this.txtCalculatedLightingPowerDensity.ValueUpdateDelayInterval = 1000;
         this.txtCalculatedLightingPowerDensity.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtCalculatedLightingPowerDensity.ValueVisible = true;
@@ -536,8 +536,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtDesiredLightingPowerDensity
         // 
         this.txtDesiredLightingPowerDensity.BackColor = System.Drawing.Color.Transparent;
-        this.txtDesiredLightingPowerDensity.BoundingMode = ValueBoundingMode.Bounded;
-        this.txtDesiredLightingPowerDensity.DisplayUnits = Core.Units.LPD;
+        this.txtDesiredLightingPowerDensity.BoundingMode = ValueBoundingMode.MinAndMaxInclusive;
+        this.txtDesiredLightingPowerDensity.DisplayUnits = Core.Units.WattsPerSquareMeter;
         this.txtDesiredLightingPowerDensity.DisplayValue = 0.0;
         this.txtDesiredLightingPowerDensity.DisplayValueIncrement = 0.0;
         this.txtDesiredLightingPowerDensity.DpiAware = true;
@@ -559,7 +559,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtDesiredLightingPowerDensity.Name = "txtDesiredLightingPowerDensity";
         this.txtDesiredLightingPowerDensity.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtDesiredLightingPowerDensity.Parameters")));
         this.txtDesiredLightingPowerDensity.Precision = 2;
-        this.txtDesiredLightingPowerDensity.PrecisionMode = DisplayPrecisionMode.Absolute;
+        this.txtDesiredLightingPowerDensity.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
         this.txtDesiredLightingPowerDensity.ReadOnly = false;
         this.txtDesiredLightingPowerDensity.ShowText = true;
         this.txtDesiredLightingPowerDensity.Size = new System.Drawing.Size(50, 20);
@@ -572,7 +572,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtDesiredLightingPowerDensity.Value = 0.0;
         this.txtDesiredLightingPowerDensity.ValueBold = false;
         this.txtDesiredLightingPowerDensity.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtDesiredLightingPowerDensity.ValueUnits = Core.Units.LPD;
+        this.txtDesiredLightingPowerDensity.ValueUnits = Core.Units.WattsPerSquareMeter;
         this.txtDesiredLightingPowerDensity.ValueUpdateDelayInterval = 750;
         this.txtDesiredLightingPowerDensity.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtDesiredLightingPowerDensity.ValueVisible = true;
@@ -582,8 +582,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtCalculatedLuminaireCount
         // 
         this.txtCalculatedLuminaireCount.BackColor = System.Drawing.Color.Transparent;
-        this.txtCalculatedLuminaireCount.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtCalculatedLuminaireCount.DisplayUnits = Core.Units.Unknown;
+        this.txtCalculatedLuminaireCount.BoundingMode = ValueBoundingMode.None;
+        this.txtCalculatedLuminaireCount.DisplayUnits = Core.Units.None;
         this.txtCalculatedLuminaireCount.DisplayValue = 0.0;
         this.txtCalculatedLuminaireCount.DisplayValueIncrement = 0.0;
         this.txtCalculatedLuminaireCount.DpiAware = true;
@@ -605,7 +605,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtCalculatedLuminaireCount.Name = "txtCalculatedLuminaireCount";
         this.txtCalculatedLuminaireCount.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtCalculatedLuminaireCount.Parameters")));
         this.txtCalculatedLuminaireCount.Precision = 0;
-        this.txtCalculatedLuminaireCount.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtCalculatedLuminaireCount.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtCalculatedLuminaireCount.ReadOnly = true;
         this.txtCalculatedLuminaireCount.ShowText = true;
         this.txtCalculatedLuminaireCount.Size = new System.Drawing.Size(50, 20);
@@ -618,7 +618,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtCalculatedLuminaireCount.Value = 0.0;
         this.txtCalculatedLuminaireCount.ValueBold = false;
         this.txtCalculatedLuminaireCount.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtCalculatedLuminaireCount.ValueUnits = Core.Units.Unknown;
+        this.txtCalculatedLuminaireCount.ValueUnits = Core.Units.None;
         this.txtCalculatedLuminaireCount.ValueUpdateDelayInterval = 1000;
         this.txtCalculatedLuminaireCount.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtCalculatedLuminaireCount.ValueVisible = true;
@@ -628,8 +628,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtDesiredLuminaireCount
         // 
         this.txtDesiredLuminaireCount.BackColor = System.Drawing.Color.Transparent;
-        this.txtDesiredLuminaireCount.BoundingMode = ValueBoundingMode.Bounded;
-        this.txtDesiredLuminaireCount.DisplayUnits = Core.Units.Unknown;
+        this.txtDesiredLuminaireCount.BoundingMode = ValueBoundingMode.MinAndMaxInclusive;
+        this.txtDesiredLuminaireCount.DisplayUnits = Core.Units.None;
         this.txtDesiredLuminaireCount.DisplayValue = 0.0;
         this.txtDesiredLuminaireCount.DisplayValueIncrement = 0.0;
         this.txtDesiredLuminaireCount.DpiAware = true;
@@ -651,7 +651,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtDesiredLuminaireCount.Name = "txtDesiredLuminaireCount";
         this.txtDesiredLuminaireCount.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtDesiredLuminaireCount.Parameters")));
         this.txtDesiredLuminaireCount.Precision = 0;
-        this.txtDesiredLuminaireCount.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtDesiredLuminaireCount.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtDesiredLuminaireCount.ReadOnly = false;
         this.txtDesiredLuminaireCount.ShowText = true;
         this.txtDesiredLuminaireCount.Size = new System.Drawing.Size(50, 20);
@@ -664,7 +664,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtDesiredLuminaireCount.Value = 0.0;
         this.txtDesiredLuminaireCount.ValueBold = false;
         this.txtDesiredLuminaireCount.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtDesiredLuminaireCount.ValueUnits = Core.Units.Unknown;
+        this.txtDesiredLuminaireCount.ValueUnits = Core.Units.None;
         this.txtDesiredLuminaireCount.ValueUpdateDelayInterval = 750;
         this.txtDesiredLuminaireCount.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtDesiredLuminaireCount.ValueVisible = true;
@@ -674,8 +674,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtCalculatedAverage
         // 
         this.txtCalculatedAverage.BackColor = System.Drawing.Color.Transparent;
-        this.txtCalculatedAverage.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtCalculatedAverage.DisplayUnits = Core.Units.Illuminance;
+        this.txtCalculatedAverage.BoundingMode = ValueBoundingMode.None;
+        this.txtCalculatedAverage.DisplayUnits = Core.Units.Lux;
         this.txtCalculatedAverage.DisplayValue = 0.0;
         this.txtCalculatedAverage.DisplayValueIncrement = 0.0;
         this.txtCalculatedAverage.DpiAware = true;
@@ -697,7 +697,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtCalculatedAverage.Name = "txtCalculatedAverage";
         this.txtCalculatedAverage.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtCalculatedAverage.Parameters")));
         this.txtCalculatedAverage.Precision = 2;
-        this.txtCalculatedAverage.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtCalculatedAverage.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtCalculatedAverage.ReadOnly = true;
         this.txtCalculatedAverage.ShowText = true;
         this.txtCalculatedAverage.Size = new System.Drawing.Size(50, 20);
@@ -710,7 +710,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtCalculatedAverage.Value = 0.0;
         this.txtCalculatedAverage.ValueBold = false;
         this.txtCalculatedAverage.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtCalculatedAverage.ValueUnits = Core.Units.Illuminance;
+        this.txtCalculatedAverage.ValueUnits = Core.Units.Lux;
         this.txtCalculatedAverage.ValueUpdateDelayInterval = 1000;
         this.txtCalculatedAverage.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtCalculatedAverage.ValueVisible = true;
@@ -720,8 +720,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtDesiredAverage
         // 
         this.txtDesiredAverage.BackColor = System.Drawing.Color.Transparent;
-        this.txtDesiredAverage.BoundingMode = ValueBoundingMode.Bounded;
-        this.txtDesiredAverage.DisplayUnits = Core.Units.Illuminance;
+        this.txtDesiredAverage.BoundingMode = ValueBoundingMode.MinAndMaxInclusive;
+        this.txtDesiredAverage.DisplayUnits = Core.Units.Lux;
         this.txtDesiredAverage.DisplayValue = 0.0;
         this.txtDesiredAverage.DisplayValueIncrement = 0.0;
         this.txtDesiredAverage.DpiAware = true;
@@ -743,7 +743,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtDesiredAverage.Name = "txtDesiredAverage";
         this.txtDesiredAverage.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtDesiredAverage.Parameters")));
         this.txtDesiredAverage.Precision = 2;
-        this.txtDesiredAverage.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtDesiredAverage.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtDesiredAverage.ReadOnly = false;
         this.txtDesiredAverage.ShowText = true;
         this.txtDesiredAverage.Size = new System.Drawing.Size(50, 20);
@@ -756,7 +756,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtDesiredAverage.Value = 0.0;
         this.txtDesiredAverage.ValueBold = false;
         this.txtDesiredAverage.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtDesiredAverage.ValueUnits = Core.Units.Illuminance;
+        this.txtDesiredAverage.ValueUnits = Core.Units.Lux;
         this.txtDesiredAverage.ValueUpdateDelayInterval = 750;
         this.txtDesiredAverage.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtDesiredAverage.ValueVisible = true;
@@ -766,8 +766,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtGridOffsetY
         // 
         this.txtGridOffsetY.BackColor = System.Drawing.Color.Transparent;
-        this.txtGridOffsetY.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtGridOffsetY.DisplayUnits = Core.Units.SpacingMeter;
+        this.txtGridOffsetY.BoundingMode = ValueBoundingMode.None;
+        this.txtGridOffsetY.DisplayUnits = Core.Units.Meters;
         this.txtGridOffsetY.DisplayValue = 0.0;
         this.txtGridOffsetY.DisplayValueIncrement = 0.0;
         this.txtGridOffsetY.DpiAware = true;
@@ -789,7 +789,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtGridOffsetY.Name = "txtGridOffsetY";
         this.txtGridOffsetY.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtGridOffsetY.Parameters")));
         this.txtGridOffsetY.Precision = 2;
-        this.txtGridOffsetY.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtGridOffsetY.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtGridOffsetY.ReadOnly = false;
         this.txtGridOffsetY.ShowText = true;
         this.txtGridOffsetY.Size = new System.Drawing.Size(80, 20);
@@ -802,7 +802,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtGridOffsetY.Value = 0.0;
         this.txtGridOffsetY.ValueBold = false;
         this.txtGridOffsetY.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtGridOffsetY.ValueUnits = Core.Units.SpacingMeter;
+        this.txtGridOffsetY.ValueUnits = Core.Units.Meters;
         this.txtGridOffsetY.ValueUpdateDelayInterval = 750;
         this.txtGridOffsetY.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtGridOffsetY.ValueVisible = true;
@@ -812,8 +812,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtGridOffsetX
         // 
         this.txtGridOffsetX.BackColor = System.Drawing.Color.Transparent;
-        this.txtGridOffsetX.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtGridOffsetX.DisplayUnits = Core.Units.SpacingMeter;
+        this.txtGridOffsetX.BoundingMode = ValueBoundingMode.None;
+        this.txtGridOffsetX.DisplayUnits = Core.Units.Meters;
         this.txtGridOffsetX.DisplayValue = 0.0;
         this.txtGridOffsetX.DisplayValueIncrement = 0.0;
         this.txtGridOffsetX.DpiAware = true;
@@ -835,7 +835,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtGridOffsetX.Name = "txtGridOffsetX";
         this.txtGridOffsetX.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtGridOffsetX.Parameters")));
         this.txtGridOffsetX.Precision = 2;
-        this.txtGridOffsetX.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtGridOffsetX.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtGridOffsetX.ReadOnly = false;
         this.txtGridOffsetX.ShowText = true;
         this.txtGridOffsetX.Size = new System.Drawing.Size(150, 20);
@@ -848,7 +848,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtGridOffsetX.Value = 0.0;
         this.txtGridOffsetX.ValueBold = false;
         this.txtGridOffsetX.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtGridOffsetX.ValueUnits = Core.Units.SpacingMeter;
+        this.txtGridOffsetX.ValueUnits = Core.Units.Meters;
         this.txtGridOffsetX.ValueUpdateDelayInterval = 750;
         this.txtGridOffsetX.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtGridOffsetX.ValueVisible = true;
@@ -858,8 +858,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtOffsetY
         // 
         this.txtOffsetY.BackColor = System.Drawing.Color.Transparent;
-        this.txtOffsetY.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtOffsetY.DisplayUnits = Core.Units.SpacingMeter;
+        this.txtOffsetY.BoundingMode = ValueBoundingMode.None;
+        this.txtOffsetY.DisplayUnits = Core.Units.Meters;
         this.txtOffsetY.DisplayValue = 0.0;
         this.txtOffsetY.DisplayValueIncrement = 0.0;
         this.txtOffsetY.DpiAware = true;
@@ -881,7 +881,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtOffsetY.Name = "txtOffsetY";
         this.txtOffsetY.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtOffsetY.Parameters")));
         this.txtOffsetY.Precision = 2;
-        this.txtOffsetY.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtOffsetY.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtOffsetY.ReadOnly = false;
         this.txtOffsetY.ShowText = true;
         this.txtOffsetY.Size = new System.Drawing.Size(80, 20);
@@ -894,7 +894,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtOffsetY.Value = 0.0;
         this.txtOffsetY.ValueBold = false;
         this.txtOffsetY.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtOffsetY.ValueUnits = Core.Units.SpacingMeter;
+        this.txtOffsetY.ValueUnits = Core.Units.Meters;
         this.txtOffsetY.ValueUpdateDelayInterval = 750;
         this.txtOffsetY.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtOffsetY.ValueVisible = true;
@@ -904,8 +904,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtOffsetX
         // 
         this.txtOffsetX.BackColor = System.Drawing.Color.Transparent;
-        this.txtOffsetX.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtOffsetX.DisplayUnits = Core.Units.SpacingMeter;
+        this.txtOffsetX.BoundingMode = ValueBoundingMode.None;
+        this.txtOffsetX.DisplayUnits = Core.Units.Meters;
         this.txtOffsetX.DisplayValue = 0.0;
         this.txtOffsetX.DisplayValueIncrement = 0.0;
         this.txtOffsetX.DpiAware = true;
@@ -927,7 +927,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtOffsetX.Name = "txtOffsetX";
         this.txtOffsetX.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtOffsetX.Parameters")));
         this.txtOffsetX.Precision = 2;
-        this.txtOffsetX.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtOffsetX.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtOffsetX.ReadOnly = false;
         this.txtOffsetX.ShowText = true;
         this.txtOffsetX.Size = new System.Drawing.Size(150, 20);
@@ -940,7 +940,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtOffsetX.Value = 0.0;
         this.txtOffsetX.ValueBold = false;
         this.txtOffsetX.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtOffsetX.ValueUnits = Core.Units.SpacingMeter;
+        this.txtOffsetX.ValueUnits = Core.Units.Meters;
         this.txtOffsetX.ValueUpdateDelayInterval = 750;
         this.txtOffsetX.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtOffsetX.ValueVisible = true;
@@ -950,8 +950,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtLayoutRotation
         // 
         this.txtLayoutRotation.BackColor = System.Drawing.Color.Transparent;
-        this.txtLayoutRotation.BoundingMode = ValueBoundingMode.Rotator;
-        this.txtLayoutRotation.DisplayUnits = Core.Units.Angle;
+        this.txtLayoutRotation.BoundingMode = ValueBoundingMode.Angle;
+        this.txtLayoutRotation.DisplayUnits = Core.Units.Degrees;
         this.txtLayoutRotation.DisplayValue = 0.0;
         this.txtLayoutRotation.DisplayValueIncrement = 0.0;
         this.txtLayoutRotation.DpiAware = true;
@@ -973,7 +973,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtLayoutRotation.Name = "txtLayoutRotation";
         this.txtLayoutRotation.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtLayoutRotation.Parameters")));
         this.txtLayoutRotation.Precision = 2;
-        this.txtLayoutRotation.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtLayoutRotation.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtLayoutRotation.ReadOnly = false;
         this.txtLayoutRotation.ShowText = true;
         this.txtLayoutRotation.Size = new System.Drawing.Size(284, 20);
@@ -986,7 +986,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtLayoutRotation.Value = 0.0;
         this.txtLayoutRotation.ValueBold = false;
         this.txtLayoutRotation.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtLayoutRotation.ValueUnits = Core.Units.Angle;
+        this.txtLayoutRotation.ValueUnits = Core.Units.Degrees;
         this.txtLayoutRotation.ValueUpdateDelayInterval = 750;
         this.txtLayoutRotation.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtLayoutRotation.ValueVisible = true;
@@ -996,8 +996,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtBoundaryOffset
         // 
         this.txtBoundaryOffset.BackColor = System.Drawing.Color.Transparent;
-        this.txtBoundaryOffset.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtBoundaryOffset.DisplayUnits = Core.Units.SpacingMeter;
+        this.txtBoundaryOffset.BoundingMode = ValueBoundingMode.None;
+        this.txtBoundaryOffset.DisplayUnits = Core.Units.Meters;
         this.txtBoundaryOffset.DisplayValue = 0.0;
         this.txtBoundaryOffset.DisplayValueIncrement = 0.0;
         this.txtBoundaryOffset.DpiAware = true;
@@ -1019,7 +1019,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtBoundaryOffset.Name = "txtBoundaryOffset";
         this.txtBoundaryOffset.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtBoundaryOffset.Parameters")));
         this.txtBoundaryOffset.Precision = 2;
-        this.txtBoundaryOffset.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtBoundaryOffset.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtBoundaryOffset.ReadOnly = false;
         this.txtBoundaryOffset.ShowText = true;
         this.txtBoundaryOffset.Size = new System.Drawing.Size(284, 20);
@@ -1032,7 +1032,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtBoundaryOffset.Value = 0.0;
         this.txtBoundaryOffset.ValueBold = false;
         this.txtBoundaryOffset.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtBoundaryOffset.ValueUnits = Core.Units.SpacingMeter;
+        this.txtBoundaryOffset.ValueUnits = Core.Units.Meters;
         this.txtBoundaryOffset.ValueUpdateDelayInterval = 750;
         this.txtBoundaryOffset.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtBoundaryOffset.ValueVisible = true;
@@ -1042,8 +1042,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtGridSizeY
         // 
         this.txtGridSizeY.BackColor = System.Drawing.Color.Transparent;
-        this.txtGridSizeY.BoundingMode = ValueBoundingMode.Bounded;
-        this.txtGridSizeY.DisplayUnits = Core.Units.SpacingMeter;
+        this.txtGridSizeY.BoundingMode = ValueBoundingMode.MinAndMaxInclusive;
+        this.txtGridSizeY.DisplayUnits = Core.Units.Meters;
         this.txtGridSizeY.DisplayValue = 0.0;
         this.txtGridSizeY.DisplayValueIncrement = 0.0;
         this.txtGridSizeY.DpiAware = true;
@@ -1065,7 +1065,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtGridSizeY.Name = "txtGridSizeY";
         this.txtGridSizeY.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtGridSizeY.Parameters")));
         this.txtGridSizeY.Precision = 2;
-        this.txtGridSizeY.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtGridSizeY.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtGridSizeY.ReadOnly = false;
         this.txtGridSizeY.ShowText = true;
         this.txtGridSizeY.Size = new System.Drawing.Size(80, 20);
@@ -1078,7 +1078,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtGridSizeY.Value = 0.0;
         this.txtGridSizeY.ValueBold = false;
         this.txtGridSizeY.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtGridSizeY.ValueUnits = Core.Units.SpacingMeter;
+        this.txtGridSizeY.ValueUnits = Core.Units.Meters;
         this.txtGridSizeY.ValueUpdateDelayInterval = 750;
         this.txtGridSizeY.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtGridSizeY.ValueVisible = true;
@@ -1088,8 +1088,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtGridSizeX
         // 
         this.txtGridSizeX.BackColor = System.Drawing.Color.Transparent;
-        this.txtGridSizeX.BoundingMode = ValueBoundingMode.Bounded;
-        this.txtGridSizeX.DisplayUnits = Core.Units.SpacingMeter;
+        this.txtGridSizeX.BoundingMode = ValueBoundingMode.MinAndMaxInclusive;
+        this.txtGridSizeX.DisplayUnits = Core.Units.Meters;
         this.txtGridSizeX.DisplayValue = 0.0;
         this.txtGridSizeX.DisplayValueIncrement = 0.0;
         this.txtGridSizeX.DpiAware = true;
@@ -1111,7 +1111,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtGridSizeX.Name = "txtGridSizeX";
         this.txtGridSizeX.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtGridSizeX.Parameters")));
         this.txtGridSizeX.Precision = 2;
-        this.txtGridSizeX.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtGridSizeX.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtGridSizeX.ReadOnly = false;
         this.txtGridSizeX.ShowText = true;
         this.txtGridSizeX.Size = new System.Drawing.Size(150, 20);
@@ -1124,7 +1124,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtGridSizeX.Value = 0.0;
         this.txtGridSizeX.ValueBold = false;
         this.txtGridSizeX.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtGridSizeX.ValueUnits = Core.Units.SpacingMeter;
+        this.txtGridSizeX.ValueUnits = Core.Units.Meters;
         this.txtGridSizeX.ValueUpdateDelayInterval = 750;
         this.txtGridSizeX.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtGridSizeX.ValueVisible = true;
@@ -1243,8 +1243,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtEstimatedLightingPowerDensity0
         // 
         this.txtEstimatedLightingPowerDensity0.BackColor = System.Drawing.Color.Transparent;
-        this.txtEstimatedLightingPowerDensity0.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtEstimatedLightingPowerDensity0.DisplayUnits = Core.Units.LPD;
+        this.txtEstimatedLightingPowerDensity0.BoundingMode = ValueBoundingMode.None;
+        this.txtEstimatedLightingPowerDensity0.DisplayUnits = Core.Units.WattsPerSquareMeter;
         this.txtEstimatedLightingPowerDensity0.DisplayValue = 0.0;
         this.txtEstimatedLightingPowerDensity0.DisplayValueIncrement = 0.0;
         this.txtEstimatedLightingPowerDensity0.DpiAware = true;
@@ -1266,7 +1266,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLightingPowerDensity0.Name = "txtEstimatedLightingPowerDensity0";
         this.txtEstimatedLightingPowerDensity0.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtEstimatedLightingPowerDensity0.Parameters")));
         this.txtEstimatedLightingPowerDensity0.Precision = 2;
-        this.txtEstimatedLightingPowerDensity0.PrecisionMode = DisplayPrecisionMode.Absolute;
+        this.txtEstimatedLightingPowerDensity0.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
         this.txtEstimatedLightingPowerDensity0.ReadOnly = true;
         this.txtEstimatedLightingPowerDensity0.ShowText = true;
         this.txtEstimatedLightingPowerDensity0.Size = new System.Drawing.Size(50, 20);
@@ -1279,7 +1279,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLightingPowerDensity0.Value = 0.0;
         this.txtEstimatedLightingPowerDensity0.ValueBold = false;
         this.txtEstimatedLightingPowerDensity0.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtEstimatedLightingPowerDensity0.ValueUnits = Core.Units.LPD;
+        this.txtEstimatedLightingPowerDensity0.ValueUnits = Core.Units.WattsPerSquareMeter;
         this.txtEstimatedLightingPowerDensity0.ValueUpdateDelayInterval = 1000;
         this.txtEstimatedLightingPowerDensity0.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtEstimatedLightingPowerDensity0.ValueVisible = true;
@@ -1289,8 +1289,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtEstimatedLuminaireCount0
         // 
         this.txtEstimatedLuminaireCount0.BackColor = System.Drawing.Color.Transparent;
-        this.txtEstimatedLuminaireCount0.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtEstimatedLuminaireCount0.DisplayUnits = Core.Units.Unknown;
+        this.txtEstimatedLuminaireCount0.BoundingMode = ValueBoundingMode.None;
+        this.txtEstimatedLuminaireCount0.DisplayUnits = Core.Units.None;
         this.txtEstimatedLuminaireCount0.DisplayValue = 0.0;
         this.txtEstimatedLuminaireCount0.DisplayValueIncrement = 0.0;
         this.txtEstimatedLuminaireCount0.DpiAware = true;
@@ -1312,7 +1312,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLuminaireCount0.Name = "txtEstimatedLuminaireCount0";
         this.txtEstimatedLuminaireCount0.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtEstimatedLuminaireCount0.Parameters")));
         this.txtEstimatedLuminaireCount0.Precision = 0;
-        this.txtEstimatedLuminaireCount0.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtEstimatedLuminaireCount0.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtEstimatedLuminaireCount0.ReadOnly = true;
         this.txtEstimatedLuminaireCount0.ShowText = true;
         this.txtEstimatedLuminaireCount0.Size = new System.Drawing.Size(50, 20);
@@ -1325,7 +1325,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLuminaireCount0.Value = 0.0;
         this.txtEstimatedLuminaireCount0.ValueBold = false;
         this.txtEstimatedLuminaireCount0.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtEstimatedLuminaireCount0.ValueUnits = Core.Units.Unknown;
+        this.txtEstimatedLuminaireCount0.ValueUnits = Core.Units.None;
         this.txtEstimatedLuminaireCount0.ValueUpdateDelayInterval = 1000;
         this.txtEstimatedLuminaireCount0.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtEstimatedLuminaireCount0.ValueVisible = true;
@@ -1335,8 +1335,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtEstimatedAverage0
         // 
         this.txtEstimatedAverage0.BackColor = System.Drawing.Color.Transparent;
-        this.txtEstimatedAverage0.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtEstimatedAverage0.DisplayUnits = Core.Units.Illuminance;
+        this.txtEstimatedAverage0.BoundingMode = ValueBoundingMode.None;
+        this.txtEstimatedAverage0.DisplayUnits = Core.Units.Lux;
         this.txtEstimatedAverage0.DisplayValue = 0.0;
         this.txtEstimatedAverage0.DisplayValueIncrement = 0.0;
         this.txtEstimatedAverage0.DpiAware = true;
@@ -1358,7 +1358,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedAverage0.Name = "txtEstimatedAverage0";
         this.txtEstimatedAverage0.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtEstimatedAverage0.Parameters")));
         this.txtEstimatedAverage0.Precision = 2;
-        this.txtEstimatedAverage0.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtEstimatedAverage0.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtEstimatedAverage0.ReadOnly = true;
         this.txtEstimatedAverage0.ShowText = true;
         this.txtEstimatedAverage0.Size = new System.Drawing.Size(50, 20);
@@ -1371,7 +1371,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedAverage0.Value = 0.0;
         this.txtEstimatedAverage0.ValueBold = false;
         this.txtEstimatedAverage0.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtEstimatedAverage0.ValueUnits = Core.Units.Illuminance;
+        this.txtEstimatedAverage0.ValueUnits = Core.Units.Lux;
         this.txtEstimatedAverage0.ValueUpdateDelayInterval = 1000;
         this.txtEstimatedAverage0.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtEstimatedAverage0.ValueVisible = true;
@@ -1424,8 +1424,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtEstimatedLightingPowerDensity2
         // 
         this.txtEstimatedLightingPowerDensity2.BackColor = System.Drawing.Color.Transparent;
-        this.txtEstimatedLightingPowerDensity2.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtEstimatedLightingPowerDensity2.DisplayUnits = Core.Units.LPD;
+        this.txtEstimatedLightingPowerDensity2.BoundingMode = ValueBoundingMode.None;
+        this.txtEstimatedLightingPowerDensity2.DisplayUnits = Core.Units.WattsPerSquareMeter;
         this.txtEstimatedLightingPowerDensity2.DisplayValue = 0.0;
         this.txtEstimatedLightingPowerDensity2.DisplayValueIncrement = 0.0;
         this.txtEstimatedLightingPowerDensity2.DpiAware = true;
@@ -1447,7 +1447,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLightingPowerDensity2.Name = "txtEstimatedLightingPowerDensity2";
         this.txtEstimatedLightingPowerDensity2.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtEstimatedLightingPowerDensity2.Parameters")));
         this.txtEstimatedLightingPowerDensity2.Precision = 2;
-        this.txtEstimatedLightingPowerDensity2.PrecisionMode = DisplayPrecisionMode.Absolute;
+        this.txtEstimatedLightingPowerDensity2.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
         this.txtEstimatedLightingPowerDensity2.ReadOnly = true;
         this.txtEstimatedLightingPowerDensity2.ShowText = true;
         this.txtEstimatedLightingPowerDensity2.Size = new System.Drawing.Size(50, 20);
@@ -1460,7 +1460,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLightingPowerDensity2.Value = 0.0;
         this.txtEstimatedLightingPowerDensity2.ValueBold = false;
         this.txtEstimatedLightingPowerDensity2.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtEstimatedLightingPowerDensity2.ValueUnits = Core.Units.LPD;
+        this.txtEstimatedLightingPowerDensity2.ValueUnits = Core.Units.WattsPerSquareMeter;
         this.txtEstimatedLightingPowerDensity2.ValueUpdateDelayInterval = 1000;
         this.txtEstimatedLightingPowerDensity2.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtEstimatedLightingPowerDensity2.ValueVisible = true;
@@ -1470,8 +1470,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtEstimatedLuminaireCount2
         // 
         this.txtEstimatedLuminaireCount2.BackColor = System.Drawing.Color.Transparent;
-        this.txtEstimatedLuminaireCount2.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtEstimatedLuminaireCount2.DisplayUnits = Core.Units.Unknown;
+        this.txtEstimatedLuminaireCount2.BoundingMode = ValueBoundingMode.None;
+        this.txtEstimatedLuminaireCount2.DisplayUnits = Core.Units.None;
         this.txtEstimatedLuminaireCount2.DisplayValue = 0.0;
         this.txtEstimatedLuminaireCount2.DisplayValueIncrement = 0.0;
         this.txtEstimatedLuminaireCount2.DpiAware = true;
@@ -1493,7 +1493,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLuminaireCount2.Name = "txtEstimatedLuminaireCount2";
         this.txtEstimatedLuminaireCount2.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtEstimatedLuminaireCount2.Parameters")));
         this.txtEstimatedLuminaireCount2.Precision = 0;
-        this.txtEstimatedLuminaireCount2.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtEstimatedLuminaireCount2.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtEstimatedLuminaireCount2.ReadOnly = true;
         this.txtEstimatedLuminaireCount2.ShowText = true;
         this.txtEstimatedLuminaireCount2.Size = new System.Drawing.Size(50, 20);
@@ -1506,7 +1506,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLuminaireCount2.Value = 0.0;
         this.txtEstimatedLuminaireCount2.ValueBold = false;
         this.txtEstimatedLuminaireCount2.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtEstimatedLuminaireCount2.ValueUnits = Core.Units.Unknown;
+        this.txtEstimatedLuminaireCount2.ValueUnits = Core.Units.None;
         this.txtEstimatedLuminaireCount2.ValueUpdateDelayInterval = 1000;
         this.txtEstimatedLuminaireCount2.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtEstimatedLuminaireCount2.ValueVisible = true;
@@ -1516,8 +1516,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtEstimatedAverage2
         // 
         this.txtEstimatedAverage2.BackColor = System.Drawing.Color.Transparent;
-        this.txtEstimatedAverage2.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtEstimatedAverage2.DisplayUnits = Core.Units.Illuminance;
+        this.txtEstimatedAverage2.BoundingMode = ValueBoundingMode.None;
+        this.txtEstimatedAverage2.DisplayUnits = Core.Units.Lux;
         this.txtEstimatedAverage2.DisplayValue = 0.0;
         this.txtEstimatedAverage2.DisplayValueIncrement = 0.0;
         this.txtEstimatedAverage2.DpiAware = true;
@@ -1539,7 +1539,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedAverage2.Name = "txtEstimatedAverage2";
         this.txtEstimatedAverage2.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtEstimatedAverage2.Parameters")));
         this.txtEstimatedAverage2.Precision = 2;
-        this.txtEstimatedAverage2.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtEstimatedAverage2.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtEstimatedAverage2.ReadOnly = true;
         this.txtEstimatedAverage2.ShowText = true;
         this.txtEstimatedAverage2.Size = new System.Drawing.Size(50, 20);
@@ -1552,7 +1552,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedAverage2.Value = 0.0;
         this.txtEstimatedAverage2.ValueBold = false;
         this.txtEstimatedAverage2.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtEstimatedAverage2.ValueUnits = Core.Units.Illuminance;
+        this.txtEstimatedAverage2.ValueUnits = Core.Units.Lux;
         this.txtEstimatedAverage2.ValueUpdateDelayInterval = 1000;
         this.txtEstimatedAverage2.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtEstimatedAverage2.ValueVisible = true;
@@ -1562,8 +1562,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtEstimatedLightingPowerDensity1
         // 
         this.txtEstimatedLightingPowerDensity1.BackColor = System.Drawing.Color.Transparent;
-        this.txtEstimatedLightingPowerDensity1.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtEstimatedLightingPowerDensity1.DisplayUnits = Core.Units.LPD;
+        this.txtEstimatedLightingPowerDensity1.BoundingMode = ValueBoundingMode.None;
+        this.txtEstimatedLightingPowerDensity1.DisplayUnits = Core.Units.WattsPerSquareMeter;
         this.txtEstimatedLightingPowerDensity1.DisplayValue = 0.0;
         this.txtEstimatedLightingPowerDensity1.DisplayValueIncrement = 0.0;
         this.txtEstimatedLightingPowerDensity1.DpiAware = true;
@@ -1585,7 +1585,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLightingPowerDensity1.Name = "txtEstimatedLightingPowerDensity1";
         this.txtEstimatedLightingPowerDensity1.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtEstimatedLightingPowerDensity1.Parameters")));
         this.txtEstimatedLightingPowerDensity1.Precision = 2;
-        this.txtEstimatedLightingPowerDensity1.PrecisionMode = DisplayPrecisionMode.Absolute;
+        this.txtEstimatedLightingPowerDensity1.PrecisionMode = DisplayPrecisionMode.FixedDecimals;
         this.txtEstimatedLightingPowerDensity1.ReadOnly = true;
         this.txtEstimatedLightingPowerDensity1.ShowText = true;
         this.txtEstimatedLightingPowerDensity1.Size = new System.Drawing.Size(50, 20);
@@ -1598,7 +1598,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLightingPowerDensity1.Value = 0.0;
         this.txtEstimatedLightingPowerDensity1.ValueBold = false;
         this.txtEstimatedLightingPowerDensity1.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtEstimatedLightingPowerDensity1.ValueUnits = Core.Units.LPD;
+        this.txtEstimatedLightingPowerDensity1.ValueUnits = Core.Units.WattsPerSquareMeter;
         this.txtEstimatedLightingPowerDensity1.ValueUpdateDelayInterval = 1000;
         this.txtEstimatedLightingPowerDensity1.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtEstimatedLightingPowerDensity1.ValueVisible = true;
@@ -1608,8 +1608,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtEstimatedLuminaireCount1
         // 
         this.txtEstimatedLuminaireCount1.BackColor = System.Drawing.Color.Transparent;
-        this.txtEstimatedLuminaireCount1.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtEstimatedLuminaireCount1.DisplayUnits = Core.Units.Unknown;
+        this.txtEstimatedLuminaireCount1.BoundingMode = ValueBoundingMode.None;
+        this.txtEstimatedLuminaireCount1.DisplayUnits = Core.Units.None;
         this.txtEstimatedLuminaireCount1.DisplayValue = 0.0;
         this.txtEstimatedLuminaireCount1.DisplayValueIncrement = 0.0;
         this.txtEstimatedLuminaireCount1.DpiAware = true;
@@ -1631,7 +1631,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLuminaireCount1.Name = "txtEstimatedLuminaireCount1";
         this.txtEstimatedLuminaireCount1.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtEstimatedLuminaireCount1.Parameters")));
         this.txtEstimatedLuminaireCount1.Precision = 0;
-        this.txtEstimatedLuminaireCount1.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtEstimatedLuminaireCount1.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtEstimatedLuminaireCount1.ReadOnly = true;
         this.txtEstimatedLuminaireCount1.ShowText = true;
         this.txtEstimatedLuminaireCount1.Size = new System.Drawing.Size(50, 20);
@@ -1644,7 +1644,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLuminaireCount1.Value = 0.0;
         this.txtEstimatedLuminaireCount1.ValueBold = false;
         this.txtEstimatedLuminaireCount1.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtEstimatedLuminaireCount1.ValueUnits = Core.Units.Unknown;
+        this.txtEstimatedLuminaireCount1.ValueUnits = Core.Units.None;
         this.txtEstimatedLuminaireCount1.ValueUpdateDelayInterval = 1000;
         this.txtEstimatedLuminaireCount1.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtEstimatedLuminaireCount1.ValueVisible = true;
@@ -1654,8 +1654,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtEstimatedAverage1
         // 
         this.txtEstimatedAverage1.BackColor = System.Drawing.Color.Transparent;
-        this.txtEstimatedAverage1.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtEstimatedAverage1.DisplayUnits = Core.Units.Illuminance;
+        this.txtEstimatedAverage1.BoundingMode = ValueBoundingMode.None;
+        this.txtEstimatedAverage1.DisplayUnits = Core.Units.Lux;
         this.txtEstimatedAverage1.DisplayValue = 0.0;
         this.txtEstimatedAverage1.DisplayValueIncrement = 0.0;
         this.txtEstimatedAverage1.DpiAware = true;
@@ -1677,7 +1677,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedAverage1.Name = "txtEstimatedAverage1";
         this.txtEstimatedAverage1.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtEstimatedAverage1.Parameters")));
         this.txtEstimatedAverage1.Precision = 2;
-        this.txtEstimatedAverage1.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtEstimatedAverage1.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtEstimatedAverage1.ReadOnly = true;
         this.txtEstimatedAverage1.ShowText = true;
         this.txtEstimatedAverage1.Size = new System.Drawing.Size(50, 20);
@@ -1690,7 +1690,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedAverage1.Value = 0.0;
         this.txtEstimatedAverage1.ValueBold = false;
         this.txtEstimatedAverage1.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtEstimatedAverage1.ValueUnits = Core.Units.Illuminance;
+        this.txtEstimatedAverage1.ValueUnits = Core.Units.Lux;
         this.txtEstimatedAverage1.ValueUpdateDelayInterval = 1000;
         this.txtEstimatedAverage1.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtEstimatedAverage1.ValueVisible = true;
@@ -1749,8 +1749,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtLuminaireRotation
         // 
         this.txtLuminaireRotation.BackColor = System.Drawing.Color.Transparent;
-        this.txtLuminaireRotation.BoundingMode = ValueBoundingMode.Rotator;
-        this.txtLuminaireRotation.DisplayUnits = Core.Units.Angle;
+        this.txtLuminaireRotation.BoundingMode = ValueBoundingMode.Angle;
+        this.txtLuminaireRotation.DisplayUnits = Core.Units.Degrees;
         this.txtLuminaireRotation.DisplayValue = 0.0;
         this.txtLuminaireRotation.DisplayValueIncrement = 0.0;
         this.txtLuminaireRotation.DpiAware = true;
@@ -1772,7 +1772,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtLuminaireRotation.Name = "txtLuminaireRotation";
         this.txtLuminaireRotation.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtLuminaireRotation.Parameters")));
         this.txtLuminaireRotation.Precision = 2;
-        this.txtLuminaireRotation.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtLuminaireRotation.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtLuminaireRotation.ReadOnly = false;
         this.txtLuminaireRotation.ShowText = true;
         this.txtLuminaireRotation.Size = new System.Drawing.Size(284, 20);
@@ -1785,7 +1785,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtLuminaireRotation.Value = 0.0;
         this.txtLuminaireRotation.ValueBold = false;
         this.txtLuminaireRotation.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtLuminaireRotation.ValueUnits = Core.Units.Angle;
+        this.txtLuminaireRotation.ValueUnits = Core.Units.Degrees;
         this.txtLuminaireRotation.ValueUpdateDelayInterval = 750;
         this.txtLuminaireRotation.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtLuminaireRotation.ValueVisible = true;
@@ -1814,8 +1814,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // txtMaskOffset
         // 
         this.txtMaskOffset.BackColor = System.Drawing.Color.Transparent;
-        this.txtMaskOffset.BoundingMode = ValueBoundingMode.Unbounded;
-        this.txtMaskOffset.DisplayUnits = Core.Units.SpacingMeter;
+        this.txtMaskOffset.BoundingMode = ValueBoundingMode.None;
+        this.txtMaskOffset.DisplayUnits = Core.Units.Meters;
         this.txtMaskOffset.DisplayValue = 0.0;
         this.txtMaskOffset.DisplayValueIncrement = 0.0;
         this.txtMaskOffset.DpiAware = true;
@@ -1837,7 +1837,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtMaskOffset.Name = "txtMaskOffset";
         this.txtMaskOffset.Parameters = ((System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtMaskOffset.Parameters")));
         this.txtMaskOffset.Precision = 2;
-        this.txtMaskOffset.PrecisionMode = DisplayPrecisionMode.Relative;
+        this.txtMaskOffset.PrecisionMode = DisplayPrecisionMode.Automatic;
         this.txtMaskOffset.ReadOnly = false;
         this.txtMaskOffset.ShowText = true;
         this.txtMaskOffset.Size = new System.Drawing.Size(284, 20);
@@ -1850,7 +1850,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtMaskOffset.Value = 0.0;
         this.txtMaskOffset.ValueBold = false;
         this.txtMaskOffset.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtMaskOffset.ValueUnits = Core.Units.SpacingMeter;
+        this.txtMaskOffset.ValueUnits = Core.Units.Meters;
         this.txtMaskOffset.ValueUpdateDelayInterval = 750;
         this.txtMaskOffset.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtMaskOffset.ValueVisible = true;
@@ -2057,7 +2057,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.LayoutViewer.BorderStyle = System.Windows.Forms.BorderStyle.FixedSingle;
         this.LayoutViewer.DisableDrawing = false;
         this.LayoutViewer.Dock = System.Windows.Forms.DockStyle.Fill;
-        this.LayoutViewer.InitialView = DefaultView.XY;
+        this.LayoutViewer.InitialView = DefaultView.Above;
         this.LayoutViewer.Location = new System.Drawing.Point(0, 0);
         this.LayoutViewer.ManualClippingPlaneFar = false;
         this.LayoutViewer.ManualClippingPlaneNear = false;

@@ -2,7 +2,6 @@ using DevExpress.XtraEditors;
 using DevExpress.XtraEditors.Repository;
 using Valrefen.Core;
 using Valrefen.Core.CalcPoints;
-using Valrefen.Core.CalcPoints.Cartography;
 using Valrefen.Core.Serialization;
 using Valrefen.Helios;
 using Valrefen.UI;
@@ -318,7 +317,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
             element.Expanded = !element.Expanded;
         }
 
-        this.LayoutViewer.SetDefaultView(DefaultView.TopView, true);
+        this.LayoutViewer.SetDefaultView(DefaultView.Above, true);
         this.LayoutViewer.ViewRenderer.DisplaySettings.GradientBackgroundEnabled = false;
         this.LayoutViewer.ViewToolbarVisible = true;
         this.LayoutViewer.StatusToolbarVisible = true;
@@ -446,13 +445,13 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
             // parameters choose.
             IlluminationDisplayUnits = Display.IlluminanceUnits;
         }
-        else if (metric == Metric.PPFD)
+        else if (metric == Metric.PhotosyntheticPhotonFluxDensity)
         {
             lblIlluminationMetric.Text = "PPFD".LocalizeOrDefault();
-            IlluminationValueUnits = Units._umols_m2_s_1;
+            IlluminationValueUnits = Units.MicroMolesPerSecondPerSquareMeter;
             // For PPFD, both value units and display units are fixed and do not follow the display
             // parameters.
-            IlluminationDisplayUnits = Units.umol_m2_s__E_m2_s;
+            IlluminationDisplayUnits = Units.MicroMolesPerSecondPerSquareMeter;
         }
 
         // Criteria

@@ -17,7 +17,7 @@ namespace Valrefen.HeliosViewer
             _progressSender = progressSender;
             // Full summary serialization is set in every constructor so each wrapped instance
             // reports the same way.
-            _helios.CalculationSummarySerializationMode = Core.Serialization.Mode.Full;
+            _helios.CalculationSummarySerializationMode = Core.Serialization.Mode.JsonDotNetJson;
         }
 
         /// <summary>
@@ -28,7 +28,7 @@ namespace Valrefen.HeliosViewer
         {
             _helios = helios;
             _progressSender = new CalculationProgressSender(baseUrl, instanceId);
-            _helios.CalculationSummarySerializationMode = Core.Serialization.Mode.Full;
+            _helios.CalculationSummarySerializationMode = Core.Serialization.Mode.JsonDotNetJson;
         }
 
         public async Task CalculateWithProgressAsync()
@@ -56,12 +56,12 @@ namespace Valrefen.HeliosViewer
 
                 _helios.Calculate();
 
-                // Polls every 100 ms until Completed, Error or Cancelled; if Calculation is or
-                // becomes null the loop ends at once.
+                // Polls every 100 ms until Complete, Final or Canceled (a failed run ends as
+                // Canceled); if Calculation is or becomes null the loop ends at once.
                 while (_helios.Calculation != null &&
-                       _helios.Calculation.ControlState != CalculationControlState.Completed &&
-                       _helios.Calculation.ControlState != CalculationControlState.Error &&
-                       _helios.Calculation.ControlState != CalculationControlState.Cancelled)
+                       _helios.Calculation.ControlState != CalculationControlState.Complete &&
+                       _helios.Calculation.ControlState != CalculationControlState.Final &&
+                       _helios.Calculation.ControlState != CalculationControlState.Canceled)
                 {
                     await Task.Delay(100);
                 }
@@ -75,7 +75,7 @@ namespace Valrefen.HeliosViewer
                 // Cancellation is reported by OnCalculationCanceled, so it is skipped here. The
                 // flag stops a second completion message if this method is called again on the
                 // same wrapper.
-                if (_helios.Calculation.ControlState != CalculationControlState.Cancelled && 
+                if (_helios.Calculation.ControlState != CalculationControlState.Canceled && 
                     !_completionSent)
                 {
                     _completionSent = true;

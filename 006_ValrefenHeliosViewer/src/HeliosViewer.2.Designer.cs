@@ -58,8 +58,6 @@ namespace Valrefen.HeliosViewer
 			}
 		}
 
-		internal ValrefenToolStripSplitButton btnMeshOverlay;
-
 		private void mnuContourStyles_Click(object sender, System.EventArgs e)
 		{
 			btnContours.DropDown.Close();
@@ -260,14 +258,6 @@ namespace Valrefen.HeliosViewer
 			var mode = ViewerMode;
 			switch (mode)
 			{
-				case Globals.Mode.ColorTemperatureMap:
-				case Globals.Mode.DaylightFactorMap:
-				case Globals.Mode.NormalizedDaylightFactorMap:
-				{
-					mnuDaylightMeters.Visible = visible;
-					viewer.mnuDisplayOptions.DropDownItems[mnuDaylightMeters.Name].Visible = visible;
-					break;
-				}
 				case Globals.Mode.AnnualDaylight:
 				{
 					mnuLuminousBox.Visible = visible;
@@ -388,16 +378,16 @@ namespace Valrefen.HeliosViewer
 
 		private void SaveDisplayToolStripMenuItem_Click(System.Object sender, System.EventArgs e)
 		{
-			var filepath = Helios.EnvironmentFolderPath.GetSaveFileName();
+			var filepath = Helios.EnvironmentFolderPath.GetSaveFileName(null);
 			var tempVar = Display;
 			var serializer = new ValrefenDataContractSerializer<DisplayParameters>();
-			serializer.SerializationMode = Mode.Binary;
+			serializer.SerializationMode = Mode.DataContractSerializerXml;
 			serializer.SaveFile(AssemblyData.AssemblyVersion, tempVar, filepath);
 		}
 
 		private void LoadDisplayToolStripMenuItem_Click(System.Object sender, System.EventArgs e)
 		{
-			var filepath = GetOpenFileName(Helios.EnvironmentFolderPath);
+			var filepath = GetOpenFileName(Helios.EnvironmentFolderPath, null);
 			var serializer = new ValrefenDataContractSerializer<DisplayParameters>();
 			var temp_Display = (DisplayParameters)serializer.LoadFile(filepath).DataObject;
 			_Display = temp_Display;

@@ -1,24 +1,18 @@
 using DevExpress.XtraEditors;
-using Valrefen.DocTools;
 using Valrefen.Helios;
-using Valrefen.Utility;
 using Valrefen.WeatherData;
-using Valrefen.WeatherData.UI;
-using Valrefen.XtraUtility.UI;
 using System;
 using System.Windows.Forms;
 using DevExpress.XtraBars;
 using DevExpress.Utils.Behaviors;
 using System.Drawing.Imaging;
-using Valrefen.ProportionalModel;
 
 using Valrefen.Graphics.OpenGL;
-using Valrefen.Helios.Imaging;
 using Valrefen.Graphics;
 using System.Data.Common;
-using Valrefen.XtraUtility.UI.PropertyEditing;
 using Valrefen.Core;
 using Valrefen.UI;
+using Valrefen.Core.CalcPoints;
 
 
 namespace Valrefen.HeliosViewer
@@ -63,42 +57,42 @@ namespace Valrefen.HeliosViewer
             {
                 // OnPropertyChanged pushes each edit and each checkbox toggle to Display right
                 // away, not when the field is validated.
-                mnuDefault.Textbox.DataBindings.Add((x) => x.LabelChecked, Display, (x) => x.ApplyDefaultMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
-                mnuInteriorMaximum.Textbox.DataBindings.Add((x) => x.LabelChecked, Display, (x) => x.ApplyInteriorMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
-                mnuExteriorMaximum.Textbox.DataBindings.Add((x) => x.LabelChecked, Display, (x) => x.ApplyExteriorMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
-                mnuCustomMaximum.Textbox.DataBindings.Add((x) => x.LabelChecked, Display, (x) => x.ApplyCustomMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
-                mnuInteriorMaximum.Textbox.DataBindings.Add((x) => x.Value, Display, (x) => x.InteriorMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
-                mnuExteriorMaximum.Textbox.DataBindings.Add((x) => x.Value, Display, (x) => x.ExteriorMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
-                mnuCustomMaximum.Textbox.DataBindings.Add((x) => x.Value, Display, (x) => x.CustomMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuDefault.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.LabelChecked, Display, (DisplayParameters x) => x.ApplyDefaultMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuInteriorMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.LabelChecked, Display, (DisplayParameters x) => x.ApplyInteriorMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuExteriorMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.LabelChecked, Display, (DisplayParameters x) => x.ApplyExteriorMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuCustomMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.LabelChecked, Display, (DisplayParameters x) => x.ApplyCustomMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuInteriorMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, Display, (DisplayParameters x) => x.InteriorMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuExteriorMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, Display, (DisplayParameters x) => x.ExteriorMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuCustomMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, Display, (DisplayParameters x) => x.CustomMaximumIlluminance, DataSourceUpdateMode.OnPropertyChanged);
 
                 // In a horticulture environment the display units are assigned once and not bound.
                 // A later change to Display.IlluminanceUnits shows in these fields only after this
                 // method runs again.
                 if (Helios.HorticultureEnviornment)
                 {
-                    mnuInteriorMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.Illuminance_Horticulture.ValueUnits();
-                    mnuExteriorMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.Illuminance_Horticulture.ValueUnits();
-                    mnuCustomMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.Illuminance_Horticulture.ValueUnits();
+                    mnuInteriorMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.PhotosyntheticPhotonFluxDensity.ValueUnits();
+                    mnuExteriorMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.PhotosyntheticPhotonFluxDensity.ValueUnits();
+                    mnuCustomMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.PhotosyntheticPhotonFluxDensity.ValueUnits();
 
-                    mnuInteriorMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.Illuminance_Horticulture.DisplayUnits(Display.IlluminanceUnits);
-                    mnuExteriorMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.Illuminance_Horticulture.DisplayUnits(Display.IlluminanceUnits);
-                    mnuCustomMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.Illuminance_Horticulture.DisplayUnits(Display.IlluminanceUnits);
+                    mnuInteriorMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.PhotosyntheticPhotonFluxDensity.DisplayUnits(Display.IlluminanceUnits);
+                    mnuExteriorMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.PhotosyntheticPhotonFluxDensity.DisplayUnits(Display.IlluminanceUnits);
+                    mnuCustomMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.PhotosyntheticPhotonFluxDensity.DisplayUnits(Display.IlluminanceUnits);
                 }
                 else
                 {
                     // Outside horticulture, DisplayUnits is bound to Display.IlluminanceUnits, so
                     // a unit change shows in the fields without a rebind.
-                    mnuInteriorMaximum.Textbox.DataBindings.Add((x) => x.DisplayUnits, Display, (x) => x.IlluminanceUnits, DataSourceUpdateMode.OnPropertyChanged);
-                    mnuExteriorMaximum.Textbox.DataBindings.Add((x) => x.DisplayUnits, Display, (x) => x.IlluminanceUnits, DataSourceUpdateMode.OnPropertyChanged);
-                    mnuCustomMaximum.Textbox.DataBindings.Add((x) => x.DisplayUnits, Display, (x) => x.IlluminanceUnits, DataSourceUpdateMode.OnPropertyChanged);
+                    mnuInteriorMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.DisplayUnits, Display, (DisplayParameters x) => x.IlluminanceUnits, DataSourceUpdateMode.OnPropertyChanged);
+                    mnuExteriorMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.DisplayUnits, Display, (DisplayParameters x) => x.IlluminanceUnits, DataSourceUpdateMode.OnPropertyChanged);
+                    mnuCustomMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.DisplayUnits, Display, (DisplayParameters x) => x.IlluminanceUnits, DataSourceUpdateMode.OnPropertyChanged);
 
-                    mnuInteriorMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.Illuminance_Lux.ValueUnits();
-                    mnuExteriorMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.Illuminance_Lux.ValueUnits();
-                    mnuCustomMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.Illuminance_Lux.ValueUnits();
+                    mnuInteriorMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.Illuminance.ValueUnits();
+                    mnuExteriorMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.Illuminance.ValueUnits();
+                    mnuCustomMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.Illuminance.ValueUnits();
 
-                    mnuInteriorMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.Illuminance_Lux.DisplayUnits(Display.IlluminanceUnits);
-                    mnuExteriorMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.Illuminance_Lux.DisplayUnits(Display.IlluminanceUnits);
-                    mnuCustomMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.Illuminance_Lux.DisplayUnits(Display.IlluminanceUnits);
+                    mnuInteriorMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.Illuminance.DisplayUnits(Display.IlluminanceUnits);
+                    mnuExteriorMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.Illuminance.DisplayUnits(Display.IlluminanceUnits);
+                    mnuCustomMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.Illuminance.DisplayUnits(Display.IlluminanceUnits);
                 }
 
             }
@@ -107,22 +101,22 @@ namespace Valrefen.HeliosViewer
                 // Luminance keeps its own default, interior, exterior and custom maximum settings.
                 // Switching modes swaps which set the fields edit and leaves the other set's
                 // values untouched.
-                mnuDefault.Textbox.DataBindings.Add((x) => x.LabelChecked, Display, (x) => x.ApplyDefaultMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
-                mnuInteriorMaximum.Textbox.DataBindings.Add((x) => x.LabelChecked, Display, (x) => x.ApplyInteriorMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
-                mnuExteriorMaximum.Textbox.DataBindings.Add((x) => x.LabelChecked, Display, (x) => x.ApplyExteriorMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
-                mnuCustomMaximum.Textbox.DataBindings.Add((x) => x.LabelChecked, Display, (x) => x.ApplyCustomMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
-                mnuInteriorMaximum.Textbox.DataBindings.Add((x) => x.Value, Display, (x) => x.InteriorMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
-                mnuExteriorMaximum.Textbox.DataBindings.Add((x) => x.Value, Display, (x) => x.ExteriorMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
-                mnuCustomMaximum.Textbox.DataBindings.Add((x) => x.Value, Display, (x) => x.CustomMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuDefault.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.LabelChecked, Display, (DisplayParameters x) => x.ApplyDefaultMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuInteriorMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.LabelChecked, Display, (DisplayParameters x) => x.ApplyInteriorMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuExteriorMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.LabelChecked, Display, (DisplayParameters x) => x.ApplyExteriorMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuCustomMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.LabelChecked, Display, (DisplayParameters x) => x.ApplyCustomMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuInteriorMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, Display, (DisplayParameters x) => x.InteriorMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuExteriorMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, Display, (DisplayParameters x) => x.ExteriorMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
+                mnuCustomMaximum.Textbox.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, Display, (DisplayParameters x) => x.CustomMaximumLuminance, DataSourceUpdateMode.OnPropertyChanged);
 
 
-                mnuInteriorMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.Luminance.ValueUnits();
-                mnuExteriorMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.Luminance.ValueUnits();
-                mnuCustomMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.Luminance.ValueUnits();
+                mnuInteriorMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.LuminanceDiffuse.ValueUnits();
+                mnuExteriorMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.LuminanceDiffuse.ValueUnits();
+                mnuCustomMaximum.Textbox.ValueUnits = Core.CalcPoints.Metric.LuminanceDiffuse.ValueUnits();
 
-                mnuInteriorMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.Luminance.DisplayUnits(Display.IlluminanceUnits);
-                mnuExteriorMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.Luminance.DisplayUnits(Display.IlluminanceUnits);
-                mnuCustomMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.Luminance.DisplayUnits(Display.IlluminanceUnits);
+                mnuInteriorMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.LuminanceDiffuse.DisplayUnits(Display.IlluminanceUnits);
+                mnuExteriorMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.LuminanceDiffuse.DisplayUnits(Display.IlluminanceUnits);
+                mnuCustomMaximum.Textbox.DisplayUnits = Core.CalcPoints.Metric.LuminanceDiffuse.DisplayUnits(Display.IlluminanceUnits);
             }
         }
     }

@@ -346,7 +346,7 @@ public partial class HeliosViewer : UserControl
 		// 
 		mnuDefault.Textbox.AccessibleName = "mnuDefaultMaximumIlluminance";
 		mnuDefault.Textbox.BackColor = Color.Transparent;
-		mnuDefault.Textbox.BoundingMode = ValueBoundingMode.NoRestrictions;
+		mnuDefault.Textbox.BoundingMode = ValueBoundingMode.None;
 		mnuDefault.Textbox.DisplayUnits = Units.None;
 		mnuDefault.Textbox.DisplayValue = 0d;
 		mnuDefault.Textbox.DisplayValueIncrement = 0d;
@@ -369,7 +369,7 @@ public partial class HeliosViewer : UserControl
 		mnuDefault.Textbox.Name = "ValrefenNumericTextbox";
 		mnuDefault.Textbox.Parameters = (Dictionary<string, double>)resources.GetObject("mnuDefault.Parameters");
 		mnuDefault.Textbox.Precision = 2;
-		mnuDefault.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.AllDigits;
+		mnuDefault.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.None;
 		mnuDefault.Textbox.ReadOnly = false;
 		mnuDefault.Textbox.ShowText = true;
 		mnuDefault.Textbox.Size = new Size(150, 21);
@@ -400,8 +400,8 @@ public partial class HeliosViewer : UserControl
 		// 
 		mnuCustomMaximum.Textbox.AccessibleName = "mnuCustomMaximumLuminance";
 		mnuCustomMaximum.Textbox.BackColor = Color.Transparent;
-		mnuCustomMaximum.Textbox.BoundingMode = ValueBoundingMode.NonNegativeWithZero;
-		mnuCustomMaximum.Textbox.DisplayUnits = Units.CandelaPerMeterSquared;
+		mnuCustomMaximum.Textbox.BoundingMode = ValueBoundingMode.MinimumInclusive;
+		mnuCustomMaximum.Textbox.DisplayUnits = Units.CandelaPerSquareMeter;
 		mnuCustomMaximum.Textbox.DisplayValue = 0d;
 		mnuCustomMaximum.Textbox.DisplayValueIncrement = 0d;
 		mnuCustomMaximum.Textbox.DpiAware = true;
@@ -423,7 +423,7 @@ public partial class HeliosViewer : UserControl
 		mnuCustomMaximum.Textbox.Name = "ValrefenNumericTextbox";
 		mnuCustomMaximum.Textbox.Parameters = (Dictionary<string, double>)resources.GetObject("mnuCustomMaximum.Parameters");
 		mnuCustomMaximum.Textbox.Precision = 2;
-		mnuCustomMaximum.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.AllDigits;
+		mnuCustomMaximum.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.None;
 		mnuCustomMaximum.Textbox.ReadOnly = false;
 		mnuCustomMaximum.Textbox.ShowText = true;
 		mnuCustomMaximum.Textbox.Size = new Size(300, 21);
@@ -436,7 +436,7 @@ public partial class HeliosViewer : UserControl
 		mnuCustomMaximum.Textbox.Value = 0d;
 		mnuCustomMaximum.Textbox.ValueBold = false;
 		mnuCustomMaximum.Textbox.ValueMode = NumericTextboxValueMode.Manual;
-		mnuCustomMaximum.Textbox.ValueUnits = Units.CandelaPerMeterSquared;
+		mnuCustomMaximum.Textbox.ValueUnits = Units.CandelaPerSquareMeter;
 		mnuCustomMaximum.Textbox.ValueUpdateDelayInterval = 1000;
 		mnuCustomMaximum.Textbox.ValueUpdateMode = ValueUpdateMode.OnLostFocusOrEnterKey;
 		mnuCustomMaximum.Textbox.ValueVisible = true;
@@ -454,8 +454,8 @@ public partial class HeliosViewer : UserControl
 		// 
 		mnuInteriorMaximum.Textbox.AccessibleName = "mnuInteriorMaximumLuminance";
 		mnuInteriorMaximum.Textbox.BackColor = Color.Transparent;
-		mnuInteriorMaximum.Textbox.BoundingMode = ValueBoundingMode.NoRestrictions;
-		mnuInteriorMaximum.Textbox.DisplayUnits = Units.CandelaPerMeterSquared;
+		mnuInteriorMaximum.Textbox.BoundingMode = ValueBoundingMode.None;
+		mnuInteriorMaximum.Textbox.DisplayUnits = Units.CandelaPerSquareMeter;
 		mnuInteriorMaximum.Textbox.DisplayValue = 0d;
 		mnuInteriorMaximum.Textbox.DisplayValueIncrement = 0d;
 		mnuInteriorMaximum.Textbox.DpiAware = true;
@@ -477,7 +477,7 @@ public partial class HeliosViewer : UserControl
 		mnuInteriorMaximum.Textbox.Name = "ValrefenNumericTextbox";
 		mnuInteriorMaximum.Textbox.Parameters = (Dictionary<string, double>)resources.GetObject("mnuInteriorMaximum.Parameters");
 		mnuInteriorMaximum.Textbox.Precision = 2;
-		mnuInteriorMaximum.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.AllDigits;
+		mnuInteriorMaximum.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.None;
 		mnuInteriorMaximum.Textbox.ReadOnly = true;
 		mnuInteriorMaximum.Textbox.ShowText = true;
 		mnuInteriorMaximum.Textbox.Size = new Size(300, 21);
@@ -490,7 +490,7 @@ public partial class HeliosViewer : UserControl
 		mnuInteriorMaximum.Textbox.Value = 0d;
 		mnuInteriorMaximum.Textbox.ValueBold = false;
 		mnuInteriorMaximum.Textbox.ValueMode = NumericTextboxValueMode.Manual;
-		mnuInteriorMaximum.Textbox.ValueUnits = Units.CandelaPerMeterSquared;
+		mnuInteriorMaximum.Textbox.ValueUnits = Units.CandelaPerSquareMeter;
 		mnuInteriorMaximum.Textbox.ValueUpdateDelayInterval = 1000;
 		mnuInteriorMaximum.Textbox.ValueUpdateMode = ValueUpdateMode.Default;
 		mnuInteriorMaximum.Textbox.ValueVisible = true;
@@ -508,8 +508,8 @@ public partial class HeliosViewer : UserControl
 		// 
 		mnuExteriorMaximum.Textbox.AccessibleName = "mnuExteriorMaximumLuminance";
 		mnuExteriorMaximum.Textbox.BackColor = Color.Transparent;
-		mnuExteriorMaximum.Textbox.BoundingMode = ValueBoundingMode.NoRestrictions;
-		mnuExteriorMaximum.Textbox.DisplayUnits = Units.CandelaPerMeterSquared;
+		mnuExteriorMaximum.Textbox.BoundingMode = ValueBoundingMode.None;
+		mnuExteriorMaximum.Textbox.DisplayUnits = Units.CandelaPerSquareMeter;
 		mnuExteriorMaximum.Textbox.DisplayValue = 0d;
 		mnuExteriorMaximum.Textbox.DisplayValueIncrement = 0d;
 		mnuExteriorMaximum.Textbox.DpiAware = true;
@@ -531,7 +531,7 @@ public partial class HeliosViewer : UserControl
 		mnuExteriorMaximum.Textbox.Name = "ValrefenNumericTextbox";
 		mnuExteriorMaximum.Textbox.Parameters = (Dictionary<string, double>)resources.GetObject("mnuExteriorMaximum.Parameters");
 		mnuExteriorMaximum.Textbox.Precision = 2;
-		mnuExteriorMaximum.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.AllDigits;
+		mnuExteriorMaximum.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.None;
 		mnuExteriorMaximum.Textbox.ReadOnly = true;
 		mnuExteriorMaximum.Textbox.ShowText = true;
 		mnuExteriorMaximum.Textbox.Size = new Size(300, 21);
@@ -544,7 +544,7 @@ public partial class HeliosViewer : UserControl
 		mnuExteriorMaximum.Textbox.Value = 0d;
 		mnuExteriorMaximum.Textbox.ValueBold = false;
 		mnuExteriorMaximum.Textbox.ValueMode = NumericTextboxValueMode.Manual;
-		mnuExteriorMaximum.Textbox.ValueUnits = Units.CandelaPerMeterSquared;
+		mnuExteriorMaximum.Textbox.ValueUnits = Units.CandelaPerSquareMeter;
 		mnuExteriorMaximum.Textbox.ValueUpdateDelayInterval = 1000;
 		mnuExteriorMaximum.Textbox.ValueUpdateMode = ValueUpdateMode.Default;
 		mnuExteriorMaximum.Textbox.ValueVisible = true;
@@ -697,7 +697,7 @@ public partial class HeliosViewer : UserControl
 		// 
 		mnuExposure.Textbox.AccessibleName = "mnuExposure";
 		mnuExposure.Textbox.BackColor = Color.Transparent;
-		mnuExposure.Textbox.BoundingMode = ValueBoundingMode.Bounded;
+		mnuExposure.Textbox.BoundingMode = ValueBoundingMode.MinAndMaxInclusive;
 		mnuExposure.Textbox.DisplayUnits = Units.None;
 		mnuExposure.Textbox.DisplayValue = 0d;
 		mnuExposure.Textbox.DisplayValueIncrement = 0.25d;
@@ -720,7 +720,7 @@ public partial class HeliosViewer : UserControl
 		mnuExposure.Textbox.Name = "ValrefenNumericTextbox";
 		mnuExposure.Textbox.Parameters = (Dictionary<string, double>)resources.GetObject("mnuExposure.Parameters");
 		mnuExposure.Textbox.Precision = 2;
-		mnuExposure.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.AllDigits;
+		mnuExposure.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.None;
 		mnuExposure.Textbox.ReadOnly = false;
 		mnuExposure.Textbox.ShowText = true;
 		mnuExposure.Textbox.Size = new Size(200, 21);
@@ -751,7 +751,7 @@ public partial class HeliosViewer : UserControl
 		// 
 		mnuGamma.Textbox.AccessibleName = "mnuGamma";
 		mnuGamma.Textbox.BackColor = Color.Transparent;
-		mnuGamma.Textbox.BoundingMode = ValueBoundingMode.Bounded;
+		mnuGamma.Textbox.BoundingMode = ValueBoundingMode.MinAndMaxInclusive;
 		mnuGamma.Textbox.DisplayUnits = Units.None;
 		mnuGamma.Textbox.DisplayValue = 1d;
 		mnuGamma.Textbox.DisplayValueIncrement = 0.1d;
@@ -774,7 +774,7 @@ public partial class HeliosViewer : UserControl
 		mnuGamma.Textbox.Name = "ValrefenNumericTextbox";
 		mnuGamma.Textbox.Parameters = (Dictionary<string, double>)resources.GetObject("mnuGamma.Parameters");
 		mnuGamma.Textbox.Precision = 2;
-		mnuGamma.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.AllDigits;
+		mnuGamma.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.None;
 		mnuGamma.Textbox.ReadOnly = false;
 		mnuGamma.Textbox.ShowText = true;
 		mnuGamma.Textbox.Size = new Size(200, 21);
@@ -828,7 +828,7 @@ public partial class HeliosViewer : UserControl
 		// 
 		mnuColorTemperature.Textbox.AccessibleName = "mnuColorTemperature";
 		mnuColorTemperature.Textbox.BackColor = Color.Transparent;
-		mnuColorTemperature.Textbox.BoundingMode = ValueBoundingMode.Bounded;
+		mnuColorTemperature.Textbox.BoundingMode = ValueBoundingMode.MinAndMaxInclusive;
 		mnuColorTemperature.Textbox.DisplayUnits = Units.Kelvin;
 		mnuColorTemperature.Textbox.DisplayValue = 1800d;
 		mnuColorTemperature.Textbox.DisplayValueIncrement = 0d;
@@ -851,7 +851,7 @@ public partial class HeliosViewer : UserControl
 		mnuColorTemperature.Textbox.Name = "ValrefenNumericTextbox";
 		mnuColorTemperature.Textbox.Parameters = (Dictionary<string, double>)resources.GetObject("mnuColorTemperature.Parameters");
 		mnuColorTemperature.Textbox.Precision = 2;
-		mnuColorTemperature.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.AllDigits;
+		mnuColorTemperature.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.None;
 		mnuColorTemperature.Textbox.ReadOnly = false;
 		mnuColorTemperature.Textbox.ShowText = true;
 		mnuColorTemperature.Textbox.Size = new Size(230, 21);
@@ -1098,7 +1098,7 @@ public partial class HeliosViewer : UserControl
 		// 
 		mnuCalcPointsPrecision.Textbox.AccessibleName = "mnuCalcPointsPrecision";
 		mnuCalcPointsPrecision.Textbox.BackColor = Color.Transparent;
-		mnuCalcPointsPrecision.Textbox.BoundingMode = ValueBoundingMode.Bounded;
+		mnuCalcPointsPrecision.Textbox.BoundingMode = ValueBoundingMode.MinAndMaxInclusive;
 		mnuCalcPointsPrecision.Textbox.DisplayUnits = Units.None;
 		mnuCalcPointsPrecision.Textbox.DisplayValue = 0d;
 		mnuCalcPointsPrecision.Textbox.DisplayValueIncrement = 1d;
@@ -1121,7 +1121,7 @@ public partial class HeliosViewer : UserControl
 		mnuCalcPointsPrecision.Textbox.Name = "ValrefenNumericTextbox";
 		mnuCalcPointsPrecision.Textbox.Parameters = (Dictionary<string, double>)resources.GetObject("mnuCalcPointsPrecision.Parameters");
 		mnuCalcPointsPrecision.Textbox.Precision = 2;
-		mnuCalcPointsPrecision.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.AllDigits;
+		mnuCalcPointsPrecision.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.None;
 		mnuCalcPointsPrecision.Textbox.ReadOnly = false;
 		mnuCalcPointsPrecision.Textbox.ShowText = true;
 		mnuCalcPointsPrecision.Textbox.Size = new Size(170, 21);
@@ -1168,7 +1168,7 @@ public partial class HeliosViewer : UserControl
 		// 
 		mnuCalcPointsSizeFactor.Textbox.AccessibleName = "mnuCalcPointsSizeFactor";
 		mnuCalcPointsSizeFactor.Textbox.BackColor = Color.Transparent;
-		mnuCalcPointsSizeFactor.Textbox.BoundingMode = ValueBoundingMode.NoRestrictions;
+		mnuCalcPointsSizeFactor.Textbox.BoundingMode = ValueBoundingMode.None;
 		mnuCalcPointsSizeFactor.Textbox.DisplayUnits = Units.None;
 		mnuCalcPointsSizeFactor.Textbox.DisplayValue = 0.05d;
 		mnuCalcPointsSizeFactor.Textbox.DisplayValueIncrement = 0.05d;
@@ -1191,7 +1191,7 @@ public partial class HeliosViewer : UserControl
 		mnuCalcPointsSizeFactor.Textbox.Name = "ValrefenNumericTextbox";
 		mnuCalcPointsSizeFactor.Textbox.Parameters = (Dictionary<string, double>)resources.GetObject("mnuCalcPointsSizeFactor.Parameters");
 		mnuCalcPointsSizeFactor.Textbox.Precision = 2;
-		mnuCalcPointsSizeFactor.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.AllDigits;
+		mnuCalcPointsSizeFactor.Textbox.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.None;
 		mnuCalcPointsSizeFactor.Textbox.ReadOnly = false;
 		mnuCalcPointsSizeFactor.Textbox.ShowText = true;
 		mnuCalcPointsSizeFactor.Textbox.Size = new Size(170, 21);
@@ -1261,7 +1261,7 @@ public partial class HeliosViewer : UserControl
 		// Viewer
 		Viewer.DisableDrawing = false;
 		Viewer.Dock = DockStyle.Fill;
-		Viewer.InitialView = DefaultView.DefaultOrientation;
+		Viewer.InitialView = DefaultView.AboveSouthWest;
 		Viewer.Location = new Point(0, 25);
 		Viewer.ManualClippingPlaneFar = false;
 		Viewer.ManualClippingPlaneNear = false;

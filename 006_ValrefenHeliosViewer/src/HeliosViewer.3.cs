@@ -57,7 +57,7 @@ public partial class HeliosViewer
         (viewer.mnuDisplayOptions.DropDownItems[this.mnuColorTemperature.Name] as ValrefenToolStripNumericTextbox).Textbox.DataBindings.Add((ValrefenNumericTextbox _) => _.Value, Display, (DisplayParameters _) => _.ColorTemperature);
         (viewer.mnuDisplayOptions.DropDownItems[this.mnuColorTemperature.Name] as ValrefenToolStripNumericTextbox).Textbox.DataBindings.Add((ValrefenNumericTextbox _) => _.ReadOnly, Display, (DisplayParameters _) => _.ColorTemperatureReadOnly);
 
-        (viewer.mnuDisplayOptions.DropDownItems[this.mnuIlluminanceUnits.Name] as ValrefenToolStripComboBox).ComboBox.ComboBox.DataSource = new Units[] { Units.Lux, Units.FootCandle };
+        (viewer.mnuDisplayOptions.DropDownItems[this.mnuIlluminanceUnits.Name] as ValrefenToolStripComboBox).ComboBox.ComboBox.DataSource = new Units[] { Units.Lux, Units.Footcandles };
         (viewer.mnuDisplayOptions.DropDownItems[this.mnuIlluminanceUnits.Name] as ValrefenToolStripComboBox).ComboBox.ComboBox.DataBindings.Add((ValrefenComboBox _) => _.SelectedItem, Display, (DisplayParameters _) => _.IlluminanceUnits);
 
     }

@@ -249,7 +249,7 @@ public partial class HeliosViewer : UserControl
 		Helios.GetProgress(ref value, ref value2, ref value3);
 		switch (Helios.Calculation.ControlState)
 		{
-		case CalculationControlState.Running:
+		case CalculationControlState.InProgress:
 			Viewer.ProgressVisible = true;
 			Viewer.ProgressTotalVisible = true;
 			if (value < 0.0)
@@ -268,23 +268,23 @@ public partial class HeliosViewer : UserControl
 				Viewer.Feedback(value3);
 			}
 			break;
-		case CalculationControlState.Completed:
+		case CalculationControlState.Complete:
 			Viewer.ProgressVisible = false;
 			Viewer.ProgressTotalVisible = false;
 			Viewer.Feedback(value3);
 			break;
-		case CalculationControlState.Inactive:
+		case CalculationControlState.Final:
 			Viewer.ProgressVisible = false;
 			Viewer.ProgressTotalVisible = false;
 			Viewer.Feedback(value3);
 			break;
-		case CalculationControlState.Suspended:
+		case CalculationControlState.Canceled:
 			Viewer.ProgressVisible = false;
 			Viewer.ProgressTotalVisible = false;
 			Viewer.Feedback(value3);
 			break;
 		case CalculationControlState.Paused:
-		case CalculationControlState.Stepping:
+		case CalculationControlState.None:
 			break;
 		}
 	}
@@ -412,7 +412,7 @@ public partial class HeliosViewer : UserControl
 		if (list.Contains(Metric.VerticalIlluminance) && Helios.DirectOnlyEnviornment)
 		{
 			list.Remove(Metric.VerticalIlluminance);
-			list = list.Prepend(Metric.HorizontalIlluminance).ToList();
+			list = list.Prepend(Metric.Illuminance).ToList();
 		}
 		mnuCalcPointsMetric.ComboBox.ComboBox.DataSource = list;
 	}
@@ -582,7 +582,7 @@ public partial class HeliosViewer : UserControl
 		{
 			return;
 		}
-		using DaylightParametersForm daylightParametersForm = new DaylightParametersForm(Helios.CalculationSettings.Daylighting, Helios.Calculation.ControlState != CalculationControlState.Completed, HeliosViewerSettings.EnableDaylightAllowed, HeliosViewerSettings.EnableDaylightElectricLightAllowed && ViewerMode != Globals.Mode.AnnualDaylight, HeliosViewerSettings.EnableAnnualDaylightAllowed && Helios.AnnualDaylightCapable && ViewerMode == Globals.Mode.AnnualDaylight, HeliosViewerSettings.SiteDatabaseFilePath, HeliosViewerSettings.WeatherDatabaseFilePath, null, HeliosViewerSettings.DaylightParametersHelpTopicProvider);
+		using DaylightParametersForm daylightParametersForm = new DaylightParametersForm(Helios.CalculationSettings.Daylighting, Helios.Calculation.ControlState != CalculationControlState.Complete, HeliosViewerSettings.EnableDaylightAllowed, HeliosViewerSettings.EnableDaylightElectricLightAllowed && ViewerMode != Globals.Mode.AnnualDaylight, HeliosViewerSettings.EnableAnnualDaylightAllowed && Helios.AnnualDaylightCapable && ViewerMode == Globals.Mode.AnnualDaylight, HeliosViewerSettings.SiteDatabaseFilePath, HeliosViewerSettings.WeatherDatabaseFilePath, null, HeliosViewerSettings.DaylightParametersHelpTopicProvider);
 		daylightParametersForm.SiteFormHelpTopicProvider = HeliosViewerSettings.WeatherSiteHelpTopicProvider;
 		daylightParametersForm.StationFormHelpTopicProvider = HeliosViewerSettings.WeatherStationHelpTopicProvider;
 		ChildForm = daylightParametersForm;
@@ -619,12 +619,12 @@ public partial class HeliosViewer : UserControl
 		// returned by Helios directly.
 		if (Helios.HorticultureEnviornment)
 		{
-			settings.EnvironmentSummary.Luminance = null;
-			settings.EnvironmentSummary.Illuminance = null;
+			settings.Environment.Luminance = null;
+			settings.Environment.Illuminance = null;
 		}
 		else
 		{
-			settings.EnvironmentSummary.Illuminance.SetIlluminanceUnits(Display.IlluminanceUnits);
+			settings.Environment.Illuminance.SetIlluminanceUnits(Display.IlluminanceUnits);
 		}
 		using SettingsForm<CalculationSummary> settingsForm = new SettingsForm<CalculationSummary>("Calculation Summary", settings, calculatedOnly: false, automap: true, settingsProvider, HeliosViewerSettings.CalculationSummaryHelpTopicProvider);
 		settingsForm.ExpandAllRows();

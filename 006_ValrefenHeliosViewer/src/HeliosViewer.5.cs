@@ -3,6 +3,7 @@ using Valrefen.Core.CalcPoints;
 using Valrefen.Helios;
 using Valrefen.WeatherData;
 using System.Collections.Concurrent;
+using System.Windows.Forms;
 
 namespace Valrefen.HeliosViewer;
 

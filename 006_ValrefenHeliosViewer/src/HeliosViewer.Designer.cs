@@ -1,6 +1,5 @@
 using Valrefen.Core;
 using Valrefen.Helios;
-using Valrefen.Helios.Visualization;
 using Valrefen.Licensing;
 using Valrefen.UI;
 using Microsoft.VisualBasic.CompilerServices;
@@ -57,15 +56,15 @@ public partial class HeliosViewer : System.Windows.Forms.UserControl
         mnuColorTemperature.Textbox.DataBindings.Add((System.Linq.Expressions.Expression<Func<ValrefenNumericTextbox, bool>>)(x => x.ReadOnly), (object)Display, (System.Linq.Expressions.Expression<Func<DisplayParameters, bool>>)(x => x.ColorTemperatureReadOnly), DataSourceUpdateMode.OnPropertyChanged);
         mnuIlluminanceUnits.ComboBox.ComboBox.DataSource = new Units[2]
         {
-            Units.IlluminanceLux,
-            Units.IlluminanceFtCandle
+            Units.Lux,
+            Units.Footcandles
         };
         mnuIlluminanceUnits.ComboBox.ComboBox.DataBindings.Add((System.Linq.Expressions.Expression<Func<ValrefenComboBox, object>>)(x => x.SelectedItem), (object)Display, (System.Linq.Expressions.Expression<Func<DisplayParameters, Units>>)(x => x.IlluminanceUnits), DataSourceUpdateMode.OnPropertyChanged);
         btnCalculationPoints.DataBindings.Add((System.Linq.Expressions.Expression<Func<ValrefenToolStripSplitButton, bool>>)(x => x.Checked), (object)Display, (System.Linq.Expressions.Expression<Func<DisplayParameters, bool>>)(x => x.CalcPoints), DataSourceUpdateMode.OnPropertyChanged);
-        mnuCalcPointsMetric.ComboBox.ComboBox.DataSource = (from x in ((IEnumerable)Enum.GetValues(typeof(CalcPoints.Metric))).Cast<CalcPoints.Metric>()
+        mnuCalcPointsMetric.ComboBox.ComboBox.DataSource = (from x in ((IEnumerable)Enum.GetValues(typeof(Core.CalcPoints.Metric))).Cast<Core.CalcPoints.Metric>()
                                                             where (int)x != 0
                                                             select x).ToArray();
-        mnuCalcPointsMetric.ComboBox.ComboBox.DataBindings.Add((System.Linq.Expressions.Expression<Func<ValrefenComboBox, object>>)(x => x.SelectedItem), (object)Display, (System.Linq.Expressions.Expression<Func<DisplayParameters, CalcPoints.Metric>>)(x => x.CalcPointsMetric), DataSourceUpdateMode.OnPropertyChanged);
+        mnuCalcPointsMetric.ComboBox.ComboBox.DataBindings.Add((System.Linq.Expressions.Expression<Func<ValrefenComboBox, object>>)(x => x.SelectedItem), (object)Display, (System.Linq.Expressions.Expression<Func<DisplayParameters, Core.CalcPoints.Metric>>)(x => x.CalcPointsMetric), DataSourceUpdateMode.OnPropertyChanged);
         mnuCalcPointsPrecision.Textbox.DataBindings.Add((System.Linq.Expressions.Expression<Func<ValrefenNumericTextbox, double>>)(x => x.Value), (object)Display, (System.Linq.Expressions.Expression<Func<DisplayParameters, int>>)(x => x.CalcPointsPrecision), DataSourceUpdateMode.OnPropertyChanged);
         mnuCalcPointsPrecisionMode.ComboBox.ComboBox.DataSource = (from x in ((IEnumerable)Enum.GetValues(typeof(DisplayPrecisionMode))).Cast<DisplayPrecisionMode>()
                                                                    where x != 0

@@ -260,24 +260,24 @@ public partial class HeliosViewer : System.Windows.Forms.UserControl
     {
         if (displayInfo?.Viewpoint is null)
         {
-            Viewer.InitialView = DefaultView.FrontLeftIsometric;
+            Viewer.InitialView = DefaultView.AboveSouthWest;
             // With no saved viewpoint, the view starts at a front-left isometric.
-            Viewer.SetDefaultView(DefaultView.FrontLeftIsometric, true);
+            Viewer.SetDefaultView(DefaultView.AboveSouthWest, true);
         }
         else
         {
             // With a saved viewpoint, the default view is set to Unknown before the viewpoint is
             // applied, so the stored camera is not replaced by a preset.
-            Viewer.InitialView = DefaultView.Unknown;
-            Viewer.SetDefaultView(DefaultView.Unknown, true);
+            Viewer.InitialView = DefaultView.None;
+            Viewer.SetDefaultView(DefaultView.None, true);
             Viewer.Viewpoint = displayInfo.Viewpoint;
         }
     }
 
     private void InitializeNavigationMode(DisplayInfo displayInfo)
     {
-        // NavigationMode.Unknown counts as unset, so the viewer keeps its current navigation mode.
-        if (displayInfo?.NavigationType is { } type and not NavigationMode.Unknown)
+        // NavigationMode.None counts as unset, so the viewer keeps its current navigation mode.
+        if (displayInfo?.NavigationType is { } type and not NavigationMode.None)
         {
             Viewer.NavigationMode = displayInfo.NavigationType;
         }

@@ -181,7 +181,7 @@ namespace Valrefen.HeliosViewer
                     // The default view is applied only after the environment loads, because it
                     // depends on the loaded geometry. When no settings file exists, or the saved
                     // type is NotSet, nothing is applied and the viewer keeps its own view.
-                    this.ApplyDefaultViewPointType(displayInfo?.ViewpointType ?? DefaultView.NotSet);
+                    this.ApplyDefaultViewPointType(displayInfo?.ViewpointType ?? DefaultView.None);
                     
                     if (this.AutoCalc)
                     {
@@ -221,7 +221,7 @@ namespace Valrefen.HeliosViewer
 
         private void ApplyDefaultViewPointType(DefaultView viewpointType)
         {
-            if (viewpointType == DefaultView.NotSet)
+            if (viewpointType == DefaultView.None)
             {
                 return;
             }
@@ -265,7 +265,7 @@ namespace Valrefen.HeliosViewer
                     // saved as Walk.
                     var displayInfo = new DisplayInfo(this.HeliosViewer1.Display, this.HeliosViewer1.Viewer.ViewRenderer.DisplaySettings, this.HeliosViewer1.Viewer.Viewpoint)
                     {
-                        ViewpointType = DefaultView.NotSet,
+                        ViewpointType = DefaultView.None,
                         NavigationType = NavigationMode.Walk
                     };
                     
@@ -280,7 +280,7 @@ namespace Valrefen.HeliosViewer
             // The progress state is reset to Idle on close whether or not AutoSave is on. Any task
             // is then closed before its update file is written, so the file records the closed
             // state.
-            this.Helios.Calculation.ProgressState = CalculationProgressState.Idle;
+            this.Helios.Calculation.ProgressState = CalculationProgressState.None;
 
             if (this.Helios.Task is not null)
             {

@@ -182,7 +182,7 @@ namespace Valrefen.HeliosViewer
                     else
                     {
                         // Force local completion (no Revit exports available or Revit not running)
-                        task.EndWithStatus(CalculationTaskStatus.Complete);
+                        task.EndWithStatus(CalculationTaskStatus.Completed);
                     }
                 }
                 catch (Exception ex)

@@ -19,6 +19,7 @@ using System.Security.Cryptography;
 using System.Windows.Forms;
 
 using Application = System.Windows.Forms.Application;
+using Globals = Valrefen.Core.Globals;
 
 namespace Valrefen.Revit
 {
@@ -278,8 +279,8 @@ namespace Valrefen.Revit
         {
             try
             {
-                Globals.EnableDefaultShowExceptionCallback();
-                Globals.EnableDefaultValrefenProfilerShowReportCallback();
+                Valrefen.UI.Globals.EnableDefaultShowExceptionCallback();
+                Valrefen.UI.Globals.EnableDefaultValrefenProfilerShowReportCallback();
 
                 // The license must exist before ExceptionSettings is assigned, because that setter
                 // reads License.InstallationId.
@@ -448,8 +449,8 @@ namespace Valrefen.Revit
             {
                 // Removes files older than 30 days from the user's temporary folder and its
                 // subfolders. A failure is logged and does not stop startup.
-                new ValrefenCleanUpFiles( FileSystem.UserLocalTemporaryFolder.FullName, includeSubDirectories: true,
-                    ValrefenCleanUpFiles.CleanUpFilesMode.RemoveFilesOlderThanArgument, TimeSpan.FromDays( 30 ) ).PerformCleanup();
+                new ValrefenCleanUpFiles( FileSystem.UserLocalTemporaryFolder.FullName, includeSubfolders: true,
+                    ValrefenCleanUpFiles.CleanUpFilesMode.Automatic, TimeSpan.FromDays( 30 ) ).PerformCleanup();
             }
             catch ( Exception ex )
             {
@@ -516,7 +517,7 @@ namespace Valrefen.Revit
             return new ValrefenSettingsProvider<T>( GetSettingsProviderInfo( settings ) );
         }
 
-        public static ValrefenSettingsProviderInfo GetSettingsProviderInfo( ElumToolsSettingsType settings )
+        public static ValrefenSettingsProviderInfo GetSettingsProviderInfo( this ElumToolsSettingsType settings )
         {
             return new ValrefenSettingsProviderInfo( CompanyNameId, ProductNameId,
                 AssemblyFileVersion, "Settings", GetSettingsFileName( settings ), true );
@@ -591,6 +592,22 @@ namespace Valrefen.Revit
                     return "CalculateViewsForm.settings";
                 case ElumToolsSettingsType.CreateDaylightingViewsForm:
                     return "CreateDaylightingViewsForm.settings";
+                case ElumToolsSettingsType.CalcPoints:
+                case ElumToolsSettingsType.CalcPointsFace:
+                case ElumToolsSettingsType.DefaultCalcPointsSettings:
+                case ElumToolsSettingsType.FacadeCalcPointsSettings:
+                case ElumToolsSettingsType.FaceHostedCalcPointsGrid:
+                case ElumToolsSettingsType.FaceHostedCalcPointsSettings:
+                case ElumToolsSettingsType.FalseColor:
+                case ElumToolsSettingsType.LinkedCalcpoints:
+                case ElumToolsSettingsType.Luminaires:
+                case ElumToolsSettingsType.PipeCalcPoints:
+                case ElumToolsSettingsType.ProjectedPoints:
+                case ElumToolsSettingsType.ProjectionCalcPointsSettings:
+                case ElumToolsSettingsType.RoadwayCalcPointsSettings:
+                case ElumToolsSettingsType.SelectViewsForm:
+                case ElumToolsSettingsType.UserInterface:
+                    return $"{settings}.settings";
                 // New settings types must be added here, or they get a null file name.
                 default:
                     return null;

@@ -1,5 +1,5 @@
 using Valrefen.Core;
-using Valrefen.Core.RegionBoolean;
+using static Valrefen.Core.RegionBoolean;
 using Valrefen.Graphics;
 using Valrefen.UI;
 using Valrefen.Revit.My.Resources;

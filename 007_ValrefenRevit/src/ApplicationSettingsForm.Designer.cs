@@ -868,6 +868,17 @@ namespace Valrefen.Revit
             chkDebug4.DataBindings.Clear();
         }
 
+        /// <summary>
+        /// The calculation settings grid edits the boolean mode categories and the calc points text
+        /// style through their own dialogs (the button editors' handlers).
+        /// </summary>
+        private void InitializeControls()
+        {
+            if (prpCalculation.DefaultEditors.Any(e => e.Editor == BuiltInCategoryButtonEdit)) return;
+            prpCalculation.DefaultEditors.Add(new DevExpress.XtraVerticalGrid.Rows.DefaultEditor(typeof(SpatialElementBooleanModeSettings), BuiltInCategoryButtonEdit));
+            prpCalculation.DefaultEditors.Add(new DevExpress.XtraVerticalGrid.Rows.DefaultEditor(typeof(FontSettings), FontButtonEdit));
+        }
+
         private void AddDataBindings()
         {
             chkErrorReporting.DataBindings.Add<CheckBox, bool, ExceptionSettings, bool>(x => x.Checked, ExceptionSettings, x => x.AutomaticallyReportExceptions);
@@ -1003,7 +1014,7 @@ namespace Valrefen.Revit
                     if (saveFileDialog.ShowDialog() == DialogResult.OK)
                     {
                         var filePath = saveFileDialog.FileName;
-                        ElumToolsSettingsManager.ExportSettings(Settings, ExceptionSettings, filePath, userName: null);
+                        ElumToolsSettingsManager.ExportSettings(Settings, ExceptionSettings, filePath);
                     }
                 }
             }
@@ -1025,7 +1036,7 @@ namespace Valrefen.Revit
                     if (openFileDialog.ShowDialog() == DialogResult.OK)
                     {
                         var filePath = openFileDialog.FileName;
-                        var (importedSettings, importedExceptionSettings) = ElumToolsSettingsManager.ImportSettings(filePath, userName: null);
+                        var (importedSettings, importedExceptionSettings) = ElumToolsSettingsManager.ImportSettings(filePath);
                         
                         if (importedSettings != null)
                         {

@@ -1,8 +1,5 @@
 using Autodesk.Revit.DB;
 using Valrefen.Core;
-using Valrefen.Core.My;
-using Valrefen.UI.Help;
-using Valrefen.UI.PropertyGrid;
 using System;
 using System.Collections.Generic;
 using System.Linq;

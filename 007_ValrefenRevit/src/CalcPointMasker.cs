@@ -3,6 +3,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using Valrefen.Core;
+using CalcPoints = Valrefen.Core.CalcPoints;
 using Autodesk.Revit.DB.Mechanical;
 using System.Collections.Immutable;
 using System.Runtime.Versioning;
@@ -83,7 +84,7 @@ namespace Valrefen.Revit
                 var keepPosition = !maskOrigin && !maskElement;
                 // A point inside any merged filled region is dropped even when no ray hit
                 // anything.
-                var withinRegionBoundary = regionShape?.Contains2D(position, overlapIsContains: true, arcIsContains: true) == true;
+                var withinRegionBoundary = regionShape?.Contains2D(position, onEdgeIsInside: true, evaluateOpenings: true) == true;
               
                 if (keepPosition && withinRegionBoundary == false)
                 {

@@ -81,7 +81,7 @@ namespace Valrefen.Revit
 			if (instance.CalcPointsSimpleDefinition.Geometry.Regions.All(r => r.UnitNormal == Vector3.UnitZ))
 			{
 				Options options2 = new Options();
-				options2.DetailLevel = ApplicationData.Settings.Calculation.AdvancedGeometry.GeometryDetailLevel;
+				options2.DetailLevel = (ViewDetailLevel)ApplicationData.Settings.Calculation.AdvancedGeometry.GeometryDetailLevel;
 				options2.ComputeReferences = true;
 				Options geomOptions = options2;
 				IEnumerable<Element> source2 = instance.Instance.Document.GetElements(options.MaskIds.EmptyIfNullValrefen()).WhereNotNullValrefen();
@@ -144,7 +144,7 @@ namespace Valrefen.Revit
                 // Per-point directions are indexed by the running progress counter, which is reset
                 // only when progress counters are initialised.
                 Vector3 direction1 = direction ?? series.Directions(ProgressCounter).Reverse();
-                RevitProjectionDefinition definiton = new RevitProjectionDefinition(position, direction1, projectedOptions, view, referenceIntersector, regionOptions.MeterAiming.Mode == MeterAimingMode.AimingFromPointBin || regionOptions.MeterAiming.Mode == MeterAimingMode.AimingFromPointBinInverted);
+                RevitProjectionDefinition definiton = new RevitProjectionDefinition(position, direction1, projectedOptions, view, referenceIntersector, regionOptions.MeterAiming.Mode == MeterAimingMode.AtPoint || regionOptions.MeterAiming.Mode == MeterAimingMode.AtPoint);
                 source1.AddValrefen<RevitIntersectionInfo>(ProjectOntoSurfaces(definiton, regionOptions.PointSpacing.MaximumValue()));
                 ++ProgressCounter;
             }
@@ -160,7 +160,7 @@ namespace Valrefen.Revit
             IEnumerable<IGrouping<int, RevitIntersectionInfo>> source2;
             // Meter aiming from the bin needs a surface normal for every kept hit. Other modes
             // only need a position.
-            if (regionOptions.MeterAiming.Mode == MeterAimingMode.AimingFromPointBin || regionOptions.MeterAiming.Mode == MeterAimingMode.AimingFromPointBinInverted)
+            if (regionOptions.MeterAiming.Mode == MeterAimingMode.AtPoint || regionOptions.MeterAiming.Mode == MeterAimingMode.AtPoint)
                 source2 = source1.Where<RevitIntersectionInfo>((Func<RevitIntersectionInfo, bool>)(x => x.Position != (object)null && x.Normal != (object)null)).GroupBy<RevitIntersectionInfo, int>((Func<RevitIntersectionInfo, int>)(x => x.BinNumber));
             else
                 source2 = source1.Where<RevitIntersectionInfo>((Func<RevitIntersectionInfo, bool>)(x => x.Position != (object)null)).GroupBy<RevitIntersectionInfo, int>((Func<RevitIntersectionInfo, int>)(x => x.BinNumber));
@@ -179,16 +179,16 @@ namespace Valrefen.Revit
                 IEnumerable<Vector3> vector3s = source4.Select<RevitIntersectionInfo, Vector3>((Func<RevitIntersectionInfo, Vector3>)(x => x.Position)).Select<Vector3, Vector3>((Func<Vector3, Vector3>)(x => x.Transform(transform3_2)));
                 if (!vector3s.IsNullOrEmptyValrefen<Vector3>())
                 {
-                    if (regionOptions.MeterAiming.Mode == MeterAimingMode.AimingFromPointBin)
+                    if (regionOptions.MeterAiming.Mode == MeterAimingMode.AtPoint)
                     {
                         IEnumerable<Vector3> list = source4.Select<RevitIntersectionInfo, Vector3>((Func<RevitIntersectionInfo, Vector3>)(x => x.Normal));
-                        source3.Add(series.WithAiming(MeterAiming.AimingFromPoint).WithPositions(vector3s.ToImmutableArray<Vector3>()).WithDirections(list.ToImmutableArray<Vector3>()).WithId(string.Format("{0}_{1}", series.Id, num1)));
+                        source3.Add(series.WithAiming(MeterAiming.AtPoint).WithPositions(vector3s.ToImmutableArray<Vector3>()).WithDirections(list.ToImmutableArray<Vector3>()).WithId(string.Format("{0}_{1}", series.Id, num1)));
                     }
-                    else if (regionOptions.MeterAiming.Mode == MeterAimingMode.AimingFromPointBinInverted)
+                    else if (regionOptions.MeterAiming.Mode == MeterAimingMode.AtPoint)
                     {
                         // The inverted mode aims along the reversed surface normal.
                         IEnumerable<Vector3> list = source4.Select<RevitIntersectionInfo, Vector3>((Func<RevitIntersectionInfo, Vector3>)(x => x.Normal.Reverse()));
-                        source3.Add(series.WithAiming(MeterAiming.AimingFromPoint).WithPositions(vector3s.ToImmutableArray<Vector3>()).WithDirections(list.ToImmutableArray<Vector3>()).WithId(string.Format("{0}_{1}", series.Id, num1)));
+                        source3.Add(series.WithAiming(MeterAiming.AtPoint).WithPositions(vector3s.ToImmutableArray<Vector3>()).WithDirections(list.ToImmutableArray<Vector3>()).WithId(string.Format("{0}_{1}", series.Id, num1)));
                     }
                     else
                         source3.Add(series.WithPositions(vector3s.ToImmutableArray<Vector3>()).WithId(string.Format("{0}_{1}", series.Id, num1)));
@@ -312,7 +312,7 @@ namespace Valrefen.Revit
                 IEnumerable<RevitIntersectionInfo> revitIntersectionInfos = list.Select<ReferenceWithContext, RevitIntersectionInfo>((Func<ReferenceWithContext, RevitIntersectionInfo>)(x => GetValidIntersection(x, projectionDefiniton.View.Document, projectionDefiniton.StartPoint, projectionDefiniton.Direction, projectionDefiniton.Options, projectionDefiniton.NormalRequired))).WhereNotNullValrefen<RevitIntersectionInfo>();
                 // Hits from the first mask hit onward are discarded, so the mask blocks everything
                 // behind it and is not kept itself.
-                IEnumerable<int> source2 = revitIntersectionInfos.IndicesWhere<RevitIntersectionInfo>((Predicate<RevitIntersectionInfo>)(x => projectionDefiniton.Options.MaskIds.EmptyIfNullValrefen<string>().Contains<string>(x.ElementUniqueId) || projectionDefiniton.Options.MaskIds.EmptyIfNullValrefen<string>().Contains<string>(x.ElementCategoryId)));
+                IEnumerable<int> source2 = revitIntersectionInfos.IndicesWhere<RevitIntersectionInfo>((Func<RevitIntersectionInfo, bool>)(x => projectionDefiniton.Options.MaskIds.EmptyIfNullValrefen<string>().Contains<string>(x.ElementUniqueId) || projectionDefiniton.Options.MaskIds.EmptyIfNullValrefen<string>().Contains<string>(x.ElementCategoryId)));
                 if (!source2.IsNullOrEmptyValrefen<int>())
                     revitIntersectionInfos = revitIntersectionInfos.Take<RevitIntersectionInfo>(source2.First<int>());
                 // A hit is kept only if it is at least two point spacings further along the ray
@@ -377,7 +377,7 @@ namespace Valrefen.Revit
                             if (!MeshTesters.ContainsKey(intersection.ElementUniqueId))
                        MeshTesters[intersection.ElementUniqueId] = (LineSurfaceIntersector)new Valrefen.Core.LineSurfaceIntersector((IList<ISurfaceGeometry>)new SurfaceGeometry3[1]
                        {
-                      new SurfaceGeometry3(GeometryParser.CreateSurfacesFromMesh(intersection.Mesh).Surfaces)
+                      new SurfaceGeometry3(GeometryParser.CreateSurfacesFromMesh(intersection.Mesh, (string)null).Surfaces)
                        }, new LineSurfaceIntersectorOptions());
                 }
                 // With multiple hits, only surfaces facing back toward the ray's source are kept,

@@ -12,12 +12,13 @@ using System.Diagnostics;
 using System.Linq;
 using System.Runtime.Versioning;
 using System.Windows.Forms;
-using EnumerationExtensions = Valrefen.Core.EnumerationExtensions;
 using EnumResourceConverterModule = Valrefen.Core.EnumResourceConverterModule;
 using ValrefenUnitConversion = Valrefen.Core.ValrefenUnitConversion;
 using MiscellaneousExtensions = Valrefen.Core.MiscellaneousExtensions;
 using NumericExtensions = Valrefen.Core.NumericExtensions;
 using StringExtensions = Valrefen.Core.StringExtensions;
+using Units = Valrefen.Core.Units;
+using Definition = Valrefen.Core.CalcPoints.Definition;
 
 #nullable enable
 namespace Valrefen.Revit;
@@ -999,7 +1000,7 @@ public class CalcPointsDefinitionInstance
         metricsParameter.Set(metricsString);
         // The stored text is parsed to a boolean, and it defaults to "False" when the parameter is
         // absent.
-        var isDaylightExterior = Conversions.ToBoolean(CalcPointsSimpleDefinition.CalculationParameters.GetValueOrDefault(CalculationParameter.IsDaylightExterior, "False"));
+        var isDaylightExterior = Conversions.ToBoolean(CalcPointsSimpleDefinition.CalculationParameters.GetValueOrDefault(CalculationParameter.DaylightExterior, "False"));
         var daylightingExterior = Instance.SharedParameter(SharedParameter.CalcPointsIsDaylightExterior);
         daylightingExterior.Set(isDaylightExterior);
         EnumResourceConverterModule.LocalizeResources = true;
@@ -1008,9 +1009,9 @@ public class CalcPointsDefinitionInstance
     private void UpdateCalculationStatusParameters(CalculationMode mode, Metric metric, Statistics statistics)
     {
         // The open-loop daily exposure metric shares its status parameters with daily exposure.
-        if (metric == Metric.DailyExposureOpenLoop)
+        if (metric == Metric.AnnualSunlightExposure)
         {
-            metric = Metric.DailyExposure;
+            metric = Metric.AnnualDaylightExposure;
         }
 
         var calculatedSharedParameter = CalcPointsFamilyParameterManager.GetCalcPointsSharedParameter(mode, metric, "Calculated");
@@ -1035,9 +1036,9 @@ public class CalcPointsDefinitionInstance
 
     public bool get_Enabled(CalculationMode mode, Metric metric)
     {
-        if (metric == Metric.DailyExposureOpenLoop)
+        if (metric == Metric.AnnualSunlightExposure)
         {
-            metric = Metric.DailyExposure;
+            metric = Metric.AnnualDaylightExposure;
         }
 
         var sharedParameter = CalcPointsFamilyParameterManager.GetCalcPointsSharedParameter(mode, metric, "Enabled");
@@ -1047,9 +1048,9 @@ public class CalcPointsDefinitionInstance
 
     public bool get_Calculated(CalculationMode mode, Metric metric)
     {
-        if (metric == Metric.DailyExposureOpenLoop)
+        if (metric == Metric.AnnualSunlightExposure)
         {
-            metric = Metric.DailyExposure;
+            metric = Metric.AnnualDaylightExposure;
         }
 
         var sharedParameter = CalcPointsFamilyParameterManager.GetCalcPointsSharedParameter(mode, metric, "Calculated");
@@ -1059,9 +1060,9 @@ public class CalcPointsDefinitionInstance
 
     public string get_Updated(CalculationMode mode, Metric metric)
     {
-        if (metric == Metric.DailyExposureOpenLoop)
+        if (metric == Metric.AnnualSunlightExposure)
         {
-            metric = Metric.DailyExposure;
+            metric = Metric.AnnualDaylightExposure;
         }
 
         var sharedParameter = CalcPointsFamilyParameterManager.GetCalcPointsSharedParameter(mode, metric, "Updated");
@@ -1221,7 +1222,7 @@ public class CalcPointsDefinitionInstance
     {
         switch (metric)
         {
-            case Metric.Illuminance or Metric.AverageLuminanceUniformity or Metric.AverageLuminance or Metric.MaximumLuminance or Metric.MaximumCandelaDensity or Metric.MaximumSolarImpingement or Metric.DailyExposure or Metric.DailyExposureOpenLoop or Metric.PassiveDaylightAutonomy or Metric.DynamicDaylightPerformance or Metric.DaylightFactor:
+            case Metric.Illuminance or Metric.LuminanceDiffuse or Metric.MaximumIntensity or Metric.AnnualDaylightExposure or Metric.AnnualSunlightExposure or Metric.BasicDaylightAutonomy or Metric.ContinuousDaylightAutonomy or Metric.DaylightFactor:
                 {
                     return true;
                 }

@@ -32,6 +32,27 @@ namespace Valrefen.Revit {
 		/// <summary>
 		/// Negative so it can never collide with a real family number added later.
 		/// </summary>
-		ObsoleteFaceBasedIlluminanceByYear = -1
+		ObsoleteFaceBasedIlluminanceByYear = -1,
+		CalcPointsAverageResultsFamily = 18,
+		CalcPointsCalculationPointsFamily = 19,
+		CalcPointsMaximumResultsFamily = 20,
+		CalcPointsMinimumResultsFamily = 21,
+		CalcPointsResultsFamily = 22,
+		CalcPointsUniformityResultsFamily = 23,
+		CalculationPointsCountFamily = 24,
+		FaceBasedCalcPoints = 25,
+		FaceHostedOrigin = 26,
+		HiddenCalcPointsCalculationPointsFamily = 27,
+		HiddenCalcPointsResultsFamily = 28,
+		LevelHosted = 29,
+		LineGridUserDefinedByOrigin = 30,
+		LineGridUserDefinedByOriginWithDescription = 31,
+		MergeAverageResultsFamily = 32,
+		MergeMaximumResultsFamily = 33,
+		MergeMinimumResultsFamily = 34,
+		PlanarGrid = 35,
+		PlanarGridWithDescription = 36,
+		PlanarGridWithMeter = 37,
+		ProFileGrid = 38,
 	};
 }

@@ -1,4 +1,5 @@
 using Valrefen.Core;
+using CalcPoints = Valrefen.Core.CalcPoints;
 using System;
 
 namespace Valrefen.Revit
@@ -54,10 +55,10 @@ namespace Valrefen.Revit
             // rejected.
             if (string.IsNullOrEmpty(suffix))
             {
-                $"CalcPointsFamilyParameterManager." +
+                ($"CalcPointsFamilyParameterManager." +
                     $"GetCalcPointsSharedParameter: suffix is null or empty " +
                     $"for mode '{mode}', metric '{metric
-                    }', returning None".Log();
+                    }', returning None").Log();
                 return SharedParameter.None;
             }
 
@@ -80,9 +81,9 @@ namespace Valrefen.Revit
         {
             if (string.IsNullOrEmpty(suffix))
             {
-                $"CalcPointsFamilyParameterManager." +
+                ($"CalcPointsFamilyParameterManager." +
                     $"GetCalcPointsSharedParameter: suffix is null or empty " +
-                    $"for metric '{metric}', returning None".Log();
+                    $"for metric '{metric}', returning None").Log();
                 return SharedParameter.None;
             }
 

@@ -414,7 +414,7 @@ namespace Valrefen.Revit
             this.txtWorkplaneOffset.Name = "txtWorkplaneOffset";
             this.txtWorkplaneOffset.Parameters = null;
             this.txtWorkplaneOffset.Precision = 2;
-            this.txtWorkplaneOffset.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.DecimalPlaces;
+            this.txtWorkplaneOffset.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.FixedDecimals;
             this.txtWorkplaneOffset.ReadOnly = false;
             this.txtWorkplaneOffset.ShowText = true;
             this.txtWorkplaneOffset.Size = new System.Drawing.Size(266, 21);
@@ -448,7 +448,7 @@ namespace Valrefen.Revit
             // txtPointsSpacing
             // 
             this.txtPointsSpacing.BackColor = System.Drawing.Color.Transparent;
-            this.txtPointsSpacing.BoundingMode = Valrefen.Core.ValueBoundingMode.Positive;
+            this.txtPointsSpacing.BoundingMode = Valrefen.Core.ValueBoundingMode.GreaterThanZero;
             this.txtPointsSpacing.DisplayUnits = Valrefen.Core.Units.Millimeters;
             this.txtPointsSpacing.DisplayValue = 304.8D;
             this.txtPointsSpacing.DisplayValueIncrement = 0D;
@@ -471,7 +471,7 @@ namespace Valrefen.Revit
             this.txtPointsSpacing.Name = "txtPointsSpacing";
             this.txtPointsSpacing.Parameters = null;
             this.txtPointsSpacing.Precision = 2;
-            this.txtPointsSpacing.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.DecimalPlaces;
+            this.txtPointsSpacing.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.FixedDecimals;
             this.txtPointsSpacing.ReadOnly = false;
             this.txtPointsSpacing.ShowText = true;
             this.txtPointsSpacing.Size = new System.Drawing.Size(266, 21);
@@ -731,7 +731,7 @@ namespace Valrefen.Revit
             this.txtMaskOffset.Name = "txtMaskOffset";
             this.txtMaskOffset.Parameters = null;
             this.txtMaskOffset.Precision = 2;
-            this.txtMaskOffset.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.DecimalPlaces;
+            this.txtMaskOffset.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.FixedDecimals;
             this.txtMaskOffset.ReadOnly = false;
             this.txtMaskOffset.ShowText = true;
             this.txtMaskOffset.Size = new System.Drawing.Size(266, 21);
@@ -755,7 +755,7 @@ namespace Valrefen.Revit
             // txtMaskSearchDistance
             // 
             this.txtMaskSearchDistance.BackColor = System.Drawing.Color.Transparent;
-            this.txtMaskSearchDistance.BoundingMode = Valrefen.Core.ValueBoundingMode.Positive;
+            this.txtMaskSearchDistance.BoundingMode = Valrefen.Core.ValueBoundingMode.GreaterThanZero;
             this.txtMaskSearchDistance.DisplayUnits = Valrefen.Core.Units.Millimeters;
             this.txtMaskSearchDistance.DisplayValue = 304.8D;
             this.txtMaskSearchDistance.DisplayValueIncrement = 0D;
@@ -779,7 +779,7 @@ namespace Valrefen.Revit
             this.txtMaskSearchDistance.Name = "txtMaskSearchDistance";
             this.txtMaskSearchDistance.Parameters = null;
             this.txtMaskSearchDistance.Precision = 2;
-            this.txtMaskSearchDistance.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.DecimalPlaces;
+            this.txtMaskSearchDistance.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.FixedDecimals;
             this.txtMaskSearchDistance.ReadOnly = false;
             this.txtMaskSearchDistance.ShowText = true;
             this.txtMaskSearchDistance.Size = new System.Drawing.Size(266, 21);

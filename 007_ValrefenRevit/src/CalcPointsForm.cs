@@ -73,7 +73,7 @@ namespace Valrefen.Revit
 
         public Core.Units LengthUnits { get; private set; } = Core.Units.Millimeters;
 
-        public Core.Units IlluminanceUnits { get; private set; } = Core.Units.Luxes;
+        public Core.Units IlluminanceUnits { get; private set; } = Core.Units.Lux;
 
         public CalcPointsStatisticsSettings StatisticsSettings { get; private set; } = new() { };
 
@@ -481,7 +481,7 @@ namespace Valrefen.Revit
 
                     RevitTransactionWrapper.InvokeTransaction(instance.Instance.Document, () =>
                     {
-                        instance.UpdateResultsParameters(forceUpdate: true);
+                        instance.UpdateResultsParameters(reset: true);
                     }, "Reset Results Parameters", "Could not reset results parameters.");
                 }
             }
@@ -539,7 +539,7 @@ namespace Valrefen.Revit
                 // The point count is checked against the spacing before any geometry is
                 // regenerated. When it fails, LoadedCount is raised first so that DisableViewer
                 // only disables the preview and does not cancel the dialog.
-                if (!CalcPointsSpacingValidator.ValidateCalcPointsCount(SelectedInstances.Select(x => x.CalcPointsSimpleDefinition), this.LengthUnits))
+                if (!CalcPointsSpacingValidator.ValidateCalcPointsCount(SelectedInstances.Select(x => x.CalcPointsSimpleDefinition), this.LengthUnits, true))
                 {
                     this.LoadedCount += 1;
                     this.DisableViewer();
@@ -552,8 +552,8 @@ namespace Valrefen.Revit
                     {
                         // Level-hosted and face-hosted instances regenerate through different
                         // paths. If either one fails, the preview is disabled.
-                        if (instance.IsLevelHosted && !instance.UpdateCalcPointsLevelHostedGeometry(updateMasking: true, addView: true, progressHandler: null)) this.DisableViewer();
-                        if (instance.IsFaceHosted && !instance.UpdateCalcPointsFaceHostedGeometry(updateMasking: true, addView: true, progressHandler: null)) this.DisableViewer();
+                        if (instance.IsLevelHosted && !instance.UpdateCalcPointsLevelHostedGeometry(updateSeriesAndResults: true, showProgress: true, maskingSolids: null)) this.DisableViewer();
+                        if (instance.IsFaceHosted && !instance.UpdateCalcPointsFaceHostedGeometry(updateSeriesAndResults: true, showProgress: true)) this.DisableViewer();
                     }
                 }
 
@@ -668,6 +668,18 @@ namespace Valrefen.Revit
         public CalculationMode ViewMode { get => _ViewMode; set { this._ViewMode = value; this.UpdateViewer(); } }
         private CalculationMode _ViewMode;
 
+        /// <summary>
+        /// Labels the preview with the metric that its calc points show.
+        /// </summary>
+        private void ShowMetricLabel()
+        {
+            var label = this.ViewMetric.ToResourceString();
+            var overlay = new Overlay(new Renderer("Metric Label Overlay"));
+            overlay.Renderer.AddText(new TextCell(label, Transform3.Identity, AlignVertical.Bottom, AlignHorizontal.Left), label, new TextStyle(new FontSettings("Arial", 1), Core.Color4.SilverLight));
+            overlay.ScaleFactor = 0.5;
+            this.Viewer1.ViewRenderer.AddOverlay(overlay);
+        }
+
         public Core.CalcPoints.Metric ViewMetric { get => _ViewMetric; set { this._ViewMetric = value; this.UpdateViewer(); } }
         private Core.CalcPoints.Metric _ViewMetric;
 
@@ -693,8 +705,8 @@ namespace Valrefen.Revit
             this.Viewer1.ViewRenderer.DisplaySettings.LengthUnits = this.LengthUnits;
             this.Viewer1.ViewToolbarVisible = true;
             this.Viewer1.StatusToolbarVisible = true;
-            this.Viewer1.Projection = ViewProjection.Top;
-            this.Viewer1.SetDefaultView(DefaultView.XYPlane, resetAll: true);
+            this.Viewer1.Projection = ViewProjection.Orthographic;
+            this.Viewer1.SetDefaultView(DefaultView.Above, resetAll: true);
             this.Viewer1.HomeCameraCommandVisible = false;
             this.Viewer1.ViewCubeCommandVisible = false;
             this.Viewer1.ViewOrientationCommandVisible = false;
@@ -761,7 +773,7 @@ namespace Valrefen.Revit
                             var hostElement = instance.HostInfo?.HostElement;
                             if (hostElement is not null)
                             {
-                                var hostedSurfaces = GeometryParser.CreateSurfacesFromElement(hostElement, instance.HostInfo.HostLinkInstance?.GetTransform(), includeEmbeddedGeometry: true, includeLinkedInstances: false, includeDisplacementElements: true, ignoreErrors: false);
+                                var hostedSurfaces = GeometryParser.CreateSurfacesFromElement(hostElement, instance.HostInfo.HostLinkInstance?.GetTransform());
                                 hostedGeometry = hostedGeometry.Concat(new[] { hostedSurfaces });
                             }
 
@@ -790,7 +802,7 @@ namespace Valrefen.Revit
                             // points, no boundary or mask geometry, and no host element.
                             if (instance.CalcPointsSeries.CalcPointsCount <= 0 && hostedGeometry.ToList().IsNullOrEmptyValrefen() && hostElement is null)
                             {
-                                var textCell = new TextCell("Preview Unavailable", Transform3.Identity, AlignVertical.Middle, AlignHorizontal.Middle);
+                                var textCell = new TextCell("Preview Unavailable", Transform3.Identity, AlignVertical.Middle, AlignHorizontal.Center);
                                 var overlay = new Overlay(new Renderer("Preview Unavailable Overlay"));
                                 overlay.Renderer.AddText(textCell, "Preview Unavailable", new TextStyle(new FontSettings("Arial", 1), Core.Color4.SilverLight));
                                 overlay.ScaleFactor = 0.5;
@@ -1079,7 +1091,7 @@ namespace Valrefen.Revit
             if (this.ViewLightComponent == Helios.HR_DisplayComponent.DiffuseIlluminance)
             {
                 if (this.CalcPointsMetricEditor1.ViewMetric == Metric.Illuminance)
-                    this.ViewMetric = Metric.PPFD;
+                    this.ViewMetric = Metric.PhotosyntheticPhotonFluxDensity;
                 else
                     this.ViewMetric = this.CalcPointsMetricEditor1.ViewMetric;
             }
@@ -1100,7 +1112,7 @@ namespace Valrefen.Revit
                 case CheckState.Unchecked:
                     {
                         var value = (CalcPointsMetricEditor1.DaylightExteriorCheckState == CheckState.Checked).ToString();
-                        UpdateAllDefinitions(d => d.WithCalculationParameters(d.CalculationParameters.SetItem(CalculationParameter.DaylightExteriorOnly, value)), forceUpdate: true);
+                        UpdateAllDefinitions(d => d.WithCalculationParameters(d.CalculationParameters.SetItem(CalculationParameter.DaylightExterior, value)), forceUpdate: true);
                         break;
                     }
             }
@@ -1241,7 +1253,7 @@ namespace Valrefen.Revit
             // first selected instance supplies the template.
             var options = this.SelectedInstances.First().CalcPointsSimpleDefinition.Options.WithMaskIds(null);
             var defaultDefinition = this.SelectedInstances.First().CalcPointsSimpleDefinition.WithOptions(options);
-            provider.Save(defaultDefinition, Core.Serialization.Mode.CacheOnly);
+            provider.Save(defaultDefinition, Core.Serialization.Mode.Automatic);
 
             BasicHint.Show("Defaults saved".LocalizeOrDefault());
         }
@@ -1252,7 +1264,7 @@ namespace Valrefen.Revit
             var factoryDefaultDefinition = GetDefaultSimpleDefinition(this.Doc.ActiveView.GetCalcPointsMetric(), ElumToolsSettingsType.CalcPointsWorkplane);
             // Saving null removes the cached user defaults. The factory layers, metrics and
             // options are then applied, while names and geometry are kept.
-            provider.Save(null, Core.Serialization.Mode.CacheOnly);
+            provider.Save(null, Core.Serialization.Mode.Automatic);
 
             UpdateAllDefinitions(d => d.WithLayers(factoryDefaultDefinition.Layers)
                                        .WithMetrics(factoryDefaultDefinition.Metrics)
@@ -1285,12 +1297,12 @@ namespace Valrefen.Revit
         {
             var info = defaultCalcPointSettings.GetSettingsProviderInfo();
             var provider = new ValrefenSettingsProvider<SimpleDefinition>(info);
-            var definition = provider.LoadIfAvailable(Core.Serialization.Mode.CacheOnly);
+            var definition = provider.LoadIfAvailable(Core.Serialization.Mode.Automatic);
 
             if (definition is not null) return definition;
 
             var optionsProvider = new ValrefenSettingsProvider<SimpleOptions>(info);
-            var options = optionsProvider.LoadIfAvailable(Core.Serialization.Mode.CacheOnly);
+            var options = optionsProvider.LoadIfAvailable(Core.Serialization.Mode.Automatic);
 
             if (options is not null)
             {
@@ -1330,7 +1342,7 @@ namespace Valrefen.Revit
             }
             // New definitions start with all four calculation modes as layers.
             var defaultLayers = (CalculationMode.Default | CalculationMode.Daylighting | CalculationMode.Emergency | CalculationMode.Horticulture).GetEnumFlags().Select(mode => mode.ToString());
-            return new Core.CalcPoints.SimpleDefinition(name: "", description: "", defaultLayers, metric, new SimpleGeometry(), options);
+            return new Core.CalcPoints.SimpleDefinition(name: "", id: "", defaultLayers, metric, new SimpleGeometry(), options);
         }
 
         #endregion
@@ -1538,7 +1550,27 @@ namespace Valrefen.Revit
             TargetElements,
             ExcludeElements,
             MaskElements,
-            UpdateSpacing
+            UpdateSpacing,
+            ExcludeElement,
+            Footprints,
+            GridDirAimingDirection,
+            GridDirAimingPoint,
+            MaskingDirection,
+            MaskingElement,
+            MaskingPoint,
+            MeterAimGrid,
+            MeterAimLineGrid,
+            MeterAimLineLuminaire,
+            MeterAimLuminaire,
+            MeterAimPointGrid,
+            MeterAimPointLuminaire,
+            MeterAimingDirection,
+            MeterAimingPoint,
+            Origin,
+            ReferenceCategoryGeometry,
+            Region,
+            TargetElement,
+            Targets,
         }
     }
 }

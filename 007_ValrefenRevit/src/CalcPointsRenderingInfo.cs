@@ -1,6 +1,5 @@
 using System.Runtime.Serialization;
 
-using Valrefen.Graphics.Rendering;
 
 namespace Valrefen.Revit;
 

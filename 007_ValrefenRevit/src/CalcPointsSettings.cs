@@ -49,7 +49,9 @@ namespace Valrefen.Revit {
         public enum FaceBasedPlacementMode {
             Ask         = 0,
             VerticalFace = 1,
-            Face      = 2
+            Face      = 2,
+            Stacked = Face,
+            Wall = VerticalFace,
         }
 
         public override string ToString() => "";

@@ -7,6 +7,8 @@ using Valrefen.Core.CalcPoints;
 using Valrefen.UI;
 using Newtonsoft.Json;
 using System.Runtime.Versioning;
+using TaskDialogResult = Autodesk.Revit.UI.TaskDialogResult;
+using Units = Valrefen.Core.Units;
 
 namespace Valrefen.Revit
 {
@@ -45,8 +47,8 @@ namespace Valrefen.Revit
             // over-limit count simply fails.
             if (result >= MaximumCalcPointsToCreate)
                 return showUI && ValidatePlethoraCalcPointsCount(
-                    MinimumSpecifiedSpacing(instances).ConvertUnits(Units.InternalUnits, lengthDisplayUnits),
-                    ReducedRecommendedSpacing(instances).ConvertUnits(Units.InternalUnits, lengthDisplayUnits),
+                    MinimumSpecifiedSpacing(instances).ConvertUnits(Units.Feet, lengthDisplayUnits),
+                    ReducedRecommendedSpacing(instances).ConvertUnits(Units.Feet, lengthDisplayUnits),
                     result,
                     lengthDisplayUnits);
             else
@@ -70,9 +72,9 @@ namespace Valrefen.Revit
 
             // All three values are converted to display units because they are both shown in the
             // dialog and returned to the caller.
-            var maximumSpecifiedSpacing = MaximumSpecifiedSpacing(instances).ConvertUnits(Units.InternalUnits, lengthDisplayUnits);
-            var maximumRecommendedSpacing = MaximumRecommendedSpacing(instances).ConvertUnits(Units.InternalUnits, lengthDisplayUnits);
-            var reducedRecommendedSpacing = ReducedRecommendedSpacing(instances).ConvertUnits(Units.InternalUnits, lengthDisplayUnits);
+            var maximumSpecifiedSpacing = MaximumSpecifiedSpacing(instances).ConvertUnits(Units.Feet, lengthDisplayUnits);
+            var maximumRecommendedSpacing = MaximumRecommendedSpacing(instances).ConvertUnits(Units.Feet, lengthDisplayUnits);
+            var reducedRecommendedSpacing = ReducedRecommendedSpacing(instances).ConvertUnits(Units.Feet, lengthDisplayUnits);
 
             var result = ValidateScarcityCalcPointsCount(
                 specifiedSpacing: maximumSpecifiedSpacing,
@@ -153,12 +155,7 @@ namespace Valrefen.Revit
                 null
             ]);
 
-            var dialogResult = RevitMessages.Show(
-                headerText: title,
-                contentText: content,
-                mainInstruction: mainInstruction,
-                dialogs: specifiedDialogs
-                );
+            var dialogResult = RevitMessages.Show(title: title, primaryText: mainInstruction, secondaryText: content, buttonText: specifiedDialogs);
 
             // Only the second command link (keep the specified spacing) confirms creation; the
             // first link, closing or cancelling all return false.
@@ -206,13 +203,13 @@ namespace Valrefen.Revit
             ]);
 
             var dialogResult = RevitMessages.Show(
-                headerText: title,
-                contentText: content,
-                mainInstruction: mainInstruction,
-                dialogs: specifiedDialogs,
+                title: title,
+                primaryText: mainInstruction,
+                secondaryText: content,
+                buttonText: specifiedDialogs,
                 verificationText: verificationText,
                 footerText: footerText,
-                beep: true);
+                checkVerification: false);
 
             // Item2 is the verification checkbox; ticking it turns validation off and saves
             // settings, so ValidateSpacing returns default from then on.

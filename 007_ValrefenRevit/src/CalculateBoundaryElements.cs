@@ -2,10 +2,10 @@ using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.Versioning;
 using System.Windows.Forms;
+using Valrefen.Core;
 
 using Autodesk.Revit.DB;
 
-using Valrefen.Graphics.Rendering;
 
 using Rvt = Autodesk.Revit.DB;
 

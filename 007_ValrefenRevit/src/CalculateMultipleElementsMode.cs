@@ -9,6 +9,11 @@ namespace Valrefen.Revit {
 		/// </summary>
 		None = 0,
 		Isolate = 1,
-		Combine = 2
+		Combine = 2,
+		AlwaysAsk = None,
+		Cancel = None,
+		Combined = Combine,
+		Individually = Isolate,
+		Multiple = Combine,
 	};
 }

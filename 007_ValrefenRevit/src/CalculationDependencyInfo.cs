@@ -7,7 +7,6 @@ using Autodesk.Revit.Exceptions;
 using Autodesk.Revit.UI;
 
 using Valrefen.Core;
-using Valrefen.Graphics.Rendering;
 using Valrefen.UI;
 
 using Newtonsoft.Json;

@@ -2,13 +2,10 @@ using Autodesk.Revit.DB;
 using Autodesk.Revit.DB.ExtensibleStorage;
 using Valrefen.Core;
 using Valrefen.Core.CalcPoints;
-using Valrefen.Core.Objects;
-using Valrefen.Core.Revit;
 using Valrefen.Core.Serialization;
-using Valrefen.Core.WPF;
 using Valrefen.Helios;
-using Valrefen.RevitHelios;
 using System.Runtime.Versioning;
+using Definition = Valrefen.Core.CalcPoints.Definition;
 
 namespace Valrefen.Revit;
 
@@ -166,7 +163,7 @@ public class CalculationManager
         using (FilteredElementCollector filter = new FilteredElementCollector(Doc))
         {
             filter.OfClass(typeof(DataStorage));
-            filter.WherePasses(new ExtensibleStorageFilter(CalculationInfoSchema.GUID));
+            filter.WherePasses(new ExtensibleStorageFilter(ExtensibleStorage.CalculationInfoSchema.GUID));
             return filter.ToList();
         }
     }
@@ -176,7 +173,7 @@ public class CalculationManager
         using (FilteredElementCollector filter = new FilteredElementCollector(Doc))
         {
             filter.OfClass(typeof(DataStorage));
-            filter.WherePasses(new ExtensibleStorageFilter(RadiositySolutionFileSchema.GUID));
+            filter.WherePasses(new ExtensibleStorageFilter(ExtensibleStorage.RadiositySolutionFileSchema.GUID));
             return filter.ToList();
         }
     }
@@ -186,7 +183,7 @@ public class CalculationManager
         using (FilteredElementCollector filter = new FilteredElementCollector(Doc))
         {
             filter.OfClass(typeof(DataStorage));
-            filter.WherePasses(new ExtensibleStorageFilter(CalculationOriginatingElementInfoSchema.GUID));
+            filter.WherePasses(new ExtensibleStorageFilter(ExtensibleStorage.CalculationOriginatingElementInfoSchema.GUID));
             return filter.ToList();
         }
     }
@@ -687,7 +684,7 @@ public class CalculationManager
     {
         var serializer = new ValrefenDataContractSerializer<T>
         {
-            SerializationMode = Valrefen.Core.Serialization.Mode.File
+            SerializationMode = Valrefen.Core.Serialization.Mode.Automatic
         };
 
         return serializer.SaveFile(AssemblyData.AssemblyVersion, data, filepath);

@@ -1,7 +1,6 @@
 using Autodesk.Revit.DB;
 using Autodesk.Revit.DB.Architecture;
 using Valrefen.Core;
-using Valrefen.Helios.Infrastructure.Data;
 
 namespace Valrefen.Revit
 {

@@ -107,7 +107,7 @@ public class CalculationTaskManager
             // and then delete its file.
             ProcessTaskFile(task, file);
 
-            if (task.Status == CalculationTaskStatus.Complete)
+            if (task.Status == CalculationTaskStatus.Completed)
             {
                 // Removes every file whose name holds the calculation id, not just the task file,
                 // so a completed calculation leaves nothing behind.
@@ -142,19 +142,19 @@ public class CalculationTaskManager
     {
         switch (task.Status)
         {
-            case CalculationTaskStatus.Complete:
+            case CalculationTaskStatus.Completed:
                 TaskCompleted?.Invoke(task);
                 DeleteTaskFile(file);
                 break;
 
-            case CalculationTaskStatus.ViewerClosed:
+            case CalculationTaskStatus.Closed:
                 ViewerClosed?.Invoke(task);
                 DeleteTaskFile(file);
                 break;
 
             // The file stays in place so a later scan can see the final Complete status and raise
             // TaskCompleted.
-            case CalculationTaskStatus.Aborted:
+            case CalculationTaskStatus.Stopped:
                 // let the calculation wrap up, and trigger the TaskCompleted event in the future
                 break;
 
@@ -173,8 +173,8 @@ public class CalculationTaskManager
     {
         switch (task.Status)
         {
-            case CalculationTaskStatus.Complete:
-            case CalculationTaskStatus.ViewerClosed:
+            case CalculationTaskStatus.Completed:
+            case CalculationTaskStatus.Closed:
                 // Files written within the last four hours are kept, so a finished result can
                 // still reach the viewer.
                 if (DateTime.UtcNow - file.LastWriteTimeUtc <= TimeSpan.FromHours(4))
@@ -188,7 +188,7 @@ public class CalculationTaskManager
                 }
                 break;
 
-            case CalculationTaskStatus.Aborted:
+            case CalculationTaskStatus.Stopped:
                 // Aborted files are kept for 24 hours; later ones are deleted, but the task is
                 // still cached and tracked below.
                 if (DateTime.UtcNow - file.LastWriteTimeUtc > TimeSpan.FromHours(24))
@@ -213,12 +213,12 @@ public class CalculationTaskManager
     private void TryAddCalculationInfoToCache(CalculationTask task)
     {
         var calculationInfoISerializable = new ValrefenDataContractSerializer<CalculationInfo>();
-        calculationInfoISerializable.SerializationMode = Mode.MemoryStream;
+        calculationInfoISerializable.SerializationMode = Mode.JsonDotNetJson;
         var calcInfofilepath = FindCalcInfoFilePath(task);
 
         if (!string.IsNullOrEmpty(calcInfofilepath) && Path.Exists(calcInfofilepath))
         {
-            calculationInfoISerializable.DeserializationMode = Mode.MemoryStream;
+            calculationInfoISerializable.DeserializationMode = Mode.JsonDotNetJson;
             var serializedObject = calculationInfoISerializable.LoadFile(calcInfofilepath, null);
             ElumToolsCalculationManager.CalculationInfoCache.TryAdd(serializedObject.DataObject.Id, serializedObject.DataObject);
         }
@@ -278,7 +278,7 @@ public class CalculationTaskManager
     public string GetStatusText()
     {
         // Only tracked tasks with Running status are included in the text.
-        List<CalculationTask> list = tasks.Values.Where((CalculationTask t) => t.Status == CalculationTaskStatus.Running).ToList();
+        List<CalculationTask> list = tasks.Values.Where((CalculationTask t) => t.Status == CalculationTaskStatus.Started).ToList();
         string serializedInfo =
             new ValrefenDataContractSerializer<List<CalculationTask>>().Serialize(AssemblyData.AssemblyVersion, list, true);
         return DateTime.Now.ToString("HH:mm:ss.fff") + Environment.NewLine + serializedInfo;

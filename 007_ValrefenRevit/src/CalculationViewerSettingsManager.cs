@@ -4,6 +4,7 @@ using Valrefen.Licensing;
 using Valrefen.Revit.My.Resources;
 using System.Drawing;
 using System.Runtime.Versioning;
+using Units = Valrefen.Core.Units;
 
 namespace Valrefen.Revit;
 

@@ -100,7 +100,7 @@ public class CategoryMaterialMap : GenericMap
                 Map[TransitionGlassId] = new MaterialMapInfo(TransitionGlassName, TransitionGlassId)
                 {
                     SurfaceType = SurfaceType.Transparent,
-                    SurfaceDaylightType = SurfaceDaylightType.LightTransition,
+                    SurfaceDaylightType = SurfaceDaylightType.Transition,
                     CategoryOverride = true
                 };
             } 
@@ -258,13 +258,13 @@ public class CategoryMaterialMap : GenericMap
     {
         // Stores the map on the host project's information element. Nothing is written to
         // materials here.
-        hostDocument.ProjectInformationElumTools().set_CategoryMaterialMap(doc: false, map);
+        hostDocument.ProjectInformationElumTools().set_CategoryMaterialMap(repairMap: false, map);
     }
 
     public static CategoryMaterialMap Load(Document hostDocument)
     {
         // The stored map comes back without a Document, so one is attached before merging.
-        var map = hostDocument.ProjectInformationElumTools().get_CategoryMaterialMap(doc: false);
+        var map = hostDocument.ProjectInformationElumTools().get_CategoryMaterialMap(repairMap: false);
         if (map == null)
         {
             map = new CategoryMaterialMap(hostDocument);

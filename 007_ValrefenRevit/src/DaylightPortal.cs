@@ -3,6 +3,7 @@ using Autodesk.Revit.DB;
 using Valrefen.Core;
 
 using Microsoft.VisualBasic;
+using Material = Autodesk.Revit.DB.Material;
 
 namespace Valrefen.Revit
 {
@@ -92,7 +93,7 @@ namespace Valrefen.Revit
 			{
 				// Errors are logged and swallowed, so one bad element does not stop processing the
 				// rest.
-				ex.Log(ExceptionMode.Ignore, $"Error creating daylight portal:  {element.FullName()}");
+				ex.Log(ExceptionMode.None, $"Error creating daylight portal:  {element.FullName()}");
 				return null;
 			}
 			return null;

@@ -5,6 +5,7 @@ using System.ComponentModel;
 using System.ComponentModel.DataAnnotations;
 using System.Drawing;
 using System.Runtime.Serialization;
+using Color = System.Drawing.Color;
 
 namespace Valrefen.Revit {
 

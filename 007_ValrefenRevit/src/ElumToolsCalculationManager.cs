@@ -5,7 +5,6 @@ using System.Linq;
 using System.Runtime.CompilerServices;
 using Valrefen.Core;
 using Valrefen.Core.CalcPoints;
-using Valrefen.Core.Dependency;
 using Valrefen.Core.Serialization;
 using Valrefen.Helios;
 using Autodesk.Revit.DB;
@@ -116,7 +115,7 @@ public class ElumToolsCalculationManager
 
         using (ElumToolsProgressForm form = new ElumToolsProgressForm(false))
         {
-            form.SetMainMessage("Loading calculation results.", calculationInfo.NameDescription, Resources.Images.AboutElumToolsCommand_Large);
+            form.SetMainMessage("Loading calculation results.", calculationInfo.NameDescription, My.Resources.Images.AboutElumToolsCommand_Large);
             form.SetProgressMarquee("Initializing...");
 
             // Settings come back null when the settings file is missing or unreadable.
@@ -127,7 +126,7 @@ public class ElumToolsCalculationManager
 
             switch (task.Mode)
             {
-                case CalculationTaskMode.Results:
+                case CalculationTaskMode.Radiosity:
                     // load calcpoints
                     form.SetProgressMarquee("Updating calc points...");
                     // Calc points are updated before the calculation info is saved, each in its
@@ -394,7 +393,7 @@ public class ElumToolsCalculationManager
             // filter out direct results
             if (settings.DirectOnlyEnviornment)
             {
-                results = results.Where(r => r.Metric != Metric.Direct);
+                results = results.Where(r => r.Metric != Metric.DirectIlluminance);
             }
 
             // apply local results

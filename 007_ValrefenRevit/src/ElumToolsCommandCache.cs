@@ -1,4 +1,3 @@
-using Valrefen.Revit.Formats;
 using Valrefen.UI;
 using Autodesk.Revit.DB;
 using System.Collections.Generic;

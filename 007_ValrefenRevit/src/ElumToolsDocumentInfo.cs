@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Linq;
 using Autodesk.Revit.DB;
 using Valrefen.Core;
+using Material = Autodesk.Revit.DB.Material;
 
 namespace Valrefen.Revit
 {

@@ -93,7 +93,7 @@ namespace Valrefen.Revit
         private static string BuildSettingsJson(ApplicationSettings settings, ExceptionSettings exceptionSettings)
         {
             ValrefenDataContractSerializer<ApplicationSettings> serializerSettings = new ValrefenDataContractSerializer<ApplicationSettings>();
-            serializerSettings.SerializationMode = Mode.Json;
+            serializerSettings.SerializationMode = Mode.JsonDotNetJson;
 
             // This writes the empty string back into the caller's settings object, not only into
             // the exported copy.
@@ -109,7 +109,7 @@ namespace Valrefen.Revit
             if (exceptionSettings != null)
             {
                 ValrefenDataContractSerializer<ExceptionSettings> serializerException = new ValrefenDataContractSerializer<ExceptionSettings>();
-                serializerException.SerializationMode = Mode.Json;
+                serializerException.SerializationMode = Mode.JsonDotNetJson;
                 exceptionSettingsString = serializerException.Serialize(AssemblyData.AssemblyVersion, exceptionSettings, true);
             }
             else
@@ -252,7 +252,7 @@ namespace Valrefen.Revit
                     }
 
                     ValrefenDataContractSerializer<ApplicationSettings> serializer = new ValrefenDataContractSerializer<ApplicationSettings>();
-                    serializer.SerializationMode = Mode.Json;
+                    serializer.SerializationMode = Mode.JsonDotNetJson;
                     appSettings = serializer.Deserialize(appSettingsString).DataObject;
                 }
             }
@@ -287,7 +287,7 @@ namespace Valrefen.Revit
                     }
 
                     ValrefenDataContractSerializer<ExceptionSettings> serializerEx = new ValrefenDataContractSerializer<ExceptionSettings>();
-                    serializerEx.SerializationMode = Mode.Json;
+                    serializerEx.SerializationMode = Mode.JsonDotNetJson;
                     exceptionSettings = serializerEx.Deserialize(exSettingsString).DataObject;
                 }
             }

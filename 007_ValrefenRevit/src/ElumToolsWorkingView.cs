@@ -6,6 +6,14 @@ namespace Valrefen.Revit {
 		None,
 		ProjectInfo,
 		WorkingView,
-		LuminairesView
+		LuminairesView,
+		CalcPointsLayoutSheet = 100,
+		LuminaireDefinition = 101,
+		LuminaireManager = 102,
+		LuminairePlacement = 103,
+		ProjectInformation = ProjectInfo,
+		RenderPreview = 104,
+		RenderViewSheet = 105,
+		Selection = 106,
 	}
 }

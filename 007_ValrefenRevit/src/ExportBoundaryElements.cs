@@ -1,5 +1,6 @@
 using Autodesk.Revit.DB;
 using System;
+using Valrefen.Core;
 using System.Collections.Generic;
 using System.Linq;
 using System.Runtime.Versioning;

@@ -91,7 +91,7 @@ internal class ExtrusionCalculationSolidCreator
         }
     }
 
-    public ExtrusionCalculationSolidCreator(Autodesk.Revit.DB.Document doc, IEnumerable<ExtrusionDefinition> extrusions, double BoundaryBuffer, double lowerBuffer, double upperBuffer, Transform3 transform)
+    public ExtrusionCalculationSolidCreator(Autodesk.Revit.DB.Document doc, IEnumerable<ExtrusionDefinition> extrusions, double BoundaryBuffer = 0, double lowerBuffer = 0, double upperBuffer = 0, Transform3 transform = null)
     {
         this.Document = doc;
         this.Definitions = extrusions.ToList();
@@ -117,5 +117,40 @@ internal class ExtrusionCalculationSolidCreator
     {
         var solids = Definitions.Select(d => Document.CreateBufferedSolid(d, BoundaryBuffer, UpperBuffer, LowerBuffer, transform, new SolidOptions(Document.GetOrCreateClippingSolidMaterialId(), Document.GetClippingSolidGraphicsStyleId()))).WhereNotNullValrefen();
         return Document.UnionSolids(solids.ToList());
+    }
+
+    /// <summary>
+    /// The model elements of the host and of its links that meet the calculation solid, in the
+    /// phase where one is given; excludeIds leave host elements out, includeIds (where given) keep
+    /// only those, and linkExcludeIds leave out elements of the link documents, by title.
+    /// </summary>
+    internal List<ElementInfo> GetElementsIntersectingSolid(IEnumerable<LinkedDocumentInfo> links, Phase phase, ICollection<ElementId> excludeIds, ICollection<ElementId> includeIds, Dictionary<string, HashSet<ElementId>> linkExcludeIds)
+    {
+        var result = new List<ElementInfo>();
+        if (CalculationSolid == null) return result;
+        result.AddRange(ElementsIntersecting(Document, CalculationSolid, phase, excludeIds, includeIds).Select(e => new ElementInfo(e)));
+        foreach (var link in links ?? Enumerable.Empty<LinkedDocumentInfo>())
+        {
+            var excluded = linkExcludeIds != null && linkExcludeIds.TryGetValue(link.LinkDocument.Title, out var ids) ? ids : null;
+            foreach (var instance in link.LinkInstances ?? new List<Instance>())
+            {
+                var solid = GetTransformedCalculationSolid(instance.GetTransform().Inverse.ToTransform3());
+                if (solid == null) continue;
+                result.AddRange(ElementsIntersecting(link.LinkDocument, solid, null, excluded, null).Select(e => new ElementInfo(e, link, instance)));
+            }
+        }
+        return result;
+    }
+
+    static IEnumerable<Element> ElementsIntersecting(Autodesk.Revit.DB.Document doc, Solid solid, Phase phase, ICollection<ElementId> excludeIds, ICollection<ElementId> includeIds)
+    {
+        using var collector = new FilteredElementCollector(doc);
+        return collector.WhereElementIsNotElementType()
+            .WherePasses(new ElementIntersectsSolidFilter(solid))
+            .Where(e => e.Category != null && e.Category.ElumToolsCategoryType(true) == Valrefen.Revit.CategoryType.Model)
+            .Where(e => excludeIds == null || !excludeIds.Contains(e.Id))
+            .Where(e => includeIds == null || includeIds.Contains(e.Id))
+            .Where(e => phase == null || e.GetPhaseStatus(phase.Id) is ElementOnPhaseStatus.Existing or ElementOnPhaseStatus.New)
+            .ToList();
     }
 }

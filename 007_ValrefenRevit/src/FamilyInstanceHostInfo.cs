@@ -3,6 +3,7 @@ using Valrefen.Core;
 using System;
 using System.Collections.Generic;
 using System.Linq;
+using MeshTriangle = Autodesk.Revit.DB.MeshTriangle;
 
 namespace Valrefen.Revit
 {

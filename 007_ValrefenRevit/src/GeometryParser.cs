@@ -2,6 +2,7 @@ using System.Collections.Generic;
 using System.Linq;
 using BIM = Autodesk.Revit.DB;
 using System;
+using Valrefen.Core;
 using System.Runtime.CompilerServices;
 
 namespace Valrefen.Revit
@@ -185,7 +186,7 @@ namespace Valrefen.Revit
 							{
 								// Both inputs are triangulated regions. A merge failure drops only
 								// that one face pair.
-								var intersection = Core.Region3.Merge(surfaces, clippingSurfaces, Core.GeometryBooleanOperation.Intersect, true, false);
+								var intersection = Core.Region3.Merge(surfaces, clippingSurfaces, Core.GeometryBooleanOperation.And, true, false);
 								if (intersection != null)
 								{
 									foreach (var surface in intersection.Surfaces)
@@ -216,7 +217,7 @@ namespace Valrefen.Revit
 				
 				// The first surface's normal sets the region normal. This matches the clipping
 				// face only up to sign, since coplanar faces may point either way.
-				var region = new Core.Region3(intersectedSurfaces, intersectedSurfaces.First().Boundary.UnitNormal, validation: Core.Region3.ValidationMode.IsSorted);
+				var region = new Core.Region3(intersectedSurfaces, intersectedSurfaces.First().Boundary.UnitNormal, mode: Core.Region3.ValidationMode.None);
 				if (region.Surfaces.Count() == 0)
 					return null;
 				return region;
@@ -265,7 +266,7 @@ namespace Valrefen.Revit
 						{
 							try
 							{
-								var intersection = Core.Region3.Merge(surfaces, clippingSurfaces, Core.GeometryBooleanOperation.Intersect, true, false);
+								var intersection = Core.Region3.Merge(surfaces, clippingSurfaces, Core.GeometryBooleanOperation.And, true, false);
 								if (intersection != null)
 								{
 									foreach (var surface in intersection.Surfaces)
@@ -291,7 +292,7 @@ namespace Valrefen.Revit
 				
 				// Create region using the clipping region's normal (both regions are coplanar)
 				var normal = clippingRegion.UnitNormal;
-				var region = new Core.Region3(intersectedSurfaces, normal, validation: Core.Region3.ValidationMode.IsSorted);
+				var region = new Core.Region3(intersectedSurfaces, normal, mode: Core.Region3.ValidationMode.None);
 				if (region.Surfaces.Count() == 0)
 					return null;
 				return region;
@@ -458,7 +459,7 @@ namespace Valrefen.Revit
 			}
 			// Re-checks the winding after Region3 has been built, so that a region whose loops
 			// were reordered or flipped is rejected.
-			var region = new Core.Region3(surfaces, normal2, validation: Core.Region3.ValidationMode.IsSorted);
+			var region = new Core.Region3(surfaces, normal2, mode: Core.Region3.ValidationMode.None);
 			foreach (var s in region.Surfaces)
 			{
 				if (s.Boundary.UnitNormal != region.UnitNormal)
@@ -514,7 +515,7 @@ namespace Valrefen.Revit
 							// Openings are reversed so that they wind the same way as the outer
 							// loops before the union.
 							var part2 = new Core.Region3(internalLoops.Select(polygon => new Core.Surface3(polygon.Reverse(), materialId)));
-							region = Core.Region3.Merge(part1, part2, Core.GeometryBooleanOperation.Union);
+							region = Core.Region3.Merge(part1, part2, Core.GeometryBooleanOperation.Or);
 							if (region != null)
 								region = new Core.Region3(region.Surfaces.Select(x => x.WithMaterialId(materialId)));
 						}
@@ -639,7 +640,7 @@ namespace Valrefen.Revit
 					// outer loop in the order are also never matched.
 					for (int i = 0; i <= separatedPolygons2.Count - 1; i++)
 					{
-						if (separatedPolygons2[i].Contains2D(polygon.Item2.Nodes.First(), coplanarTest: true, awayTest: true))
+						if (separatedPolygons2[i].Contains2D(polygon.Item2.Nodes.First(), onEdgeIsInside: true, evaluateOpenings: true))
 						{
 							separatedPolygons1[i] = new Core.Surface3(separatedPolygons1[i].Polygons.Concat(new[] { polygon.Item1 }));
 							separatedPolygons2[i] = new Core.Surface3(separatedPolygons2[i].Polygons.Concat(new[] { polygon.Item2 }));
@@ -754,8 +755,8 @@ namespace Valrefen.Revit
 
 		public static Core.Region3? CreateTriangulatedRegionFromFace(BIM.PlanarFace face, string materialId) =>
 			new Core.Region3(CreateTriangulatedSurfacesFromFace(face, materialId).Surfaces,
-				normal: face.FaceNormal.ToVector3(),
-				validation: Core.Region3.ValidationMode.IsSorted);
+				unitNormal: face.FaceNormal.ToVector3(),
+				mode: Core.Region3.ValidationMode.None);
 		public static List<Core.TriangleMesh3> CreateTriangulatedSurfacesFromSolid(string materialGroup, BIM.Solid solid)
 		{
 			if (DisableTriangulation)
@@ -1095,7 +1096,7 @@ namespace Valrefen.Revit
 			public List<BIM.Solid> ParseElement(BIM.Element element, BIM.Transform transform)
 			{
 				var geometryOptions = new Autodesk.Revit.DB.Options();
-				geometryOptions.DetailLevel = ApplicationData.Settings.Calculation.AdvancedGeometry.GeometryDetailLevel;
+				geometryOptions.DetailLevel = (BIM.ViewDetailLevel)ApplicationData.Settings.Calculation.AdvancedGeometry.GeometryDetailLevel;
 				geometryOptions.ComputeReferences = true;
 
 				// Replacing Parser detaches the handler from the previous GeometryParser, so a
@@ -1154,7 +1155,7 @@ namespace Valrefen.Revit
 			public Core.SurfaceGeometry3 ParseElement(BIM.Element element, BIM.Transform transform)
 			{
 				var geometryOptions = new Autodesk.Revit.DB.Options();
-				geometryOptions.DetailLevel = ApplicationData.Settings.Calculation.AdvancedGeometry.GeometryDetailLevel;
+				geometryOptions.DetailLevel = (BIM.ViewDetailLevel)ApplicationData.Settings.Calculation.AdvancedGeometry.GeometryDetailLevel;
 				geometryOptions.ComputeReferences = true;
 
 				Parser = new GeometryParser(geometryOptions);
@@ -1221,7 +1222,7 @@ namespace Valrefen.Revit
 			public List<BIM.Curve> ParseElement(BIM.Element element, BIM.Transform transform)
 			{
 				var geometryOptions = new Autodesk.Revit.DB.Options();
-				geometryOptions.DetailLevel = ApplicationData.Settings.Calculation.AdvancedGeometry.GeometryDetailLevel;
+				geometryOptions.DetailLevel = (BIM.ViewDetailLevel)ApplicationData.Settings.Calculation.AdvancedGeometry.GeometryDetailLevel;
 				geometryOptions.ComputeReferences = true;
 
 				Parser = new GeometryParser(geometryOptions);

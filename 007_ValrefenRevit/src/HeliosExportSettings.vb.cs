@@ -115,10 +115,10 @@ public class HeliosExportSettings
     /// </summary>
     public RadiosityParameters GetRadiosityParameters()
     {
-        if (LightComponent == HR_DisplayComponent.HR_RAY_INTERREFLECTION)
+        if (LightComponent == HR_DisplayComponent.Interreflected)
         {
             var la = new LightAbsorbed();
-            la.Threshold = 0;
+            la.InteriorStoppingCriterion = la.ExteriorStoppingCriterion = 0;
             return ElumToolsCalculationSettings.Radiosity.WithLightAbsorbed(la);
         }
         else

@@ -2,17 +2,13 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Windows.Forms;
-using static Valrefen.Core.AmbiguousExtensions;
-using static Valrefen.Core.DisplayPrecisionExtensions;
 using static Valrefen.Core.EnumerableExtensions;
 using static Valrefen.Core.EnumResourceConverterModule;
 using static Valrefen.Core.ValrefenUnitConversion;
 using static Valrefen.UI.ValrefenNumericTextboxExtensions;
 using static Valrefen.UI.StringExtensions;
 
-using static Valrefen.Core.Foundation;
-using static Valrefen.Revit.Foundation;
-using static Valrefen.Revit.WarningClusters;
+using Color = System.Drawing.Color;
 
 namespace Valrefen.Revit
 {
@@ -158,8 +154,8 @@ namespace Valrefen.Revit
             //txtGridU
             //
             this.txtGridU.BackColor = Color.Transparent;
-            this.txtGridU.BoundingMode = Valrefen.Core.ValueBoundingMode.LowerAndUpperBound;
-            this.txtGridU.DisplayUnits = Valrefen.Core.Units.ProjectLength;
+            this.txtGridU.BoundingMode = Valrefen.Core.ValueBoundingMode.MinAndMaxInclusive;
+            this.txtGridU.DisplayUnits = Valrefen.Core.Units.Feet;
             this.txtGridU.DisplayValue = 0.0;
             this.txtGridU.DisplayValueIncrement = 0.0;
             this.txtGridU.DpiAware = true;
@@ -181,7 +177,7 @@ namespace Valrefen.Revit
             this.txtGridU.Name = "txtGridU";
             this.txtGridU.Parameters = (System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtGridU.Parameters"));
             this.txtGridU.Precision = 2;
-            this.txtGridU.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.Significant;
+            this.txtGridU.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.SignificantFigures;
             this.txtGridU.ReadOnly = true;
             this.txtGridU.ShowText = true;
             this.txtGridU.Size = new Size(230, 21);
@@ -204,8 +200,8 @@ namespace Valrefen.Revit
             //txtGridV
             //
             this.txtGridV.BackColor = Color.Transparent;
-            this.txtGridV.BoundingMode = Valrefen.Core.ValueBoundingMode.LowerAndUpperBound;
-            this.txtGridV.DisplayUnits = Valrefen.Core.Units.ProjectLength;
+            this.txtGridV.BoundingMode = Valrefen.Core.ValueBoundingMode.MinAndMaxInclusive;
+            this.txtGridV.DisplayUnits = Valrefen.Core.Units.Feet;
             this.txtGridV.DisplayValue = 0.0;
             this.txtGridV.DisplayValueIncrement = 0.0;
             this.txtGridV.DpiAware = true;
@@ -227,7 +223,7 @@ namespace Valrefen.Revit
             this.txtGridV.Name = "txtGridV";
             this.txtGridV.Parameters = (System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtGridV.Parameters"));
             this.txtGridV.Precision = 2;
-            this.txtGridV.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.Significant;
+            this.txtGridV.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.SignificantFigures;
             this.txtGridV.ReadOnly = true;
             this.txtGridV.ShowText = true;
             this.txtGridV.Size = new Size(230, 21);
@@ -250,8 +246,8 @@ namespace Valrefen.Revit
             //txtRotation
             //
             this.txtRotation.BackColor = Color.Transparent;
-            this.txtRotation.BoundingMode = Valrefen.Core.ValueBoundingMode.LowerAndUpperBound;
-            this.txtRotation.DisplayUnits = Valrefen.Core.Units.ProjectAngle;
+            this.txtRotation.BoundingMode = Valrefen.Core.ValueBoundingMode.MinAndMaxInclusive;
+            this.txtRotation.DisplayUnits = Valrefen.Core.Units.Degrees;
             this.txtRotation.DisplayValue = 0.0;
             this.txtRotation.DisplayValueIncrement = 0.0;
             this.txtRotation.DpiAware = true;
@@ -273,7 +269,7 @@ namespace Valrefen.Revit
             this.txtRotation.Name = "txtRotation";
             this.txtRotation.Parameters = (System.Collections.Generic.Dictionary<string, double>)(resources.GetObject("txtRotation.Parameters"));
             this.txtRotation.Precision = 2;
-            this.txtRotation.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.Significant;
+            this.txtRotation.PrecisionMode = Valrefen.Core.DisplayPrecisionMode.SignificantFigures;
             this.txtRotation.ReadOnly = true;
             this.txtRotation.ShowText = true;
             this.txtRotation.Size = new Size(230, 21);
@@ -286,7 +282,7 @@ namespace Valrefen.Revit
             this.txtRotation.Value = 0.0;
             this.txtRotation.ValueBold = false;
             this.txtRotation.ValueMode = Valrefen.UI.NumericTextboxValueMode.Default;
-            this.txtRotation.ValueUnits = Valrefen.Core.Units.ProjectAngle;
+            this.txtRotation.ValueUnits = Valrefen.Core.Units.Degrees;
             this.txtRotation.ValueUpdateDelayInterval = 1000;
             this.txtRotation.ValueUpdateMode = Valrefen.UI.ValueUpdateMode.OnInput;
             this.txtRotation.ValueVisible = true;

@@ -4,17 +4,12 @@ using System.Linq;
 using System.Windows.Forms;
 using Autodesk.Revit.DB;
 
-using static Valrefen.Core.AmbiguousExtensions;
-using static Valrefen.Core.DisplayPrecisionExtensions;
 using static Valrefen.Core.EnumerableExtensions;
 using static Valrefen.Core.EnumResourceConverterModule;
 using static Valrefen.Core.ValrefenUnitConversion;
 using static Valrefen.UI.ValrefenNumericTextboxExtensions;
 using static Valrefen.UI.StringExtensions;
 
-using static Valrefen.Core.Foundation;
-using static Valrefen.Revit.Foundation;
-using static Valrefen.Revit.WarningClusters;
 
 namespace Valrefen.Revit
 {
@@ -110,19 +105,19 @@ namespace Valrefen.Revit
         public string Mode { get; set; }
         public Document Doc { get; set; }
         /// <summary>
-        /// Horticulture requires metric calculation points, and every other mode requires discrete
-        /// ones. The label text is built from both resource strings.
+        /// Horticulture requires PPFD calculation points, and every other mode requires illuminance
+        /// ones. The label text is built from the mode and metric resource strings.
         /// </summary>
         private void Initialize(CalculationMode calculationMode)
         {
             Text = Valrefen.UI.ControlExtensions.LocalizeOrDefault("Layout Assistant Selection");
             if (calculationMode == CalculationMode.Horticulture)
             {
-                lblCalcPointRequirements.Text = "Must be " + calculationMode.ToResourceString() + " " + Valrefen.Core.CalcPoints.Metric.ToResourceString();
+                lblCalcPointRequirements.Text = "Must be " + calculationMode.ToResourceString() + " " + Valrefen.Core.CalcPoints.Metric.PhotosyntheticPhotonFluxDensity.ToResourceString();
             }
             else
             {
-                lblCalcPointRequirements.Text = "Must be " + calculationMode.ToResourceString() + " " + Valrefen.Core.CalcPoints.Discrete.ToResourceString();
+                lblCalcPointRequirements.Text = "Must be " + calculationMode.ToResourceString() + " " + Valrefen.Core.CalcPoints.Metric.Illuminance.ToResourceString();
             }
         }
 

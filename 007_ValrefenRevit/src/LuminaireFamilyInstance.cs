@@ -13,8 +13,6 @@ using Autodesk.Revit.DB.Lighting;
 using Autodesk.Revit.DB.Architecture;
 using Autodesk.Revit.DB.ExtensibleStorage;
 using System.Collections;
-using Point = Valrefen.Core.Point;
-using Vector = Valrefen.Core.Vector;
 using Autodesk.Revit.DB.Structure;
 
 namespace Valrefen.Revit;
@@ -373,7 +371,7 @@ public class FbxLightSource : IEquatable<FbxLightSource> {
 			// Photometry is dereferenced without a null check, and a profile that failed to parse
 			// leaves Source null, so such a light source is dropped from Sources.
 			if ((_Source == null) && (this.Photometry.HasParseErrors == false)) {
-				SourceDefinition? sourceDefinition = new SourceDefinition(new Candela(this.Photometry.Data));
+				SourceDefinition? sourceDefinition = new SourceDefinition(this.Photometry.Data);
 				if (sourceDefinition != null) {
 					// The total light loss factor taken from the light source is laid over the
 					// default factor set, so the source's own value replaces the total of that

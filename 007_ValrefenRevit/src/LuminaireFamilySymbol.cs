@@ -682,7 +682,7 @@ namespace Valrefen.Revit
 
 			// A file-backed photometry is used as it is. Any other kind is written out as an .ies
 			// file next to the original path, so Revit has a real file to point at.
-			if (f.GetKind() == PhotometricFile.Kind.File)
+			if (f.GetKind() == PhotometricFile.Kind.LM63)
 			{
 				filePath = f.FilePath;
 			}
@@ -1088,7 +1088,7 @@ namespace Valrefen.Revit
 			get
 			{
 				// An empty or unrecognised stored string reads as NearField.
-				return this.Symbol.SharedParameter(SharedParameter.LuminaireCieType).AsString().ParseEnumOrDefault(IndoorCieType.NearField);
+				return this.Symbol.SharedParameter(SharedParameter.LuminaireCieType).AsString().ParseEnumOrDefault(IndoorCieType.None);
 			}
 			set
 			{
@@ -1165,16 +1165,16 @@ namespace Valrefen.Revit
 			{
 				switch (llf.Type)
 				{
-					case LightLossFactorType.Temperature:
+					case LightLossFactorType.TemperatureFactor:
 						TemperatureFactor = llf.Value;
 						break;
-					case LightLossFactorType.Voltage:
+					case LightLossFactorType.VoltageFactor:
 						VoltageFactor = llf.Value;
 						break;
-					case LightLossFactorType.Ballast:
+					case LightLossFactorType.BallastFactor:
 						BallastFactor = llf.Value;
 						break;
-					case LightLossFactorType.LampTilt:
+					case LightLossFactorType.LampTiltFactor:
 						LampTiltFactor = llf.Value;
 						break;
 					case LightLossFactorType.SurfaceDirtDepreciation:
@@ -1194,13 +1194,13 @@ namespace Valrefen.Revit
 		{
 			switch (factorType)
 			{
-				case LightLossFactorType.Temperature:
+				case LightLossFactorType.TemperatureFactor:
 					return TemperatureFactor;
-				case LightLossFactorType.Voltage:
+				case LightLossFactorType.VoltageFactor:
 					return VoltageFactor;
-				case LightLossFactorType.Ballast:
+				case LightLossFactorType.BallastFactor:
 					return BallastFactor;
-				case LightLossFactorType.LampTilt:
+				case LightLossFactorType.LampTiltFactor:
 					return LampTiltFactor;
 				case LightLossFactorType.SurfaceDirtDepreciation:
 					return SurfaceDirtDepreciation;

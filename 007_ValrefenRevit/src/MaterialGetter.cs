@@ -91,7 +91,7 @@ namespace Valrefen.Revit
             // Later changes to the settings do not affect this instance.
             GeometryOptions = new Options
             {
-                DetailLevel = Settings.AdvancedGeometry.GeometryDetailLevel,
+                DetailLevel = (ViewDetailLevel)Settings.AdvancedGeometry.GeometryDetailLevel,
                 ComputeReferences = true
             };
             SelectedMaterialUniqueIds = new HashSet<string>();
@@ -112,7 +112,7 @@ namespace Valrefen.Revit
         {
             // Elements are split by BoundaryElement.IsInstance, so each element lands in exactly
             // one group.
-            var boundaries = BoundaryElement.Create(elements.Where(e => BoundaryElement.IsInstance(e)), io: false);
+            var boundaries = BoundaryElement.Create(elements.Where(e => BoundaryElement.IsInstance(e)));
             var otherElements = elements.Where(e => !BoundaryElement.IsInstance(e)).ToList();
             ParseBoundaryElements(boundaries);
             AddElementMaterialsToCache(otherElements);

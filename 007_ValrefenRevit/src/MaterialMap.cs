@@ -11,6 +11,9 @@ using System.Runtime.Versioning;
 using System.Runtime.Serialization;
 using System.Windows.Forms;
 using Document = Autodesk.Revit.DB.Document;
+using TaskDialogResult = Autodesk.Revit.UI.TaskDialogResult;
+using TaskDialog = Autodesk.Revit.UI.TaskDialog;
+using Material = Autodesk.Revit.DB.Material;
 
 namespace Valrefen.Revit;
 
@@ -360,7 +363,7 @@ public class MaterialMap : GenericMap
 
     public static void Save(Document hostDocument, MaterialMap map)
     {
-        hostDocument.ProjectInformationElumTools().set_MaterialMap(doc: false, map);
+        hostDocument.ProjectInformationElumTools().set_MaterialMap(repairMap: false, map);
         // The map is stored before project materials are written, so the saved data does not
         // depend on that update succeeding.
         map.UpdateMaterialsDatabase(); 
@@ -368,7 +371,7 @@ public class MaterialMap : GenericMap
 
     public static void Save(LinkedDocumentInfo link, MaterialMap map)
     {
-        link.LinkElement.set_MaterialMap(doc: false, map);
+        link.LinkElement.set_MaterialMap(repairMap: false, map);
         map.UpdateMaterialsDatabase();
     }
 
@@ -391,7 +394,7 @@ public class MaterialMap : GenericMap
             
             // A missing host element yields an empty map, which the merge then fills from the
             // project's materials.
-            var map = element?.get_MaterialMap(doc: false);
+            var map = element?.get_MaterialMap(repairMap: false);
             if (map == null)
             {
                 map = new MaterialMap();
@@ -434,7 +437,7 @@ public class MaterialMap : GenericMap
                 // Don't return here - we can still load/merge materials even without the element
             }
                 
-            var map = link.LinkElement?.get_MaterialMap(doc: false);
+            var map = link.LinkElement?.get_MaterialMap(repairMap: false);
             if (map == null)
             {
                 map = new MaterialMap();

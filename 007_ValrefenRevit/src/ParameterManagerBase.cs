@@ -44,7 +44,7 @@ namespace Valrefen.Revit
             }
 
             try {
-                DefinitionGroup parameterGroup = file.Groups[groupName];
+                DefinitionGroup parameterGroup = file.Groups.get_Item(groupName);
                 if (parameterGroup == null) {
                     StringExtensions.Log("ParameterManagerBase.GetParameterGroup: Group '" + groupName + "' not found in file, returning null");
                     throw new Exception(string.Format("The shared parameters group could not be found:  {0}", groupName));
@@ -81,7 +81,7 @@ namespace Valrefen.Revit
                 if (string.IsNullOrEmpty(resourceDescription))
                     $"ParameterManagerBase.GetParameterDefinition: ResourceDescription returned null or empty for parameter '{parameter}'".Log();
 
-                Definition definition = group.Definitions[resourceDescription];
+                Definition definition = group.Definitions.get_Item(resourceDescription);
 
                 if (definition == null) {
                     var guid = parameter.Guid;
@@ -164,7 +164,7 @@ namespace Valrefen.Revit
                 file.Delete();
             }
             catch (Exception ex) {
-                ex.Log(ExceptionMode.DoNotShowUserMessage, "Could not delete shared parameters file:  " + file.FullName);
+                ex.Log(ExceptionMode.Log, "Could not delete shared parameters file:  " + file.FullName);
             }
         }
     }

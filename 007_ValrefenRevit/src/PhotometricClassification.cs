@@ -25,7 +25,7 @@ namespace Valrefen.Revit
         {
             // The parameterless constructor gives editors and deserializers a blank state with no
             // classification and a zero rating.
-            this.CieType = IndoorCieType.NONE;
+            this.CieType = IndoorCieType.None;
             this.LuminaireEfficacyRating = 0;
         }
 

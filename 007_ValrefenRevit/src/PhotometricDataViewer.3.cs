@@ -32,35 +32,35 @@ namespace Valrefen.Revit
             // add duplicate bindings for the same properties, which WinForms rejects.
             if (ViewModel.SourceDefinitionExists)
             {
-                txtPhotometricFilename.DataBindings.Add(x => x.Text, ViewModel, x => x.PhotometricFileName, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtPhotometricFilename.DataBindings.Add((TextBox x) => x.Text, ViewModel, (PhotometricDataViewerViewModel x) => x.PhotometricFileName, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
                 // The description is written back on validation rather than on every keystroke,
                 // unlike the numeric readouts.
-                txtDescription.DataBindings.Add(x => x.Text, ViewModel, x => x.Description, dataSourceUpdateMode: DataSourceUpdateMode.OnValidation);
+                txtDescription.DataBindings.Add((TextBox x) => x.Text, ViewModel, (PhotometricDataViewerViewModel x) => x.Description, dataSourceUpdateMode: DataSourceUpdateMode.OnValidation);
                 
-                txtOriginalLampCount.DataBindings.Add(x => x.Value, ViewModel, x => x.OriginalLampCount, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
-                txtOriginalLampLumens.DataBindings.Add(x => x.Value, ViewModel, x => x.OriginalLampLumens, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
-                txtOriginalLuminaireWatts.DataBindings.Add(x => x.Value, ViewModel, x => x.OriginalInputWatts, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
-                txtOriginalBallastFactor.DataBindings.Add(x => x.Value, ViewModel, x => x.OriginalBallastFactor, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
-                txtOriginalTotalLampLumens.DataBindings.Add(x => x.Value, ViewModel, x => x.OriginalTotalLampLumens, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
-                txtOriginalLuminaireLumens.DataBindings.Add(x => x.Value, ViewModel, x => x.OriginalLuminaireLumens, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
-                txtOriginalEfficiency.DataBindings.Add(x => x.Value, ViewModel, x => x.OriginalEfficiency, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtOriginalLampCount.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, ViewModel, (PhotometricDataViewerViewModel x) => x.OriginalLampCount, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtOriginalLampLumens.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, ViewModel, (PhotometricDataViewerViewModel x) => x.OriginalLampLumens, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtOriginalLuminaireWatts.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, ViewModel, (PhotometricDataViewerViewModel x) => x.OriginalInputWatts, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtOriginalBallastFactor.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, ViewModel, (PhotometricDataViewerViewModel x) => x.OriginalBallastFactor, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtOriginalTotalLampLumens.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, ViewModel, (PhotometricDataViewerViewModel x) => x.OriginalTotalLampLumens, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtOriginalLuminaireLumens.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, ViewModel, (PhotometricDataViewerViewModel x) => x.OriginalLuminaireLumens, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtOriginalEfficiency.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, ViewModel, (PhotometricDataViewerViewModel x) => x.OriginalEfficiency, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
 
-                txtCustomTotalLampLumens.DataBindings.Add(x => x.Value, ViewModel, x => x.TotalLampLumens, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
-                txtCustomLuminaireLumens.DataBindings.Add(x => x.Value, ViewModel, x => x.LuminaireLumens, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
-                txtCustomEfficiency.DataBindings.Add(x => x.Value, ViewModel, x => x.Efficiency, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtCustomTotalLampLumens.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, ViewModel, (PhotometricDataViewerViewModel x) => x.TotalLampLumens, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtCustomLuminaireLumens.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, ViewModel, (PhotometricDataViewerViewModel x) => x.LuminaireLumens, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtCustomEfficiency.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, ViewModel, (PhotometricDataViewerViewModel x) => x.Efficiency, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
 
                 // All four lumen fields share one text override, which lets absolute photometry
                 // show the same replacement text in each of them instead of a lumen number.
-                txtOriginalLampLumens.DataBindings.Add(x=> x.TextOverride, ViewModel, x => x.AbsolutePhotometryTextOverride, dataSourceUpdateMode: DataSourceUpdateMode.OnValidation);
-                txtOriginalTotalLampLumens.DataBindings.Add(x => x.TextOverride, ViewModel, x => x.AbsolutePhotometryTextOverride, dataSourceUpdateMode: DataSourceUpdateMode.OnValidation);
-                txtCustomLampLumens.DataBindings.Add(x => x.TextOverride, ViewModel, x => x.AbsolutePhotometryTextOverride, dataSourceUpdateMode: DataSourceUpdateMode.OnValidation);
-                txtCustomTotalLampLumens.DataBindings.Add(x => x.TextOverride, ViewModel, x => x.AbsolutePhotometryTextOverride, dataSourceUpdateMode: DataSourceUpdateMode.OnValidation);
+                txtOriginalLampLumens.DataBindings.Add((ValrefenNumericTextbox x) => x.TextOverride, ViewModel, (PhotometricDataViewerViewModel x) => x.AbsolutePhotometryTextOverride, dataSourceUpdateMode: DataSourceUpdateMode.OnValidation);
+                txtOriginalTotalLampLumens.DataBindings.Add((ValrefenNumericTextbox x) => x.TextOverride, ViewModel, (PhotometricDataViewerViewModel x) => x.AbsolutePhotometryTextOverride, dataSourceUpdateMode: DataSourceUpdateMode.OnValidation);
+                txtCustomLampLumens.DataBindings.Add((ValrefenNumericTextbox x) => x.TextOverride, ViewModel, (PhotometricDataViewerViewModel x) => x.AbsolutePhotometryTextOverride, dataSourceUpdateMode: DataSourceUpdateMode.OnValidation);
+                txtCustomTotalLampLumens.DataBindings.Add((ValrefenNumericTextbox x) => x.TextOverride, ViewModel, (PhotometricDataViewerViewModel x) => x.AbsolutePhotometryTextOverride, dataSourceUpdateMode: DataSourceUpdateMode.OnValidation);
 
-                txtOriginalLuminousLength.DataBindings.Add(x => x.Value, ViewModel, x => x.OriginalLuminousLength, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
-                txtOriginalLuminousWidth.DataBindings.Add(x => x.Value, ViewModel, x => x.OriginalLuminousWidth, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
-                txtOriginalLuminousHeight.DataBindings.Add(x => x.Value, ViewModel, x => x.OriginalLuminousHeight, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtOriginalLuminousLength.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, ViewModel, (PhotometricDataViewerViewModel x) => x.OriginalLuminousLength, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtOriginalLuminousWidth.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, ViewModel, (PhotometricDataViewerViewModel x) => x.OriginalLuminousWidth, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
+                txtOriginalLuminousHeight.DataBindings.Add((ValrefenNumericTextbox x) => x.Value, ViewModel, (PhotometricDataViewerViewModel x) => x.OriginalLuminousHeight, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged);
 
-                btnSpecifyLLF.DataBindings.Add(x => x.Text, ViewModel, x => x.TotalLightLossFactor, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged, formatString: "0.00");
+                btnSpecifyLLF.DataBindings.Add((Button x) => x.Text, ViewModel, (PhotometricDataViewerViewModel x) => x.TotalLightLossFactor, dataSourceUpdateMode: DataSourceUpdateMode.OnPropertyChanged, formatString: "0.00");
             }
         }
 
@@ -217,7 +217,7 @@ namespace Valrefen.Revit
                 // Long messages are wrapped to 35 characters per line. Each line is moved one unit
                 // down from the previous one, so line 0 sits at y = 0, line 1 at y = -1, and so
                 // on.
-                var lines = ViewerMessage.Wrap(35);
+                var lines = ViewerMessage.Wrap(35).ToList();
                 const string textStyleName = "Luminaire Manager Message";
                 var textStyle = new TextStyle(new FontSettings("Arial", 1), new Color4(0.5, 0, 0, 0.5));
                 overlay.Renderer.AddTextStyle(textStyleName, textStyle);

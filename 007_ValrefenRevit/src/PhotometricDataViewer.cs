@@ -23,7 +23,6 @@ using static Valrefen.Core.ExceptionExtensions;
 namespace Valrefen.Revit
 {
     [SupportedOSPlatform("windows")]
-    [Microsoft.VisualBasic.CompilerServices.DesignerGenerated]
     public partial class PhotometricDataViewer : UserControl
     {
         private PhotometricDataViewerViewModel ViewModel = new PhotometricDataViewerViewModel();
@@ -71,7 +70,7 @@ namespace Valrefen.Revit
 
         private bool ViewModelInvalidated;
 
-        private Valrefen.Core.Units _DisplayUnits = Valrefen.Core.Units.Imperial;
+        private Valrefen.Core.Units _DisplayUnits = Valrefen.Core.Units.Feet;
 
         private System.ComponentModel.IContainer components;
         internal System.Windows.Forms.TabControl tabLuminaireDefinition;
@@ -176,18 +175,10 @@ namespace Valrefen.Revit
         internal System.Windows.Forms.Label lblNotes;
 
         public event NewPhotometricFileEventHandler NewPhotometricFile;
-        public delegate void NewPhotometricFileEventHandler(object Sourcefile);
 
         public event NewEmergencyPhotometricFileEventHandler NewEmergencyPhotometricFile;
-        /// <summary>
-        /// EmergencyOutputFactor is passed by reference so a handler can return the factor that
-        /// goes with the chosen emergency file.
-        /// </summary>
-        public delegate void NewEmergencyPhotometricFileEventHandler(FileInfo FileInfo,
-                                                                     ref double EmergencyOutputFactor);
 
         public event SourceDefinitionChangedEventHandler SourceDefinitionChanged;
-        public delegate void SourceDefinitionChangedEventHandler(IPhotometricData data);
 
         private float DpiFactor
         {

@@ -29,29 +29,29 @@ namespace Valrefen.Revit
                 || unitsId == UnitTypeId.FeetFractionalInches
                 || unitsId == UnitTypeId.UsSurveyFeet)
             {
-                return Units.IesFeet;
+                return Units.Feet;
             }
 
             if (unitsId == UnitTypeId.Inches
                 || unitsId == UnitTypeId.FractionalInches)
             {
-                return Units.IesInches;
+                return Units.Inches;
             }
 
             if (unitsId == UnitTypeId.Meters
                 || unitsId == UnitTypeId.MetersCentimeters)
             {
-                return Units.IesMeters;
+                return Units.Meters;
             }
 
             if (unitsId == UnitTypeId.Centimeters)
             {
-                return Units.IesCentimeters;
+                return Units.Centimeters;
             }
 
             if (unitsId == UnitTypeId.Millimeters)
             {
-                return Units.IesMillimeters;
+                return Units.Millimeters;
             }
 
             // Any other length unit, such as decimeters, throws rather than falling back to a
@@ -69,12 +69,12 @@ namespace Valrefen.Revit
 
             if (unitsId == UnitTypeId.Footcandles)
             {
-                return Units.IesFootCandles;
+                return Units.Footcandles;
             }
 
             if (unitsId == UnitTypeId.Lux)
             {
-                return Units.IesLux;
+                return Units.Lux;
             }
 
             throw new UnsupportedUnitsException(options);
@@ -102,11 +102,11 @@ namespace Valrefen.Revit
                         // so the schema's unit list must keep that order.
                         if (schema.CurrentUnits == 0)
                         {
-                            return Units.IesFootCandles;
+                            return Units.Footcandles;
                         }
                         else
                         {
-                            return Units.IesLux;
+                            return Units.Lux;
                         }
                     }
                 }

@@ -55,9 +55,9 @@ namespace Valrefen.Revit
 
                 // Calculation point luminance
 
-                if (calcMetric == Metric.Luminance)
+                if (calcMetric == Metric.LuminanceDiffuse)
                 {
-                    calcMetric = Metric.AdaptiveLuminance;
+                    calcMetric = Metric.LuminanceLevelIndex;
                 }
 
                 // Indirect illuminance not supported

@@ -84,7 +84,7 @@ namespace Valrefen.Revit
 					// For meshes the ray from the projection point to the hit is re-cast on the
 					// mesh tester for the element's link, and the first polygon's normal is used.
 					LineSegment3 projectionLine = new LineSegment3(ProjectionPoint, Position);
-					var intersection = CalcPointProjector.MeshTesters[this.Element.UniqueLinkId].SurfacesIntersectingLine(projectionLine, LineSegment3.LineMode.Forward).FirstOrDefault();
+					var intersection = CalcPointProjector.MeshTesters[this.Element.UniqueLinkId].SurfacesIntersectingLine(projectionLine, LineSegment3.LineMode.Ray).FirstOrDefault();
 					if (intersection is null) return null;
 					return intersection.Geometry.Polygons.First().UnitNormal;
 				}

@@ -11,6 +11,8 @@ using System.Linq;
 using System.Runtime.Versioning;
 using CSDialogResult = System.Windows.Forms.DialogResult;
 using TaskDialog = Autodesk.Revit.UI.TaskDialog;
+using TaskDialogResult = Autodesk.Revit.UI.TaskDialogResult;
+using TaskDialogIcon = Autodesk.Revit.UI.TaskDialogIcon;
 
 namespace Valrefen.Revit
 {
@@ -812,7 +814,7 @@ namespace Valrefen.Revit
             {
                 // CommandLink1 logs in the detailed exception mode. Every other result logs with
                 // the message only. The exception is logged on every path.
-                ex.Log(Valrefen.Core.ExceptionMode.Detailed, message);
+                ex.Log(Valrefen.Core.ExceptionMode.LogAndShow, message);
                 return report;
             }
             else
@@ -910,7 +912,7 @@ namespace Valrefen.Revit
             var title = "Title";
             var instructionPrimary = "Primary Text";
             var instructionSecondary = "Secondary Text";
-            var dialog = new Valrefen.UI.TaskDialog(title, new TaskDialogLabel(instructionPrimary, instructionSecondary), new TaskDialogButton[] { new TaskDialogButton("Btn"), new TaskDialogButton("Btn"), new TaskDialogButton("Btn"), new TaskDialogButton("Btn"), new TaskDialogButton("Btn") });
+            var dialog = new Valrefen.UI.TaskDialog(title, new TaskDialogItemBase[] { new TaskDialogLabel(instructionPrimary, instructionSecondary), new TaskDialogButton("Btn"), new TaskDialogButton("Btn"), new TaskDialogButton("Btn"), new TaskDialogButton("Btn"), new TaskDialogButton("Btn") });
             // MaximumDialogWidth is read only here. Dialogs built with the Revit TaskDialog are
             // not limited by it.
             dialog.MaximumWidth = MaximumDialogWidth;

@@ -4,6 +4,7 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Linq;
+using Color = System.Drawing.Color;
 
 namespace Valrefen.Revit
 {
@@ -33,7 +34,7 @@ namespace Valrefen.Revit
         }
         public bool Calculate { get; set; } = true;
                 public CalculationMode CalculationMode { get; set; } = CalculationMode.Default;
-        public HR_DisplayComponent HR_DisplayComponent { get; set; } = HR_DisplayComponent.DEC;
+        public HR_DisplayComponent HR_DisplayComponent { get; set; } = HR_DisplayComponent.Composite;
         /// <summary>
         /// Raw ElementId values are kept as longs; GetBoundaryElementsId rebuilds ElementId objects
         /// from them on demand.
@@ -47,7 +48,7 @@ namespace Valrefen.Revit
         {
             // Resolves each id against the given document; boundary elements are created without
             // eager loading.
-            return GetBoundaryElementsId().Select(x => BoundaryElement.Create(new (doc.GetElement(x)), eagerLoad: false)).ToList();
+            return GetBoundaryElementsId().Select(x => BoundaryElement.Create(new ElementInfo(doc.GetElement(x)))).ToList();
         }
         private string _calculationId;
         public void AssignCalculationId(string calculationId)

@@ -2,6 +2,7 @@ using Autodesk.Revit.DB.Electrical;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
 using Valrefen.Core;
+using CalcPoints = Valrefen.Core.CalcPoints;
 using Microsoft.VisualBasic.CompilerServices;
 using System;
 using System.ComponentModel;
@@ -84,14 +85,14 @@ public class ScheduleCreatorForm : ValrefenForm
 		chkList_CalculationModes.Items.Add(EnumResourceConverterModule.ToResourceString(CalculationMode.Daylighting));
 		chkList_CalculationModes.Items.Add(EnumResourceConverterModule.ToResourceString(CalculationMode.Horticulture));
 		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance));
-		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Luminance));
-		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.CandelaPerMeterSquared));
-		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.HorizontalFootCandle));
-		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.VerticalFootCandle));
-		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.ValrefenHorizontalDloxRating));
-		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.PhotopicLux));
-		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.ScotopicLux));
-		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.TLightPeakHorizontalDloxRating));
+		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.LuminanceDiffuse));
+		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.LuminanceDiffuse));
+		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance));
+		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.VerticalIlluminance));
+		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.DaylightFactor));
+		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance));
+		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance));
+		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.DaylightFactor));
 		// LocalizeResources is a shared static setting, so it must be turned back on here.
 		// Otherwise the lists below, and any later caller, would get unlocalized text.
 		EnumResourceConverterModule.LocalizeResources = true;
@@ -112,20 +113,20 @@ public class ScheduleCreatorForm : ValrefenForm
 		chkListRoomSpace.Items.Add(EnumResourceConverterModule.ToResourceString(RoomSpaceParameters.SpaceNumber));
 		chkListRoomSpace.Items.Add(EnumResourceConverterModule.ToResourceString(RoomSpaceParameters.SpaceSpecifiedLighingLoad));
 		chkListRoomSpace.Items.Add(EnumResourceConverterModule.ToResourceString(RoomSpaceParameters.SpaceSpecifiedLighitngLoadPerArea));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.AverageAvgMinRation));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MaximumMinimumRatio));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MaxMinRatio));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MinimumMaximumRatio));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.InterDepthMaximum));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.InterDepthMinimum));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.InterDepthAverage));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.InterDepthNonUniformity));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.InterDepthUniformity));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.DescriptiveMaximum));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.DescriptiveMinimum));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.DescriptiveAverage));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.DescriptiveNonUniformity));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.DescriptiveUniformity));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.AverageToMinimumRatio));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MaximumToMinimumRatio));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MaximumToAverageRatio));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MinimumToMaximumRatio));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.Maximum));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.Minimum));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.Average));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MaximumToMinimumRatio));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MinimumToAverageRatio));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.Maximum));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.Minimum));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.Average));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MaximumToMinimumRatio));
+		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MinimumToAverageRatio));
 	}
 
 	/// <summary>
@@ -175,44 +176,44 @@ public class ScheduleCreatorForm : ValrefenForm
 				result = result.SetEnumFlag(CalcPoints.Metric.Illuminance, bIsOn: true);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Luminance))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.LuminanceDiffuse))
 			{
-				result = result.SetEnumFlag(CalcPoints.Metric.Luminance, bIsOn: true);
+				result = result.SetEnumFlag(CalcPoints.Metric.LuminanceDiffuse, bIsOn: true);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.HorizontalFootCandle))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance))
 			{
-				result = result.SetEnumFlag(CalcPoints.Metric.HorizontalFootCandle, bIsOn: true);
+				result = result.SetEnumFlag(CalcPoints.Metric.Illuminance, bIsOn: true);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.CandelaPerMeterSquared))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.LuminanceDiffuse))
 			{
-				result = result.SetEnumFlag(CalcPoints.Metric.CandelaPerMeterSquared, bIsOn: true);
+				result = result.SetEnumFlag(CalcPoints.Metric.LuminanceDiffuse, bIsOn: true);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.ValrefenHorizontalDloxRating))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.DaylightFactor))
 			{
-				result = result.SetEnumFlag(CalcPoints.Metric.ValrefenHorizontalDloxRating, bIsOn: true);
+				result = result.SetEnumFlag(CalcPoints.Metric.DaylightFactor, bIsOn: true);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.VerticalFootCandle))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.VerticalIlluminance))
 			{
-				result = result.SetEnumFlag(CalcPoints.Metric.VerticalFootCandle, bIsOn: true);
+				result = result.SetEnumFlag(CalcPoints.Metric.VerticalIlluminance, bIsOn: true);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.PhotopicLux))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance))
 			{
-				result = result.SetEnumFlag(CalcPoints.Metric.PhotopicLux, bIsOn: true);
+				result = result.SetEnumFlag(CalcPoints.Metric.Illuminance, bIsOn: true);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.ScotopicLux))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance))
 			{
-				result = result.SetEnumFlag(CalcPoints.Metric.ScotopicLux, bIsOn: true);
+				result = result.SetEnumFlag(CalcPoints.Metric.Illuminance, bIsOn: true);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.TLightPeakHorizontalDloxRating))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.DaylightFactor))
 			{
-				result = result.SetEnumFlag(CalcPoints.Metric.TLightPeakHorizontalDloxRating, bIsOn: true);
+				result = result.SetEnumFlag(CalcPoints.Metric.DaylightFactor, bIsOn: true);
 				continue;
 			}
 		}
@@ -231,74 +232,74 @@ public class ScheduleCreatorForm : ValrefenForm
 		StatisticType result = default;
 		foreach (object item in chkList_Statistics.CheckedItems)
 		{
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.AverageAvgMinRation))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.AverageToMinimumRatio))
 			{
-				result = result.SetEnumFlag(StatisticType.AverageAvgMinRation);
+				result = result.SetEnumFlag(StatisticType.AverageToMinimumRatio);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MaximumMinimumRatio))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MaximumToMinimumRatio))
 			{
-				result = result.SetEnumFlag(StatisticType.MaximumMinimumRatio);
+				result = result.SetEnumFlag(StatisticType.MaximumToMinimumRatio);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MaxMinRatio))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MaximumToAverageRatio))
 			{
-				result = result.SetEnumFlag(StatisticType.MaxMinRatio);
+				result = result.SetEnumFlag(StatisticType.MaximumToAverageRatio);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MinimumMaximumRatio))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MinimumToMaximumRatio))
 			{
-				result = result.SetEnumFlag(StatisticType.MinimumMaximumRatio);
+				result = result.SetEnumFlag(StatisticType.MinimumToMaximumRatio);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.InterDepthMaximum))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.Maximum))
 			{
-				result = result.SetEnumFlag(StatisticType.InterDepthMaximum);
+				result = result.SetEnumFlag(StatisticType.Maximum);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.InterDepthMinimum))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.Minimum))
 			{
-				result = result.SetEnumFlag(StatisticType.InterDepthMinimum);
+				result = result.SetEnumFlag(StatisticType.Minimum);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.InterDepthAverage))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.Average))
 			{
-				result = result.SetEnumFlag(StatisticType.InterDepthAverage);
+				result = result.SetEnumFlag(StatisticType.Average);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.InterDepthNonUniformity))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MaximumToMinimumRatio))
 			{
-				result = result.SetEnumFlag(StatisticType.InterDepthNonUniformity);
+				result = result.SetEnumFlag(StatisticType.MaximumToMinimumRatio);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.InterDepthUniformity))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MinimumToAverageRatio))
 			{
-				result = result.SetEnumFlag(StatisticType.InterDepthUniformity);
+				result = result.SetEnumFlag(StatisticType.MinimumToAverageRatio);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.DescriptiveMaximum))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.Maximum))
 			{
-				result = result.SetEnumFlag(StatisticType.DescriptiveMaximum);
+				result = result.SetEnumFlag(StatisticType.Maximum);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.DescriptiveMinimum))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.Minimum))
 			{
-				result = result.SetEnumFlag(StatisticType.DescriptiveMinimum);
+				result = result.SetEnumFlag(StatisticType.Minimum);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.DescriptiveAverage))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.Average))
 			{
-				result = result.SetEnumFlag(StatisticType.DescriptiveAverage);
+				result = result.SetEnumFlag(StatisticType.Average);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.DescriptiveNonUniformity))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MaximumToMinimumRatio))
 			{
-				result = result.SetEnumFlag(StatisticType.DescriptiveNonUniformity);
+				result = result.SetEnumFlag(StatisticType.MaximumToMinimumRatio);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.DescriptiveUniformity))
+			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MinimumToAverageRatio))
 			{
-				result = result.SetEnumFlag(StatisticType.DescriptiveUniformity);
+				result = result.SetEnumFlag(StatisticType.MinimumToAverageRatio);
 				continue;
 			}
 		}
@@ -430,14 +431,14 @@ public class ScheduleCreatorForm : ValrefenForm
 		chkList_CalculationModes.SetItemChecked(2, definition.CalculationModes.HasFlag(CalculationMode.Daylighting));
 		chkList_CalculationModes.SetItemChecked(3, definition.CalculationModes.HasFlag(CalculationMode.Horticulture));
 		chkList_Metrics.SetItemChecked(0, definition.Metrics.HasFlag(CalcPoints.Metric.Illuminance));
-		chkList_Metrics.SetItemChecked(1, definition.Metrics.HasFlag(CalcPoints.Metric.Luminance));
-		chkList_Metrics.SetItemChecked(2, definition.Metrics.HasFlag(CalcPoints.Metric.CandelaPerMeterSquared));
-		chkList_Metrics.SetItemChecked(3, definition.Metrics.HasFlag(CalcPoints.Metric.HorizontalFootCandle));
-		chkList_Metrics.SetItemChecked(4, definition.Metrics.HasFlag(CalcPoints.Metric.VerticalFootCandle));
-		chkList_Metrics.SetItemChecked(5, definition.Metrics.HasFlag(CalcPoints.Metric.ValrefenHorizontalDloxRating));
-		chkList_Metrics.SetItemChecked(6, definition.Metrics.HasFlag(CalcPoints.Metric.PhotopicLux));
-		chkList_Metrics.SetItemChecked(7, definition.Metrics.HasFlag(CalcPoints.Metric.ScotopicLux));
-		chkList_Metrics.SetItemChecked(8, definition.Metrics.HasFlag(CalcPoints.Metric.TLightPeakHorizontalDloxRating));
+		chkList_Metrics.SetItemChecked(1, definition.Metrics.HasFlag(CalcPoints.Metric.LuminanceDiffuse));
+		chkList_Metrics.SetItemChecked(2, definition.Metrics.HasFlag(CalcPoints.Metric.LuminanceDiffuse));
+		chkList_Metrics.SetItemChecked(3, definition.Metrics.HasFlag(CalcPoints.Metric.Illuminance));
+		chkList_Metrics.SetItemChecked(4, definition.Metrics.HasFlag(CalcPoints.Metric.VerticalIlluminance));
+		chkList_Metrics.SetItemChecked(5, definition.Metrics.HasFlag(CalcPoints.Metric.DaylightFactor));
+		chkList_Metrics.SetItemChecked(6, definition.Metrics.HasFlag(CalcPoints.Metric.Illuminance));
+		chkList_Metrics.SetItemChecked(7, definition.Metrics.HasFlag(CalcPoints.Metric.Illuminance));
+		chkList_Metrics.SetItemChecked(8, definition.Metrics.HasFlag(CalcPoints.Metric.DaylightFactor));
 		chkList_DescriptionFields.SetItemChecked(0, definition.DescriptiveFields.HasFlag(ScheduleDescriptiveFields.CalculationPointsName));
 		chkList_DescriptionFields.SetItemChecked(1, definition.DescriptiveFields.HasFlag(ScheduleDescriptiveFields.Calculated));
 		chkList_DescriptionFields.SetItemChecked(2, definition.DescriptiveFields.HasFlag(ScheduleDescriptiveFields.Updated));
@@ -446,20 +447,20 @@ public class ScheduleCreatorForm : ValrefenForm
 		chkList_DescriptionFields.SetItemChecked(5, definition.DescriptiveFields.HasFlag(ScheduleDescriptiveFields.DaylightingCondition));
 		chkList_DescriptionFields.SetItemChecked(6, definition.DescriptiveFields.HasFlag(ScheduleDescriptiveFields.DaylightingSite));
 		chkList_DescriptionFields.SetItemChecked(7, definition.DescriptiveFields.HasFlag(ScheduleDescriptiveFields.PointsCount));
-		chkList_Statistics.SetItemChecked(0, definition.StatisticTypes.HasFlag(StatisticType.AverageAvgMinRation));
-		chkList_Statistics.SetItemChecked(1, definition.StatisticTypes.HasFlag(StatisticType.MaximumMinimumRatio));
-		chkList_Statistics.SetItemChecked(2, definition.StatisticTypes.HasFlag(StatisticType.MaxMinRatio));
-		chkList_Statistics.SetItemChecked(3, definition.StatisticTypes.HasFlag(StatisticType.MinimumMaximumRatio));
-		chkList_Statistics.SetItemChecked(4, definition.StatisticTypes.HasFlag(StatisticType.InterDepthMaximum));
-		chkList_Statistics.SetItemChecked(5, definition.StatisticTypes.HasFlag(StatisticType.InterDepthMinimum));
-		chkList_Statistics.SetItemChecked(6, definition.StatisticTypes.HasFlag(StatisticType.InterDepthAverage));
-		chkList_Statistics.SetItemChecked(7, definition.StatisticTypes.HasFlag(StatisticType.InterDepthNonUniformity));
-		chkList_Statistics.SetItemChecked(8, definition.StatisticTypes.HasFlag(StatisticType.InterDepthUniformity));
-		chkList_Statistics.SetItemChecked(9, definition.StatisticTypes.HasFlag(StatisticType.DescriptiveMaximum));
-		chkList_Statistics.SetItemChecked(10, definition.StatisticTypes.HasFlag(StatisticType.DescriptiveMinimum));
-		chkList_Statistics.SetItemChecked(11, definition.StatisticTypes.HasFlag(StatisticType.DescriptiveAverage));
-		chkList_Statistics.SetItemChecked(12, definition.StatisticTypes.HasFlag(StatisticType.DescriptiveNonUniformity));
-		chkList_Statistics.SetItemChecked(13, definition.StatisticTypes.HasFlag(StatisticType.DescriptiveUniformity));
+		chkList_Statistics.SetItemChecked(0, definition.StatisticTypes.HasFlag(StatisticType.AverageToMinimumRatio));
+		chkList_Statistics.SetItemChecked(1, definition.StatisticTypes.HasFlag(StatisticType.MaximumToMinimumRatio));
+		chkList_Statistics.SetItemChecked(2, definition.StatisticTypes.HasFlag(StatisticType.MaximumToAverageRatio));
+		chkList_Statistics.SetItemChecked(3, definition.StatisticTypes.HasFlag(StatisticType.MinimumToMaximumRatio));
+		chkList_Statistics.SetItemChecked(4, definition.StatisticTypes.HasFlag(StatisticType.Maximum));
+		chkList_Statistics.SetItemChecked(5, definition.StatisticTypes.HasFlag(StatisticType.Minimum));
+		chkList_Statistics.SetItemChecked(6, definition.StatisticTypes.HasFlag(StatisticType.Average));
+		chkList_Statistics.SetItemChecked(7, definition.StatisticTypes.HasFlag(StatisticType.MaximumToMinimumRatio));
+		chkList_Statistics.SetItemChecked(8, definition.StatisticTypes.HasFlag(StatisticType.MinimumToAverageRatio));
+		chkList_Statistics.SetItemChecked(9, definition.StatisticTypes.HasFlag(StatisticType.Maximum));
+		chkList_Statistics.SetItemChecked(10, definition.StatisticTypes.HasFlag(StatisticType.Minimum));
+		chkList_Statistics.SetItemChecked(11, definition.StatisticTypes.HasFlag(StatisticType.Average));
+		chkList_Statistics.SetItemChecked(12, definition.StatisticTypes.HasFlag(StatisticType.MaximumToMinimumRatio));
+		chkList_Statistics.SetItemChecked(13, definition.StatisticTypes.HasFlag(StatisticType.MinimumToAverageRatio));
 	}
 
 	/// <summary>

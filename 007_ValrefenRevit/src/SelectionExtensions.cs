@@ -556,7 +556,7 @@ public static class SelectionExtensions
             {
                 // With both allowed, points on elements are picked so a single filter can accept
                 // host and linked elements together.
-                return doc.Selection.PickObjects(ObjectType.PointOnElement, new LinkCategoryFilter(doc.Document, category), toolTip).GetElements(doc.Document).ToList();
+                return doc.Selection.PickObjects(ObjectType.PointOnElement, new LinkCategoryFilter(doc.Document, [category]), toolTip).GetElements(doc.Document).ToList();
             }
             
             // Only host applicable.
@@ -574,7 +574,7 @@ public static class SelectionExtensions
             {
                 // Links only: LinkedElement picks return references into the linked documents,
                 // which GetElements resolves.
-                return doc.Selection.PickObjects(ObjectType.LinkedElement, new LinkCategoryFilter(doc.Document, category), toolTip).GetElements(doc.Document).ToList();
+                return doc.Selection.PickObjects(ObjectType.LinkedElement, new LinkCategoryFilter(doc.Document, [category]), toolTip).GetElements(doc.Document).ToList();
             }
 
             // Reached only when allowedModels contains neither flag.

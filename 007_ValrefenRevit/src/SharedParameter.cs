@@ -916,6 +916,12 @@ namespace Valrefen.Revit
         /// VoltageNominal is the last member, so it has the highest value. Appending after it
         /// leaves every existing value unchanged.
         /// </summary>
-        VoltageNominal
+        VoltageNominal,
+        CalcPointsCalculationMode = CalcPointsCalculationModes,
+        CalcPointsMetric = CalcPointsMetrics,
+        DaylightViewType = ViewDaylightFunction,
+        LightComponent = ViewLightComponent,
+        Undefined = None,
+        ViewResultsToUse = ViewResultsMode,
     }
 }

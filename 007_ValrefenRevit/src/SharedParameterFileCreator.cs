@@ -532,12 +532,12 @@ public abstract class SharedParameterFileCreator
         }
     }
 
-    protected Definition AddParameter(string group, SharedParameter parameter, ForgeTypeId dataType, bool visible, bool userModifiable)
+    protected Definition AddParameter(string group, SharedParameter parameter, ForgeTypeId dataType, bool visible, bool user)
     {
-        return AddParameter(group, parameter, dataType, visible, userModifiable, null!);
+        return AddParameter(group, parameter, dataType, visible, user, null!);
     }
 
-    protected Definition AddParameter(string groupName, SharedParameter parameter, ForgeTypeId dataType, bool visible, bool userModifiable, string description)
+    protected Definition AddParameter(string groupName, SharedParameter parameter, ForgeTypeId dataType, bool visible, bool user, string description)
     {
         if (string.IsNullOrEmpty(groupName))
         {
@@ -584,7 +584,7 @@ public abstract class SharedParameterFileCreator
             var opt = new ExternalDefinitionCreationOptions(resourceKey, dataType)
             {
                 Visible = visible,
-                UserModifiable = userModifiable
+                UserModifiable = user
             };
             if (!description.IsNullOrEmpty())
             {

@@ -71,6 +71,47 @@ namespace Valrefen.Revit
             }
         }
 
+        /// <summary>
+        /// Binds the main file's ElumTools parameters: view parameters to views, luminaire instance
+        /// and type parameters to lighting fixtures, boundary parameters to rooms, spaces and areas.
+        /// </summary>
+        private void ApplyMainFileParameters()
+        {
+            if (_document?.Application == null || _manager is null || string.IsNullOrEmpty(_manager.MainSharedParameterPath))
+            {
+                StringExtensions.Log("SharedParameterInitializer.ApplyMainFileParameters: no document or main shared parameter file");
+                return;
+            }
+            _document.Application.SharedParametersFilename = _manager.MainSharedParameterPath;
+            DefinitionFile file = _document.Application.OpenSharedParameterFile();
+            if (file == null)
+            {
+                StringExtensions.Log($"SharedParameterInitializer.ApplyMainFileParameters: OpenSharedParameterFile returned null for path '{_manager.MainSharedParameterPath}'");
+                return;
+            }
+            BindGroup(file, SharedParameterMainFileCreator.ViewGroupName, true, BuiltInCategory.OST_Views);
+            BindGroup(file, SharedParameterMainFileCreator.LuminaireInstanceGroupName, true, BuiltInCategory.OST_LightingFixtures);
+            BindGroup(file, SharedParameterMainFileCreator.LuminaireTypeGroupName, false, BuiltInCategory.OST_LightingFixtures);
+            BindGroup(file, SharedParameterMainFileCreator.CalculationBoundaryElementGroupName, true, BuiltInCategory.OST_Rooms, BuiltInCategory.OST_MEPSpaces, BuiltInCategory.OST_Areas);
+        }
+
+        /// <summary>
+        /// Binds every parameter of the file group that ElumTools knows.
+        /// </summary>
+        private void BindGroup(DefinitionFile file, string groupName, bool instanceBinding, params BuiltInCategory[] categories)
+        {
+            var definitionGroup = file.Groups.get_Item(groupName);
+            if (definitionGroup == null) return;
+            var guids = new HashSet<Guid>(definitionGroup.Definitions.OfType<ExternalDefinition>().Select(d => d.GUID));
+            foreach (SharedParameter parameter in Enum.GetValues(typeof(SharedParameter)))
+            {
+                Guid guid;
+                try { guid = SharedParameterGuids.Guid(parameter); }
+                catch (KeyNotFoundException) { continue; }
+                if (guids.Contains(guid)) BindParameter(definitionGroup, instanceBinding, parameter, Autodesk.Revit.DB.GroupTypeId.General, categories);
+            }
+        }
+
         private void ApplyTM32LightningParameters()
         {
             if (_document?.Application == null)

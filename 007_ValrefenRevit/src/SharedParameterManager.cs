@@ -260,10 +260,10 @@ namespace Valrefen.Revit
         }
 
         /// <summary>
-        /// With ValidateFile true (the default) any mismatch rebuilds the setup; false only
+        /// With createNew true (the default) any mismatch rebuilds the setup; false only
         /// repoints the application when the main file still exists.
         /// </summary>
-        public virtual DefinitionFile GetMainSharedParametersFile(bool ValidateFile = true)
+        public virtual DefinitionFile GetMainSharedParametersFile(bool createNew = true)
         {
             try
             {
@@ -278,7 +278,7 @@ namespace Valrefen.Revit
                     return activeFile;
                 }
 
-                if (ValidateFile || !File.Exists(DefineFileInfo().FullName))
+                if (createNew || !File.Exists(DefineFileInfo().FullName))
                 {
                     // Validate shared parameter settings
                     Reset(false);

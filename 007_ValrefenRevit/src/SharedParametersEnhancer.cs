@@ -225,6 +225,19 @@ public class SharedParametersEnhancer : ParameterManagerBase, IDisposable
     }
 
     /// <summary>
+    /// The TM32 parameters that stand for the ones ElumTools reads from every luminaire type (input
+    /// watts and the luminous area), whatever the luminaire ParameterMode.
+    /// </summary>
+    protected internal void UpdateMinimalParameters()
+    {
+        bool instanceBinding = false;
+        UpdateLightingFixtureParameter("Electrical - Required", instanceBinding, SharedParameter.RatedInputPower, GroupTypeId.ElectricalLighting);
+        UpdateLightingFixtureParameter("General - Required", instanceBinding, SharedParameter.LengthofLuminousArea, GroupTypeId.LightPhotometrics);
+        UpdateLightingFixtureParameter("General - Required", instanceBinding, SharedParameter.WidthofLuminousArea, GroupTypeId.LightPhotometrics);
+        UpdateLightingFixtureParameter("General - Required", instanceBinding, SharedParameter.HeightofLuminousArea, GroupTypeId.LightPhotometrics);
+    }
+
+    /// <summary>
     /// Uses the same rules as the required list. The optional list only runs in remove mode or when
     /// ParameterMode is RequiredAndOptional.
     /// </summary>
@@ -477,7 +490,7 @@ public class SharedParametersEnhancer : ParameterManagerBase, IDisposable
                             {
                                 // The DefinitionGroups indexer returns null for an unknown group
                                 // name. That case is logged instead of thrown.
-                                var definitionGroup = defFile.Groups[groupname];
+                                var definitionGroup = defFile.Groups.get_Item(groupname);
                                 if (definitionGroup != null)
                                 {
                                     // The definition is deleted from the creator's file first.
@@ -530,7 +543,7 @@ public class SharedParametersEnhancer : ParameterManagerBase, IDisposable
                             var defFile = Document.Application.OpenSharedParameterFile();
                             if (defFile != null)
                             {
-                                var definitionGroup = defFile.Groups[groupname];
+                                var definitionGroup = defFile.Groups.get_Item(groupname);
                                 if (definitionGroup != null)
                                 {
                                     MainParametersCreator.DeleteParameterByGuid(parameterDef.Guid);
@@ -607,7 +620,7 @@ public class SharedParametersEnhancer : ParameterManagerBase, IDisposable
                 {
                     // The legacy parameter's own GUID is used here, not the equivalent's, so only
                     // the legacy entry is deleted from the main file.
-                    Guid guid = SharedParameterGuids.get_Guid(parameter);
+                    Guid guid = SharedParameterGuids.Guid(parameter);
                     if (MainParametersCreator != null)
                     {
                         MainParametersCreator.DeleteParameterByGuid(guid);

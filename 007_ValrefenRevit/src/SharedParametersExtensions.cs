@@ -9,6 +9,11 @@ namespace Valrefen.Revit
 {
     internal static class SharedParametersExtensions
     {
+        extension(SharedParameter parameter)
+        {
+            public Guid Guid => SharedParameterGuids.Guid(parameter);
+        }
+
         /// <summary>
         /// Returns null for Undefined, for a missing parameter, and after any exception.
         /// </summary>

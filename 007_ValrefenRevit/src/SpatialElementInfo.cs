@@ -86,7 +86,7 @@ namespace Valrefen.Revit
         public static Func<Autodesk.Revit.DB.Element, SpatialElementInfo> FromElement = element => new SpatialElementInfo
         {
             Name = element.Name,
-            BoundryElement = BoundaryElement.Create(new(element), eagerLoad: false),
+            BoundryElement = BoundaryElement.Create(new ElementInfo(element)),
             Id = element.Id.Value.ToString(),
             ElementType = GetSpatialElementType(element),
             Description = GetElementDescription(element),

@@ -18,7 +18,15 @@ namespace Valrefen.Revit
 
         List<SpatialElement> ISpatialElementRepository.GetSpatialElementsInfo(List<Element> elements)
         {
-            return ISpatialElementRepository_GetSpatialElementsInfo(elements);
+            return elements?.OfType<SpatialElement>().ToList() ?? new List<SpatialElement>();
+        }
+
+        /// <summary>
+        /// The rooms, spaces, areas and filled regions of the document that make valid boundaries.
+        /// </summary>
+        public List<BoundaryElement> GetAllBoundaryElements(Document doc)
+        {
+            return BoundaryElement.Create(new SpatialElementRepository(doc).GetSpatialElements().Select(e => new ElementInfo(e))).ToList();
         }
 
         /// <summary>

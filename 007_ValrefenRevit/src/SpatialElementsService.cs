@@ -56,7 +56,7 @@ namespace Valrefen.Revit
                         // A failure to wrap one element is logged and yields null, which the
                         // following filter drops, so one bad element never stops the service from
                         // being built.
-                        try { return BoundaryElement.Create(new ElementInfo(x), isSelected: false); }
+                        try { return BoundaryElement.Create(new ElementInfo(x)); }
                         catch (Exception ex) { ex.Log($"SpatialElementsService constructor: Exception creating BoundaryElement for element ID {x?.Id}"); return null; }
                     })
                     .Where(x => x != null)
@@ -354,7 +354,7 @@ namespace Valrefen.Revit
         }
 
         // Business logic methods
-        public (bool isValid, string errorMessage) ValidateGroupCreation(List<SpatialElementInfo> selectedElements)
+        public (bool IsValid, string ErrorMessage) ValidateGroupCreation(List<SpatialElementInfo> selectedElements)
         {
             // A group needs at least two elements; null counts as none.
             if (selectedElements == null || selectedElements.Count < 2)
@@ -368,7 +368,7 @@ namespace Valrefen.Revit
         /// Whitespace-only names are rejected here, while CheckIfNameIsValid below only rejects
         /// null or empty ones.
         /// </summary>
-        public (bool isValid, string errorMessage) ValidateGroupName(string groupName)
+        public (bool IsValid, string ErrorMessage) ValidateGroupName(string groupName)
         {
             if (string.IsNullOrWhiteSpace(groupName))
             {
@@ -866,7 +866,7 @@ namespace Valrefen.Revit
                                 StringExtensions.Log($"SpatialElementsService.GetBoundriesById: GetElement returned null for ID '{x.Id}'");
                                 return null;
                             }
-                            return BoundaryElement.Create(new ElementInfo(element), isSelected: false);
+                            return BoundaryElement.Create(new ElementInfo(element));
                         }
                         catch (Exception ex)
                         {

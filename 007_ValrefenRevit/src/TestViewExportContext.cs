@@ -1,4 +1,5 @@
 using Autodesk.Revit.DB;
+using InstanceNode = Autodesk.Revit.DB.InstanceNode;
 using Autodesk.Revit.DB.Visual;
 using Autodesk.Revit.UI;
 using Valrefen.Core;

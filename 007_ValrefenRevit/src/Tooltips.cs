@@ -72,7 +72,7 @@ public sealed class Tooltips
 
                 // The extra line can stack after "Direct Only" only if component were both values,
                 // so in practice at most one of the two suffixes applies.
-                if (component == Helios.HR_DisplayComponent.Global)
+                if (component == Helios.HR_DisplayComponent.Composite)
                     title += Environment.NewLine + "Global Illumination";
 
                 break;

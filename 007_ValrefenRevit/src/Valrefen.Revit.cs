@@ -428,9 +428,9 @@ public sealed class ViewResults
             // instance counts as not visible.
             if (lightComponent == HR_DisplayComponent.DaylightCoefficient)
             {
-                if (metric == Core.CalcPoints.Metric.LS_NormalIlluminance)
+                if (metric == Core.CalcPoints.Metric.Illuminance)
                 {
-                    metric = Core.CalcPoints.Metric.LS_NormalIlluminanceDaylightCoefficient;
+                    metric = Core.CalcPoints.Metric.DaylightFactor;
                 }
                 else
                 {
@@ -591,8 +591,8 @@ public sealed class ViewResults
                 // Points and values are split with the same chunk size, so the parts pair up index
                 // for index. With 2,500 points this gives three primitives of 1000, 1000 and 500
                 // points.
-                var pointsParts = positions.SplitValrefen(number);
-                var valuesParts = values.SplitValrefen(number);
+                var pointsParts = positions.SplitValrefen(number).ToList();
+                var valuesParts = values.SplitValrefen(number).ToList();
 
                 for (var i = 0; i <= pointsParts.Count - 1; i++)
                 {
@@ -795,34 +795,10 @@ public sealed class ViewResults
 
         switch (metric)
         {
-            case Core.CalcPoints.Metric.LS_NormalIlluminance:
-            case Core.CalcPoints.Metric.LS_NormalIlluminanceDaylightCoefficient:
-            case Core.CalcPoints.Metric.LS_VerticalIlluminance:
+            case Core.CalcPoints.Metric.Illuminance:
+            case Core.CalcPoints.Metric.DaylightFactor:
+            case Core.CalcPoints.Metric.VerticalIlluminance:
                 resultsSchema.SetUnits([ProjectUnits.Illuminance(document).Abbreviation()], [1]);
-                break;
-
-            case Core.CalcPoints.Metric.LS_GroundContrast:
-                // Ground contrast is unitless when the project uses lux, and is labelled in
-                // foot-candles otherwise.
-                resultsSchema.SetUnits([ProjectUnits.Illuminance(document) == Core.Units.Lux ? Core.Units.Unitless.Abbreviation() : Core.Units.FootCandles.Abbreviation()], [1]);
-
-                break;
-
-            case Core.CalcPoints.Metric.LS_Contrast:
-                resultsSchema.SetUnits([Core.Units.Percent.Abbreviation()], [1]);
-                break;
-
-            case Core.CalcPoints.Metric.LS_DiffuseContrast:
-                resultsSchema.SetUnits([Core.Units.None.Abbreviation()], [1]);
-                break;
-
-            case Core.CalcPoints.Metric.LS_AngleOfTiltFromVertical:
-            case Core.CalcPoints.Metric.LS_AngleDegrees:
-                resultsSchema.SetUnits([Core.Units.Degrees.Abbreviation()], [1]);
-                break;
-
-            case Core.CalcPoints.Metric.LS_ClearanceContrast:
-                resultsSchema.SetUnits([Core.Units.Ratio.Abbreviation()], [1]);
                 break;
 
             // Unlisted metrics get no schema, and RegisterResult would then receive null.

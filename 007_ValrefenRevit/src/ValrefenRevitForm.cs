@@ -69,13 +69,13 @@ public class ValrefenRevitForm : ValrefenForm
 	/// "Band" or "Column" removed, not just a suffix. For example, grid "_grdCalculations" and
 	/// column "_NameColumn" give the key "_grdCalculations__Name".
 	/// </summary>
-	protected void LocalizeGrid(DevExpress.XtraGrid.Views.BandedGrid.BandedGridView view, DevExpress.XtraGrid.GridControl grid)
+	protected void LocalizeGrid(DevExpress.XtraGrid.Views.Grid.GridView view, DevExpress.XtraGrid.GridControl grid)
 	{
-		foreach (DevExpress.XtraGrid.Views.BandedGrid.GridBand band in view.Bands)
+		foreach (DevExpress.XtraGrid.Views.BandedGrid.GridBand band in (view as DevExpress.XtraGrid.Views.BandedGrid.BandedGridView)?.Bands ?? Enumerable.Empty<DevExpress.XtraGrid.Views.BandedGrid.GridBand>())
 		{
 			band.Caption = ApplicationData.GetResource(grid.Name + "_" + band.Name.Replace("Band", ""));
 		}
-		foreach (DevExpress.XtraGrid.Views.BandedGrid.BandedGridColumn column in view.Columns)
+		foreach (DevExpress.XtraGrid.Columns.GridColumn column in view.Columns)
 		{
 			column.Caption = ApplicationData.GetResource(grid.Name + "_" + column.Name.Replace("Column", ""));
 		}

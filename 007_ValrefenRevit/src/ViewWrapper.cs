@@ -143,7 +143,7 @@ namespace Valrefen.Revit
                 var parameter = View.SharedParameter( SharedParameter.ViewDaylightFunction );
                 // A missing or unparseable value reads as CalculationProvider, which
                 // ApplyDaylightFunction treats as never set.
-                return parameter.AsString().ParseEnumOrDefault( SurfaceDaylightType.CalculationProvider );
+                return parameter.AsString().ParseEnumOrDefault( SurfaceDaylightType.None );
             }
             set
             {
@@ -166,11 +166,23 @@ namespace Valrefen.Revit
         }
 
         /// <summary>
+        /// Keeps the calc points families shown in this view after its categories were isolated:
+        /// the categories of the document's calc points instances are shown again. The name is
+        /// the transaction's, as the filter this stands for.
+        /// </summary>
+        public void ApplyCalcPointsFamilyFilter( string filterName )
+        {
+            var categories = Document.GetCalcPointsDefinitions().Select( d => d.Instance?.Category ).Where( c => c != null ).GroupBy( c => c.Id.Value ).Select( g => g.First() ).ToList();
+            if ( categories.Count == 0 ) return;
+            Document.InvokeTransaction( () => { foreach ( var category in categories ) View.SetCategoryHidden( category.Id, false ); }, filterName );
+        }
+
+        /// <summary>
         /// Sets this View's SurfaceDaylightType to Interior if the value has not been explicitly set
         /// </summary>
         public void ApplyDaylightFunction()
         {
-            if ( DaylightFunction == SurfaceDaylightType.CalculationProvider )
+            if ( DaylightFunction == SurfaceDaylightType.None )
                 DaylightFunction = SurfaceDaylightType.Interior;
         }
 

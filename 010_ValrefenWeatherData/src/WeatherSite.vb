@@ -147,6 +147,19 @@ Public Class WeatherSite
         Me.IsValid = site.IsValid
     End Sub
 
+    ''' <summary>
+    ''' Copies another site into this one, so the objects bound to it stay in place.
+    ''' </summary>
+    Public Sub [Set](ByVal site As WeatherSite)
+        Me.Index = site.Index
+        Me.Name = site.Name
+        Me.Latitude = site.Latitude
+        Me.Longitude = site.Longitude
+        Me.WeatherStationIndex = site.WeatherStationIndex
+        Me.WeatherStationName = site.WeatherStationName
+        Me.IsValid = site.IsValid
+    End Sub
+
     Public Overrides Function ToString() As String
         Return Name
     End Function

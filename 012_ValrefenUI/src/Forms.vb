@@ -23,6 +23,18 @@ Public Class ExceptionForm
     Public Sub New(title As String, message As String, exception As String)
         MyBase.New(title, message, exception)
     End Sub
+
+    ''' <summary>
+    ''' Shows an exception that ValrefenException.Show passes on, titled with its product or assembly.
+    ''' </summary>
+    Public Shared Sub ShowException(exception As Valrefen.Core.ValrefenException)
+        Dim title = If(String.IsNullOrEmpty(exception.ProductName) OrElse String.IsNullOrEmpty(exception.ProductVersion),
+            String.Format("{0} ({1})", exception.AssemblyName, exception.AssemblyVersion),
+            String.Format("{0} ({1})", exception.ProductName, exception.ProductVersion))
+        Using form As New ExceptionForm(title, exception.Message, exception.ExceptionString)
+            form.ShowDialog()
+        End Using
+    End Sub
 End Class
 
 ''' <summary>

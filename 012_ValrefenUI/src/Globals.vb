@@ -20,15 +20,7 @@ Public Module Globals
     ''' Shows the exceptions that ValrefenException.Show passes on in an ExceptionForm.
     ''' </summary>
     Public Sub EnableDefaultShowExceptionCallback()
-        ValrefenExceptionSettings.ShowCallback =
-            Sub(exception)
-                Dim title = If(String.IsNullOrEmpty(exception.ProductName) OrElse String.IsNullOrEmpty(exception.ProductVersion),
-                    String.Format("{0} ({1})", exception.AssemblyName, exception.AssemblyVersion),
-                    String.Format("{0} ({1})", exception.ProductName, exception.ProductVersion))
-                Using form As New ExceptionForm(title, exception.Message, exception.ExceptionString)
-                    form.ShowDialog()
-                End Using
-            End Sub
+        ValrefenExceptionSettings.ShowCallback = AddressOf ExceptionForm.ShowException
     End Sub
 
     ''' <summary>

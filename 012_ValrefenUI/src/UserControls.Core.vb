@@ -37,12 +37,12 @@ Public Class LightLossFactorsForm
     End Property
 End Class
 
-Friend Module SettingsConversion
+Public Module SettingsConversion
 
     ''' <summary>
     ''' The same settings file, named for Valrefen.Utilities.
     ''' </summary>
-    Friend Function ToUtilities(info As CoreSettingsProviderInfo) As Valrefen.Utilities.ValrefenSettingsProviderInfo
+    Public Function ToUtilities(info As CoreSettingsProviderInfo) As Valrefen.Utilities.ValrefenSettingsProviderInfo
         If info Is Nothing Then Return Nothing
         If Not String.IsNullOrEmpty(info.OverrideFilePath) Then Return New Valrefen.Utilities.ValrefenSettingsProviderInfo(info.OverrideFilePath)
         Return New Valrefen.Utilities.ValrefenSettingsProviderInfo(info.CompanyName, info.ProductName, info.ProductVersion, info.RelativeFolderPath, info.Filename, info.Upgrade)

@@ -40,8 +40,11 @@ End Class
 Public Class ValrefenToolStripComboBox
     Inherits ToolStripControlHost
 
+    Public Event SelectedIndexChanged As EventHandler
+
     Public Sub New()
         MyBase.New(New ValrefenLabelComboBox())
+        AddHandler ComboBox.SelectedIndexChanged, Sub(sender, e) RaiseEvent SelectedIndexChanged(Me, e)
     End Sub
 
     Public ReadOnly Property ComboBox As ValrefenLabelComboBox

@@ -286,7 +286,12 @@ Public Class ValrefenNumericTextbox
     Private Sub ShowValue()
         If txtValue.Focused AndAlso Not Updating Then Return
         Updating = True
-        txtValue.Text = FormatValue()
+        Try
+            txtValue.Text = FormatValue()
+        Catch ex As InvalidOperationException
+            ' The value and display units are set one at a time; while they are of different
+            ' kinds the text waits for the next change.
+        End Try
         Updating = False
     End Sub
 #End Region

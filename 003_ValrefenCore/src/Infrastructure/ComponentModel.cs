@@ -43,6 +43,12 @@ public class NumericStringTypeConverter : TypeConverter
 /// </summary>
 public class SerializableExpandableObjectConverter : ExpandableObjectConverter
 {
+    /// <summary>
+    /// No conversion to text, so serializers that honour type converters (Json.NET) write the
+    /// object's members and read them back.
+    /// </summary>
+    public override bool CanConvertTo(ITypeDescriptorContext context, Type destinationType)
+        => destinationType != typeof(string) && base.CanConvertTo(context, destinationType);
 }
 
 /// <summary>

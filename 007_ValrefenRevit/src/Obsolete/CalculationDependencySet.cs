@@ -89,7 +89,7 @@ namespace Valrefen.Revit.Obsolete
                 }
                 catch (Autodesk.Revit.Exceptions.ArgumentException x)
                 {
-                    x.Log(ExceptionMode.LogOnly, "Could not update dependency info.");
+                    x.Log(ExceptionMode.Log, "Could not update dependency info.");
                 }
             }
 
@@ -125,7 +125,7 @@ namespace Valrefen.Revit.Obsolete
                 }
                 catch (Autodesk.Revit.Exceptions.ArgumentException x)
                 {
-                    x.Log(ExceptionMode.LogOnly, "Could not update dependency info.");
+                    x.Log(ExceptionMode.Log, "Could not update dependency info.");
                 }
             }
 

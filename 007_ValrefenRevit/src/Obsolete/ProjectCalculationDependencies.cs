@@ -48,7 +48,7 @@ namespace Valrefen.Revit.Obsolete
 
         private static void Save(ProjectCalculationDependencies dependencies)
         {
-            dependencies.Doc.ProjectInformationElumTools().CalculationDependencies = dependencies;
+            dependencies.Doc.ProjectInformationElumTools().CalculationDependencies(dependencies);
         }
 
         /// <summary>
@@ -60,7 +60,7 @@ namespace Valrefen.Revit.Obsolete
 
             // The stored object has no Doc and stale ids, so it is used only as a source for
             // refreshed sets.
-            ProjectCalculationDependencies doNotUse = doc.ProjectInformationElumTools().CalculationDependencies;
+            ProjectCalculationDependencies doNotUse = doc.ProjectInformationElumTools().CalculationDependencies();
 
             if (doNotUse != null)
             {

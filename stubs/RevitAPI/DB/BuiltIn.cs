@@ -286,6 +286,8 @@ namespace Autodesk.Revit.DB
         ROOM_NUMBER = -1000045,
         TEXT_SIZE = -1000047,
         VIEW_NAME = -1000048,
+        VIEW_PHASE = -1000049,
+        FUNCTION_PARAM = -1000050,
     }
 }
 

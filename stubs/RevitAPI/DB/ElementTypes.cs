@@ -102,6 +102,21 @@ namespace Autodesk.Revit.DB
     public class Ceiling : HostObject { }
     public class RoofBase : HostObject { }
     public class FaceWall : HostObject { }
+
+    public enum ShellLayerType { Exterior, Interior }
+
+    public static class HostObjectUtils
+    {
+        // The faces of a wall that look along (Exterior) or against (Interior) its orientation; of a floor, ceiling or roof, its top or bottom.
+        public static IList<Reference> GetSideFaces(HostObject hostObject, ShellLayerType shellLayerType)
+        {
+            var outward = hostObject is Wall wall ? wall.Orientation : XYZ.BasisZ;
+            if (shellLayerType == ShellLayerType.Interior) outward = -outward;
+            return Geom.Solids(hostObject.get_Geometry(new Options())).SelectMany(s => s.FaceList)
+                .Where(f => f.ComputeNormal(UV.Zero).DotProduct(outward) > 0.99)
+                .Select(f => f.Reference ?? new Reference(hostObject, f, f.Loops[0][0])).ToList();
+        }
+    }
     public class CurtainSystemBase : HostObject { }
     public class Opening : Element { }
     public class PropertyLine : Element { }
@@ -126,9 +141,43 @@ namespace Autodesk.Revit.DB
         public static ElementId GetActiveDesignOptionId(Document document) => ElementId.InvalidElementId;
     }
 
-    public class SharedParameterElement : Element { }
+    public class SharedParameterElement : Element
+    {
+        public Guid GuidValue { get; internal set; }
+        // The shared parameter bound in the document under this GUID, or null.
+        public static SharedParameterElement Lookup(Document document, Guid guid)
+        {
+            var definition = document.Bindings.Select(b => b.Definition).OfType<ExternalDefinition>().FirstOrDefault(d => d.GUID == guid);
+            return definition == null ? null : new SharedParameterElement { Document = document, Id = definition.Id, Name = definition.Name, GuidValue = guid };
+        }
+    }
 
     public class ProjectInfo : Element { }
+
+    // The project's place on earth; latitude and longitude in radians.
+    public class SiteLocation : Element
+    {
+        public string PlaceName { get; set; } = "";
+        public double Latitude { get; set; }
+        public double Longitude { get; set; }
+        public double TimeZone { get; set; }
+    }
+
+    public class ProjectPosition
+    {
+        public ProjectPosition(double eastWest, double northSouth, double elevation, double angle) { EastWest = eastWest; NorthSouth = northSouth; Elevation = elevation; Angle = angle; }
+        public double EastWest { get; set; }
+        public double NorthSouth { get; set; }
+        public double Elevation { get; set; }
+        public double Angle { get; set; }
+    }
+
+    // The shared coordinates of the project: an offset and a rotation of project north from true north.
+    public class ProjectLocation : Element
+    {
+        internal ProjectPosition Position = new ProjectPosition(0, 0, 0, 0);
+        public ProjectPosition GetProjectPosition(XYZ point) => new ProjectPosition(Position.EastWest, Position.NorthSouth, Position.Elevation, Position.Angle);
+    }
 
     public class SketchPlane : Element
     {

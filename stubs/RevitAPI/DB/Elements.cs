@@ -91,6 +91,15 @@ namespace Autodesk.Revit.DB
         public GeometryElement get_Geometry(Options options) => Geometry.Count == 0 && !(this is Instance) ? null : new GeometryElement(GetGeometryObjects());
         internal virtual IEnumerable<GeometryObject> GetGeometryObjects() => Geometry;
         public GeometryObject GetGeometryObjectFromReference(Reference reference) => reference?.GeometryObject;
+        // The materials of the element's faces and meshes; the stand-in paints no faces.
+        public ICollection<ElementId> GetMaterialIds(bool returnPaintMaterials)
+        {
+            if (returnPaintMaterials) return new List<ElementId>();
+            var geometry = get_Geometry(new Options());
+            var ids = Geom.Solids(geometry).SelectMany(s => s.FaceList).Select(f => f.MaterialElementId)
+                .Concat(geometry?.OfType<Mesh>().Select(m => m.MaterialElementId) ?? Enumerable.Empty<ElementId>());
+            return ids.Where(id => id != ElementId.InvalidElementId).GroupBy(id => id.Value).Select(g => g.First()).ToList();
+        }
         public ElementOnPhaseStatus GetPhaseStatus(ElementId phaseId)
         {
             int At(ElementId id) => Document.Phases.Cast<Phase>().ToList().FindIndex(p => p.Id == id);

@@ -191,11 +191,15 @@ namespace Autodesk.Revit.DB
             context.OnMaterial(new MaterialNode(doc, id));
         }
 
+        // The light's parameters by name; the photometric web file and its cache also under the names of a light asset.
         static Asset LightAsset(Element e)
         {
             var a = new Asset("Light");
             foreach (var p in e.Parameters.Concat((e as FamilyInstance)?.Symbol?.Parameters ?? Enumerable.Empty<Parameter>()))
                 if (p.HasValue) a.Items.Add(p.StorageType == StorageType.Double ? new AssetPropertyDouble(p.Definition.Name, p.AsDouble()) : (AssetProperty)new AssetPropertyString(p.Definition.Name, p.AsValueString()));
+            var symbol = (e as FamilyInstance)?.Symbol;
+            if (symbol?.get_Parameter(BuiltInParameter.FILE_PATH_PARAM)?.AsString() is string file) a.Items.Add(new AssetPropertyString("Photometric Web File", file));
+            if (symbol?.get_Parameter(BuiltInParameter.ELEM_LIGHT_PHOTOMETRIC_WEB_CACHE)?.AsString() is string cache) a.Items.Add(new AssetPropertyString("Photometric Web Cache", cache));
             return a;
         }
     }
@@ -273,13 +277,14 @@ namespace Autodesk.Revit.DB.Visual
 {
     public enum AssetPropertyType { APT_Unknown, APT_Boolean, APT_Enum, APT_Integer, APT_Float, APT_Double, APT_DoubleArray2d, APT_DoubleArray3d, APT_DoubleArray4d, APT_DoubleMatrix44, APT_String, APT_Time, APT_Distance, APT_Asset, APT_Reference, APT_Int64, APT_UInt64, APT_List, APT_FloatArray, APT_Properties }
 
-    public class DoubleArray : IEnumerable
+    public class DoubleArray : IEnumerable<double>
     {
         internal DoubleArray(IEnumerable<double> values) { items = values.ToList(); }
         readonly List<double> items;
         public int Size => items.Count;
         public double get_Item(int index) => items[index];
-        public IEnumerator GetEnumerator() => items.GetEnumerator();
+        public IEnumerator<double> GetEnumerator() => items.GetEnumerator();
+        IEnumerator IEnumerable.GetEnumerator() => GetEnumerator();
     }
 
     public class AssetProperty : APIObject

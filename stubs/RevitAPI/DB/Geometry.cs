@@ -529,8 +529,45 @@ namespace Autodesk.Revit.DB
         public ElementId GraphicsStyleId { get; set; }
     }
 
+    public class Frame
+    {
+        public Frame(XYZ origin, XYZ basisX, XYZ basisY, XYZ basisZ) { Origin = origin; BasisX = basisX; BasisY = basisY; BasisZ = basisZ; }
+        public XYZ Origin { get; }
+        public XYZ BasisX { get; }
+        public XYZ BasisY { get; }
+        public XYZ BasisZ { get; }
+    }
+
     public static class GeometryCreationUtilities
     {
+        // The profile turned about the frame's Z axis from startAngle to endAngle, in steps of at most 15 degrees,
+        // closed by the profile at both ends unless it turns a whole circle.
+        public static Solid CreateRevolvedGeometry(Frame coordinateFrame, IList<CurveLoop> profileLoops, double startAngle, double endAngle)
+        {
+            var s = new Solid();
+            int steps = Math.Max(1, (int)Math.Ceiling(Math.Abs(endAngle - startAngle) / (Math.PI / 12)));
+            var loops = profileLoops.Select(l => l.Points()).ToList();
+            List<XYZ> At(List<XYZ> loop, int k) => loop.Select(Transform.CreateRotationAtPoint(coordinateFrame.BasisZ, startAngle + (endAngle - startAngle) * k / steps, coordinateFrame.Origin).OfPoint).ToList();
+            foreach (var loop in loops)
+                for (int k = 0; k < steps; k++)
+                {
+                    List<XYZ> a = At(loop, k), b = At(loop, k + 1);
+                    for (int i = 0; i < loop.Count; i++)
+                    {
+                        int j = (i + 1) % loop.Count;
+                        var quad = new List<XYZ> { a[i], a[j], b[j], b[i] };
+                        if (quad[0].DistanceTo(quad[3]) < 1e-9 && quad[1].DistanceTo(quad[2]) < 1e-9) continue;
+                        s.FaceList.Items.Add(PlanarFace.Create(new List<List<XYZ>> { quad }, ElementId.InvalidElementId));
+                    }
+                }
+            if (Math.Abs(Math.Abs(endAngle - startAngle) - 2 * Math.PI) > 1e-9)
+            {
+                s.FaceList.Items.Add(PlanarFace.Create(loops.Select(l => At(l, 0)).ToList(), ElementId.InvalidElementId));
+                s.FaceList.Items.Add(PlanarFace.Create(loops.Select(l => At(l, steps)).ToList(), ElementId.InvalidElementId));
+            }
+            return s;
+        }
+
         public static Solid CreateExtrusionGeometry(IList<CurveLoop> profileLoops, XYZ extrusionDir, double extrusionDist) =>
             CreateExtrusionGeometry(profileLoops, extrusionDir, extrusionDist, new SolidOptions(ElementId.InvalidElementId, ElementId.InvalidElementId));
         public static Solid CreateExtrusionGeometry(IList<CurveLoop> profileLoops, XYZ extrusionDir, double extrusionDist, SolidOptions options)

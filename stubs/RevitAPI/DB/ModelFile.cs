@@ -139,7 +139,19 @@ namespace Autodesk.Revit.DB
             foreach (var face in e.Geometry.OfType<Solid>().SelectMany(s => s.Faces)) face.Reference = new Reference(e, face, null);
             if (o["parameters"] is JObject parameters)
                 foreach (var p in parameters.Properties())
-                    e.AddParameter(Definition(p.Name, p.Value, definitions), Value(p.Value is JObject v && v["value"] != null ? v["value"] : p.Value));
+                    e.AddParameter(Definition(p.Name, p.Value, definitions), p.Name == "ELEM_LIGHT_PHOTOMETRIC_WEB_CACHE" && (string)p.Value == "" ? WebCache(folder, (string)parameters["FILE_PATH_PARAM"])
+                        : Value(p.Value is JObject v && v["value"] != null ? v["value"] : p.Value));
+        }
+
+        // An empty web cache is filled from the photometric web file beside the model, as loading the file fills it:
+        // the file's bytes, two to a UTF-16 character.
+        static string WebCache(string folder, string file)
+        {
+            var path = string.IsNullOrEmpty(file) ? null : Path.Combine(folder, file);
+            if (path == null || !File.Exists(path)) return "";
+            var bytes = File.ReadAllBytes(path);
+            if (bytes.Length % 2 == 1) bytes = bytes.Concat(new byte[] { 32 }).ToArray();
+            return System.Text.Encoding.Unicode.GetString(bytes);
         }
 
         static Definition Definition(string name, JToken value, Dictionary<string, Definition> definitions)

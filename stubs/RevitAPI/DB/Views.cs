@@ -65,7 +65,11 @@ namespace Autodesk.Revit.DB
         public PlanViewRange GetViewRange() => Range;
     }
 
-    public class ViewDrafting : View { }
+    public class ViewDrafting : View
+    {
+        public static ViewDrafting Create(Document document, ElementId viewFamilyTypeId) =>
+            document.AddElement(new ViewDrafting { ViewType = ViewType.DraftingView, Name = "Drafting View", TypeId = viewFamilyTypeId }, BuiltInCategory.OST_Views);
+    }
 
     public class ViewSheet : View
     {
@@ -81,6 +85,7 @@ namespace Autodesk.Revit.DB
         public string ColumnHeading { get; set; } = "";
         public ElementId ParameterId { get; internal set; } = ElementId.InvalidElementId;
         public ScheduleFieldType FieldType { get; internal set; }
+        public bool IsHidden { get; set; }
         public string GetName() => ColumnHeading;
     }
 
@@ -91,9 +96,21 @@ namespace Autodesk.Revit.DB
         internal readonly List<ScheduleField> Fields = new List<ScheduleField>();
         public int GetFieldCount() => Fields.Count;
         public ScheduleField GetField(int index) => Fields[index];
+        public ScheduleField AddField(ScheduleFieldType fieldType, ElementId parameterId)
+        {
+            var field = new ScheduleField { FieldType = fieldType, ParameterId = parameterId };
+            Fields.Add(field);
+            return field;
+        }
     }
 
-    public class ViewSchedule : View { public ScheduleDefinition Definition { get; } = new ScheduleDefinition(); }
+    public class ViewSchedule : View
+    {
+        public ScheduleDefinition Definition { get; } = new ScheduleDefinition();
+        public ElementId CategoryId { get; private set; } = ElementId.InvalidElementId;
+        public static ViewSchedule CreateSchedule(Document document, ElementId categoryId) =>
+            document.AddElement(new ViewSchedule { ViewType = ViewType.Schedule, Name = "Schedule", CategoryId = categoryId }, BuiltInCategory.OST_Views);
+    }
 
     public class ViewSet : IEnumerable<View>
     {

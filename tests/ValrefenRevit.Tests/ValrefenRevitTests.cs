@@ -1,0 +1,88 @@
+using Autodesk.Revit.ApplicationServices;
+using Autodesk.Revit.DB;
+using Valrefen.Core;
+using Valrefen.Revit;
+using Xunit;
+using Material = Autodesk.Revit.DB.Material;
+using SurfaceType = Valrefen.Revit.SurfaceType;
+
+namespace ValrefenRevit.Tests;
+
+/// <summary>
+/// Valrefen.Revit's own rules on the example model of the Revit API stand-in.
+/// </summary>
+public class ValrefenRevitTests
+{
+    static Document OpenSample() => new Application().OpenDocumentFile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample.model.json"));
+
+    static Element Get(Document doc, long id) => doc.GetElement(new ElementId(id));
+
+    [Fact]
+    public void CalculationInfo_RoundTripsThroughExtensibleStorage_AndNullRemovesIt()
+    {
+        var doc = OpenSample();
+        var wall = Get(doc, 2001);
+
+        wall.CalculationInfo = new CalculationInfo { Id = "calc-1", Name = "Office", Mode = CalculationMode.Daylighting };
+
+        var stored = wall.CalculationInfo;
+        Assert.Equal("calc-1", stored.Id);
+        Assert.Equal("Office", stored.Name);
+        Assert.Equal(CalculationMode.Daylighting, stored.Mode);
+        Assert.Null(Get(doc, 2002).CalculationInfo);
+
+        wall.CalculationInfo = null;
+        Assert.Null(wall.CalculationInfo);
+    }
+
+    [Fact]
+    public void MaterialMapInfo_TakesRevitColourAndWritesTransmittanceBack()
+    {
+        var doc = OpenSample();
+        var material = (Material)Get(doc, 1101);
+
+        var info = new MaterialMapInfo(material);
+        Assert.Equal(235 / 255d, info.ReflectanceColor.R, 6);
+        Assert.Equal(0, info.Transmittance, 6);
+        Assert.False(info.IsTransmissive());
+        Assert.True(MaterialMapInfo.SameRevitProperties(info, material));
+
+        var changed = new MaterialMapInfo(material) { SurfaceType = SurfaceType.Transparent, Transmittance = 0.4 };
+        Assert.True(MaterialMapInfo.MaterialsAreUnequal(info, changed));
+        Assert.True(changed.IsTransmissive());
+
+        doc.InvokeTransaction(() => MaterialMapInfo.UpdateProperties(material, changed), "Update material");
+        Assert.Equal(40, material.Transparency);
+        Assert.True(MaterialMapInfo.SameRevitProperties(changed, material));
+        Assert.False(MaterialMapInfo.SameRevitProperties(info, material));
+    }
+
+    [Fact]
+    public void HeliosExport_WritesWallSurfacesWithTheirMaterialAndTheLuminaire()
+    {
+        // The add-in's start names the product; default settings then replace any saved ones.
+        ApplicationData.Initialize("www.vendor.example/ElumTools", "ElumTools", "00000000-0000-0000-0000-000000000000",
+            new Version(1, 0), typeof(ApplicationData).Assembly.Location, Valrefen.Licensing.LicensedProduct.ElumTools, Valrefen.Licensing.RenewalMode.AsNeeded, _ => { });
+        ApplicationData.Settings = new ApplicationSettings();
+        var doc = OpenSample();
+        // The luminaires' light sources are read through a 3D working view, made from a 3D view type.
+        // As the document upgrade does: the project's shared parameters are bound first.
+        var parameters = new SharedParameterManager(doc);
+        Assert.True(parameters.SharedParameterFileIsInitialized);
+        doc.InvokeTransaction(() => parameters.SetupSharedParametersFile(), "Update Project Parameters");
+        doc.InvokeTransaction(() => { doc.AddElement(new ViewFamilyType { Name = "3D View", ViewFamily = ViewFamily.ThreeDimensional }, BuiltInCategory.INVALID); }, "Add 3D view type");
+        var settings = new HeliosExportSettings(doc, doc.GetLoadedLinkedDocuments(), null, ApplicationData.Settings.Calculation, "Office", "", CalculationMode.Default, default);
+        var export = HeliosExport.Create(settings);
+
+        Assert.True(export.InitializeEnvironment());
+        export.AddEntities(new[] { Get(doc, 2001), Get(doc, 3101) }.Select(e => new ElementInfo(e)));
+        Assert.True(export.FinalizeEnvironment());
+
+        var wall = Assert.Single(export.World.Entities, e => !e.IsLuminaire);
+        Assert.Contains("POLYGONS", wall.FileData);
+        Assert.Single(export.World.Entities, e => e.IsLuminaire);
+        Assert.Contains(export.ExportMaterials.Values, m => m.MaterialName == "Wall Paint");
+        Assert.NotEmpty(export.World.Photometry);
+        Assert.True(File.Exists(export.EnvironmentFilePath));
+    }
+}
