@@ -559,7 +559,7 @@ public partial class HeliosStandalone
 
 		var serializer = new ValrefenDataContractSerializer<ResultGroup>
 		{
-			SerializationMode = Mode.DataContractSerializerXml,
+			SerializationMode = Mode.JsonDotNetJson,
 		};
 		// An override lets results be saved under a different file name without changing the
 		// loaded one.

@@ -24,7 +24,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         var _file = Path.ChangeExtension(EnvironmentFilePath, ".layoutassistant");
         var _serializer = new Core.Serialization.ValrefenDataContractSerializer<LuminaireLayoutAssistant>()
         {
-            SerializationMode = Core.Serialization.Mode.DataContractSerializerXml
+            SerializationMode = Core.Serialization.Mode.JsonDotNetJson
         };
         _serializer.SaveFile(AssemblyData.AssemblyVersion, Assistant, _file, null);
 

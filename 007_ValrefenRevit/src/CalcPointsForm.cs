@@ -1253,7 +1253,7 @@ namespace Valrefen.Revit
             // first selected instance supplies the template.
             var options = this.SelectedInstances.First().CalcPointsSimpleDefinition.Options.WithMaskIds(null);
             var defaultDefinition = this.SelectedInstances.First().CalcPointsSimpleDefinition.WithOptions(options);
-            provider.Save(defaultDefinition, Core.Serialization.Mode.Automatic);
+            provider.Save(defaultDefinition, Core.Serialization.Mode.JsonDotNetJson);
 
             BasicHint.Show("Defaults saved".LocalizeOrDefault());
         }
@@ -1264,7 +1264,7 @@ namespace Valrefen.Revit
             var factoryDefaultDefinition = GetDefaultSimpleDefinition(this.Doc.ActiveView.GetCalcPointsMetric(), ElumToolsSettingsType.CalcPointsWorkplane);
             // Saving null removes the cached user defaults. The factory layers, metrics and
             // options are then applied, while names and geometry are kept.
-            provider.Save(null, Core.Serialization.Mode.Automatic);
+            provider.Save(null, Core.Serialization.Mode.JsonDotNetJson);
 
             UpdateAllDefinitions(d => d.WithLayers(factoryDefaultDefinition.Layers)
                                        .WithMetrics(factoryDefaultDefinition.Metrics)
@@ -1297,12 +1297,12 @@ namespace Valrefen.Revit
         {
             var info = defaultCalcPointSettings.GetSettingsProviderInfo();
             var provider = new ValrefenSettingsProvider<SimpleDefinition>(info);
-            var definition = provider.LoadIfAvailable(Core.Serialization.Mode.Automatic);
+            var definition = provider.LoadIfAvailable(Core.Serialization.Mode.JsonDotNetJson);
 
             if (definition is not null) return definition;
 
             var optionsProvider = new ValrefenSettingsProvider<SimpleOptions>(info);
-            var options = optionsProvider.LoadIfAvailable(Core.Serialization.Mode.Automatic);
+            var options = optionsProvider.LoadIfAvailable(Core.Serialization.Mode.JsonDotNetJson);
 
             if (options is not null)
             {

@@ -684,7 +684,7 @@ public class CalculationManager
     {
         var serializer = new ValrefenDataContractSerializer<T>
         {
-            SerializationMode = Valrefen.Core.Serialization.Mode.Automatic
+            SerializationMode = Valrefen.Core.Serialization.Mode.JsonDotNetJson
         };
 
         return serializer.SaveFile(AssemblyData.AssemblyVersion, data, filepath);

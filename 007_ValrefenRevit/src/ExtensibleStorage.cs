@@ -176,7 +176,7 @@ public sealed class ExtensibleStorage
       {
         // Serializing definition
 
-        var valrefenSerializer = new ValrefenDataContractSerializer<Definition>() { SerializationMode = Valrefen.Core.Serialization.Mode.Automatic };
+        var valrefenSerializer = new ValrefenDataContractSerializer<Definition>() { SerializationMode = Valrefen.Core.Serialization.Mode.JsonDotNetJson };
         // Full mode is used for this type on write while the reader uses the default serializer.
         // Any change to the write mode must stay readable by the default-mode reader. The assembly
         // version is embedded so the stored payload records which add-in version wrote it.
@@ -303,7 +303,7 @@ public sealed class ExtensibleStorage
           {
             // Full serialization mode for this type. The paired getter reads with the default
             // serializer.
-            var valrefenSerializer = new ValrefenDataContractSerializer<SeriesGroup>() { SerializationMode = Valrefen.Core.Serialization.Mode.Automatic };
+            var valrefenSerializer = new ValrefenDataContractSerializer<SeriesGroup>() { SerializationMode = Valrefen.Core.Serialization.Mode.JsonDotNetJson };
             var content = valrefenSerializer.Serialize(AssemblyData.AssemblyVersion, value);
             content = CompressionZip.Compress(content);
             using (var entity = new Entity(CalcPointsSeriesGroupSchema))
@@ -391,7 +391,7 @@ public sealed class ExtensibleStorage
           }
           else
           {
-            var valrefenSerializer = new ValrefenDataContractSerializer<ResultGroup>() { SerializationMode = Valrefen.Core.Serialization.Mode.Automatic };
+            var valrefenSerializer = new ValrefenDataContractSerializer<ResultGroup>() { SerializationMode = Valrefen.Core.Serialization.Mode.JsonDotNetJson };
             var content = valrefenSerializer.Serialize(AssemblyData.AssemblyVersion, value);
             content = CompressionZip.Compress(content);
             using (var entity = new Entity(CalcPointsResultsGroupSchema))
@@ -477,7 +477,7 @@ public sealed class ExtensibleStorage
           }
           else
           {
-            var valrefenSerializer = new ValrefenDataContractSerializer<StatisticsOptions>() { SerializationMode = Valrefen.Core.Serialization.Mode.Automatic };
+            var valrefenSerializer = new ValrefenDataContractSerializer<StatisticsOptions>() { SerializationMode = Valrefen.Core.Serialization.Mode.JsonDotNetJson };
             var content = valrefenSerializer.Serialize(AssemblyData.AssemblyVersion, value);
             content = CompressionZip.Compress(content);
             using (var entity = new Entity(CalcPointsStatisticsOptionsSchema))
@@ -1296,7 +1296,7 @@ public sealed class ExtensibleStorage
           {
             // Written in Full mode but read with the default serializer. Both sides must stay
             // compatible.
-            var valrefenSerializer = new ValrefenDataContractSerializer<CalculationInfo>() { SerializationMode = Valrefen.Core.Serialization.Mode.Automatic };
+            var valrefenSerializer = new ValrefenDataContractSerializer<CalculationInfo>() { SerializationMode = Valrefen.Core.Serialization.Mode.JsonDotNetJson };
             var content = valrefenSerializer.Serialize(AssemblyData.AssemblyVersion, value);
             content = CompressionZip.Compress(content);
             using (var entity = new Entity(CalculationInfoSchema))
@@ -1826,7 +1826,7 @@ public sealed class ExtensibleStorage
 
         // Serializing RoomGroups
 
-        var valrefenSerializer = new ValrefenDataContractSerializer<List<RoomGroup>>() { SerializationMode = Valrefen.Core.Serialization.Mode.Automatic };
+        var valrefenSerializer = new ValrefenDataContractSerializer<List<RoomGroup>>() { SerializationMode = Valrefen.Core.Serialization.Mode.JsonDotNetJson };
         var content = valrefenSerializer.Serialize(AssemblyData.AssemblyVersion, value);        
         // Serialization completed
 

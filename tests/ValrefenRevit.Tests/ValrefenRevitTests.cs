@@ -1,5 +1,6 @@
 using Autodesk.Revit.ApplicationServices;
 using Autodesk.Revit.DB;
+using Autodesk.Revit.DB.ExtensibleStorage;
 using Valrefen.Core;
 using Valrefen.Revit;
 using Xunit;
@@ -16,6 +17,14 @@ public class ValrefenRevitTests
     static Document OpenSample() => new Application().OpenDocumentFile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "sample.model.json"));
 
     static Element Get(Document doc, long id) => doc.GetElement(new ElementId(id));
+
+    // The add-in's start names the product; default settings then replace any saved ones.
+    static void StartAddIn()
+    {
+        ApplicationData.Initialize("www.vendor.example/ElumTools", "ElumTools", "00000000-0000-0000-0000-000000000000",
+            new Version(1, 0), typeof(ApplicationData).Assembly.Location, Valrefen.Licensing.LicensedProduct.ElumTools, Valrefen.Licensing.RenewalMode.AsNeeded, _ => { });
+        ApplicationData.Settings = new ApplicationSettings();
+    }
 
     [Fact]
     public void CalculationInfo_RoundTripsThroughExtensibleStorage_AndNullRemovesIt()
@@ -60,10 +69,7 @@ public class ValrefenRevitTests
     [Fact]
     public void HeliosExport_WritesWallSurfacesWithTheirMaterialAndTheLuminaire()
     {
-        // The add-in's start names the product; default settings then replace any saved ones.
-        ApplicationData.Initialize("www.vendor.example/ElumTools", "ElumTools", "00000000-0000-0000-0000-000000000000",
-            new Version(1, 0), typeof(ApplicationData).Assembly.Location, Valrefen.Licensing.LicensedProduct.ElumTools, Valrefen.Licensing.RenewalMode.AsNeeded, _ => { });
-        ApplicationData.Settings = new ApplicationSettings();
+        StartAddIn();
         var doc = OpenSample();
         // The luminaires' light sources are read through a 3D working view, made from a 3D view type.
         // As the document upgrade does: the project's shared parameters are bound first.
@@ -84,5 +90,32 @@ public class ValrefenRevitTests
         Assert.Contains(export.ExportMaterials.Values, m => m.MaterialName == "Wall Paint");
         Assert.NotEmpty(export.World.Photometry);
         Assert.True(File.Exists(export.EnvironmentFilePath));
+    }
+
+    [Fact]
+    public void CalcPointsInvalidationUpdater_BlocksTheCalculationSetWhoseCalculationDependsOnTheChangedRoom()
+    {
+        StartAddIn();
+        var doc = OpenSample();
+        var (office, meeting) = (Get(doc, 3001), Get(doc, 3002));
+        doc.InvokeTransaction(() =>
+        {
+            // As the document upgrade does: the document is marked as ElumTools' own.
+            doc.AddElement(new ViewFamilyType { Name = "Drafting", ViewFamily = ViewFamily.Drafting }, BuiltInCategory.INVALID);
+            doc.FindOrCreateWorkingViewDrafting(ElumToolsWorkingView.ProjectInformation).ProjectVersion(new ElumToolsVersionInfo());
+            // A calculation of the office, running in the batch calculation manager for its set.
+            var dependencies = new CalculationDependencyInfo { OriginatingElementIds = { office.UniqueId } };
+            DataStorage.Create(doc).CalculationInfo = new CalculationInfo { Id = "calc-1", Name = "Office", Mode = CalculationMode.Default, DependencyInfo = dependencies };
+            doc.ProjectInformation.CalculationSets = new List<RoomGroup> { new RoomGroup { Name = "Offices", ActiveCalculationId = "calc-1" } };
+        }, "Add calculation");
+        new CalcPointsInvalidationUpdater().Register(doc);
+
+        // A room the calculation does not depend on leaves it valid.
+        doc.InvokeTransaction(() => ElementTransformUtils.MoveElement(doc, meeting.Id, new XYZ(1, 0, 0)), "Move meeting room");
+        Assert.Equal("calc-1", Assert.Single(doc.ProjectInformation.CalculationSets).ActiveCalculationId);
+
+        // The set's export is blocked (the recommended answer), so it no longer runs the calculation.
+        doc.InvokeTransaction(() => ElementTransformUtils.MoveElement(doc, office.Id, new XYZ(1, 0, 0)), "Move office");
+        Assert.Equal("", Assert.Single(doc.ProjectInformation.CalculationSets).ActiveCalculationId);
     }
 }
