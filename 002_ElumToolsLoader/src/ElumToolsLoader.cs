@@ -33,7 +33,7 @@ public class ElumToolsLoader : IExternalApplication
                 return Result.Failed;
             }
 
-            var assembly = System.Runtime.Loader.AssemblyLoadContext.Default.LoadFromAssemblyPath(appAssemblyPath);
+            var assembly = System.Reflection.Assembly.LoadFrom(appAssemblyPath);
             Type appType = assembly.GetType("ElumTools.ElumToolsApplication")
                 ?? throw new InvalidOperationException("Type ElumTools.ElumToolsApplication not found in ElumTools.dll.");
             _realApp = Activator.CreateInstance(appType)!;
@@ -76,20 +76,21 @@ public class ElumToolsLoader : IExternalApplication
     }
 
     /// <summary>
-    /// Loads every bundle-local assembly into the default ALC before
-    /// <c>ElumTools.dll</c> is loaded. Assemblies that fail to load are skipped.
+    /// Loads every bundle-local assembly before <c>ElumTools.dll</c> is loaded, except those
+    /// already loaded by name (the host's Revit API). Assemblies that fail to load are skipped.
     /// </summary>
     private static void PreLoadBundleAssemblies(string bundleDir)
     {
         // Runs before ElumTools.dll is loaded so its dependencies resolve from this folder; the
         // match also includes ElumTools.dll itself and this loader.
-        foreach (var dll in Directory.GetFiles(bundleDir, "*.dll"))
+        var loaded = new HashSet<string>(AppDomain.CurrentDomain.GetAssemblies().Select(a => a.GetName().Name), StringComparer.OrdinalIgnoreCase);
+        foreach (var dll in Directory.GetFiles(bundleDir, "*.dll").Where(f => !loaded.Contains(Path.GetFileNameWithoutExtension(f))))
         {
             try
             {
                 // A file that cannot load, such as a non-managed DLL, is skipped so one bad file
                 // does not stop startup.
-                System.Runtime.Loader.AssemblyLoadContext.Default.LoadFromAssemblyPath(dll);
+                System.Reflection.Assembly.LoadFrom(dll);
             }
             catch
             {
