@@ -1,10 +1,7 @@
 using Autodesk.Revit.Attributes;
 using Autodesk.Revit.UI;
-using ElumTools.UI;
 using Valrefen.Core;
-using Valrefen.Core.Geometry.Vector;
 using Valrefen.Revit;
-using Valrefen.Revit.DB.Exceptions;
 
 namespace ElumTools;
 

@@ -2,11 +2,9 @@ using Autodesk.Revit.DB.Events;
 using Autodesk.Revit.Exceptions;
 using Autodesk.Revit.UI;
 using Valrefen.Core;
-using Valrefen.Core.Geometry;
 using Valrefen.Core.Obsolete.CalcPoints;
-using Valrefen.Core.Reflection;
+using static Valrefen.Core.Reflection;
 using Valrefen.Revit;
-using Valrefen.Revit.Geo.Projectors;
 using PromptForFamilyInstancePlacementOptions = Autodesk.Revit.UI.PromptForFamilyInstancePlacementOptions;
 using Transaction = Autodesk.Revit.DB.Transaction;
 

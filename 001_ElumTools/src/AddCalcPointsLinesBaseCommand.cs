@@ -1,6 +1,5 @@
 using Valrefen.Core;
 using Valrefen.Revit;
-using Valrefen.Revit.Geo;
 
 namespace ElumTools;
 

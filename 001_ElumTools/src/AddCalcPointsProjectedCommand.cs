@@ -1,10 +1,8 @@
+using Valrefen.Core;
 using Autodesk.Revit.Attributes;
 using Autodesk.Revit.UI;
-using ElumTools.UI;
-using Valrefen.Core.Geometry;
-using Valrefen.Core.Reflection;
+using static Valrefen.Core.Reflection;
 using Valrefen.Revit;
-using Valrefen.Revit.Geo.Projectors;
 
 namespace ElumTools;
 

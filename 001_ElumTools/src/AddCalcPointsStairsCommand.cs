@@ -1,8 +1,7 @@
 using Autodesk.Revit.DB.Architecture;
 using Valrefen.Core;
-using Valrefen.Core.Reflection;
+using static Valrefen.Core.Reflection;
 using Valrefen.Revit;
-using Valrefen.Revit.Geo;
 using static Valrefen.Revit.SelectionExtensions;
 
 namespace ElumTools;

@@ -1,11 +1,8 @@
 using Autodesk.Revit.Attributes;
 using Autodesk.Revit.UI;
-using ElumTools.UI;
 using Valrefen.Core;
-using Valrefen.Core.Geometry;
-using Valrefen.Core.Reflection;
+using static Valrefen.Core.Reflection;
 using Valrefen.Revit;
-using Valrefen.Revit.Geo.Projectors;
 using static Valrefen.Revit.SelectionExtensions;
 
 namespace ElumTools;

@@ -188,7 +188,7 @@ public sealed class AddEditCalcPoints
             // A failed level-hosted geometry update aborts the whole operation, even if earlier
             // instances in the list were already updated. The face-hosted update result is
             // ignored.
-            if (!(instance.UpdateCalcPointsLevelHostedGeometry(false, true)))
+            if (!(instance.UpdateCalcPointsLevelHostedGeometry(false, true, null)))
                 return false;
             instance.UpdateCalcPointsFaceHostedGeometry(false, true);
 
@@ -833,7 +833,7 @@ public sealed class AddEditCalcPoints
         }
 
         // The region is taken from the planar face outline, so the grid covers exactly that face.
-        Region3 region = Valrefen.Revit.GeometryParser.CreateRegionFromPlanarFace(pf);
+        Region3 region = Valrefen.Revit.GeometryParser.CreateRegionFromPlanarFace(pf, pf.SurfaceMaterialId(instance.Instance.Document.Title));
         SimpleGeometry geometry = new SimpleGeometry(region);
         instance.CalcPointsDefinition = definition.WithName(name).WithId(id).WithGeometry(geometry);
         return true;

@@ -3,7 +3,6 @@ using System.IO;
 using System.Xml;
 using System.Runtime.Versioning;
 using Valrefen.Core;
-using Valrefen.Core.IO;
 using Valrefen.Revit;
 
 namespace ElumTools

@@ -1,3 +1,4 @@
+using Valrefen.Core;
 using Autodesk.Revit.Attributes;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;

@@ -88,6 +88,7 @@ namespace ElumTools
             // edits made in the dialog are what gets processed.
             var view = new BatchCalculationsManagerForm(UIDoc, spatialRepository, spatialService);
             selectionPresenter = new BatchCalculationManagerPresenter(view, spatialService);
+            view.Presenter = selectionPresenter;
             selectionPresenter.Initialize();
 
             return selectionPresenter.ManageBoundarySelection(UIDoc);

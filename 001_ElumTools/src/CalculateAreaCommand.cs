@@ -30,7 +30,7 @@ public class CalculateAreaCommand : CalculateBoundariesBaseCommand
             return Enumerable.Empty<ElementInfo>();
         }
 
-        Area? element = UIDoc!.SelectArea();
+        Area? element = UIDoc!.SelectArea() as Area;
         // A cancelled pick yields a null area, and the null filter then leaves an empty sequence.
         return new[] { new ElementInfo(element) }.WhereNotNullValrefen();
     }

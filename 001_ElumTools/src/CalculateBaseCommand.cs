@@ -1,7 +1,6 @@
 using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
 using Valrefen.Helios;
-using Valrefen.Helios.Revit;
 using Valrefen.Licensing;
 using Valrefen.Revit;
 using System.Collections.Generic;
@@ -56,7 +55,7 @@ public abstract class CalculateBaseCommand : ElumToolsProjectAnyViewCommand
         View? currentView = Doc!.ActiveGraphicalViewDocOrUIDoc(UIDoc!);
         // The annual simulation check applies only in point mode with both daylighting and annual
         // daylighting enabled.
-        if (currentView != null && currentView.GetCalculationMode() == CalculationMode.Point)
+        if (currentView != null && currentView.GetCalculationMode() == CalculationMode.Daylighting)
         {
             if ((ProjectSettings?.Daylighting?.DaylightEnabled ?? false) && ProjectSettings.Daylighting.AnnualDaylightEnabled)
             {
@@ -110,5 +109,12 @@ public abstract class CalculateBaseCommand : ElumToolsProjectAnyViewCommand
             Tooltips.CalculationMode(currentView.GetCalculationMode(), currentView.GetLightComponent(), ProjectSettings);
         }
         return true;
+    }
+
+    private bool AssertDocNotNullOrWarn()
+    {
+        if (Doc is not null) return true;
+        RevitMessages.NullReferenceDetected(nameof(Document));
+        return false;
     }
 }

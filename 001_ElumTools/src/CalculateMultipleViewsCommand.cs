@@ -5,6 +5,7 @@ using Valrefen.Core;
 using Valrefen.Revit;
 using System.Runtime.Versioning;
 using System.Windows.Forms;
+using View = Autodesk.Revit.DB.View;
 namespace ElumTools;
 [SupportedOSPlatform("windows")]
 [Transaction(TransactionMode.Manual)]

@@ -16,6 +16,7 @@ using Valrefen.Helios;
 using Valrefen.HeliosViewer;
 using Valrefen.Licensing;
 using Valrefen.WeatherData;
+using InstanceNode = Autodesk.Revit.DB.InstanceNode;
 
 
 namespace ElumTools

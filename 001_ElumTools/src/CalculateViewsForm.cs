@@ -1,3 +1,4 @@
+using Valrefen.Core;
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;

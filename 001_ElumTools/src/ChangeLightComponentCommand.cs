@@ -40,12 +40,12 @@ namespace ElumTools
     [Transaction(TransactionMode.Manual)]
     public class GlobalIlluminationCommand : ChangeLightComponentCommand
     {
-        public override HR_DisplayComponent LightComponent => HR_DisplayComponent.GlobalIllumination;
+        public override HR_DisplayComponent LightComponent => HR_DisplayComponent.Composite;
     }
     [Transaction(TransactionMode.Manual)]
     public class DirectOnlyCommand : ChangeLightComponentCommand
     {
-        public override HR_DisplayComponent LightComponent => HR_DisplayComponent.DirectOnly;
+        public override HR_DisplayComponent LightComponent => HR_DisplayComponent.Direct;
     }
     [Transaction(TransactionMode.Manual), SupportedOSPlatform("windows")]
     public class ResetLightComponentCommand : ChangeLightComponentCommand
@@ -57,11 +57,11 @@ namespace ElumTools
                 // Without a document or an active graphical view the reset falls back to global
                 // illumination.
                 if (Doc == null || UIDoc == null)
-                    return HR_DisplayComponent.GlobalIllumination;
+                    return HR_DisplayComponent.Composite;
 
                 var view = Doc.ActiveGraphicalViewDocOrUIDoc(UIDoc);
                 if (view == null)
-                    return HR_DisplayComponent.GlobalIllumination;
+                    return HR_DisplayComponent.Composite;
 
                 var componentParameterValue = view?.SharedParameter(Valrefen.Revit.SharedParameter.ViewResultsToUse)?.AsString();
                 // If no results-to-use value is stored, the default follows the calculation mode:
@@ -72,8 +72,8 @@ namespace ElumTools
                     var activeMode = view.GetCalculationMode();
                     return activeMode switch
                     {
-                        CalculationMode.Emergency => HR_DisplayComponent.DirectOnly,
-                        _ => HR_DisplayComponent.GlobalIllumination,
+                        CalculationMode.Emergency => HR_DisplayComponent.Direct,
+                        _ => HR_DisplayComponent.Composite,
                     };
                 }
                 // A stored value produces -1, which matches no named component, and

@@ -22,7 +22,7 @@ namespace ElumTools
 
 			// Missing or null-site daylight settings are seeded from the Revit project before the
 			// form opens.
-			if (ProjectSettings.Daylighting == null || ProjectSettings.Daylighting.Site.IsNull)
+			if (ProjectSettings.Daylighting == null || ProjectSettings.Daylighting.Site == null)
 				ProjectSettings.Daylighting = Doc.RevitProjectInitialDaylightParameters(ProjectSettings);
 
 			// Set before the form opens and kept even on cancel, since the same settings object is
@@ -37,7 +37,7 @@ namespace ElumTools
 				{
 					// The settings are written back to project information only on OK, then the
 					// daylighting UI is refreshed for the active view.
-					Doc.ProjectInformationElumTools().ProjectSettings = ProjectSettings;
+					Doc.ProjectInformationElumTools().ProjectSettings(ProjectSettings);
 					ElumToolsApplication.RefreshDaylightingUI(Doc.ActiveGraphicalView(), ProjectSettings);
 					return Result.Succeeded;
 				}

@@ -1,3 +1,4 @@
+using Valrefen.Core;
 using Autodesk.Revit.Attributes;
 using Autodesk.Revit.UI;
 using Valrefen.Revit;

@@ -13,6 +13,7 @@ using Control = System.Windows.Forms.Control;
 using Color = System.Drawing.Color;
 using Point = System.Drawing.Point;
 using Form = System.Windows.Forms.Form;
+using Panel = System.Windows.Forms.Panel;
 
 namespace ElumTools;
 

@@ -13,6 +13,14 @@ namespace ElumTools
     [Autodesk.Revit.Attributes.Transaction(Autodesk.Revit.Attributes.TransactionMode.Manual)]
     public class ElementViewInfoCommand : ElumToolsTestCommand
     {
+        public override Autodesk.Revit.UI.Result Execute()
+        {
+            // Lists how each picked element relates to the active view.
+            ElementViewInfo.View = ActiveCommandView;
+            new Valrefen.UI.GridForm("Element View Info", SafeUIDoc.SelectElements().Select(e => new ElementViewInfo(e)).ToList()).ShowDialog();
+            return Autodesk.Revit.UI.Result.Succeeded;
+        }
+
         /// <summary>
         /// Row model describing how one element relates to the shared static View. View must be set
         /// before any view-based property is read.
@@ -20,6 +28,8 @@ namespace ElumTools
         class ElementViewInfo
         {
             private Element Element;
+
+            public ElementViewInfo(Element element) => Element = element;
 
 
 

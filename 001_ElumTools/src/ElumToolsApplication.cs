@@ -85,7 +85,7 @@ namespace ElumTools
 					 $"Assembly:  {args.Name}",
 					 $"Exception: {ex.Message}",
 					 $"StackTrace: {ex.StackTrace}");
-				ex.Log(ExceptionMode.NoThrowButExclaimForDebug, message);
+				ex.Log(ExceptionMode.Log, message);
 
 				return null;
 			}
@@ -328,7 +328,7 @@ namespace ElumTools
 			}
 			catch (Exception ex)
 			{
-				ex.Log(ExceptionMode.NoDisplay, "Could not compress dummy text on startup");
+				ex.Log(ExceptionMode.Log, "Could not compress dummy text on startup");
 			}
 		}
 
@@ -485,7 +485,7 @@ namespace ElumTools
 						var validity = e.Document.ElumToolsValidateDocument();
 						// An invalid document throws to the catch below. It is logged there, and
 						// the RefreshUI call after this block is skipped.
-						if (validity == RevitExtensions.ElumToolsDocumentValidation.Invalid)
+						if (validity is RevitExtensions.ElumToolsDocumentValidation.Invalid or RevitExtensions.ElumToolsDocumentValidation.Failed)
 							throw new Exception($"{ApplicationData.ProductNameId} could not initialize document.");
 						else if (validity == RevitExtensions.ElumToolsDocumentValidation.OutOfDate)
 						{
@@ -956,8 +956,8 @@ namespace ElumTools
 			button = MetricButton.CreatePushButton(typeof(ChangeMetricUnifiedGlareRatingCommand).Name, "Unified|Glare Rating", "View Unified Glare Rating results In the active view.", helpId);
 			button = MetricButton.CreatePushButton(typeof(ChangeMetricDaylightFactorCommand).Name, "Daylight|Factor", "View Daylight Factor results In the active view.", helpId);
 			button = MetricButton.CreatePushButton(typeof(ChangeMetricPhotosyntheticPhotonFluxDensityCommand).Name, "Photosynthetic Photon Flux Density", "View Photosynthetic Photon Flux Density results In the active view.", helpId);
-			button = MetricButton.CreatePushButton(typeof(ChangeMetricCylindricalIlluminanceCommand).Name, Metric.EML.ToResourceString(), "View " + Metric.EML.ToResourceString() + " results In the active view.", helpId);
-			button = MetricButton.CreatePushButton(typeof(ChangeMetricCylindricalIlluminanceToIlluminanceCommand).Name, Metric.CEML.ToResourceString(), "View " + Metric.CEML.ToResourceString() + " results In the active view.", helpId);
+			button = MetricButton.CreatePushButton(typeof(ChangeMetricCylindricalIlluminanceCommand).Name, Metric.CylindricalIlluminance.ToResourceString(), "View " + Metric.CylindricalIlluminance.ToResourceString() + " results In the active view.", helpId);
+			button = MetricButton.CreatePushButton(typeof(ChangeMetricCylindricalIlluminanceToIlluminanceCommand).Name, Metric.CylindricalIlluminanceToIlluminance.ToResourceString(), "View " + Metric.CylindricalIlluminanceToIlluminance.ToResourceString() + " results In the active view.", helpId);
 
 			RefreshMetricButton(null);
 		}
@@ -1099,7 +1099,7 @@ namespace ElumTools
 			}
 			catch (System.Exception ex)
 			{
-				ex.Log(ExceptionMode.NoThrowButExclaimForDebug, "Could not refresh ribbon UI.");
+				ex.Log(ExceptionMode.Log, "Could not refresh ribbon UI.");
 			}
 			finally
 			{
@@ -1232,7 +1232,7 @@ namespace ElumTools
 			if (LightComponentButton == null) return;
 
 			// With no view, global illumination is shown, which matches the Automatic default.
-			HR_DisplayComponent component = view != null ? view.GetLightComponent() : HR_DisplayComponent.DirectWithInterreflection;
+			HR_DisplayComponent component = view != null ? view.GetLightComponent() : HR_DisplayComponent.Composite;
 			CalculationMode mode = view != null ?
 								view.GetCalculationMode() : CalculationMode.GeneralUse;
 
@@ -1252,13 +1252,13 @@ namespace ElumTools
 
 			switch (component)
 			{
-				case HR_DisplayComponent.DirectOnly:
+				case HR_DisplayComponent.Direct:
 					LightComponentButton.ItemText = RevitRibbonUI.GetResource("Direct Only");
 					LightComponentButton.Image = RevitRibbonUI.GetRibbonButtonImage("DirectOnlyCommand_Small");
 					LightComponentButton.LargeImage = RevitRibbonUI.GetRibbonButtonImage("DirectOnlyCommand_Large");
 					break;
 
-				case HR_DisplayComponent.DirectWithInterreflection:
+				case HR_DisplayComponent.Composite:
 				default:
 					LightComponentButton.ItemText = RevitRibbonUI.WrapButtonText(RevitRibbonUI.GetResource("Global|Illumination"));
 					LightComponentButton.Image = RevitRibbonUI.GetRibbonButtonImage("GlobalIlluminationCommand_Small");
@@ -1326,13 +1326,13 @@ namespace ElumTools
 					MetricButton.Image = RevitRibbonUI.GetRibbonButtonImage("ChangeMetricPhotosyntheticPhotonFluxDensityCommand_Small");
 					MetricButton.LargeImage = RevitRibbonUI.GetRibbonButtonImage("ChangeMetricPhotosyntheticPhotonFluxDensityCommand_Large");
 					break;
-				case Metric.EML:
-					MetricButton.ItemText = RevitRibbonUI.WrapButtonText(Metric.EML.ToResourceString());
+				case Metric.CylindricalIlluminance:
+					MetricButton.ItemText = RevitRibbonUI.WrapButtonText(Metric.CylindricalIlluminance.ToResourceString());
 					MetricButton.Image = RevitRibbonUI.GetRibbonButtonImage("ChangeMetricCylindricalIlluminanceCommand_Small");
 					MetricButton.LargeImage = RevitRibbonUI.GetRibbonButtonImage("ChangeMetricCylindricalIlluminanceCommand_Large");
 					break;
-				case Metric.CEML:
-					MetricButton.ItemText = RevitRibbonUI.WrapButtonText(Metric.CEML.ToResourceString());
+				case Metric.CylindricalIlluminanceToIlluminance:
+					MetricButton.ItemText = RevitRibbonUI.WrapButtonText(Metric.CylindricalIlluminanceToIlluminance.ToResourceString());
 					MetricButton.Image = RevitRibbonUI.GetRibbonButtonImage("ChangeMetricCylindricalIlluminanceToIlluminanceCommand_Small");
 					MetricButton.LargeImage = RevitRibbonUI.GetRibbonButtonImage("ChangeMetricCylindricalIlluminanceToIlluminanceCommand_Large");
 					break;
@@ -1420,11 +1420,11 @@ namespace ElumTools
 			}
 			catch (RevitServerException ex)
 			{
-				ex.Log(ExceptionMode.NoThrowButExclaimForDebug, exceptionMessage);
+				ex.Log(ExceptionMode.Log, exceptionMessage);
 			}
 			catch (Autodesk.Revit.Exceptions.InternalException ex)
 			{
-				ex.Log(ExceptionMode.NoThrowButExclaimForDebug, exceptionMessage);
+				ex.Log(ExceptionMode.Log, exceptionMessage);
 			}
 		}
 

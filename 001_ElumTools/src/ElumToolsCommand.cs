@@ -10,6 +10,8 @@ using Autodesk.Revit.UI;
 using Valrefen.Core;
 using Valrefen.Revit;
 using Valrefen.UI;
+using TaskDialog = Autodesk.Revit.UI.TaskDialog;
+using TaskDialogResult = Autodesk.Revit.UI.TaskDialogResult;
 namespace ElumTools;
 
 /// <summary>
@@ -147,13 +149,15 @@ public abstract class ElumToolsCommand : IExternalCommand, IExternalCommandAvail
             return Result.Cancelled;
         else if (RequiresValidatedDocument && !Doc!.IsFamilyDocument)
         {
-            // Family documents skip validation entirely; any result other than Validated or
-            // NotValidated is treated as an error, not a cancel.
+            // Family documents skip validation entirely; the validator answers Success, LimitedCommandAccess
+            // or Failed, and a failure is treated as an error, not a cancel.
             switch (Doc.ElumToolsValidateDocument())
             {
                 case RevitExtensions.ElumToolsDocumentValidation.Validated:
+                case RevitExtensions.ElumToolsDocumentValidation.Success:
                     return ExecuteCommand(ref message, elements);
                 case RevitExtensions.ElumToolsDocumentValidation.NotValidated:
+                case RevitExtensions.ElumToolsDocumentValidation.LimitedCommandAccess:
                     return Result.Cancelled;
                 default:
                     throw new Exception($"{ApplicationData.ProductNameId} could not validate document during command.");
@@ -221,7 +225,7 @@ public abstract class ElumToolsCommand : IExternalCommand, IExternalCommandAvail
             try
             {
                 var projectInformationElement = Doc.ProjectInformationElumTools();
-                ProjectSettings = projectInformationElement != null ? projectInformationElement.ProjectSettings : null;
+                ProjectSettings = projectInformationElement != null ? projectInformationElement.ProjectSettings() : null;
                 // A document without stored settings gets defaults, so ProjectSettings is never
                 // null once a document is present.
                 if (ProjectSettings == null) ProjectSettings = new ProjectSettings();

@@ -14,6 +14,8 @@ using Valrefen.Licensing;
 using Valrefen.Revit;
 using Valrefen.UI;
 using static Valrefen.Revit.RevitExtensions;
+using TaskDialog = Valrefen.UI.TaskDialog;
+using TaskDialogIcon = Valrefen.UI.TaskDialogIcon;
 
 namespace ElumTools
 {
@@ -833,7 +835,7 @@ namespace ElumTools
 
 				Series newSeries = null;
 				var seriesResults = new List<SeriesResult>();
-				var modesToUpgrade = new[] { Valrefen.Core.Obsolete.CalcPoints.CalcPointsMode.Perpendicular, Valrefen.Core.Obsolete.CalcPoints.CalcPointsMode.HorizontalPlane, Valrefen.Core.Obsolete.CalcPoints.CalcPointsMode.Veriticle };
+				var modesToUpgrade = new[] { Valrefen.Core.Obsolete.CalcPoints.CalcPointsMode.Default, Valrefen.Core.Obsolete.CalcPoints.CalcPointsMode.Daylighting, Valrefen.Core.Obsolete.CalcPoints.CalcPointsMode.Emergency };
 
 				// Reads the newest set before the per-mode loop, because that loop moves grid.Mode
 				// and the set being returned depends on the current mode.
@@ -848,7 +850,7 @@ namespace ElumTools
 					{
 						continue;
 					}
-					else if (grid.Status != Valrefen.Core.Obsolete.CalcPoints.CalcPointsStatus.Ready)
+					else if (grid.Status != Valrefen.Core.Obsolete.CalcPoints.CalcPointsStatus.Calculated)
 					{
 						continue;
 					}
@@ -871,9 +873,9 @@ namespace ElumTools
 					// grid.CalculatedUtc.Value throws if this mode has no calculation time. The
 					// outer catch then logs the failure and the whole grid is reported as not
 					// converted.
-					seriesResults.Add(new SeriesResult(singleModePoints.Select(p => p.Total), Metric.IlluminanceTotal.ToString(), newSeries.Id, definition.Id, grid.CalculationId, mode.ToString(), Metric.IlluminanceTotal, grid.CalculatedUtc.Value));
-					seriesResults.Add(new SeriesResult(singleModePoints.Select(p => p.Direct), Metric.IlluminanceDirect.ToString(), newSeries.Id, definition.Id, grid.CalculationId, mode.ToString(), Metric.IlluminanceDirect, grid.CalculatedUtc.Value));
-					seriesResults.Add(new SeriesResult(singleModePoints.Select(p => p.Interreflected), Metric.IlluminanceInterrflected.ToString(), newSeries.Id, definition.Id, grid.CalculationId, mode.ToString(), Metric.IlluminanceInterrflected, grid.CalculatedUtc.Value));
+					seriesResults.Add(new SeriesResult(singleModePoints.Select(p => p.Total), Metric.Illuminance.ToString(), newSeries.Id, definition.Id, grid.CalculationId, mode.ToString(), Metric.Illuminance, grid.CalculatedUtc.Value));
+					seriesResults.Add(new SeriesResult(singleModePoints.Select(p => p.Direct), Metric.DirectIlluminance.ToString(), newSeries.Id, definition.Id, grid.CalculationId, mode.ToString(), Metric.DirectIlluminance, grid.CalculatedUtc.Value));
+					seriesResults.Add(new SeriesResult(singleModePoints.Select(p => p.Interreflected), Metric.InterreflectedIlluminance.ToString(), newSeries.Id, definition.Id, grid.CalculationId, mode.ToString(), Metric.InterreflectedIlluminance, grid.CalculatedUtc.Value));
 				}
 
 				instance.CalcPointsDefinition = definition;

@@ -11,16 +11,11 @@ using Autodesk.Revit.DB.ExtensibleStorage;
 
 using Valrefen.Core;
 using Valrefen.Core.CalcPoints;
-using Valrefen.Core.Network;
-using Valrefen.Core.WindowsForms;
 
 using Valrefen.Licensing;
 
 using Valrefen.Revit;
-using Valrefen.Revit.UI;
-using Valrefen.Revit.UI.Elum;
 using System.IO;
-using Valrefen.Core.Simulation;
 using RevitApplication = global::Autodesk.Revit.ApplicationServices.Application;
 
 namespace ElumTools
@@ -344,11 +339,9 @@ namespace ElumTools
 		/// <returns></returns>
 		private bool AssoicateCalculationStatusFormulas(Document parentFamily, FamilyInstance nestedInstance)
 		{
-			var mode = nestedInstance.SharedParameter(SharedParameter.CalcPointsCalculationMode, false)
-				.AsString().ModeStringToEnum();
+			var mode = CalcPointsFamilyParameterManager.ModeStringToEnum(nestedInstance.SharedParameter(SharedParameter.CalcPointsCalculationMode, false).AsString());
 
-			var metric = nestedInstance.SharedParameter(SharedParameter.CalcPointsMetric, false)
-				.AsString().MetricStringToEnum();
+			var metric = CalcPointsFamilyParameterManager.MetricStringToEnum(nestedInstance.SharedParameter(SharedParameter.CalcPointsMetric, false).AsString());
 
 			// Enabled, Calculated and Updated are each linked in turn. The first failure stops the
 			// loop.
@@ -370,12 +363,6 @@ namespace ElumTools
 			Metric metric,
 			CalculationStatusParameter parameterType)
 		{
-			// Uniformity results in any mode other than Average have no status parameters to link.
-			// They count as success so the loop continues.
-			if (metric == Metric.UNIFORMITY &&
-				mode != CalculationMode.Average)
-				return true;
-
 			var manager = parentFamily.FamilyManager;
 			// First() throws if the instance has no parameter with this exact name.
 			var instanceParameter = nestedInstance.GetParameters(parameterType.ToString()).First();
@@ -396,10 +383,8 @@ namespace ElumTools
 			StatisticType statistic)
 		{
 			var manager = parentDocument.FamilyManager;
-			var metric = nestedInstance.SharedParameter(SharedParameter.CalcPointsMetric, false)
-				.AsString().MetricStringToEnum();
-			var mode = nestedInstance.SharedParameter(SharedParameter.CalcPointsCalculationMode, false)
-				.AsString().ModeStringToEnum();
+			var metric = CalcPointsFamilyParameterManager.MetricStringToEnum(nestedInstance.SharedParameter(SharedParameter.CalcPointsMetric, false).AsString());
+			var mode = CalcPointsFamilyParameterManager.ModeStringToEnum(nestedInstance.SharedParameter(SharedParameter.CalcPointsCalculationMode, false).AsString());
 			var instanceParameter = nestedInstance.SharedParameter(GetResultsParameter(metric, statistic), false);
 			var parentParamName = CalcPointsFamilyParameterManager
 				.GetCalcPointsSharedParameter(mode, metric, statistic.ToString())
@@ -407,22 +392,6 @@ namespace ElumTools
 			var parentParameter = manager.get_Parameter(parentParamName);
 
 			var result = AssoicateParameters(parentDocument, nestedInstance.Document, parentParameter, instanceParameter);
-
-			// Additional hanlding for the UGR.
-			// - If the metric is UGR we need to also associate with the UGR Max parameter.
-			if (result)
-			{
-				if (metric == Metric.UGR)
-				{
-					// Reuses the same mode and statistic with the UGRMax metric. For example, UGR
-					// and Average also link the UGRMax Average pair.
-					metric = Metric.UGRMax;
-					instanceParameter = nestedInstance.SharedParameter(GetResultsParameter(metric, statistic), false);
-					parentParamName = CalcPointsFamilyParameterManager.GetCalcPointsSharedParameter(mode, metric, statistic.ToString()).ResourceDescription().ToAscii();
-					parentParameter = manager.get_Parameter(parentParamName);
-					result = AssoicateParameters(parentDocument, nestedInstance.Document, parentParameter, instanceParameter);
-				}
-			}
 
 			return result;
 		}
@@ -521,14 +490,9 @@ namespace ElumTools
 				case StatisticType.Minimum:
 				case StatisticType.Average:
 				case StatisticType.Maximum:
-				case StatisticType.Median:
 				case StatisticType.StandardDeviation:
 					return CalcPointsFamilyParameterManager.GetCalcPointsSharedParameter(
 						metric, statistic.ToString());
-				case StatisticType.MergeMinimum:
-				case StatisticType.MergeAverage:
-				case StatisticType.MergeMaximum:
-					return CalcPointsFamilyParameterManager.GetCalcPointsSharedParameter(statistic.ToString());
 				default:
 					// Statistics without a results parameter return the SharedParameter value 0.
 					// Callers only reach this for non-ratio types, all of which are handled by the
@@ -550,11 +514,7 @@ namespace ElumTools
 				case StatisticType.Minimum:
 				case StatisticType.Average:
 				case StatisticType.Maximum:
-				case StatisticType.Median:
 				case StatisticType.StandardDeviation:
-				case StatisticType.MergeMinimum:
-				case StatisticType.MergeAverage:
-				case StatisticType.MergeMaximum:
 					return true;
 				default:
 					return false;
@@ -571,12 +531,10 @@ namespace ElumTools
 		{
 			switch (type)
 			{
-				case StatisticType.Uniformity:
-				case StatisticType.UniformityMinMax:
-				case StatisticType.UniformityMaxMin:
-				case StatisticType.UGR:
-				case StatisticType.UniformityVar:
-				case StatisticType.UGRVar:
+				case StatisticType.MinimumToAverageRatio:
+				case StatisticType.MinimumToMaximumRatio:
+				case StatisticType.MaximumToMinimumRatio:
+				case StatisticType.CoefficientOfVariation:
 					return true;
 				default:
 					return false;

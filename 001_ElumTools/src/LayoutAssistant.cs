@@ -6,7 +6,6 @@ using Valrefen.Core;
 using Valrefen.Core.CalcPoints;
 using Valrefen.Core.Photometry;
 using Valrefen.Core.Serialization;
-using Valrefen.Core.Windows;
 using Valrefen.Helios;
 using Valrefen.Revit;
 using Valrefen.UI;
@@ -15,6 +14,8 @@ using Autodesk.Revit.DB.Architecture;
 using System.Collections.Generic;
 using System.Windows.Forms;
 using System.Runtime.Versioning;
+using TaskDialog = Autodesk.Revit.UI.TaskDialog;
+using TaskDialogResult = Autodesk.Revit.UI.TaskDialogResult;
 
 
 namespace ElumTools
@@ -73,9 +74,9 @@ namespace ElumTools
 
 				var assistant = new LuminaireLayoutAssistant(layoutInfo, criteria, layout);
 				var serializer = new ValrefenDataContractSerializer<LuminaireLayoutAssistant>();
-				serializer.SerializationMode = Mode.Binary | Mode.GZip;
+				serializer.SerializationMode = Mode.JsonDotNetJson;
 				// The job file is written beside the environment file, with the same name and the
-				// extension ".layoutassistant", as a binary, GZip-compressed data contract.
+				// extension ".layoutassistant", as JSON.
 				serializer.SaveFile(AssemblyData.AssemblyVersion, assistant, System.IO.Path.ChangeExtension(export.EnvironmentFilePath, ".layoutassistant"), null);
 				return HeliosExport.OpenCalculationViewerNewCalculation(export, true);
 			}
@@ -133,8 +134,8 @@ namespace ElumTools
 			double gridRotation = ceilingRotation == null ? 0 : Math.Atan2(ceilingRotation.Y, ceilingRotation.X).ToDegrees();
 			double layoutRotation = LayoutLuminaire.Orient.ToDegrees();
 
-			var rectLayout = new RectangularLayout(Vector2.Origin, Vector2.Origin, isCeilingGrid, shiftAlternate, spacing, Vector2.Origin, alignment, false, false, 0, CriterionMode.Maximum, null);
-			var regionLayout = new RegionLayout(boundary, luminaire, position, layoutRotation, exclusion, null, rectLayout, 0, 0, gridRotation, null, StaggerSpacing.None, RegionLayoutCalculationDepth.AllSubregions);
+			var rectLayout = new RectangularLayout(Vector2.Origin, Vector2.Origin, isCeilingGrid, shiftAlternate, spacing, Vector2.Origin, alignment, false, false, 0, CriterionMode.MaximumInclusive, null);
+			var regionLayout = new RegionLayout(boundary, luminaire, position, layoutRotation, exclusion, null, rectLayout, 0, 0, gridRotation, null, StaggerSpacing.None, RegionLayoutCalculationDepth.High);
 			return regionLayout;
 		}
 
@@ -292,11 +293,11 @@ namespace ElumTools
 		IEnumerable<CalcPointsDefinitionInstance> ValidateCalcPoints(UIDocument doc, IEnumerable<CalcPointsDefinitionInstance> calcPointInstances, bool showAlert)
 		{
 			var viewMetric = doc.ActiveView.GetCalcPointsMetric();
-			// Calc points are accepted only when the view metric is ImperialFoot or ImperialInch.
-			// Any other metric returns null, which later makes ValidateAllCalcPoints fail.
-			if ((viewMetric == Metric.ImperialFoot) || (viewMetric == Metric.ImperialInch))
+			// Calc points are accepted only when the view shows a metric. With none, null is
+			// returned, which later makes ValidateAllCalcPoints fail.
+			if (viewMetric != Metric.None)
 			{
-				var result = calcPointInstances?.Distinct().Where(x => x.Enabled(doc.ActiveGraphicalView.GetCalculationMode(), viewMetric)).WhereNotNullValrefen().EmptyIfNullValrefen();
+				var result = calcPointInstances?.Distinct().Where(x => x.get_Enabled(doc.ActiveGraphicalView.GetCalculationMode(), viewMetric)).WhereNotNullValrefen().EmptyIfNullValrefen();
 				result = CalcPointsDefinitionInstance.FilterByWorkingViewVisibility(result, showAlert);
 				return result;
 			}
@@ -402,7 +403,7 @@ namespace ElumTools
 					}
 					catch (Exception ex)
 					{
-						ex.Log(ExceptionMode.DoNotThrowGUI, "Error occured while rolling back transaction:  " + operation);
+						ex.Log(ExceptionMode.Log, "Error occured while rolling back transaction:  " + operation);
 					}
 				}
 			}
@@ -469,7 +470,7 @@ namespace ElumTools
 			compositeBuffer?.RemoveInvalidOpenings();
 			// The normalised mask is combined with the composite boundary region before it is
 			// handed to RegionLayout.
-			var combined = compositeBuffer == null ? null : Region3.Merge(compositeBuffer, boundary, GeometryBooleanOperation.Combine);
+			var combined = compositeBuffer == null ? null : Region3.Merge(compositeBuffer, boundary, GeometryBooleanOperation.Or);
 			return combined;
 		}
 

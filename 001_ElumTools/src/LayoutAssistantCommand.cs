@@ -28,7 +28,7 @@ public class LayoutAssistantCommand : CalculateBaseCommand
     {
         View view = RevitExtensions.ActiveGraphicalView(Doc);
         CalculationMode calculationMode = view.GetCalculationMode();
-        if (calculationMode == CalculationMode.Precise && ProjectSettings.Daylighting.DaylightEnabled && ProjectSettings.Daylighting.AnnualDaylightEnabled)
+        if (calculationMode == CalculationMode.Daylighting && ProjectSettings.Daylighting.DaylightEnabled && ProjectSettings.Daylighting.AnnualDaylightEnabled)
         {
             Tooltips.LayoutAssistantNotApplicableAnnualDaylightSimulation();
             return false;

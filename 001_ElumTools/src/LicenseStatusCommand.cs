@@ -21,9 +21,9 @@ namespace ElumTools
     {
         public override Result Execute()
         {
-            // DEBUG mode is set before serializing so the dialog shows the license in that form.
+            // Readable JSON is set before serializing so the dialog shows the license in that form.
             ValrefenDataContractSerializer<License> serializor = new ValrefenDataContractSerializer<License>();
-            serializor.SerializationMode = Mode.DEBUG;
+            serializor.SerializationMode = Mode.JsonDotNetJson;
             Assembly me = typeof(License).Assembly;
             Version ver = me.GetName().Version;
             // The version of the licensing assembly goes into the output together with the current

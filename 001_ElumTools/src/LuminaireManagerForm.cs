@@ -28,6 +28,7 @@ using DevExpress.XtraGrid.Views.Grid.ViewInfo;
 using System.Diagnostics;
 using System.Text;
 using DevExpress.Utils.Drawing;
+using TaskDialog = Valrefen.UI.TaskDialog;
 
 namespace ElumTools
 {
@@ -988,7 +989,7 @@ namespace ElumTools
     }
 
     /// <summary>
-    /// Failures are collected into exceptions and logged with ExceptionMode.Ignore, so the user
+    /// Failures are collected into exceptions and logged with ExceptionMode.Log, so the user
     /// gets no dialog. Every file in the package is saved, but only the first one is assigned.
     /// </summary>
     private void DragDropInstabase( Uri uri )
@@ -1027,7 +1028,7 @@ namespace ElumTools
       }
       catch (Exception ex)
       {
-        ex.Log( ExceptionMode.Ignore, "Could not drag-drop from Instabase to Luminaire Manager." );
+        ex.Log( ExceptionMode.Log, "Could not drag-drop from Instabase to Luminaire Manager." );
       }
     }
 

@@ -6,12 +6,10 @@ using Autodesk.Revit.DB;
 using Valrefen.Helios;
 using Valrefen.Core;
 using Valrefen.Revit;
-using Valrefen.Revit.ParameterCalculations;
 using System;
 using System.Diagnostics;
 using System.Collections.Generic;
 using System.Linq;
-using Valrefen.Revit.Extensions;
 
 namespace ElumTools;
 

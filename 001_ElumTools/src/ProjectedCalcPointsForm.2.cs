@@ -12,7 +12,6 @@ using Valrefen.Graphics.OpenGL;
 using Valrefen.Helios;
 using Valrefen.Revit;
 using Valrefen.UI;
-using LightingAnalysisPlugin;
 
 namespace ElumTools
 {
@@ -73,12 +72,12 @@ namespace ElumTools
                         if (i2.CalcPointsSeries!=null) calcPointsRenderer.Draw(i2.CalcPointsSimpleDefinition, i2.CalcPointsSeries, res, true);
 
                         List<SurfaceGeometry3> surfaceGeometries = i2.AssociatedBoundaryElements
-                            .Where(b => b.CalcPointsSeries != null)
-                            .Select((e) => e.CalcPointsSeries!.Geometry.LowResolutionSurfaces).ToList() ?? [];
+                            .Where(b => b.CalcPointsDefinitions.Any(d => d.CalcPointsSeries != null))
+                            .Select((e) => e.Element.LowResolutionSurfaces).ToList() ?? [];
                         // Boundary outlines use the low-resolution surfaces of each associated
                         // boundary element that has calc points; elements without a series are
                         // skipped so their missing geometry is never dereferenced.
-                        r.AddLines(surfaceGeometries, "CalcPointsGeometryAreaBoundaries", new LineStyle(new Color4(0.75, 0, 0, 1)) { Width = MinimumLineWidth });
+                        r.AddLines(surfaceGeometries, "CalcPointsGeometryAreaBoundaries", new LineStyle(new Color4(0.75, 0, 0, 1), 1.0));
 
                         IEnumerable<SurfaceGeometry3> additionalGeometry = i2.AssociatedBoundaryElements.Select((e) => e.SolidGeometry);
                         Element? element = i2.HostInfo?.HostElement;
@@ -293,7 +292,7 @@ namespace ElumTools
             {
                 UpdateViewerOnly = true;
                 var name = txtName.Text;
-                UpdateAllDefinitions((d) => (ProjectedDefinition)d.WithName(name), validateNames: false);
+                UpdateAllDefinitions((d) => (ProjectedDefinition)d.WithName(name));
                 UpdateNames(updateAll: false);
                 UpdateViewerOnly = false;
             }
@@ -386,12 +385,12 @@ namespace ElumTools
         {
             // In illuminance display mode the footcandle metric is mapped to horizontal
             // illuminance, with units handled separately through the illuminance unit setting.
-            if (ViewLightComponent == HR_DisplayComponent.Illuminance)
+            if (ViewLightComponent == HR_DisplayComponent.Composite)
             {
                 switch (CalcPointsMetricEditor1.ViewMetric)
                 {
-                    case Metric.HorizontalFootcandles:
-                        ViewMetric = Metric.HorizontalIlluminance;
+                    case Metric.Illuminance:
+                        ViewMetric = Metric.Illuminance;
                         break;
                     default:
                         ViewMetric = CalcPointsMetricEditor1.ViewMetric;
@@ -506,7 +505,7 @@ namespace ElumTools
 
         private void btnTargetCategoryForms_Click(object sender, EventArgs e)
         {
-            using var f = new CategorySelectionForm("Select Target Categories", Doc.Document, TargetCategories.EmptyIfNullValrefen().Select(x => x.Id).ToHashSet());
+            using var f = new CategorySelectionForm("Select Target Categories", Doc.Document, TargetCategories.EmptyIfNullValrefen().Select(x => x.Id).ToHashSet(), false);
             {
                 f.ShowDialog();
 
@@ -526,7 +525,7 @@ namespace ElumTools
 
         private void btnExcludeCategoryForms_Click(object sender, EventArgs e)
         {
-            using var f = new CategorySelectionForm("Select Exclude Categories", Doc.Document, ExcludeCategories.EmptyIfNullValrefen().Select(x => x.Id).ToHashSet());
+            using var f = new CategorySelectionForm("Select Exclude Categories", Doc.Document, ExcludeCategories.EmptyIfNullValrefen().Select(x => x.Id).ToHashSet(), false);
             {
                 f.ShowDialog();
 

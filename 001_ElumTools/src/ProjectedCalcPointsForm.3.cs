@@ -10,6 +10,7 @@ using System.Windows.Forms;
 using Autodesk.Revit.DB;
 using static Valrefen.Core.CalcPoints.MetricExtensions;
 using static Valrefen.Revit.CalcPointsForm;
+using SelectionMode = Valrefen.Revit.CalcPointsForm.SelectionMode;
 
 namespace ElumTools
 {
@@ -61,14 +62,14 @@ namespace ElumTools
             // in the model.
             SelectedBoundaryElements = SelectedInstances.First().AssociatedBoundaryElements;
 
-            HideDialogForSelection(SelectionMode.Exclude);
+            HideDialogForSelection(SelectionMode.ExcludeElement);
         }
 
         private void btnSelectMasking_Click(object sender, EventArgs e)
         {
             SelectedBoundaryElements = SelectedInstances.First().AssociatedBoundaryElements;
 
-            HideDialogForSelection(SelectionMode.Mask);
+            HideDialogForSelection(SelectionMode.MaskingElement);
         }
 
         private void chkAllowMultipleIntersections_CheckedChanged(object sender, EventArgs e)
@@ -103,7 +104,7 @@ namespace ElumTools
             // are ignored.
             var options = SelectedInstances.First().CalcPointsSimpleDefinition.Options;
             var definition = SelectedInstances.First().CalcPointsSimpleDefinition.WithOptions(options);
-            provider.Save(definition, Mode.All);
+            provider.Save(definition, Mode.Automatic);
 
             Valrefen.UI.BasicHint.Show("Defaults saved".LocalizeOrDefault());
         }
@@ -115,14 +116,14 @@ namespace ElumTools
 
             // Saving null clears the stored user defaults, so later loads fall back to factory
             // values; the open definitions are then reset to factory layers, metrics and options.
-            provider.Save((SimpleDefinition)null, Mode.All);
+            provider.Save((SimpleDefinition)null, Mode.Automatic);
 
             UpdateAllDefinitions(d =>
             {
                 return d.WithSimpleDefinition(d.SimpleDefinition.WithLayers(factoryDefaultDefinition.Layers)
                     .WithMetrics(factoryDefaultDefinition.Metrics)
                     .WithOptions(factoryDefaultDefinition.Options));
-            }, useDefaultSettings: false, fileLoading: false);
+            });
 
             Valrefen.UI.BasicHint.Show("Defaults reset".LocalizeOrDefault());
         }
@@ -138,11 +139,11 @@ namespace ElumTools
             var categories = TargetElements.Select(x => x.Element.Category);
 
             if (SelectedInstances.SelectMany(x => x.AssociatedBoundaryElements).All(e => e.Element.Element.Category.BuiltInCategory == BuiltInCategory.OST_Stairs))
-                return GetDefaultSimpleDefinition(Doc.ActiveView.GetCalcPointsMetric(), ElumToolsSettingsType.PipeCalcPoints);
+                return CalcPointsForm.GetDefaultSimpleDefinition(Doc.ActiveView.GetCalcPointsMetric(), ElumToolsSettingsType.PipeCalcPoints);
             else if (SelectedInstances.SelectMany(x => x.AssociatedBoundaryElements).Select(b => b.Element.Element).All(e => e.IsLinked))
-                return GetDefaultSimpleDefinition(Doc.ActiveView.GetCalcPointsMetric(), ElumToolsSettingsType.LinkedCalcpoints);
+                return CalcPointsForm.GetDefaultSimpleDefinition(Doc.ActiveView.GetCalcPointsMetric(), ElumToolsSettingsType.LinkedCalcpoints);
             else
-                return GetDefaultSimpleDefinition(Doc.ActiveView.GetCalcPointsMetric(), ElumToolsSettingsType.ProjectedCalcPoints);
+                return CalcPointsForm.GetDefaultSimpleDefinition(Doc.ActiveView.GetCalcPointsMetric(), ElumToolsSettingsType.ProjectedCalcPoints);
         }
 
         private ValrefenSettingsProvider<SimpleDefinition> GetSettingsProvider()
@@ -167,7 +168,7 @@ namespace ElumTools
         {
             if (e.Item.Name == "btnContextResetCalcPoints")
             {
-                UpdateAllDefinitions(d => d, useDefaultSettings: true, fileLoading: false);
+                UpdateAllDefinitions(d => d, forceUpdate: true);
             }
         }
 
@@ -231,7 +232,7 @@ namespace ElumTools
             // Re-enables the viewer before rebuilding, so the update is rendered.
             ViewerDisabled = false;
 
-            UpdateAllDefinitions(d => d, useDefaultSettings: true, fileLoading: false);
+            UpdateAllDefinitions(d => d, forceUpdate: true);
         }
 
         /// <summary>
@@ -254,7 +255,7 @@ namespace ElumTools
                         var options = d.SimpleDefinition.Options.WithRegionOptions(regionOptions).WithLineOptions(lineOptions);
                         d = d.WithSimpleDefinition(d.SimpleDefinition.WithOptions(options));
                         return d;
-                    }, useDefaultSettings: false, fileLoading: false);
+                    });
                     return true;
             }
 
@@ -270,7 +271,7 @@ namespace ElumTools
                 // Computing reuses the Retry result with SelectMode set to Compute, so the caller
                 // runs the calculation instead of a model selection. If spacing validation returns
                 // false, the dialog stays open and nothing is started.
-                SelectMode = SelectionMode.Compute;
+                SelectMode = SelectionMode.None;
                 DialogResult = DialogResult.Retry;
             }
         }

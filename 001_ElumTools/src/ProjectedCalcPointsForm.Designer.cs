@@ -288,8 +288,8 @@ namespace ElumTools
             cbxName.Size = new global::System.Drawing.Size(220, 21);
             cbxName.TabIndex = 1000;
             txtWorkplaneOffset.BackColor = global::System.Drawing.Color.Transparent;
-            txtWorkplaneOffset.BoundingMode = global::Valrefen.Core.ValueBoundingMode.Default;
-            txtWorkplaneOffset.DisplayUnits = global::Valrefen.Core.Units.FeetAndFractionalInches;
+            txtWorkplaneOffset.BoundingMode = global::Valrefen.Core.ValueBoundingMode.None;
+            txtWorkplaneOffset.DisplayUnits = global::Valrefen.Core.Units.Feet;
             txtWorkplaneOffset.DisplayValue = 0.0;
             txtWorkplaneOffset.DisplayValueIncrement = 0.0;
             txtWorkplaneOffset.DpiAware = true;
@@ -311,7 +311,7 @@ namespace ElumTools
             txtWorkplaneOffset.Name = "txtWorkplaneOffset";
             txtWorkplaneOffset.Parameters = null;
             txtWorkplaneOffset.Precision = 2;
-            txtWorkplaneOffset.PrecisionMode = global::Valrefen.Core.DisplayPrecisionMode.Strict;
+            txtWorkplaneOffset.PrecisionMode = global::Valrefen.Core.DisplayPrecisionMode.FixedDecimals;
             txtWorkplaneOffset.ReadOnly = false;
             txtWorkplaneOffset.ShowText = true;
             txtWorkplaneOffset.Size = new global::System.Drawing.Size(266, 21);
@@ -324,15 +324,15 @@ namespace ElumTools
             txtWorkplaneOffset.Value = 0.0;
             txtWorkplaneOffset.ValueBold = false;
             txtWorkplaneOffset.ValueMode = global::Valrefen.UI.NumericTextboxValueMode.Default;
-            txtWorkplaneOffset.ValueUnits = global::Valrefen.Core.Units.FeetFractionalInches;
+            txtWorkplaneOffset.ValueUnits = global::Valrefen.Core.Units.Feet;
             txtWorkplaneOffset.ValueUpdateDelayInterval = 1500;
             txtWorkplaneOffset.ValueUpdateMode = global::Valrefen.UI.ValueUpdateMode.Default;
             txtWorkplaneOffset.ValueVisible = true;
             txtWorkplaneOffset.ValueWidth = 50;
             txtWorkplaneOffset.Writeable = true;
             txtPointsSpacing.BackColor = global::System.Drawing.Color.Transparent;
-            txtPointsSpacing.BoundingMode = global::Valrefen.Core.ValueBoundingMode.Decimal;
-            txtPointsSpacing.DisplayUnits = global::Valrefen.Core.Units.FeetAndFractionalInches;
+            txtPointsSpacing.BoundingMode = global::Valrefen.Core.ValueBoundingMode.None;
+            txtPointsSpacing.DisplayUnits = global::Valrefen.Core.Units.Feet;
             txtPointsSpacing.DisplayValue = 304.8;
             txtPointsSpacing.DisplayValueIncrement = 0.0;
             txtPointsSpacing.DpiAware = true;
@@ -355,7 +355,7 @@ namespace ElumTools
             txtPointsSpacing.Name = "txtPointsSpacing";
             txtPointsSpacing.Parameters = null;
             txtPointsSpacing.Precision = 2;
-            txtPointsSpacing.PrecisionMode = global::Valrefen.Core.DisplayPrecisionMode.Strict;
+            txtPointsSpacing.PrecisionMode = global::Valrefen.Core.DisplayPrecisionMode.FixedDecimals;
             txtPointsSpacing.ReadOnly = false;
             txtPointsSpacing.ShowText = true;
             txtPointsSpacing.Size = new global::System.Drawing.Size(266, 21);
@@ -368,7 +368,7 @@ namespace ElumTools
             txtPointsSpacing.Value = 1.0;
             txtPointsSpacing.ValueBold = false;
             txtPointsSpacing.ValueMode = global::Valrefen.UI.NumericTextboxValueMode.Default;
-            txtPointsSpacing.ValueUnits = global::Valrefen.Core.Units.FeetFractionalInches;
+            txtPointsSpacing.ValueUnits = global::Valrefen.Core.Units.Feet;
             txtPointsSpacing.ValueUpdateDelayInterval = 1500;
             txtPointsSpacing.ValueUpdateMode = global::Valrefen.UI.ValueUpdateMode.OnValueChanged;
             txtPointsSpacing.ValueVisible = true;
@@ -482,8 +482,8 @@ namespace ElumTools
             ContentRegionGeometry.Size = new global::System.Drawing.Size(283, 202);
             ContentRegionGeometry.TabIndex = 4;
             txtMaximumProjectionDistance.BackColor = global::System.Drawing.Color.Transparent;
-            txtMaximumProjectionDistance.BoundingMode = global::Valrefen.Core.ValueBoundingMode.Decimal;
-            txtMaximumProjectionDistance.DisplayUnits = global::Valrefen.Core.Units.FeetAndFractionalInches;
+            txtMaximumProjectionDistance.BoundingMode = global::Valrefen.Core.ValueBoundingMode.None;
+            txtMaximumProjectionDistance.DisplayUnits = global::Valrefen.Core.Units.Feet;
             txtMaximumProjectionDistance.DisplayValue = 304.8;
             txtMaximumProjectionDistance.DisplayValueIncrement = 0.0;
             txtMaximumProjectionDistance.DpiAware = true;
@@ -506,7 +506,7 @@ namespace ElumTools
             txtMaximumProjectionDistance.Name = "txtMaximumProjectionDistance";
             txtMaximumProjectionDistance.Parameters = null;
             txtMaximumProjectionDistance.Precision = 2;
-            txtMaximumProjectionDistance.PrecisionMode = global::Valrefen.Core.DisplayPrecisionMode.Strict;
+            txtMaximumProjectionDistance.PrecisionMode = global::Valrefen.Core.DisplayPrecisionMode.FixedDecimals;
             txtMaximumProjectionDistance.ReadOnly = false;
             txtMaximumProjectionDistance.ShowText = true;
             txtMaximumProjectionDistance.Size = new global::System.Drawing.Size(236, 21);
@@ -519,7 +519,7 @@ namespace ElumTools
             txtMaximumProjectionDistance.Value = 1.0;
             txtMaximumProjectionDistance.ValueBold = false;
             txtMaximumProjectionDistance.ValueMode = global::Valrefen.UI.NumericTextboxValueMode.Default;
-            txtMaximumProjectionDistance.ValueUnits = global::Valrefen.Core.Units.FeetFractionalInches;
+            txtMaximumProjectionDistance.ValueUnits = global::Valrefen.Core.Units.Feet;
             txtMaximumProjectionDistance.ValueUpdateDelayInterval = 1500;
             txtMaximumProjectionDistance.ValueUpdateMode = global::Valrefen.UI.ValueUpdateMode.OnValueChanged;
             txtMaximumProjectionDistance.ValueVisible = true;

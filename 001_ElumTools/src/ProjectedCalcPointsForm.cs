@@ -383,7 +383,7 @@ public partial class ProjectedCalcPointsForm : ValrefenForm
         Viewer1.ViewToolbarVisible = true;
         Viewer1.StatusToolbarVisible = true;
         Viewer1.Projection = ViewProjection.Perspective;
-        Viewer1.SetDefaultView(DefaultView.IsometricWestNorth, true);
+        Viewer1.SetDefaultView(DefaultView.AboveNorthWest, true);
         Viewer1.set_CommandVisible(ViewerCommand.RoomTool, false);
         Viewer1.set_CommandVisible(ViewerCommand.ShopDrawingTool, false);
         Viewer1.set_CommandVisible(ViewerCommand.SectionTool, false);

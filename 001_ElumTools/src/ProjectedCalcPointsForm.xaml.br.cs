@@ -1,3 +1,7 @@
+using Valrefen.Core;
+using Valrefen.Revit;
+using Valrefen.UI;
+
 namespace ElumTools
 {
     [global::System.Runtime.Versioning.SupportedOSPlatform("windows")]
@@ -23,7 +27,7 @@ namespace ElumTools
         public global::Valrefen.Core.Units LengthUnits { get; private set; }
             = global::Valrefen.Core.Units.Feet;
         public global::Valrefen.Core.Units IlluminanceUnits { get; private set; }
-            = global::Valrefen.Core.Units.FootCandles;
+            = global::Valrefen.Core.Units.Footcandles;
         public global::Valrefen.Core.CalcPointsStatisticsSettings StatisticsSettings { get; private set; }
             = new global::Valrefen.Core.CalcPointsStatisticsSettings();
 
@@ -193,7 +197,7 @@ namespace ElumTools
             ViewMode = viewMode == 0 ? global::Valrefen.Revit.CalculationMode.Default : viewMode;
             // A zero metric is treated as unset and falls back to IlluminanceAverage before the
             // metric editor's check state is set from it.
-            ViewMetric = viewMetric == 0 ? global::Valrefen.Core.CalcPoints.Metric.IlluminanceAverage : viewMetric;
+            ViewMetric = viewMetric == 0 ? global::Valrefen.Core.CalcPoints.Metric.Illuminance : viewMetric;
             ViewLightComponent = viewLightComponent;
 
             DefaultCalcPointSettings = defaultCalcPointSettings;
@@ -241,22 +245,22 @@ namespace ElumTools
             // Element ids from all instances are joined and made distinct; ids that fail to parse
             // are dropped. The document of the first instance resolves them all, so every instance
             // is taken to share that document. With no instances, TargetElements is null.
-            TargetElements = Instances.FirstOrDefault()?.Instance.Document.GetElementsFromIds([.. Instances.SelectMany(x => x.CalcPointsDefinition.Options.GetTargetElementIds())?.Distinct()?.Select(x => global::Valrefen.Revit.ElementInfo.ParseElementId(x)).WhereNotNullValrefen()]);
+            TargetElements = Instances.FirstOrDefault()?.Instance.Document.GetElementsFromIds([.. Instances.SelectMany(x => ((global::Valrefen.Core.CalcPoints.ProjectedDefinition)x.CalcPointsDefinition).Options.GetTargetElementIds())?.Distinct()?.Select(x => global::Valrefen.Revit.ElementInfo.ParseElementId(x)).WhereNotNullValrefen()]);
             // Category ids are parsed with long.Parse, so a stored id that is not a number throws
             // here. They are not made distinct, so a category used by several instances appears
             // once for each instance. Category.GetCategory may return null for an id the document
             // does not know.
-            TargetCategories = [.. Instances.SelectMany(x => x.CalcPointsDefinition.Options.GetTargetCategoryIds())?.Select(s => new global::Autodesk.Revit.DB.ElementId(long.Parse(s)))?.Select(x => global::Autodesk.Revit.DB.Category.GetCategory(Doc.Document, x))?? []];
+            TargetCategories = [.. Instances.SelectMany(x => ((global::Valrefen.Core.CalcPoints.ProjectedDefinition)x.CalcPointsDefinition).Options.GetTargetCategoryIds())?.Select(s => new global::Autodesk.Revit.DB.ElementId(long.Parse(s)))?.Select(x => global::Autodesk.Revit.DB.Category.GetCategory(Doc.Document, x))?? []];
 
-            ExcludeElements = Instances.FirstOrDefault()?.Instance.Document.GetElementsFromIds([.. Instances.SelectMany(x => x.CalcPointsDefinition.Options.GetExcludeElementIds())?.Distinct()?.Select(x => global::Valrefen.Revit.ElementInfo.ParseElementId(x)).WhereNotNullValrefen()]);
-            ExcludeCategories = [.. Instances.SelectMany(x => x.CalcPointsDefinition.Options.GetExcludeCategoryIds())?.Select(s => new global::Autodesk.Revit.DB.ElementId(long.Parse(s)))?.Select(x => global::Autodesk.Revit.DB.Category.GetCategory(Doc.Document, x))?? []];
+            ExcludeElements = Instances.FirstOrDefault()?.Instance.Document.GetElementsFromIds([.. Instances.SelectMany(x => ((global::Valrefen.Core.CalcPoints.ProjectedDefinition)x.CalcPointsDefinition).Options.GetExcludeElementIds())?.Distinct()?.Select(x => global::Valrefen.Revit.ElementInfo.ParseElementId(x)).WhereNotNullValrefen()]);
+            ExcludeCategories = [.. Instances.SelectMany(x => ((global::Valrefen.Core.CalcPoints.ProjectedDefinition)x.CalcPointsDefinition).Options.GetExcludeCategoryIds())?.Select(s => new global::Autodesk.Revit.DB.ElementId(long.Parse(s)))?.Select(x => global::Autodesk.Revit.DB.Category.GetCategory(Doc.Document, x))?? []];
 
             // Mask elements follow the same rule as targets and excludes: distinct ids, parsed,
             // unparseable ones dropped, resolved in the first instance's document.
-            var maskElementIds = Instances.SelectMany(x => x.CalcPointsDefinition.Options.GetMaskElementIds())?.Distinct();
+            var maskElementIds = Instances.SelectMany(x => ((global::Valrefen.Core.CalcPoints.ProjectedDefinition)x.CalcPointsDefinition).Options.GetMaskElementIds())?.Distinct();
             var elementIds = maskElementIds.Select(x => global::Valrefen.Revit.ElementInfo.ParseElementId(x)).WhereNotNullValrefen();
             MaskElements = Instances.FirstOrDefault()?.Instance.Document.GetElementsFromIds(elementIds);
-            MaskCategories = [.. Instances.SelectMany(x => x.CalcPointsDefinition.Options.GetMaskCategoryIds())?.Select(s => new global::Autodesk.Revit.DB.ElementId(long.Parse(s)))?.Select(x => global::Autodesk.Revit.DB.Category.GetCategory(Doc.Document, x))?? []];
+            MaskCategories = [.. Instances.SelectMany(x => ((global::Valrefen.Core.CalcPoints.ProjectedDefinition)x.CalcPointsDefinition).Options.GetMaskCategoryIds())?.Select(s => new global::Autodesk.Revit.DB.ElementId(long.Parse(s)))?.Select(x => global::Autodesk.Revit.DB.Category.GetCategory(Doc.Document, x))?? []];
 
             InitializeAccordion();
             InitializeLengthUnits();

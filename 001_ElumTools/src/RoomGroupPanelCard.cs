@@ -308,11 +308,9 @@ namespace ElumTools
         {
             switch (_currentGroup.HR_DisplayComponent)
             {
-                case HR_DisplayComponent.Automatic:
-                    return "Automatic";
-                case HR_DisplayComponent.GlobalIllumination:
+                case HR_DisplayComponent.Composite:
                     return "Global Illumination";
-                case HR_DisplayComponent.DirectOnly:
+                case HR_DisplayComponent.Direct:
                     return "Direct Only";
                 default:
                     return _currentGroup.HR_DisplayComponent.ToString();
@@ -405,7 +403,7 @@ namespace ElumTools
                 // The last phase in the document's phase list is used. If the document has no
                 // phases, this is null.
                 Phase phase = doc.Phases.Cast<Phase>().LastOrDefault();
-                var allLinkedDocs = doc.GetAllLinkedDocuments();
+                var allLinkedDocs = doc.GetLoadedLinkedDocuments();
                 
                 // Use the current global Calculation Settings
                 var calcSettings = ApplicationData.Settings.Calculation;

@@ -4,6 +4,8 @@ using DevExpress.XtraEditors.Controls;
 using System;
 using System.Drawing;
 using System.Windows.Forms;
+using Color = System.Drawing.Color;
+using Timer = System.Windows.Forms.Timer;
 
 namespace ElumTools
 {    

@@ -124,7 +124,7 @@ public class RoomViewerCommand : ElumToolsTestCommand
         
         Options options = new Options()
         {
-            DetailLevel = Valrefen.Revit.ApplicationData
+            DetailLevel = (ViewDetailLevel)Valrefen.Revit.ApplicationData
                                                  .Settings.Calculation.AdvancedGeometry
                                                  .GeometryDetailLevel,
             ComputeReferences = true

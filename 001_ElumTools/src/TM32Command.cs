@@ -3,16 +3,11 @@ using Autodesk.Revit.UI;
 using Autodesk.Revit.DB;
 using Valrefen.Core;
 using Valrefen.Revit;
-using Valrefen.Revit.EnergyStar;
-using Valrefen.Revit.EnergyStar.Product;
-using Valrefen.Revit.EnergyStar.Product.Cloud;
-using Valrefen.Revit.EnergyStar.Window;
 using Valrefen.Revit.SelectionFilters;
 using Microsoft.VisualBasic;
 using System;
 using System.Windows.Forms;
 using ApplicationData = Valrefen.Revit.ApplicationData;
-using FilterCategoryType = Valrefen.Revit.SelectionFilters.FilterCategoryType;
 using RevitMessages = Valrefen.Revit.RevitMessages;
 
 namespace ElumTools;

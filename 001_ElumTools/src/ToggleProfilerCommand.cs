@@ -1,7 +1,7 @@
 using Autodesk.Revit.Attributes;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.UI;
-using Valrefen.Core.ValrefenProfiler;
+using static Valrefen.Core.ValrefenProfiler;
 using Valrefen.Revit;
 using Valrefen.Revit.SelectionFilters;
 using Microsoft.VisualBasic;

@@ -7,7 +7,7 @@ using Valrefen.Core;
 
 namespace Valrefen.Revit
 {
-    internal static class SharedParametersExtensions
+    public static class SharedParametersExtensions
     {
         extension(SharedParameter parameter)
         {

@@ -12,5 +12,12 @@ public class Win32WindowWrapper : IWin32Window
 
     public IntPtr Handle { get; }
 
-    public static Win32WindowWrapper GetCurrentProcessMainWindow() => new Win32WindowWrapper(Process.GetCurrentProcess().MainWindowHandle);
+    /// <summary>
+    /// Null when the process has no main window (as under Mono), so forms are shown without an owner.
+    /// </summary>
+    public static Win32WindowWrapper GetCurrentProcessMainWindow()
+    {
+        var handle = Process.GetCurrentProcess().MainWindowHandle;
+        return handle == IntPtr.Zero ? null : new Win32WindowWrapper(handle);
+    }
 }

@@ -227,3 +227,21 @@ namespace DevExpress.Utils.Drawing
         public Graphics Graphics { get; }
     }
 }
+
+namespace DevExpress.Utils.Extensions
+{
+    public static class CollectionExtensions
+    {
+        /// <summary>Replaces the first item that matches with the given item, or adds it when none matches.</summary>
+        public static void AddOrReplace<T>(this IList<T> list, Func<T, bool> match, T item)
+        {
+            for (int i = 0; i < list.Count; i++)
+            {
+                if (!match(list[i])) continue;
+                list[i] = item;
+                return;
+            }
+            list.Add(item);
+        }
+    }
+}

@@ -152,15 +152,19 @@ namespace ElumTools.Extensions.RibbonUI
             return pullDownButton.AddPushButton(data);
         }
 
-        public static ImageSource GetRibbonButtonImage(string resourceKey)
+        public static object GetRibbonButtonImage(string resourceKey)
+        {
+            // Without WPF (Mono) the ribbon takes the resource image itself.
+            var image = ElumTools.Resources.Images.ResourceManager.GetObject(resourceKey) as System.Drawing.Image;
+            if (image is null || Type.GetType("System.Windows.Media.ImageSource, PresentationCore") is null) { return image; }
+            return ToImageSource(image);
+        }
+
+        private static object ToImageSource(System.Drawing.Image image)
         {
             // The resource image is disposed once it has been converted, so the returned
             // ImageSource must not depend on it.
-            using (var image = ElumTools.Resources.Images.ResourceManager.GetObject(resourceKey) as System.Drawing.Image)
-            {
-                if (image is null) { return null; }
-                return image.ToImageSource();
-            }
+            using (image) { return image.ToImageSource(); }
         }
 
         public static string WrapButtonText(string text)
