@@ -123,6 +123,12 @@ namespace Valrefen.Revit
 					return "ElumTools Calc Point Result Shape";
 				case CalcPointsFamilyKind.ResultValue:
 					return "ElumTools Calc Point Result Value";
+				case CalcPointsFamilyKind.LineGridUserDefinedByOrigin:
+					return ApplicationData.ProductNameId +
+						" Calc Points, Line Grid User Defined By Origin";
+				case CalcPointsFamilyKind.LineGridUserDefinedByOriginWithDescription:
+					return ApplicationData.ProductNameId +
+						" Calc Points, Line Grid User Defined By Origin With Description";
 			}
 			return null;
 		}

@@ -62,6 +62,7 @@ namespace Autodesk.Revit.DB
             switch (e)
             {
                 case Level l: l.Elevation = (double?)o["elevation"] ?? 0; break;
+                case ViewFamilyType vt: vt.ViewFamily = (ViewFamily)Enum.Parse(typeof(ViewFamily), (string)o["viewFamily"] ?? "Invalid"); break;
                 case Material m:
                     if (o["color"] is JArray rgb) m.Color = new Color((byte)rgb[0], (byte)rgb[1], (byte)rgb[2]);
                     m.Transparency = (int?)o["transparency"] ?? 0;

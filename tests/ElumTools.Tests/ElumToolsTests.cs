@@ -1,0 +1,174 @@
+using System.Net;
+using System.Net.Sockets;
+using System.Windows.Forms;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.UI;
+using Valrefen.Licensing.Stubs;
+using Valrefen.Revit;
+using Xunit;
+using Application = Autodesk.Revit.ApplicationServices.Application;
+using Form = System.Windows.Forms.Form;
+
+namespace ElumTools.Tests;
+
+/// <summary>
+/// Does Revit's part as RevitHost does: starts the add-in once, opens the sample model, runs commands
+/// through IExternalCommand.Execute. The licence server refuses, on a free port of this machine.
+/// </summary>
+public sealed class RevitSession : IDisposable
+{
+    public readonly UIControlledApplication UIControlled;
+    public readonly UIApplication UIApp;
+    public readonly Result Startup;
+    readonly ElumToolsApplication AddIn = new();
+    readonly RefusingLicenseServer Server;
+
+    public RevitSession()
+    {
+        var listener = new TcpListener(IPAddress.Loopback, 0);
+        listener.Start();
+        var port = ((IPEndPoint)listener.LocalEndpoint).Port;
+        listener.Stop();
+        Environment.SetEnvironmentVariable("VALREFEN_LICENSE_SERVER", $"http://127.0.0.1:{port}/");
+        Server = new RefusingLicenseServer($"http://127.0.0.1:{port}/");
+        var app = new Application();
+        UIControlled = new UIControlledApplication(app);
+        UIApp = new UIApplication(app);
+        Startup = AddIn.OnStartup(UIControlled);
+    }
+
+    public Document Open()
+    {
+        foreach (var open in UIApp.Application.Documents.ToList()) open.Close(false);
+        var doc = UIApp.Application.OpenDocumentFile("sample.model.json");
+        UIApp.ActiveUIDocument = new UIDocument(doc) { App = UIApp };
+        return doc;
+    }
+
+    public Result Run(IExternalCommand command)
+    {
+        string message = "";
+        return command.Execute(new ExternalCommandData(UIApp), ref message, new ElementSet());
+    }
+
+    public void Dispose()
+    {
+        AddIn.OnShutdown(UIControlled);
+        Server.Dispose();
+    }
+}
+
+[CollectionDefinition("Revit")]
+public class RevitCollection : ICollectionFixture<RevitSession> { }
+
+/// <summary>
+/// A command of the tests' own: renames the first wall in a transaction of its own, then ends with the
+/// given result; the base command's transaction group keeps or rolls back the rename.
+/// </summary>
+[Autodesk.Revit.Attributes.Transaction(Autodesk.Revit.Attributes.TransactionMode.Manual)]
+public class RenameWallCommand(Result result) : ElumToolsProjectUnlicensedCommand
+{
+    protected override bool RequiresValidatedDocument => false;
+
+    public override Result Execute()
+    {
+        using var transaction = new Transaction(Doc, "Rename");
+        transaction.Start();
+        new FilteredElementCollector(Doc).OfClass(typeof(Wall)).First().Name = "Renamed";
+        transaction.Commit();
+        return result;
+    }
+}
+
+[Collection("Revit")]
+public class ElumToolsTests(RevitSession revit)
+{
+    static bool Available(IExternalCommandAvailability command, UIApplication app) => command.IsCommandAvailable(app, new CategorySet());
+
+    [Fact]
+    public void StartupPutsACommandBehindEveryRibbonButton()
+    {
+        Assert.Equal(Result.Succeeded, revit.Startup);
+        var buttons = UIFramework.RevitRibbonControl.RibbonControl.Tabs.SelectMany(t => t.Panels).Select(p => p.Owner).Where(p => p != null)
+            .SelectMany(p => p.Items).SelectMany(i => i is PulldownButton d ? d.Items.Prepend(i) : new[] { i }).OfType<PushButton>().ToList();
+        Assert.Contains(buttons, b => b.ClassName == "ElumTools.CreateScheduleCommand");
+        Assert.All(buttons, b => Assert.True(typeof(IExternalCommand).IsAssignableFrom(typeof(ElumToolsApplication).Assembly.GetType(b.ClassName)), b.ClassName));
+
+        revit.Open();
+        Assert.Equal(Result.Succeeded, revit.Run(new HelloWorldCommand()));
+    }
+
+    [Fact]
+    public void LicensedCommandIsCancelledWhileAnUnlicensedOneRuns()
+    {
+        var doc = revit.Open();
+        Assert.Equal(RevitExtensions.ElumToolsDocumentValidation.Success, doc.ElumToolsValidateDocument());
+        var dialogs = 0;
+        void Close(object sender, EventArgs e)
+        {
+            var form = System.Windows.Forms.Application.OpenForms.Cast<Form>().FirstOrDefault(x => x.Controls.Find("btnActivate", true).Length > 0);
+            if (form is null) return;
+            dialogs++;
+            form.Close();
+        }
+        System.Windows.Forms.Application.Idle += Close;
+        try { Assert.Equal(Result.Cancelled, revit.Run(new MaterialMapCommand())); }
+        finally { System.Windows.Forms.Application.Idle -= Close; }
+        Assert.Equal(1, dialogs);
+
+        var lightSources = doc.Settings.Categories.get_Item(BuiltInCategory.OST_LightingFixtureSource).Id;
+        var hidden = doc.ActiveView.GetCategoryHidden(lightSources);
+        Assert.Equal(Result.Succeeded, revit.Run(new ToggleLightSourceVisibilityCommand()));
+        Assert.NotEqual(hidden, doc.ActiveView.GetCategoryHidden(lightSources));
+    }
+
+    [Fact]
+    public void AvailabilityFollowsLicenceDocumentAndInitialization()
+    {
+        var noDocument = new UIApplication(revit.UIApp.Application);
+        Assert.True(Available(new AboutElumToolsCommand(), noDocument));
+        Assert.False(Available(new ToggleLightSourceVisibilityCommand(), noDocument));
+
+        var doc = revit.Open();
+        ElumToolsApplication.RefreshUI(doc, revit.UIApp.ActiveUIDocument);
+        Assert.Equal(!doc.ElumToolsInitialized(), ElumToolsApplication.InitializeProjectButton.Visible);
+        Assert.False(Available(new MaterialMapCommand(), revit.UIApp));
+        doc.ElumToolsValidateDocument();
+        ElumToolsApplication.RefreshUI(doc, revit.UIApp.ActiveUIDocument);
+        Assert.True(Available(new ToggleLightSourceVisibilityCommand(), revit.UIApp));
+    }
+
+    [Fact]
+    public void TransactionGroupKeepsOnlyASucceededCommand()
+    {
+        var doc = revit.Open();
+        Wall Wall() => new FilteredElementCollector(doc).OfClass(typeof(Wall)).Cast<Wall>().First();
+        var name = Wall().Name;
+
+        Assert.Equal(Result.Cancelled, revit.Run(new RenameWallCommand(Result.Failed)));
+        Assert.Equal(name, Wall().Name);
+        Assert.Equal(Result.Succeeded, revit.Run(new RenameWallCommand(Result.Succeeded)));
+        Assert.Equal("Renamed", Wall().Name);
+    }
+
+    [Fact]
+    public void ValidationInitializesThenUpgradesAnOlderProject()
+    {
+        var doc = revit.Open();
+        Assert.False(doc.ElumToolsInitialized());
+
+        Assert.Equal(RevitExtensions.ElumToolsDocumentValidation.Success, doc.ElumToolsValidateDocument());
+        Assert.True(doc.ElumToolsInitialized());
+        Assert.Equal(typeof(ElumToolsApplication).Assembly.GetName().Version, doc.ElumToolsVersion());
+
+        var info = doc.ProjectInformationElumTools();
+        using (var transaction = new Transaction(doc, "Older"))
+        {
+            transaction.Start();
+            info.ProjectVersion(new ElumToolsVersionInfo { Versions = { new() { Version = new Version(1, 0), TimeStampUtc = DateTime.UtcNow } } });
+            transaction.Commit();
+        }
+        Assert.Equal(RevitExtensions.ElumToolsDocumentValidation.Success, doc.ElumToolsValidateDocument());
+        Assert.Equal(typeof(ElumToolsApplication).Assembly.GetName().Version, doc.ElumToolsVersion());
+    }
+}
