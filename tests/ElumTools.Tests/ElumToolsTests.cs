@@ -1,4 +1,5 @@
 using System.Net;
+using System.Reflection;
 using System.Net.Sockets;
 using System.Windows.Forms;
 using Autodesk.Revit.DB;
@@ -49,6 +50,48 @@ public sealed class RevitSession : IDisposable
     {
         string message = "";
         return command.Execute(new ExternalCommandData(UIApp), ref message, new ElementSet());
+    }
+
+    /// <summary>
+    /// Runs a licensed command from behind the licence check, as the base command goes on once the
+    /// licence is active: its own data, the document's validation, one transaction group, Execute.
+    /// </summary>
+    public Result RunBehindLicence(ElumToolsCommand command, params TaskDialogResult[] answers)
+    {
+        foreach (var answer in answers) UIHost.Answers.Enqueue(answer);
+        typeof(ElumToolsCommand).GetMethod("InitializeCommandData", BindingFlags.NonPublic | BindingFlags.Instance)!
+            .Invoke(command, [new ExternalCommandData(UIApp)]);
+        var doc = UIApp.ActiveUIDocument?.Document;
+        try
+        {
+            if (doc is null) return command.Execute();
+            if (doc.ElumToolsValidateDocument() != RevitExtensions.ElumToolsDocumentValidation.Success) return Result.Cancelled;
+            using var group = new TransactionGroup(doc, command.GetType().Name);
+            group.Start();
+            var result = command.Execute();
+            if (result == Result.Succeeded) group.Assimilate();
+            return result;
+        }
+        finally
+        {
+            UIHost.Answers.Clear();
+            ElumToolsCommandCache.Clear();
+            ElumToolsApplication.RefreshUI(doc, UIApp.ActiveUIDocument);
+        }
+    }
+
+    /// <summary>Runs the action while answer handles each form that it shows, as a user would.</summary>
+    public static void Answering(Action<Form> answer, Action run)
+    {
+        var seen = new HashSet<Form>();
+        void Idle(object sender, EventArgs e)
+        {
+            foreach (var form in System.Windows.Forms.Application.OpenForms.Cast<Form>().ToList())
+                if (form.Visible && seen.Add(form)) answer(form);
+        }
+        System.Windows.Forms.Application.Idle += Idle;
+        try { run(); }
+        finally { System.Windows.Forms.Application.Idle -= Idle; }
     }
 
     public void Dispose()
@@ -170,5 +213,17 @@ public class ElumToolsTests(RevitSession revit)
         }
         Assert.Equal(RevitExtensions.ElumToolsDocumentValidation.Success, doc.ElumToolsValidateDocument());
         Assert.Equal(typeof(ElumToolsApplication).Assembly.GetName().Version, doc.ElumToolsVersion());
+    }
+}
+
+[Collection("Revit")]
+public class ViewModeTests(RevitSession revit)
+{
+    [Fact]
+    public void ModeCommandSetsTheActiveViewsMode()
+    {
+        var doc = revit.Open();
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new EmergencyModeCommand()));
+        Assert.Equal(CalculationMode.Emergency, doc.ActiveView.GetCalculationMode());
     }
 }
