@@ -158,7 +158,7 @@ public class HeliosExport
         if (list.Count == 0) return null;
         foreach (var boundary in list) AddDependencyOriginatingElement(boundary.Element.Element);
 
-        var surfaces = list.SelectMany(b => b.SolidGeometry.Surfaces).Select(s => s.WithMaterialId(CategoryMap.SurfacesWithoutMaterial.MaterialId)).ToList();
+        var surfaces = list.SelectMany(b => b.SolidGeometry.Surfaces).Select(s => s.WithMaterialId(AddMaterial(CategoryMap.SurfacesWithoutMaterial))).ToList();
         var boundaryEntity = AddEntity("Boundaries", surfaces, false);
 
         var booleanMode = ExportSettings.ElumToolsCalculationSettings.SpatialElements.BooleanMode;

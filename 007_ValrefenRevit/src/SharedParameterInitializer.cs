@@ -73,7 +73,7 @@ namespace Valrefen.Revit
 
         /// <summary>
         /// Binds the main file's ElumTools parameters: view parameters to views, luminaire instance
-        /// and type parameters to lighting fixtures, boundary parameters to rooms, spaces and areas.
+        /// and type parameters to lighting fixtures, boundary parameters to rooms, spaces, areas and filled regions.
         /// </summary>
         private void ApplyMainFileParameters()
         {
@@ -92,7 +92,7 @@ namespace Valrefen.Revit
             BindGroup(file, SharedParameterMainFileCreator.ViewGroupName, true, BuiltInCategory.OST_Views);
             BindGroup(file, SharedParameterMainFileCreator.LuminaireInstanceGroupName, true, BuiltInCategory.OST_LightingFixtures);
             BindGroup(file, SharedParameterMainFileCreator.LuminaireTypeGroupName, false, BuiltInCategory.OST_LightingFixtures);
-            BindGroup(file, SharedParameterMainFileCreator.CalculationBoundaryElementGroupName, true, BuiltInCategory.OST_Rooms, BuiltInCategory.OST_MEPSpaces, BuiltInCategory.OST_Areas);
+            BindGroup(file, SharedParameterMainFileCreator.CalculationBoundaryElementGroupName, true, BuiltInCategory.OST_Rooms, BuiltInCategory.OST_MEPSpaces, BuiltInCategory.OST_Areas, BuiltInCategory.OST_DetailComponents);
         }
 
         /// <summary>

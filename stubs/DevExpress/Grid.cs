@@ -104,6 +104,10 @@ namespace DevExpress.XtraGrid
             public GridSurface() { DoubleBuffered = true; }
             public event DataGridViewCellMouseEventHandler BeforeCellMouseDown;
             protected override void OnCellMouseDown(DataGridViewCellMouseEventArgs e) { BeforeCellMouseDown?.Invoke(this, e); base.OnCellMouseDown(e); }
+            // A grid being disposed clears its selection: DevExpress raises no SelectionChanged then.
+            bool closing;
+            protected override void OnSelectionChanged(EventArgs e) { if (!closing) base.OnSelectionChanged(e); }
+            protected override void Dispose(bool disposing) { closing = true; base.Dispose(disposing); }
         }
     }
 }

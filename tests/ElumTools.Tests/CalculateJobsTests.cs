@@ -1,0 +1,132 @@
+using System.Windows.Forms;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.UI;
+using Valrefen.Core.Serialization;
+using Valrefen.Helios;
+using Valrefen.Revit;
+using Xunit;
+using Form = System.Windows.Forms.Form;
+
+namespace ElumTools.Tests;
+
+/// <summary>
+/// The calculate jobs, from behind the licence check: each exports its environment, writes the
+/// calculation task beside it and hands both to the calculation viewer, a program of its own. Here
+/// the child process that starts the viewer only prints Mono's version (MONO_ENV_OPTIONS), so no
+/// viewer window opens; the test reads what was handed over.
+/// </summary>
+[Collection("Revit")]
+public class CalculateJobsTests(RevitSession revit)
+{
+    readonly List<string> Errors = new();
+
+    static IEnumerable<string> Texts(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x.Text }.Concat(Texts(x)));
+
+    Result Calculate(ElumToolsCommand command, Action<Form>? answer = null, params TaskDialogResult[] answers)
+    {
+        var options = Environment.GetEnvironmentVariable("MONO_ENV_OPTIONS");
+        Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", "--version");
+        var result = Result.Failed;
+        try
+        {
+            RevitSession.Answering(form =>
+            {
+                if (answer != null && form is not Valrefen.UI.ExceptionForm) { answer(form); return; }
+                Errors.Add(string.Join(" ", Texts(form)));
+                form.Close();
+            }, () => result = revit.RunBehindLicence(command, answers));
+        }
+        finally { Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", options); }
+        return result;
+    }
+
+    /// <summary>The task of the calculation that the element started, read from the file beside its environment.</summary>
+    static CalculationTask TaskOf(Element element)
+    {
+        var id = element.CalculationOriginatingElementInfo?.CalculationId;
+        Assert.NotNull(id);
+        var calculations = Path.Combine(ApplicationData.FileSystem.UserLocalTemporaryFolder.FullName, "Calculations");
+        return Directory.GetFiles(calculations, "*.task", SearchOption.AllDirectories)
+            .Select(f => new ValrefenDataContractSerializer<CalculationTask>().LoadFile(f, null).DataObject)
+            .Single(t => t?.CalculationId == id);
+    }
+
+    /// <summary>The tasks written since the given time for environments of that name.</summary>
+    static List<CalculationTask> TasksSince(DateTime since, string environmentName)
+    {
+        var calculations = Path.Combine(ApplicationData.FileSystem.UserLocalTemporaryFolder.FullName, "Calculations");
+        return Directory.GetFiles(calculations, environmentName + ".task", SearchOption.AllDirectories).Where(f => File.GetLastWriteTimeUtc(f) >= since)
+            .Select(f => new ValrefenDataContractSerializer<CalculationTask>().LoadFile(f, null).DataObject).ToList();
+    }
+
+    static void Click(Form form, string button) => ((Button)form.Controls.Find(button, true).Single()).PerformClick();
+
+    [Fact]
+    public void CalculateBoundaryCommandsHandTheirEnvironmentToTheViewer()
+    {
+        var commands = new (ElumToolsCommand command, string[] picks)[]
+        {
+            (new CalculateBoundaryCommand(), ["3001"]), (new CalculateRoomCommand(), ["3002"]), (new CalculateSpaceCommand(), ["95001"]),
+            (new CalculateBoundariesCommand(), ["3001", "95001"]), (new CalculateRoomsCommand(), ["3001", "3002"]), (new CalculateSpacesCommand(), ["95001"]),
+        };
+        foreach (var (command, picks) in commands)
+        {
+            var doc = revit.Open();
+            UIHost.Picks.Enqueue(picks);
+            // Unanswered dialogs take their first link: enable volume computations, isolate each element.
+            Assert.Equal(Result.Succeeded, Calculate(command));
+            Assert.Empty(Errors);
+            foreach (var task in picks.Select(p => TaskOf(doc.GetElement(new ElementId(long.Parse(p))))))
+            {
+                Assert.True(File.Exists(task.EnvironmentFilePath), command.GetType().Name);
+                Assert.Equal(CalculationMode.GeneralUse.ToString(), task.CalcPointsLayerId);
+            }
+        }
+    }
+
+    [Fact]
+    public void CalculateSelectedElementsCommandExportsTheSelection()
+    {
+        var doc = revit.Open();
+        var since = DateTime.UtcNow;
+        var selection = revit.UIApp.ActiveUIDocument.Selection;
+        typeof(Autodesk.Revit.UI.Selection.Selection).GetField("selected", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)!
+            .SetValue(selection, new List<ElementId> { new(3001L), new(2001L), new(3101L) });
+        Assert.Equal(Result.Succeeded, Calculate(new CalculateSelectedElementsCommand()));
+        Assert.Empty(Errors);
+        var task = Assert.Single(TasksSince(since, "Selected Elements"));
+        var folder = Path.GetDirectoryName(task.EnvironmentFilePath)!;
+        Assert.Single(Directory.GetFiles(folder, "LED Troffer*.ent"));
+        Assert.Contains(File.ReadAllLines(task.EnvironmentFilePath), l => l.Contains(doc.GetElement(new ElementId(2001L)).UniqueId));
+    }
+
+    [Fact]
+    public void CalculateViewCommandsExportTheirViews()
+    {
+        var doc = revit.Open();
+        var since = DateTime.UtcNow;
+        Assert.Equal(Result.Succeeded, Calculate(new CalculateActiveViewCommand()));
+        Assert.Empty(Errors);
+        Assert.Single(TasksSince(since, "{3D}"));
+
+        since = DateTime.UtcNow;
+        CalculateViewsForm.SelectedViewIdsSettings[doc] = [doc.ActiveView.UniqueId];
+        Assert.Equal(Result.Succeeded, Calculate(new CalculateMultipleViewsCommand(), form => Click(form, "btnCalculate")));
+        Assert.Empty(Errors);
+        Assert.Single(TasksSince(since, "{3D}"));
+    }
+
+    [Fact]
+    public void CreateDaylightingViewsCommandCreatesTheNamedViews()
+    {
+        var doc = revit.Open();
+        Assert.Equal(Result.Succeeded, Calculate(new CreateDaylightingViewsCommand(), form =>
+        {
+            form.Controls.Find("txtInteriorViewName", true).Single().Text = "Inside";
+            Click(form, "btnOk");
+        }));
+        Assert.Empty(Errors);
+        Assert.Equal("Inside", revit.UIApp.ActiveUIDocument.ActiveView.Name);
+        Assert.Contains(new FilteredElementCollector(doc).OfClass(typeof(View3D)), v => v.Name.EndsWith("Daylighting Exterior"));
+    }
+}
