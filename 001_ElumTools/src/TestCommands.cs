@@ -83,7 +83,9 @@ public class CustomExporterTestCommand : ElumToolsTestCommand
     public override Result Execute()
     {
         if (ActiveCommandView is not View3D view) return Result.Cancelled;
-        new CustomExporter(SafeDoc, new TestViewExportContext(view)).Export(view);
+        var context = new TestViewExportContext(view);
+        new CustomExporter(SafeDoc, context).Export(view);
+        TaskDialog.Show("Custom Exporter Test", $"{context.GetElements().Count()} elements, {context.Surfaces.Count} surfaces");
         return Result.Succeeded;
     }
 }

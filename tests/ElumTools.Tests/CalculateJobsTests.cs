@@ -59,7 +59,11 @@ public class CalculateJobsTests(RevitSession revit)
             .Select(f => new ValrefenDataContractSerializer<CalculationTask>().LoadFile(f, null).DataObject).ToList();
     }
 
-    static void Click(Form form, string button) => ((Button)form.Controls.Find(button, true).Single()).PerformClick();
+    /// <summary>Clicks the button named or labelled so, where the form has one.</summary>
+    static void Click(Form form, string button) =>
+        Controls(form).OfType<Button>().FirstOrDefault(b => b.Name == button || b.Text.Replace("&", "") == button)?.PerformClick();
+
+    static IEnumerable<Control> Controls(Control c) => c.Controls.Cast<Control>().SelectMany(x => Controls(x).Prepend(x));
 
     [Fact]
     public void CalculateBoundaryCommandsHandTheirEnvironmentToTheViewer()
@@ -128,5 +132,44 @@ public class CalculateJobsTests(RevitSession revit)
         Assert.Empty(Errors);
         Assert.Equal("Inside", revit.UIApp.ActiveUIDocument.ActiveView.Name);
         Assert.Contains(new FilteredElementCollector(doc).OfClass(typeof(View3D)), v => v.Name.EndsWith("Daylighting Exterior"));
+    }
+
+    [Fact]
+    public void CalculationStatusCommandShowsTheTaskManagersStatus()
+    {
+        revit.Open();
+        Assert.Equal(Result.Succeeded, revit.Run(new CalculationStatusCommand()));
+        var form = System.Windows.Forms.Application.OpenForms.OfType<CalculationStatusForm>().Single();
+        Assert.Contains("ArrayOfCalculationTask", form.Controls.Find("txtCalcStatus", true).Single().Text);
+        form.Close();
+    }
+
+    [Fact]
+    public void ViewCalculationDependenciesCommandWritesTheCalculationsForExplorer()
+    {
+        revit.Open();
+        var since = DateTime.UtcNow;
+        // Explorer is Windows': here its start fails once the dump is written.
+        Assert.Throws<System.ComponentModel.Win32Exception>(() => Calculate(new ViewCalculationDependenciesCommand(), form => Click(form, "Yes")));
+        Assert.Contains(new DirectoryInfo(Path.GetTempPath()).GetFiles("*.txt"), f => f.LastWriteTimeUtc >= since && File.ReadAllText(f.FullName).Contains("ArrayOfCalculationInfo"));
+    }
+
+    [Fact]
+    public void CustomExporterTestCommandReportsWhatTheViewShows()
+    {
+        revit.Open();
+        var printed = new List<string>();
+        UIHost.Print = printed.Add;
+        try { Assert.Equal(Result.Succeeded, Calculate(new CustomExporterTestCommand())); }
+        finally { UIHost.Print = Console.WriteLine; }
+        Assert.Contains(printed, p => System.Text.RegularExpressions.Regex.IsMatch(p, "^  [1-9][0-9]* elements, [1-9][0-9]* surfaces"));
+    }
+
+    [Fact]
+    public void PostCommandPostsRevitsFilledRegionCommand()
+    {
+        revit.Open();
+        Assert.Equal(Result.Succeeded, Calculate(new PostCommand()));
+        Assert.EndsWith(PostableCommand.FilledRegion.ToString(), revit.UIApp.Posted.Last().Name);
     }
 }
