@@ -19,7 +19,7 @@ namespace ElumTools
                 return Result.Failed;
             }
 
-            using (var luminaireManagerForm = new LuminaireManagerForm(Doc, SelectedElements, ApplicationData.GetSettingsProviderInfo(ElumToolsSettingsType.Application)))
+            using (var luminaireManagerForm = new LuminaireManagerForm(Doc, SelectedElements, ApplicationData.GetSettingsProviderInfo(ElumToolsSettingsType.LuminaireManagerForm)))
             {
                 // Display units must be set before Initialize so the viewer starts in the
                 // project's length units.

@@ -12,6 +12,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Windows;
+using MessageBox = System.Windows.Forms.MessageBox;
 using ViewType = Autodesk.Revit.DB.ViewType;
 
 namespace ElumTools;

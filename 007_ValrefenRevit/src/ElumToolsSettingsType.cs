@@ -34,7 +34,6 @@ namespace Valrefen.Revit {
 		CreateScheduleForm,
 		CalculateViewsForm,
 		CreateDaylightingViewsForm,
-		Application = ApplicationSettings,
 		CalcPoints = 100,
 		CalcPointsFace = 101,
 		Calcpoints = CalcPoints,

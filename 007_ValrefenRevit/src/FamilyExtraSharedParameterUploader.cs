@@ -52,11 +52,14 @@ namespace Valrefen.Revit
             // this method.
             const bool instanceBinding = false;
 
-            // The definition groups are looked up by name in the main shared parameter file. The
-            // argument true is handed to GetMainSharedParametersFile each time, so this method and
-            // the optional one read the same file on their own.
+            // The definition groups are looked up by name in the TM-32 file. The argument true is
+            // handed to GetMainSharedParametersFile each time, so this method and the optional one
+            // write the files on their own.
             var sharedParametersFile = _sharedParametersManager.Manager.GetMainSharedParametersFile(true);
             var fileCreator = _sharedParametersManager.SharedParameterTM32FileCreator;
+            // The TM-32 groups are in the TM-32 file written beside the main file.
+            familyDoc.Application.SharedParametersFilename = fileCreator.GetPath();
+            sharedParametersFile = familyDoc.Application.OpenSharedParameterFile();
 
             // The first argument to AddParameterToFamily picks the definition group in the file.
             // The fourth argument picks the display group in the family editor, and the two need
@@ -118,6 +121,9 @@ namespace Valrefen.Revit
 
             var sharedParametersFile = _sharedParametersManager.Manager.GetMainSharedParametersFile(true);
             var fileCreator = _sharedParametersManager.SharedParameterTM32FileCreator;
+            // The TM-32 groups are in the TM-32 file written beside the main file.
+            familyDoc.Application.SharedParametersFilename = fileCreator.GetPath();
+            sharedParametersFile = familyDoc.Application.OpenSharedParameterFile();
 
             // In this method groupId stays General from here on and is never reassigned. So every
             // field in the acoustics, electrical, emergency, mechanical and photometric sets lands

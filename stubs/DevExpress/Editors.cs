@@ -377,8 +377,10 @@ namespace DevExpress.XtraEditors
         public BorderStyles BorderStyle { get; set; }
     }
 
-    public class SeparatorControl : Control
+    public class SeparatorControl : Control, ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         public Color LineColor { get; set; } = SystemColors.ControlDark;
         public int LineThickness { get; set; } = 1;
 

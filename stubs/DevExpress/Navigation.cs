@@ -318,8 +318,10 @@ namespace DevExpress.XtraVerticalGrid
         }
     }
 
-    public class PropertyGridControl : PropertyGrid
+    public class PropertyGridControl : PropertyGrid, ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         object selected;
         readonly HashSet<string> hidden = new();
 

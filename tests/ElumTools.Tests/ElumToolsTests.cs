@@ -64,7 +64,7 @@ public sealed class RevitSession : IDisposable
         var doc = UIApp.ActiveUIDocument?.Document;
         try
         {
-            if (doc is null) return command.Execute();
+            if (doc is null || doc.IsFamilyDocument) return command.Execute();
             if (doc.ElumToolsValidateDocument() != RevitExtensions.ElumToolsDocumentValidation.Success) return Result.Cancelled;
             using var group = new TransactionGroup(doc, command.GetType().Name);
             group.Start();

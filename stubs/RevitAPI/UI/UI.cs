@@ -346,6 +346,7 @@ namespace Autodesk.Revit.UI.Selection
         List<ElementId> selected = new List<ElementId>();
         internal Selection(Document document) { this.document = document; }
         public ICollection<ElementId> GetElementIds() => selected.ToList();
+        public void SetElementIds(ICollection<ElementId> elementIds) => selected = elementIds.ToList();
         public Reference PickObject(ObjectType objectType) => PickObject(objectType, null, "");
         public Reference PickObject(ObjectType objectType, string statusPrompt) => PickObject(objectType, null, statusPrompt);
         public Reference PickObject(ObjectType objectType, ISelectionFilter selectionFilter) => PickObject(objectType, selectionFilter, "");

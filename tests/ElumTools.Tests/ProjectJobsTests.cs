@@ -1,0 +1,212 @@
+using System.ComponentModel;
+using System.Windows.Forms;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.DB.ExtensibleStorage;
+using Autodesk.Revit.UI;
+using Valrefen.Core;
+using Valrefen.Graphics.OpenGL;
+using Valrefen.Revit;
+using Valrefen.UI.OpenGL;
+using Xunit;
+using Form = System.Windows.Forms.Form;
+
+namespace ElumTools.Tests;
+
+/// <summary>
+/// The luminaire, material and test-tab jobs, each run from behind the licence check. The GLSL files of the
+/// modern GL path aren't in the repo, so the viewers draw with the legacy path, as the LegacyOpenGL setting does.
+/// </summary>
+[Collection("Revit")]
+public class ProjectJobsTests
+{
+    readonly RevitSession revit;
+
+    public ProjectJobsTests(RevitSession revit)
+    {
+        this.revit = revit;
+        CanvasOpenGL.LegacyOpenGL = true;
+    }
+
+    /// <summary>Runs the command, closing each form it shows, and returns the forms with their texts.</summary>
+    List<(Form Form, string Text)> Closing(ElumToolsCommand command, Result expected, params string[] picks)
+    {
+        var shown = new List<(Form, string)>();
+        if (picks.Length > 0) UIHost.Picks.Enqueue(picks);
+        RevitSession.Answering(form =>
+        {
+            shown.Add((form, form.Text + ": " + string.Join(" | ", Texts(form))));
+            form.Close();
+        }, () => Assert.Equal(expected, revit.RunBehindLicence(command)));
+        UIHost.Picks.Clear();
+        return shown;
+    }
+
+    static IEnumerable<string> Texts(Control control) =>
+        control.Controls.Cast<Control>().SelectMany(c => Texts(c).Prepend(c is DataGridView grid ? "rows=" + grid.Rows.Count : c.Text));
+
+    /// <summary>The number of rows of each grid form shown.</summary>
+    static IEnumerable<int> Rows(IEnumerable<(Form Form, string Text)> shown) =>
+        shown.Where(s => s.Form is Valrefen.UI.GridForm).Select(s => int.Parse(System.Text.RegularExpressions.Regex.Match(s.Text, "rows=([0-9]+)").Groups[1].Value));
+
+    [Fact]
+    public void LuminaireManagerStoresAnEditedLampLumensOnTheFamilyType()
+    {
+        var doc = revit.Open();
+        var timer = new System.Windows.Forms.Timer { Interval = 500 };
+        RevitSession.Answering(form =>
+        {
+            if (form is not LuminaireManagerForm manager) { form.Close(); return; }
+            // The type's row is focused; the user types new lamp lumens, the viewer takes them on its next tick, then OK.
+            var lumens = (Valrefen.UI.ValrefenNumericTextbox)manager.Controls.Find("txtCustomLampLumens", true).Single();
+            lumens.Value = 5000;
+            foreach (System.Windows.Forms.Binding binding in lumens.DataBindings) binding.WriteValue();
+            timer.Tick += (s, e) => { timer.Stop(); ((Button)manager.Controls.Find("btnOk", true).Single()).PerformClick(); };
+            timer.Start();
+        }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new LuminaireManagerCommand())));
+
+        Assert.Equal(5000, doc.GetElement(new ElementId(1202L)).SharedParameter(SharedParameter.LuminaireLampLumens).AsDouble());
+    }
+
+    [Fact]
+    public void MaterialMapStoresAChangedReflectanceAndBlocksTheCalculationSetThatDependsOnIt()
+    {
+        var doc = revit.Open();
+        RevitSession.Answering(form => form.Close(), () => doc.ElumToolsValidateDocument());
+        var paint = doc.GetElement(new ElementId(1101L));
+        doc.InvokeTransaction(() =>
+        {
+            var dependencies = new CalculationDependencyInfo { OriginatingElementIds = { paint.UniqueId } };
+            DataStorage.Create(doc).CalculationInfo = new CalculationInfo { Id = "calc-1", Name = "Office", Mode = CalculationMode.Default, DependencyInfo = dependencies };
+            doc.ProjectInformation.CalculationSets = new List<RoomGroup> { new RoomGroup { Name = "Offices", ActiveCalculationId = "calc-1" } };
+        }, "Add calculation");
+
+        RevitSession.Answering(form =>
+        {
+            if (form is not MaterialMapForm map) { form.Close(); return; }
+            map.MaterialMaps[0].Map.Values.Single(m => m.MaterialName == paint.Name).Reflectance = 0.3;
+            ((Button)map.Controls.Find("btnOk", true).Single()).PerformClick();
+        }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new MaterialMapCommand(), TaskDialogResult.CommandLink1)));
+
+        Assert.Equal(0.3, MaterialMap.Load(doc).Map[paint.Name].Reflectance, 6);
+        Assert.Equal("", Assert.Single(doc.ProjectInformation.CalculationSets).ActiveCalculationId);
+    }
+
+    [Fact]
+    public void InstabaseHandsItsCatalogueAddressToTheBrowserAndTheResetAsksForAReset()
+    {
+        revit.Open();
+        // No browser here: the shell refuses the address and the error form shows what was handed on.
+        string Opened(ElumToolsCommand command) => Assert.Single(Closing(command, Result.Cancelled), f => f.Text.Contains("Could not open:")).Text;
+
+        var catalogue = Opened(new LuminaireInstabaseCommand());
+        Assert.Contains("Could not open:  https://photometry.vendor.example/IITC/?" + ApplicationData.License.InstabaseId, catalogue);
+        Assert.DoesNotContain("reset", catalogue);
+        Assert.Contains("/IITC/?" + ApplicationData.License.InstabaseId + "&reset=4", Opened(new LuminaireInstabaseResetCommand()));
+    }
+
+    [Fact]
+    public void FolderCommandsCreateTheDownloadFolderAndStartExplorerOnTheirFolder()
+    {
+        revit.Open();
+        var downloads = ApplicationData.FileSystem.PhotometricDataDownloadedFromInstabaseFolder;
+        downloads.Delete();
+
+        // This machine has no Explorer.exe, so the start of the file browser is refused.
+        Assert.Throws<Win32Exception>(() => revit.RunBehindLicence(new LuminaireOpenDownloadedFromInstabaseFolderCommand()));
+        Assert.True(Directory.Exists(downloads.FullName));
+        Assert.Throws<Win32Exception>(() => revit.RunBehindLicence(new LuminaireOpenLuminaireFamiliesFolderCommand()));
+    }
+
+    [Fact]
+    public void TM32CommandAddsTheTM32ParametersToTheEditedFamily()
+    {
+        var doc = revit.Open();
+        var family = doc.EditFamily((Family)doc.GetElement(new ElementId(1201L)));
+        revit.UIApp.ActiveUIDocument = new UIDocument(family) { App = revit.UIApp };
+
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new TM32Command()));
+        Assert.NotNull(family.FamilyManager.get_Parameter("Rated Input Power"));
+        Assert.NotNull(family.FamilyManager.get_Parameter("Color Rendering Index"));
+    }
+
+    [Fact]
+    public void LuminaireParserListsEveryLuminaire()
+    {
+        revit.Open();
+        Assert.Equal(2, Assert.Single(Rows(Closing(new LuminaireParserCommand(), Result.Succeeded))));
+    }
+
+    [Fact]
+    public void LuminaireInfoListsThePickedLuminaire()
+    {
+        revit.Open();
+        Assert.Equal(1, Assert.Single(Rows(Closing(new LuminaireInfoCommand(), Result.Succeeded, "3101"))));
+    }
+
+    [Fact]
+    public void LightSourceInfoListsThePickedLuminairesLightSource()
+    {
+        revit.Open();
+        Assert.Equal(1, Assert.Single(Rows(Closing(new LightSourceInfoCommand(), Result.Succeeded, "3101"))));
+    }
+
+    [Fact]
+    public void ElementParametersShowsTheInstanceItsTypeAndItsFamily()
+    {
+        var doc = revit.Open();
+        var instance = (FamilyInstance)doc.GetElement(new ElementId(3101L));
+        var grids = Closing(new ElementParametersCommand(), Result.Succeeded, "3101");
+        Assert.Equal(new[] { instance.Parameters.Size, instance.Symbol.Parameters.Size, instance.Symbol.Family.Parameters.Size }, Rows(grids));
+        Assert.Contains(grids, g => g.Form.Text.Contains("1202 -- 2x4 4000 lm"));
+    }
+
+    [Fact]
+    public void FaceInfoReportsThePickedFace()
+    {
+        revit.Open();
+        var printed = new List<string>();
+        UIHost.Print = printed.Add;
+        try { Closing(new FaceInfoCommand(), Result.Succeeded, "2101"); }
+        finally { UIHost.Print = Console.WriteLine; }
+        Assert.Contains(printed, line => line.Contains("Area:  480"));
+    }
+
+    /// <summary>Runs a viewer command and returns the box of what its viewer showed, and the other forms' texts.</summary>
+    (AxisAlignedBoundingBox3 Box, List<string> Others) Viewed(ElumToolsCommand command, Result expected, params string[] picks)
+    {
+        AxisAlignedBoundingBox3 box = null;
+        var others = new List<string>();
+        foreach (var (form, text) in Closing(command, expected, picks))
+            if (form is ViewerForm viewer) box = viewer.Viewer1.ViewRenderer.Renderer.BoundingBox;
+            else others.Add(text);
+        Assert.NotNull(box);
+        return (box, others);
+    }
+
+    [Fact]
+    public void ElementViewerShowsTheSelectedElements()
+    {
+        revit.Open();
+        revit.UIApp.ActiveUIDocument.Selection.SetElementIds([new ElementId(3101L)]);
+        var (box, dialogs) = Viewed(new ElementViewerCommand(), Result.Succeeded);
+        Assert.Equal(2, dialogs.Count);
+        Assert.Equal(2, box.Maximum.X - box.Minimum.X, 3);
+    }
+
+    [Fact]
+    public void RoomViewerShowsThePickedRoom()
+    {
+        revit.Open();
+        var (box, _) = Viewed(new RoomViewerCommand(), Result.Succeeded, "3001");
+        Assert.Equal(9, box.Maximum.Z - box.Minimum.Z, 3);
+    }
+
+    [Fact]
+    public void ViewViewerShowsWhatTheActive3DViewShows()
+    {
+        revit.Open();
+        var (box, messages) = Viewed(new ViewViewerCommand(), Result.Cancelled);
+        Assert.Single(messages);
+        Assert.Equal(32, box.Maximum.X - box.Minimum.X, 0);
+    }
+}
