@@ -129,6 +129,20 @@ public class ProjectJobsTests
         Assert.NotNull(family.FamilyManager.get_Parameter("Color Rendering Index"));
     }
 
+    /// <summary>
+    /// The calc-points family kinds it upgrades have no family name or file, so the test stops at the first pick:
+    /// after the message, the open dialog's title names the family to pick.
+    /// </summary>
+    [Fact]
+    public void InitializeCalcPointsFamiliesAsksForTheCalcPointsFamilyAndStopsWhenThePickIsCancelled()
+    {
+        revit.Open();
+        var shown = Closing(new InitializeCalcPointsFamiliesCommand(), Result.Cancelled);
+        Assert.Equal(2, shown.Count);
+        Assert.StartsWith("CalcPointsCalculationPointsFamily:", shown[1].Text);
+        Assert.Contains("Revit Family (*.rfa)", shown[1].Text);
+    }
+
     [Fact]
     public void LuminaireParserListsEveryLuminaire()
     {
