@@ -109,7 +109,7 @@ public class ProjectJobsTests
     {
         revit.Open();
         var downloads = ApplicationData.FileSystem.PhotometricDataDownloadedFromInstabaseFolder;
-        downloads.Delete();
+        if (!downloads.EnumerateFileSystemInfos().Any()) downloads.Delete();
 
         // This machine has no Explorer.exe, so the start of the file browser is refused.
         Assert.Throws<Win32Exception>(() => revit.RunBehindLicence(new LuminaireOpenDownloadedFromInstabaseFolderCommand()));
