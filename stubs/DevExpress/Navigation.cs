@@ -318,10 +318,13 @@ namespace DevExpress.XtraVerticalGrid
         }
     }
 
-    public class PropertyGridControl : PropertyGrid
+    public class PropertyGridControl : PropertyGrid, ISupportInitialize
     {
         object selected;
         readonly HashSet<string> hidden = new();
+
+        public void BeginInit() { }
+        public void EndInit() { }
 
         public PropertyGridControl()
         {

@@ -70,6 +70,8 @@ namespace Autodesk.Revit.DB
                 case Family f:
                     f.FamilyCategory = e.Category;
                     f.Hosting = (string)o["hosting"] is string h ? (FamilyHostingBehavior)Enum.Parse(typeof(FamilyHostingBehavior), h) : FamilyHostingBehavior.None;
+                    foreach (var sub in o["subcategories"] ?? new JArray())
+                        if (!f.FamilyCategory.Subs.Contains((string)sub)) f.FamilyCategory.Subs.Items.Add(new Category(doc, doc.NextId().Value, (string)sub) { Parent = f.FamilyCategory });
                     break;
                 case FamilySymbol s:
                     s.Family = (Family)doc.GetElement(Id(o["family"]));

@@ -1,0 +1,195 @@
+using System.ComponentModel;
+using System.Windows.Forms;
+using Autodesk.Revit.DB;
+using Autodesk.Revit.UI;
+using Valrefen.Core;
+using Valrefen.Graphics.OpenGL;
+using Valrefen.Revit;
+using Xunit;
+using Form = System.Windows.Forms.Form;
+
+namespace ElumTools.Tests;
+
+/// <summary>
+/// The general jobs: about, licence, update and help links, newsreel, settings, the test tab's
+/// toggles and error dialogs, and the base command's first-use question.
+/// </summary>
+[Collection("Revit")]
+public class GeneralJobsTests(RevitSession revit)
+{
+    static T Find<T>(Form form, string name) where T : Control => (T)form.Controls.Find(name, true).Single();
+
+    static string Texts(Control control) => control.Text + "\n" + string.Join("\n", control.Controls.Cast<Control>().Select(Texts));
+
+    /// <summary>Runs the command and returns the texts of the forms it showed, each closed as a user would.</summary>
+    List<string> Shown(IExternalCommand command, out Result result, Action<Form>? answer = null)
+    {
+        var texts = new List<string>();
+        var run = Result.Failed;
+        RevitSession.Answering(form => { answer?.Invoke(form); texts.Add(Texts(form)); form.Close(); }, () => run = revit.Run(command));
+        result = run;
+        return texts;
+    }
+
+    [Fact]
+    public void AboutBoxShowsTheProduct()
+    {
+        var forms = Shown(new AboutElumToolsCommand(), out var result);
+        Assert.Equal(Result.Cancelled, result);
+        Assert.Contains(ApplicationData.ProductFullName, Assert.Single(forms));
+    }
+
+    [Fact]
+    public void ActivationSendsTheKeyAndShowsTheRefusal()
+    {
+        var forms = Shown(new ActivateLicenseCommand(), out var result, form =>
+        {
+            Find<TextBox>(form, "txtKey").Text = "TEST-KEY";
+            Find<Button>(form, "btnActivate").PerformClick();
+        });
+        Assert.Equal(Result.Cancelled, result);
+        Assert.Contains("refused", Assert.Single(forms));
+        Assert.False(ApplicationData.License.IsActive);
+    }
+
+    [Fact]
+    public void MultiUserCheckOutIsRefusedAndCheckInHasNothingToReturn()
+    {
+        Assert.Contains("refused", Assert.Single(Shown(new ConnectedLicenseActivateCommand(), out var result)));
+        Assert.Equal(Result.Cancelled, result);
+        Assert.Empty(Shown(new ConnectedLicenseDeactivateCommand(), out result));
+        Assert.Equal(Result.Cancelled, result);
+        Assert.False(ApplicationData.License.IsCheckedOut);
+    }
+
+    [Fact]
+    public void LicenceManagerShowsTheLicenceThenChecksForUpdates()
+    {
+        Assert.Contains(ApplicationData.License.ProductNameFullVersion, Assert.Single(Shown(new LicenseManagerCommand(), out var result)));
+        Assert.Equal(Result.Cancelled, result);
+        Assert.False(ApplicationData.License.UpdateRequired);
+    }
+
+    [Fact]
+    public void LicenceStatusShowsTheLicenceAsJson()
+    {
+        var status = Assert.Single(Shown(new LicenseStatusCommand(), out var result));
+        Assert.Equal(Result.Cancelled, result);
+        Assert.Contains("License Status", status);
+        Assert.Contains("\"LicensedProduct\"", status);
+    }
+
+    [Fact]
+    public void UpdateAndPatchHandTheUpdatesPageToTheShell()
+    {
+        // Mono's shell can't open a web address, so the hand-off ends in Process.Start's error.
+        foreach (var command in new ElumToolsCommand[] { new UpdateAvailableCommand(), new PatchAvailableCommand() })
+            Assert.Contains("LaunchCheckForUpdatesWebPage", Assert.Throws<Win32Exception>(() => revit.Run(command)).StackTrace);
+    }
+
+    [Fact]
+    public void LinksHandTheirAddressToTheBrowser()
+    {
+        // The browser can't be started here: the failure is logged and shown with the address.
+        var links = new Dictionary<ElumToolsCommand, string>
+        {
+            [new TrainingCommand()] = "https://www.maker.example/ElumTools/Training",
+            [new HelpStoreLinkCommand()] = "https://www.vendor.example/Store",
+            [new HelpSupportLinkCommand()] = "https://www.vendor.example/Support",
+            [new HelpSupportRequestCommand()] = $"https://www.vendor.example/SupportRequest?&Product=ElumTools&Version={ApplicationData.AssemblyFileVersion}&InstallID=",
+        };
+        foreach (var link in links)
+        {
+            Assert.Contains("Could not open:  " + link.Value, Assert.Single(Shown(link.Key, out var result)));
+            Assert.Equal(Result.Cancelled, result);
+        }
+    }
+
+    [Fact]
+    public void HelpOpensTheProductTopicInTheLocalHelp()
+    {
+        // The web help first asks wininet.dll whether the machine is online, which Mono lacks; the
+        // local help goes to WinForms' Help, which Mono leaves empty.
+        ApplicationData.Settings.UseLocalHelp = true;
+        try
+        {
+            Assert.Empty(Shown(new HelpCommand(), out var result));
+            Assert.Equal(Result.Cancelled, result);
+        }
+        finally { ApplicationData.Settings.UseLocalHelp = false; }
+    }
+
+    [Fact]
+    public void NewsreelHandsItsPageToTheShell()
+    {
+        Assert.Contains("Newsreel.Launch", Assert.Throws<Win32Exception>(() => revit.Run(new NewsreelCommand())).StackTrace);
+    }
+
+    [Fact]
+    public void SettingsSavedOnOkAreApplied()
+    {
+        var legacy = ApplicationData.Settings.LegacyOpenGL;
+        try
+        {
+            Shown(new ApplicationSettingsCommand(), out var result, form =>
+            {
+                Find<TabControl>(form, "tabSettings").SelectedTab = Find<TabPage>(form, "tabMiscellaneous");
+                var check = Find<CheckBox>(form, "chkLegacyOpenGL");
+                check.Select();
+                check.Checked = !legacy;
+                Find<Button>(form, "btnOK").Select();
+                Find<Button>(form, "btnOK").PerformClick();
+            });
+            Assert.Equal(Result.Succeeded, result);
+            Assert.Equal(!legacy, CanvasOpenGL.LegacyOpenGL);
+            Assert.Equal(!legacy, ApplicationData.SettingsProvider.Load().LegacyOpenGL);
+        }
+        finally
+        {
+            ApplicationData.Settings.LegacyOpenGL = CanvasOpenGL.LegacyOpenGL = legacy;
+            ApplicationData.SettingsProvider.Save(ApplicationData.Settings);
+        }
+    }
+
+    [Fact]
+    public void ThrowErrorShowsBothErrorDialogs()
+    {
+        var forms = Shown(new ThrowErrorCommand(), out var result);
+        Assert.Equal(Result.Cancelled, result);
+        Assert.Collection(forms, f => Assert.Contains("Test file access exception", f), f => Assert.Contains("This is a test exception.", f));
+    }
+
+    [Fact]
+    public void ProfilerTogglesAndReportsWhenTurnedOff()
+    {
+        Assert.Empty(Shown(new ToggleProfilerCommand(), out _));
+        Assert.True(ValrefenProfiler.Profiler.Enabled);
+        Assert.Contains("ValrefenProfiler Results", Assert.Single(Shown(new ToggleProfilerCommand(), out _)));
+        Assert.False(ValrefenProfiler.Profiler.Enabled);
+    }
+
+    [Fact]
+    public void CalcPointsSubcategoryVisibilityToggles()
+    {
+        var doc = revit.Open();
+        var points = doc.Settings.Categories.get_Item(BuiltInCategory.OST_GenericModel).SubCategories.get_Item("ElumTools Calculation Points");
+        Assert.Empty(Shown(new ToggleCalcPointsFamilyVisibilityCommand(), out var result));
+        Assert.Equal(Result.Succeeded, result);
+        Assert.True(doc.ActiveView.GetCategoryHidden(points.Id));
+    }
+
+    [Fact]
+    public void FirstUseAsksOnceAboutUsageReports()
+    {
+        ApplicationData.ExceptionSettings.AutomaticallyReportExceptionsInitialized = false;
+        UIHost.Answers.Enqueue(TaskDialogResult.CommandLink2);
+        revit.Run(new ConnectedLicenseDeactivateCommand());
+        UIHost.Answers.Enqueue(TaskDialogResult.CommandLink1);
+        revit.Run(new ConnectedLicenseDeactivateCommand());
+        Assert.Single(UIHost.Answers);
+        UIHost.Answers.Clear();
+        var saved = ApplicationData.ExceptionSettingsProvider.Load();
+        Assert.True(saved.AutomaticallyReportExceptionsInitialized);
+        Assert.False(saved.AutomaticallyReportExceptions);
+    }
+}
