@@ -14,6 +14,6 @@ Public NotInheritable Class Newsreel
     End Sub
 
     Public Shared Sub Launch(mode As Mode, installationId As String)
-        If mode = Newsreel.Mode.UserAction Then Process.Start(NewsreelUrl & "?InstallID=" & Uri.EscapeDataString(If(installationId, "")))
+        If mode = Newsreel.Mode.UserAction Then Valrefen.Core.Web.OpenWithBrowser(NewsreelUrl & "?InstallID=" & Uri.EscapeDataString(If(installationId, "")))
     End Sub
 End Class

@@ -88,7 +88,7 @@ public class GeneralJobsTests(RevitSession revit)
     }
 
     [Fact]
-    public void LinksHandTheirAddressToTheBrowser()
+    public void LinksAndNewsreelHandTheirAddressToTheBrowser()
     {
         // The browser can't be started here: the failure is logged and shown with the address.
         var links = new Dictionary<ElumToolsCommand, string>
@@ -97,6 +97,7 @@ public class GeneralJobsTests(RevitSession revit)
             [new HelpStoreLinkCommand()] = "https://www.vendor.example/Store",
             [new HelpSupportLinkCommand()] = "https://www.vendor.example/Support",
             [new HelpSupportRequestCommand()] = $"https://www.vendor.example/SupportRequest?&Product=ElumTools&Version={ApplicationData.AssemblyFileVersion}&InstallID=",
+            [new NewsreelCommand()] = "https://www.vendor.example/Newsreel?InstallID=",
         };
         foreach (var link in links)
         {
@@ -117,12 +118,6 @@ public class GeneralJobsTests(RevitSession revit)
             Assert.Equal(Result.Cancelled, result);
         }
         finally { ApplicationData.Settings.UseLocalHelp = false; }
-    }
-
-    [Fact]
-    public void NewsreelHandsItsPageToTheShell()
-    {
-        Assert.Contains("Newsreel.Launch", Assert.Throws<Win32Exception>(() => revit.Run(new NewsreelCommand())).StackTrace);
     }
 
     [Fact]
