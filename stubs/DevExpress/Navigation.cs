@@ -325,9 +325,6 @@ namespace DevExpress.XtraVerticalGrid
         object selected;
         readonly HashSet<string> hidden = new();
 
-        public void BeginInit() { }
-        public void EndInit() { }
-
         public PropertyGridControl()
         {
             OptionsBehavior = new(this);
