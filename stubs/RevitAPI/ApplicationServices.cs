@@ -41,6 +41,16 @@ namespace Autodesk.Revit.ApplicationServices
             return doc;
         }
 
+        // Creates a new, unsaved project from a template, here a model file in the stand-in's format.
+        public Document NewProjectDocument(string templateFileName)
+        {
+            var doc = ModelFile.Load(this, templateFileName);
+            doc.PathName = ""; doc.Title = "Project" + (Docs.Count + 1);
+            Docs.Add(doc);
+            DocumentCreated?.Invoke(this, new DocumentCreatedEventArgs(doc));
+            return doc;
+        }
+
         internal void CloseDocument(Document doc)
         {
             DocumentClosing?.Invoke(this, new DocumentClosingEventArgs(doc));

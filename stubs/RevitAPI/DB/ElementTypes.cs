@@ -231,6 +231,8 @@ namespace Autodesk.Revit.DB
         public double Height { get; internal set; } = 8;
         public Level Level => Document.GetElement(LevelIdValue) as Level;
         public string Number { get; set; } = "";
+        // A room's name is its ROOM_NAME parameter, where it has one.
+        public override string Name { get => get_Parameter(BuiltInParameter.ROOM_NAME)?.AsString() ?? base.Name; set { if (get_Parameter(BuiltInParameter.ROOM_NAME) is Parameter p) p.Set(value); else base.Name = value; } }
         public double Area => Boundary.Count == 0 ? 0 : Boundary.Select((l, i) => PlanArea(l) * (i == 0 ? 1 : -1)).Sum();
         static double PlanArea(CurveLoop l) { var p = l.Points(); double a = 0; for (int i = 0; i < p.Count; i++) a += p[i].X * p[(i + 1) % p.Count].Y - p[(i + 1) % p.Count].X * p[i].Y; return Math.Abs(a / 2); }
         public IList<IList<BoundarySegment>> GetBoundarySegments(SpatialElementBoundaryOptions options) =>

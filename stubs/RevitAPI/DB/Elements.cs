@@ -40,6 +40,7 @@ namespace Autodesk.Revit.DB
     {
         internal List<Parameter> ParameterList = new List<Parameter>();
         internal Dictionary<Guid, Entity> Entities = new Dictionary<Guid, Entity>();
+        internal Newtonsoft.Json.Linq.JObject Source;
         internal List<GeometryObject> Geometry = new List<GeometryObject>();
         internal ElementId TypeId = ElementId.InvalidElementId;
         internal ElementId LevelIdValue = ElementId.InvalidElementId;

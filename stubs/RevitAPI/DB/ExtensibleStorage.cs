@@ -39,6 +39,7 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
         public AccessLevel ReadAccessLevel { get; }
         public AccessLevel WriteAccessLevel { get; }
         public Field GetField(string name) => fields.FirstOrDefault(f => f.FieldName == name);
+        internal IEnumerable<Field> Fields => fields;
         public static Schema Lookup(Guid guid) => registry.TryGetValue(guid, out var s) ? s : null;
     }
 
@@ -104,7 +105,7 @@ namespace Autodesk.Revit.DB.ExtensibleStorage
             foreach (var kv in values) e.values[kv.Key] = kv.Value is System.Collections.IList l && !(kv.Value is string) ? Clone(l) : kv.Value;
             return e;
         }
-        internal IEnumerable<KeyValuePair<string, object>> Values => values;
+        internal Dictionary<string, object> Values => values;
     }
 
     public class ExtensibleStorageFilter : ElementFilter

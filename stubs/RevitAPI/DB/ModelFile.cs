@@ -20,6 +20,7 @@ namespace Autodesk.Revit.DB
             ["ViewSheet"] = (typeof(ViewSheet), BuiltInCategory.OST_Views), ["FilledRegion"] = (typeof(FilledRegion), BuiltInCategory.OST_DetailComponents),
             ["RevitLinkInstance"] = (typeof(RevitLinkInstance), BuiltInCategory.OST_RvtLinks), ["Element"] = (typeof(Element), BuiltInCategory.OST_GenericModel),
             ["TextNoteType"] = (typeof(TextNoteType), BuiltInCategory.INVALID), ["ViewFamilyType"] = (typeof(ViewFamilyType), BuiltInCategory.INVALID),
+            ["ViewDrafting"] = (typeof(ViewDrafting), BuiltInCategory.OST_Views),
         };
 
         internal static Document Load(Application app, string path)
@@ -41,6 +42,7 @@ namespace Autodesk.Revit.DB
             if (!Classes.TryGetValue(cls, out var c)) throw new Exceptions.FileAccessException("Unknown element class " + cls + " in the model file.");
             var e = (Element)Activator.CreateInstance(c.Type, true);
             e.Name = (string)o["name"] ?? cls;
+            e.Source = o;
             var category = (string)o["category"] is string name ? (BuiltInCategory)Enum.Parse(typeof(BuiltInCategory), name) : c.Category;
             return doc.AddElement(e, category, (long?)o["id"] ?? 0);
         }
@@ -115,6 +117,7 @@ namespace Autodesk.Revit.DB
                     sheet.ViewType = ViewType.DrawingSheet; sheet.SheetNumber = (string)o["sheetNumber"] ?? "";
                     sheet.Placed = (o["views"] ?? new JArray()).Select(Id).ToList();
                     break;
+                case ViewDrafting drafting: drafting.ViewType = ViewType.DraftingView; break;
                 case ViewPlan plan:
                     plan.ViewType = (string)o["viewType"] == "CeilingPlan" ? ViewType.CeilingPlan : ViewType.FloorPlan;
                     plan.GenLevelId = e.LevelIdValue; plan.Origin = new XYZ(0, 0, level?.Elevation ?? 0);
@@ -142,6 +145,26 @@ namespace Autodesk.Revit.DB
                 foreach (var p in parameters.Properties())
                     e.AddParameter(Definition(p.Name, p.Value, definitions), p.Name == "ELEM_LIGHT_PHOTOMETRIC_WEB_CACHE" && (string)p.Value == "" ? WebCache(folder, (string)parameters["FILE_PATH_PARAM"])
                         : Value(p.Value is JObject v && v["value"] != null ? v["value"] : p.Value));
+            foreach (var entity in (o["entities"] as JObject)?.Properties() ?? Enumerable.Empty<JProperty>())
+            {
+                var schema = ExtensibleStorage.Schema.Lookup(new Guid(entity.Name));
+                if (schema == null && entity.Value["$schema"] is JObject saved)
+                {
+                    // The document carries its schemas, as a Revit project does.
+                    var builder = new ExtensibleStorage.SchemaBuilder(new Guid(entity.Name)).SetSchemaName((string)saved["name"]);
+                    foreach (var f in ((JObject)saved["fields"]).Properties())
+                        if ((string)f.Value[1] == "Array") builder.AddArrayField(f.Name, Type.GetType((string)f.Value[0])); else builder.AddSimpleField(f.Name, Type.GetType((string)f.Value[0]));
+                    schema = builder.Finish();
+                }
+                if (schema == null) continue;
+                var stored = new ExtensibleStorage.Entity(schema);
+                foreach (var field in ((JObject)entity.Value).Properties())
+                {
+                    var f = schema.GetField(field.Name);
+                    if (f != null && field.Name != "$schema") stored.Values[field.Name] = field.Value.ToObject(f.ContainerType == ExtensibleStorage.ContainerType.Array ? typeof(List<>).MakeGenericType(f.ValueType) : f.ValueType);
+                }
+                e.Entities[schema.GUID] = stored;
+            }
         }
 
         // An empty web cache is filled from the photometric web file beside the model, as loading the file fills it:
@@ -181,7 +204,7 @@ namespace Autodesk.Revit.DB
             _ => (object)(double)v
         };
 
-        // Writes back the elements' classes, names, categories and parameters (geometry is not written).
+        // Writes back the elements' classes, names, categories, parameters and extensible storage; the rest of an element read from a model file is written as it was read.
         internal static void Save(Document doc, string path)
         {
             var elements = new JArray();
@@ -191,8 +214,21 @@ namespace Autodesk.Revit.DB
                 if (cls == null) continue;
                 var parameters = new JObject();
                 foreach (var p in e.ParameterList.Where(p => p.HasValue))
-                    parameters[p.Definition.Name] = p.StorageType switch { StorageType.Double => p.AsDouble(), StorageType.Integer => new JObject { ["int"] = p.AsInteger() }, StorageType.ElementId => new JObject { ["id"] = p.AsElementId().Value }, _ => p.AsString() };
-                elements.Add(new JObject { ["id"] = e.Id.Value, ["class"] = cls, ["name"] = e.Name, ["category"] = e.Category?.BuiltInCategory.ToString(), ["parameters"] = parameters });
+                {
+                    JToken value = p.StorageType switch { StorageType.Double => p.AsDouble(), StorageType.Integer => new JObject { ["int"] = p.AsInteger() }, StorageType.ElementId => new JObject { ["id"] = p.AsElementId().Value }, _ => p.AsString() };
+                    parameters[p.Definition.Name] = p.Definition is ExternalDefinition x ? new JObject { ["value"] = value, ["guid"] = x.GUID.ToString(), ["type"] = DefinitionFile.Types.FirstOrDefault(t => t.Value == x.GetDataType()).Key } : value;
+                }
+                var entities = new JObject();
+                foreach (var entity in e.Entities.Values)
+                {
+                    var values = JObject.FromObject(entity.Values.ToDictionary(v => v.Key, v => v.Value));
+                    values["$schema"] = new JObject { ["name"] = entity.Schema.SchemaName, ["fields"] = new JObject(entity.Schema.Fields.Select(f => new JProperty(f.FieldName, new JArray(f.ValueType.FullName, f.ContainerType.ToString())))) };
+                    entities[entity.Schema.GUID.ToString()] = values;
+                }
+                var element = (JObject)e.Source?.DeepClone() ?? new JObject();
+                element.Merge(new JObject { ["id"] = e.Id.Value, ["class"] = cls, ["name"] = e.Name, ["category"] = e.Category?.BuiltInCategory.ToString(), ["parameters"] = parameters, ["entities"] = entities },
+                    new JsonMergeSettings { MergeArrayHandling = MergeArrayHandling.Replace });
+                elements.Add(element);
             }
             File.WriteAllText(path, new JObject { ["title"] = doc.Title, ["familyDocument"] = doc.IsFamilyDocument, ["elements"] = elements }.ToString());
         }
