@@ -31,7 +31,7 @@ public class AddCalcPointsFaceCommand : ElumToolsProjectCommand
 
         // Clear the static mask so that state from an earlier command does not change this one.
         CalcPointMasker.MaskCateorgyElementIds = null;
-        var symbol = Doc.GetOrLoadCalcPointsSymbol(CalcPointsFamilyKind.FaceBasedCalcPoints);
+        var symbol = Doc.GetOrLoadCalcPointsSymbol(CalcPointsFamilyKind.FaceHostedMain);
         // Without the face-based family symbol no instances can be placed, so the command stops.
         if (symbol is null) return Result.Failed;
 

@@ -158,7 +158,7 @@ namespace DevExpress.XtraBars.Navigation
 
     public delegate void AccordionControlContextButtonCustomizeEventHandler(object sender, AccordionControlContextButtonCustomizeEventArgs e);
 
-    public class AccordionControl : Panel
+    public class AccordionControl : Panel, ISupportInitialize
     {
         int updating;
 
@@ -178,6 +178,8 @@ namespace DevExpress.XtraBars.Navigation
 
         public void BeginUpdate() => updating++;
         public void EndUpdate() { if (--updating <= 0) { updating = 0; LayoutElements(); } }
+        public void BeginInit() => BeginUpdate();
+        public void EndInit() => EndUpdate();
 
         internal void OnExpandedChanged(AccordionControlElement element)
         {
@@ -318,8 +320,10 @@ namespace DevExpress.XtraVerticalGrid
         }
     }
 
-    public class PropertyGridControl : PropertyGrid
+    public class PropertyGridControl : PropertyGrid, ISupportInitialize
     {
+        public void BeginInit() { }
+        public void EndInit() { }
         object selected;
         readonly HashSet<string> hidden = new();
 

@@ -1,0 +1,150 @@
+using Autodesk.Revit.DB;
+using Autodesk.Revit.UI;
+using Valrefen.Core.CalcPoints;
+using Valrefen.Revit;
+using Xunit;
+using Form = System.Windows.Forms.Form;
+
+namespace ElumTools.Tests;
+
+[Collection("Revit")]
+public class CalcPointsJobsTests(RevitSession revit)
+{
+    // No shader files ship with the graphics part: the calc points forms' viewer draws in the legacy OpenGL mode
+    // that the application setting LegacyOpenGL selects.
+    static CalcPointsJobsTests() => Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL = true;
+
+    /// <summary>The forms the last run showed; an error dialog is closed and listed too.</summary>
+    readonly List<Form> Shown = [];
+
+    /// <summary>
+    /// Runs the command from behind the licence check with the given picks and task dialog answers,
+    /// pressing OK on each form it shows and closing a list.
+    /// </summary>
+    Result Run(ElumToolsCommand command, string[][] picks, params TaskDialogResult[] answers)
+    {
+        Shown.Clear();
+        foreach (var pick in picks) UIHost.Picks.Enqueue(pick);
+        var result = Result.Failed;
+        RevitSession.Answering(form =>
+        {
+            if (form.GetType().Name == "ElumToolsProgressForm") return;
+            Shown.Add(form);
+            if (form.Controls.Find("btnOK", true).FirstOrDefault() is System.Windows.Forms.Button ok) ok.PerformClick();
+            else form.Close();
+        }, () => result = revit.RunBehindLicence(command, answers));
+        UIHost.Picks.Clear();
+        return result;
+    }
+
+    static List<string> Names(Document doc) => doc.GetCalcPointsDefinitions().Select(i => i.CalcPointsDefinition.Name).OrderBy(n => n).ToList();
+
+    List<string> ShownForms => Shown.Select(f => f.GetType().Name).ToList();
+
+    CalcPointsDefinitionInstance AddOfficePoints(Document doc)
+    {
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsRoomCommand(), [["3001"]]));
+        return Assert.Single(doc.GetCalcPointsDefinitions());
+    }
+
+    [Fact]
+    public void AddCalcPointsRoomPlacesAnInstanceHoldingTheRoomsDefinition()
+    {
+        var doc = revit.Open();
+        var instance = AddOfficePoints(doc);
+        Assert.Equal(["CalcPointsForm"], ShownForms);
+        Assert.Equal("101 Office", instance.CalcPointsDefinition.Name);
+        Assert.Equal(300, Assert.Single(instance.CalcPointsSimpleDefinition.Geometry.Regions).Area, 3);
+        Assert.Equal(3001, Assert.Single(instance.AssociatedElements).Element.Id.Value);
+    }
+
+    [Fact]
+    public void AddCalcPointsBoundaryTakesOnePickedBoundary()
+    {
+        var doc = revit.Open();
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsBoundaryCommand(), [["3002"]]));
+        Assert.Equal(["102 Meeting"], Names(doc));
+    }
+
+    [Fact]
+    public void AddCalcPointsBoundariesMakesOneInstancePerBoundaryOrOneForAll()
+    {
+        var doc = revit.Open();
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsBoundariesCommand(), [["3001", "3002"]], TaskDialogResult.CommandLink1));
+        Assert.Equal(["101 Office", "102 Meeting"], Names(doc));
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsBoundariesCommand(), [["3001", "3002"]], TaskDialogResult.CommandLink2));
+        Assert.Equal(["101 Office", "101 Office; 102 Meeting", "102 Meeting"], Names(doc));
+    }
+
+    [Fact]
+    public void AddCalcPointsLinesTakesTheLinesOfPickedElements()
+    {
+        var doc = revit.Open();
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsLinesCommand(), [["3002"]]));
+        var instance = Assert.Single(doc.GetCalcPointsDefinitions());
+        Assert.Equal("Lines", instance.CalcPointsDefinition.Name);
+        Assert.Equal(doc.GetElement(new ElementId(3002)).UniqueId, Assert.Single(instance.CalcPointsSimpleDefinition.Geometry.Lines).Id);
+    }
+
+    [Fact]
+    public void AddCalcPointsProjectedProjectsFromPickedRegions()
+    {
+        var doc = revit.Open();
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsProjectedCommand(), [["5001"]], TaskDialogResult.CommandLink1));
+        Assert.Equal(["ProjectedCalcPointsForm"], ShownForms);
+        var instance = Assert.Single(doc.GetCalcPointsDefinitions());
+        Assert.Equal("Task Area", Assert.IsType<ProjectedDefinition>(instance.CalcPointsDefinition).Name);
+        var points = instance.CalcPointsSeries.Series.SelectMany(s => s.Positions).ToList();
+        // The task area, drawn 2.5 ft above the level, is projected down onto the floor's top.
+        Assert.Equal(20, points.Count);
+        Assert.All(points, p => Assert.Equal(0, p.Z, 6));
+    }
+
+    [Fact]
+    public void EditCalcPointsOpensThePickedElementsPoints()
+    {
+        var doc = revit.Open();
+        var instance = AddOfficePoints(doc);
+        Assert.Equal(Result.Succeeded, Run(new EditCalcPointsCommand(), [["3001"]]));
+        Assert.Equal(["CalcPointsForm"], ShownForms);
+        Assert.Equal(instance.Instance.Id, Assert.Single(doc.GetCalcPointsDefinitions()).Instance.Id);
+    }
+
+    [Fact]
+    public void EditCalcPointsMultipleOpensThePickedInstances()
+    {
+        var doc = revit.Open();
+        var instance = AddOfficePoints(doc);
+        Assert.Equal(Result.Succeeded, Run(new EditCalcPointsMultipleCommand(), [[instance.Instance.Id.Value.ToString()]]));
+        Assert.Equal(["CalcPointsForm"], ShownForms);
+        Assert.Single(doc.GetCalcPointsDefinitions());
+    }
+
+    [Fact]
+    public void PointsAndSpatialMapModesSwitchTheActiveView()
+    {
+        var doc = revit.Open();
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new SpatialMapModeCommand()));
+        Assert.True(ViewWrapper.Create(doc.ActiveView).SpatialMapMode);
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new PointsModeCommand()));
+        Assert.False(ViewWrapper.Create(doc.ActiveView).SpatialMapMode);
+    }
+
+    [Fact]
+    public void ProjectCalcPointDefinitionProjectsThePickedInstance()
+    {
+        var doc = revit.Open();
+        var instance = AddOfficePoints(doc);
+        Assert.Equal(Result.Succeeded, Run(new ProjectCalcPointDefinitionCommand(), [[instance.Instance.Id.Value.ToString()]]));
+        Assert.Empty(ShownForms);
+    }
+
+    [Fact]
+    public void RoomAssociationListsPickedBoundariesWithTheirRooms()
+    {
+        revit.Open();
+        Assert.Equal(Result.Succeeded, Run(new RoomAssociationCommand(), [["3001", "5001"]]));
+        var grid = (System.Windows.Forms.DataGridView)Assert.Single(Shown).Controls.OfType<System.Windows.Forms.DataGridView>().Single();
+        Assert.Equal(["Office/Office", "Task Area/"], grid.Rows.Cast<System.Windows.Forms.DataGridViewRow>().Select(r => $"{r.Cells[0].Value}/{r.Cells[1].Value}"));
+    }
+}
