@@ -110,7 +110,7 @@ public static partial class RevitExtensions
         if (box == null) return null;
         var t = info.LinkTransform == null ? box.Transform : info.LinkTransform.Multiply(box.Transform);
         var corners = new[] { new XYZ(box.Min.X, box.Min.Y, box.Max.Z), new XYZ(box.Max.X, box.Min.Y, box.Max.Z), new XYZ(box.Max.X, box.Max.Y, box.Max.Z), new XYZ(box.Min.X, box.Max.Y, box.Max.Z) };
-        return new Region3(new Surface3(new Polygon3(corners.Select(c => t.OfPoint(c).ToVector3()))));
+        return new Region3(info.UniqueLinkId, new Surface3(new Polygon3(corners.Select(c => t.OfPoint(c).ToVector3()))));
     }
 
     public static LineString3 ToLineString3(this Curve curve) => new LineString3(curve.Tessellate().Select(p => p.ToVector3()));

@@ -101,6 +101,17 @@ public class CalcPointsJobsTests(RevitSession revit)
     }
 
     [Fact]
+    public void AddCalcPointsTopographyAndStairsProjectOntoThePickedElementsTops()
+    {
+        var doc = revit.Open();
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsTopographyCommand(), [["94002"]]));
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsStairsCommand(), [["94003"]]));
+        Assert.Equal(["ProjectedCalcPointsForm"], ShownForms);
+        var tops = doc.GetCalcPointsDefinitions().Select(i => i.CalcPointsSeries.Series.SelectMany(s => s.Positions).Select(p => p.Z).Distinct().Single()).OrderBy(z => z);
+        Assert.Equal([1.0, 3.0], tops.Select(z => Math.Round(z, 6)));
+    }
+
+    [Fact]
     public void EditCalcPointsOpensThePickedElementsPoints()
     {
         var doc = revit.Open();

@@ -20,6 +20,7 @@ namespace Autodesk.Revit.DB
             ["ViewSheet"] = (typeof(ViewSheet), BuiltInCategory.OST_Views), ["FilledRegion"] = (typeof(FilledRegion), BuiltInCategory.OST_DetailComponents),
             ["RevitLinkInstance"] = (typeof(RevitLinkInstance), BuiltInCategory.OST_RvtLinks), ["Element"] = (typeof(Element), BuiltInCategory.OST_GenericModel),
             ["TextNoteType"] = (typeof(TextNoteType), BuiltInCategory.INVALID), ["ViewFamilyType"] = (typeof(ViewFamilyType), BuiltInCategory.INVALID),
+            ["Stairs"] = (typeof(Stairs), BuiltInCategory.OST_Stairs),
         };
 
         internal static Document Load(Application app, string path)
