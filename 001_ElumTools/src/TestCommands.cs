@@ -52,7 +52,7 @@ public class PortalViewerCommand : ElumToolsTestCommand
 {
     public override Result Execute()
     {
-        var portal = DaylightPortal.Create(SafeUIDoc.SelectElement(), new Dictionary<Document, MaterialMap>(), Transform.Identity, SafeDoc);
+        var portal = DaylightPortal.Create(SafeUIDoc.SelectElement(), MaterialMap.GetMaterialMaps(SafeDoc), Transform.Identity, SafeDoc);
         if (portal is null) return Result.Cancelled;
         new GridForm("Daylight Portal", new[] { portal }).ShowDialog();
         return Result.Succeeded;

@@ -77,6 +77,18 @@ public class CalcPointsJobsTests(RevitSession revit)
     }
 
     [Fact]
+    public void AddCalcPointsFacePlacesFaceHostedPointsOverTheWholeFace()
+    {
+        var doc = revit.Open();
+        UIHost.Points.Enqueue(new XYZ(5, 5, 0));
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsFaceCommand(), [], TaskDialogResult.CommandLink2));
+        Assert.Equal(["CalcPointsForm"], ShownForms);
+        var instance = Assert.Single(doc.GetCalcPointsDefinitions());
+        Assert.Equal(2101, instance.HostInfo.HostElement.Id.Value);
+        Assert.Equal(32 * 15, Assert.Single(instance.CalcPointsSimpleDefinition.Geometry.Regions).Area, 3);
+    }
+
+    [Fact]
     public void AddCalcPointsLinesTakesTheLinesOfPickedElements()
     {
         var doc = revit.Open();
@@ -151,11 +163,22 @@ public class CalcPointsJobsTests(RevitSession revit)
     }
 
     [Fact]
+    public void PortalViewerShowsThePortalOfAPickedWindow()
+    {
+        revit.Open();
+        Assert.Equal(Result.Succeeded, Run(new PortalViewerCommand(), [["94006"]]));
+        var grid = Assert.Single(Shown).Controls.OfType<System.Windows.Forms.DataGridView>().Single();
+        var portal = Assert.IsType<DaylightPortal>(Assert.Single(grid.Rows.Cast<System.Windows.Forms.DataGridViewRow>()).DataBoundItem);
+        Assert.Equal(2001, portal.Host.Id.Value);
+        Assert.True(portal.IsValid);
+    }
+
+    [Fact]
     public void RoomAssociationListsPickedBoundariesWithTheirRooms()
     {
         revit.Open();
         Assert.Equal(Result.Succeeded, Run(new RoomAssociationCommand(), [["3001", "5001"]]));
-        var grid = (System.Windows.Forms.DataGridView)Assert.Single(Shown).Controls.OfType<System.Windows.Forms.DataGridView>().Single();
+        var grid = Assert.Single(Shown).Controls.OfType<System.Windows.Forms.DataGridView>().Single();
         Assert.Equal(["Office/Office", "Task Area/"], grid.Rows.Cast<System.Windows.Forms.DataGridViewRow>().Select(r => $"{r.Cells[0].Value}/{r.Cells[1].Value}"));
     }
 }

@@ -134,7 +134,11 @@ namespace Autodesk.Revit.UI
                 while (UIHost.Points.Count > 0)
                 {
                     var p = UIHost.Points.Dequeue();
-                    var fi = Document.Create.NewFamilyInstance(p, familySymbol, DB.Structure.StructuralType.NonStructural);
+                    // A face-based family goes onto the element face at the point, as the user's click hosts it.
+                    var face = familySymbol.Family.Hosting != FamilyHostingBehavior.Face ? null : Document.Elements.Where(e => !(e is FamilyInstance))
+                        .SelectMany(e => Geom.Solids(e.get_Geometry(new Options())).SelectMany(s => s.Faces)).FirstOrDefault(f => f.Project(p)?.Distance < 1e-6);
+                    var fi = face != null ? Document.Create.NewFamilyInstance(face.Reference, p, XYZ.BasisX, familySymbol)
+                        : Document.Create.NewFamilyInstance(p, familySymbol, DB.Structure.StructuralType.NonStructural);
                     UIHost.Print($"[Revit] placed {familySymbol.Name} ({fi.Id}) at {p}");
                 }
                 t.Commit();
