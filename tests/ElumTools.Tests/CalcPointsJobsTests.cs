@@ -158,8 +158,15 @@ public class CalcPointsJobsTests(RevitSession revit)
     {
         var doc = revit.Open();
         var instance = AddOfficePoints(doc);
+        using (var transaction = new Transaction(doc, "Clear"))
+        {
+            transaction.Start();
+            instance.CalcPointsSeries = null;
+            transaction.Commit();
+        }
         Assert.Equal(Result.Succeeded, Run(new ProjectCalcPointDefinitionCommand(), [[instance.Instance.Id.Value.ToString()]]));
         Assert.Empty(ShownForms);
+        Assert.NotEmpty(Assert.Single(doc.GetCalcPointsDefinitions()).CalcPointsSeries.Series.SelectMany(s => s.Positions));
     }
 
     [Fact]
