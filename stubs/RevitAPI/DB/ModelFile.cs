@@ -21,6 +21,7 @@ namespace Autodesk.Revit.DB
             ["RevitLinkInstance"] = (typeof(RevitLinkInstance), BuiltInCategory.OST_RvtLinks), ["Element"] = (typeof(Element), BuiltInCategory.OST_GenericModel),
             ["TextNoteType"] = (typeof(TextNoteType), BuiltInCategory.INVALID), ["ViewFamilyType"] = (typeof(ViewFamilyType), BuiltInCategory.INVALID),
             ["ViewDrafting"] = (typeof(ViewDrafting), BuiltInCategory.OST_Views),
+            ["Stairs"] = (typeof(Stairs), BuiltInCategory.OST_Stairs),
         };
 
         internal static Document Load(Application app, string path)
@@ -74,6 +75,8 @@ namespace Autodesk.Revit.DB
                     f.Hosting = (string)o["hosting"] is string h ? (FamilyHostingBehavior)Enum.Parse(typeof(FamilyHostingBehavior), h) : FamilyHostingBehavior.None;
                     foreach (var sub in o["subcategories"] ?? new JArray())
                         if (!f.FamilyCategory.Subs.Contains((string)sub)) f.FamilyCategory.Subs.Items.Add(new Category(doc, doc.NextId().Value, (string)sub) { Parent = f.FamilyCategory });
+                    foreach (var p in (o["instanceParameters"] as JObject)?.Properties() ?? Enumerable.Empty<JProperty>())
+                        f.InstanceParameters.Add((Definition(p.Name, p.Value, definitions), Value(p.Value is JObject v && v["value"] != null ? v["value"] : p.Value)));
                     break;
                 case FamilySymbol s:
                     s.Family = (Family)doc.GetElement(Id(o["family"]));
@@ -91,6 +94,7 @@ namespace Autodesk.Revit.DB
                     fi.Placement.Origin = at;
                     fi.Location = new LocationPoint { Point = at, Rotation = ((double?)o["rotation"] ?? 0) * Math.PI / 180 };
                     fi.Symbol = symbol; fi.Category = symbol.Category;
+                    foreach (var (d, v) in symbol.Family.InstanceParameters) fi.AddParameter(d, v);
                     fi.Host = doc.GetElement(Id(o["host"]));
                     break;
                 case Wall w:
