@@ -89,6 +89,50 @@ public class CalculateJobsTests(RevitSession revit)
     }
 
     [Fact]
+    public void AnnualDaylightSimulationCommandCalculatesThePickedRoomForDaylighting()
+    {
+        var doc = revit.Open();
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new DaylightingModeCommand()));
+        UIHost.Picks.Enqueue(["3001"]);
+        Assert.Equal(Result.Succeeded, Calculate(new AnnualDaylightSimulationCommand()));
+        Assert.Empty(Errors);
+        Assert.Equal(CalculationMode.Daylighting.ToString(), TaskOf(doc.GetElement(new ElementId(3001L))).CalcPointsLayerId);
+    }
+
+    [Fact]
+    public void BatchCalculationsCommandCalculatesAGroupPickedInTheModel()
+    {
+        revit.Open();
+        var since = DateTime.UtcNow;
+        UIHost.Picks.Enqueue(["3001", "3002"]);
+        var picked = false;
+        // The manager shows twice: once to select in the model, once to calculate the new group.
+        void Idle(object sender, EventArgs e)
+        {
+            var manager = System.Windows.Forms.Application.OpenForms.OfType<BatchCalculationsManagerForm>().FirstOrDefault(f => f.Visible && f.CanFocus);
+            if (manager is null || System.Windows.Forms.Application.OpenForms.OfType<EditGroupDialog>().Any()) return;
+            Click(manager, picked ? "Calculate" : "Select in Model");
+            picked = true;
+        }
+        System.Windows.Forms.Application.Idle += Idle;
+        Result result;
+        try
+        {
+            result = Calculate(new BatchCalculationsCommand(), form =>
+            {
+                if (form is not EditGroupDialog) return;
+                Controls(form).OfType<TextBox>().First().Text = "Offices";
+                Click(form, "OK");
+            });
+        }
+        finally { System.Windows.Forms.Application.Idle -= Idle; }
+        Assert.Equal(Result.Succeeded, result);
+        Assert.Empty(Errors);
+        var task = Assert.Single(TasksSince(since, "Offices"));
+        Assert.True(File.Exists(task.EnvironmentFilePath));
+    }
+
+    [Fact]
     public void CalculateSelectedElementsCommandExportsTheSelection()
     {
         var doc = revit.Open();
