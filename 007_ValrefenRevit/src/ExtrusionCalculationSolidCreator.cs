@@ -147,7 +147,7 @@ internal class ExtrusionCalculationSolidCreator
         using var collector = new FilteredElementCollector(doc);
         return collector.WhereElementIsNotElementType()
             .WherePasses(new ElementIntersectsSolidFilter(solid))
-            .Where(e => e.Category != null && e.Category.ElumToolsCategoryType(true) == Valrefen.Revit.CategoryType.Model)
+            .Where(e => e.Category != null && e.Category.ElumToolsCategoryType(true) is Valrefen.Revit.CategoryType.Common or Valrefen.Revit.CategoryType.Model)
             .Where(e => excludeIds == null || !excludeIds.Contains(e.Id))
             .Where(e => includeIds == null || includeIds.Contains(e.Id))
             .Where(e => phase == null || e.GetPhaseStatus(phase.Id) is ElementOnPhaseStatus.Existing or ElementOnPhaseStatus.New)

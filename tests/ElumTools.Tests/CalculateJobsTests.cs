@@ -36,7 +36,11 @@ public class CalculateJobsTests(RevitSession revit)
                 form.Close();
             }, () => result = revit.RunBehindLicence(command, answers));
         }
-        finally { Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", options); }
+        finally
+        {
+            Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", options);
+            UIHost.Picks.Clear();
+        }
         return result;
     }
 
@@ -71,7 +75,9 @@ public class CalculateJobsTests(RevitSession revit)
         var commands = new (ElumToolsCommand command, string[] picks)[]
         {
             (new CalculateBoundaryCommand(), ["3001"]), (new CalculateRoomCommand(), ["3002"]), (new CalculateSpaceCommand(), ["95001"]),
-            (new CalculateBoundariesCommand(), ["3001", "95001"]), (new CalculateRoomsCommand(), ["3001", "3002"]), (new CalculateSpacesCommand(), ["95001"]),
+            (new CalculateFilledRegionCommand(), ["5001"]),
+            (new CalculateBoundariesCommand(), ["3001", "5001"]), (new CalculateRoomsCommand(), ["3001", "3002"]), (new CalculateSpacesCommand(), ["95001"]),
+            (new CalculateFilledRegionsCommand(), ["5001"]), (new CalculateAreaCommand(), ["95003"]), (new CalculateAreasCommand(), ["95003"]),
         };
         foreach (var (command, picks) in commands)
         {
