@@ -20,8 +20,6 @@ public class CalculateJobsTests(RevitSession revit)
 {
     readonly List<string> Errors = new();
 
-    static IEnumerable<string> Texts(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x.Text }.Concat(Texts(x)));
-
     Result Calculate(ElumToolsCommand command, Action<Form>? answer = null, params TaskDialogResult[] answers)
     {
         var options = Environment.GetEnvironmentVariable("MONO_ENV_OPTIONS");
@@ -32,7 +30,7 @@ public class CalculateJobsTests(RevitSession revit)
             RevitSession.Answering(form =>
             {
                 if (answer != null && form is not Valrefen.UI.ExceptionForm) { answer(form); return; }
-                Errors.Add(string.Join(" ", Texts(form)));
+                Errors.Add(string.Join(" ", Controls(form).Select(c => c.Text)));
                 form.Close();
             }, () => result = revit.RunBehindLicence(command, answers));
         }
@@ -51,7 +49,7 @@ public class CalculateJobsTests(RevitSession revit)
         Assert.NotNull(id);
         var calculations = Path.Combine(ApplicationData.FileSystem.UserLocalTemporaryFolder.FullName, "Calculations");
         return Directory.GetFiles(calculations, "*.task", SearchOption.AllDirectories)
-            .Select(f => new ValrefenDataContractSerializer<CalculationTask>().LoadFile(f, null).DataObject)
+            .Select(f => new ValrefenDataContractSerializer<CalculationTask>().LoadFile(f, null)?.DataObject)
             .Single(t => t?.CalculationId == id);
     }
 
