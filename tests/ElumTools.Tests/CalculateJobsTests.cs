@@ -20,8 +20,6 @@ public class CalculateJobsTests(RevitSession revit)
 {
     readonly List<string> Errors = new();
 
-    static IEnumerable<string> Texts(Control c) => c.Controls.Cast<Control>().SelectMany(x => new[] { x.Text }.Concat(Texts(x)));
-
     Result Calculate(ElumToolsCommand command, Action<Form>? answer = null, params TaskDialogResult[] answers)
     {
         var options = Environment.GetEnvironmentVariable("MONO_ENV_OPTIONS");
@@ -32,11 +30,15 @@ public class CalculateJobsTests(RevitSession revit)
             RevitSession.Answering(form =>
             {
                 if (answer != null && form is not Valrefen.UI.ExceptionForm) { answer(form); return; }
-                Errors.Add(string.Join(" ", Texts(form)));
+                Errors.Add(string.Join(" ", Controls(form).Select(c => c.Text)));
                 form.Close();
             }, () => result = revit.RunBehindLicence(command, answers));
         }
-        finally { Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", options); }
+        finally
+        {
+            Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", options);
+            UIHost.Picks.Clear();
+        }
         return result;
     }
 
@@ -47,7 +49,7 @@ public class CalculateJobsTests(RevitSession revit)
         Assert.NotNull(id);
         var calculations = Path.Combine(ApplicationData.FileSystem.UserLocalTemporaryFolder.FullName, "Calculations");
         return Directory.GetFiles(calculations, "*.task", SearchOption.AllDirectories)
-            .Select(f => new ValrefenDataContractSerializer<CalculationTask>().LoadFile(f, null).DataObject)
+            .Select(f => new ValrefenDataContractSerializer<CalculationTask>().LoadFile(f, null)?.DataObject)
             .Single(t => t?.CalculationId == id);
     }
 
@@ -71,7 +73,9 @@ public class CalculateJobsTests(RevitSession revit)
         var commands = new (ElumToolsCommand command, string[] picks)[]
         {
             (new CalculateBoundaryCommand(), ["3001"]), (new CalculateRoomCommand(), ["3002"]), (new CalculateSpaceCommand(), ["95001"]),
-            (new CalculateBoundariesCommand(), ["3001", "95001"]), (new CalculateRoomsCommand(), ["3001", "3002"]), (new CalculateSpacesCommand(), ["95001"]),
+            (new CalculateFilledRegionCommand(), ["5001"]),
+            (new CalculateBoundariesCommand(), ["3001", "5001"]), (new CalculateRoomsCommand(), ["3001", "3002"]), (new CalculateSpacesCommand(), ["95001"]),
+            (new CalculateFilledRegionsCommand(), ["5001"]), (new CalculateAreaCommand(), ["95003"]), (new CalculateAreasCommand(), ["95003"]),
         };
         foreach (var (command, picks) in commands)
         {
@@ -86,6 +90,50 @@ public class CalculateJobsTests(RevitSession revit)
                 Assert.Equal(CalculationMode.GeneralUse.ToString(), task.CalcPointsLayerId);
             }
         }
+    }
+
+    [Fact]
+    public void AnnualDaylightSimulationCommandCalculatesThePickedRoomForDaylighting()
+    {
+        var doc = revit.Open();
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new DaylightingModeCommand()));
+        UIHost.Picks.Enqueue(["3001"]);
+        Assert.Equal(Result.Succeeded, Calculate(new AnnualDaylightSimulationCommand()));
+        Assert.Empty(Errors);
+        Assert.Equal(CalculationMode.Daylighting.ToString(), TaskOf(doc.GetElement(new ElementId(3001L))).CalcPointsLayerId);
+    }
+
+    [Fact]
+    public void BatchCalculationsCommandCalculatesAGroupPickedInTheModel()
+    {
+        revit.Open();
+        var since = DateTime.UtcNow;
+        UIHost.Picks.Enqueue(["3001", "3002"]);
+        var picked = false;
+        // The manager shows twice: once to select in the model, once to calculate the new group.
+        void Idle(object sender, EventArgs e)
+        {
+            var manager = System.Windows.Forms.Application.OpenForms.OfType<BatchCalculationsManagerForm>().FirstOrDefault(f => f.Visible && f.CanFocus);
+            if (manager is null || System.Windows.Forms.Application.OpenForms.OfType<EditGroupDialog>().Any()) return;
+            Click(manager, picked ? "Calculate" : "Select in Model");
+            picked = true;
+        }
+        System.Windows.Forms.Application.Idle += Idle;
+        Result result;
+        try
+        {
+            result = Calculate(new BatchCalculationsCommand(), form =>
+            {
+                if (form is not EditGroupDialog) return;
+                Controls(form).OfType<TextBox>().First().Text = "Offices";
+                Click(form, "OK");
+            });
+        }
+        finally { System.Windows.Forms.Application.Idle -= Idle; }
+        Assert.Equal(Result.Succeeded, result);
+        Assert.Empty(Errors);
+        var task = Assert.Single(TasksSince(since, "Offices"));
+        Assert.True(File.Exists(task.EnvironmentFilePath));
     }
 
     [Fact]
