@@ -626,7 +626,7 @@ public sealed class AddEditCalcPoints
     /// <returns>The resulting calc points instance.</returns>
     public static FamilyInstance PlaceNewLevelHostedInstance(Document doc, BoundaryElement boundary, View view)
     {
-        Autodesk.Revit.DB.FamilySymbol symbol = doc.GetOrLoadCalcPointsSymbol(CalcPointsFamilyKind.LevelHosted);
+        Autodesk.Revit.DB.FamilySymbol symbol = doc.GetOrLoadCalcPointsSymbol(CalcPointsFamilyKind.LevelHostedMain);
         if (symbol is null)
             return null;
 
@@ -668,7 +668,7 @@ public sealed class AddEditCalcPoints
     /// <returns>The resulting calc points instance.</returns>
     public static FamilyInstance PlaceNewLevelHostedInstance(Document doc, LineElement line, View view)
     {
-        Autodesk.Revit.DB.FamilySymbol symbol = doc.GetOrLoadCalcPointsSymbol(CalcPointsFamilyKind.LevelHosted);
+        Autodesk.Revit.DB.FamilySymbol symbol = doc.GetOrLoadCalcPointsSymbol(CalcPointsFamilyKind.LevelHostedMain);
         if (symbol is null)
             return null;
 

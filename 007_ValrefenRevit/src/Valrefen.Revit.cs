@@ -566,19 +566,22 @@ public sealed class ViewResults
             // instance with no results is never recorded in CalcPointsResultsDisplay.
             result = results.Count() > 0;
 
-            // This schema is built and finished on every BuildPrimitives call that has results,
+            // This schema is built and finished by the first BuildPrimitives call that has results,
             // and nothing in this method reads or writes it afterwards.
             Guid guid = new("8D87948D-CF9C-4518-98A3-55A3450B7D12");
 
-            SchemaBuilder schemaBuilder = new(guid);
-            schemaBuilder.SetSchemaName("ElumToolsCalcIdSchema");
-            schemaBuilder.SetDocumentation("Schema for storing calculation IDs for ElumTools primitives");
+            if (Schema.Lookup(guid) is null)
+            {
+                SchemaBuilder schemaBuilder = new(guid);
+                schemaBuilder.SetSchemaName("ElumToolsCalcIdSchema");
+                schemaBuilder.SetDocumentation("Schema for storing calculation IDs for ElumTools primitives");
 
-            // Add calc ID map field
-            schemaBuilder.AddSimpleField("PrimitiveCalcIdMap", typeof(string));
-            schemaBuilder.SetReadAccessLevel(AccessLevel.Public);
-            schemaBuilder.SetWriteAccessLevel(AccessLevel.Public);
-            schemaBuilder.Finish();
+                // Add calc ID map field
+                schemaBuilder.AddSimpleField("PrimitiveCalcIdMap", typeof(string));
+                schemaBuilder.SetReadAccessLevel(AccessLevel.Public);
+                schemaBuilder.SetWriteAccessLevel(AccessLevel.Public);
+                schemaBuilder.Finish();
+            }
 
             foreach (var r in results)
             {

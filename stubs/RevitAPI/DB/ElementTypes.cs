@@ -35,6 +35,8 @@ namespace Autodesk.Revit.DB
         public Category FamilyCategory { get; internal set; }
         internal FamilyHostingBehavior Hosting = FamilyHostingBehavior.None;
         internal Document FamilyDocument;
+        // The family's instance parameters: each placed instance gets them with these values.
+        internal List<(Definition Definition, object Value)> InstanceParameters = new List<(Definition, object)>();
     }
 
     public enum FamilyHostingBehavior { None, Wall, Floor, Ceiling, Roof, Face }

@@ -70,6 +70,8 @@ namespace Autodesk.Revit.DB
                 case Family f:
                     f.FamilyCategory = e.Category;
                     f.Hosting = (string)o["hosting"] is string h ? (FamilyHostingBehavior)Enum.Parse(typeof(FamilyHostingBehavior), h) : FamilyHostingBehavior.None;
+                    foreach (var p in (o["instanceParameters"] as JObject)?.Properties() ?? Enumerable.Empty<JProperty>())
+                        f.InstanceParameters.Add((Definition(p.Name, p.Value, definitions), Value(p.Value is JObject v && v["value"] != null ? v["value"] : p.Value)));
                     break;
                 case FamilySymbol s:
                     s.Family = (Family)doc.GetElement(Id(o["family"]));
@@ -87,6 +89,7 @@ namespace Autodesk.Revit.DB
                     fi.Placement.Origin = at;
                     fi.Location = new LocationPoint { Point = at, Rotation = ((double?)o["rotation"] ?? 0) * Math.PI / 180 };
                     fi.Symbol = symbol; fi.Category = symbol.Category;
+                    foreach (var (d, v) in symbol.Family.InstanceParameters) fi.AddParameter(d, v);
                     fi.Host = doc.GetElement(Id(o["host"]));
                     break;
                 case Wall w:

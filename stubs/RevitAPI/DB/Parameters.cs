@@ -269,6 +269,7 @@ namespace Autodesk.Revit.Creation
             fi.LevelIdValue = level?.Id ?? host?.LevelIdValue ?? ElementId.InvalidElementId;
             document.AddElement(fi, BuiltInCategory.INVALID);
             fi.Symbol = symbol;
+            foreach (var (d, v) in symbol.Family?.InstanceParameters ?? new List<(Definition, object)>()) fi.AddParameter(d, v);
             return fi;
         }
     }

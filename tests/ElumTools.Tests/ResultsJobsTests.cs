@@ -1,0 +1,130 @@
+using Autodesk.Revit.DB;
+using Autodesk.Revit.UI;
+using Valrefen.Core.CalcPoints;
+using Valrefen.Helios;
+using Valrefen.Revit;
+using Xunit;
+using Form = System.Windows.Forms.Form;
+
+namespace ElumTools.Tests;
+
+[Collection("Revit")]
+public class ResultsJobsTests(RevitSession revit)
+{
+    static void Press(Form form, string button) => ((System.Windows.Forms.Button)form.Controls.Find(button, true).Single()).PerformClick();
+
+    /// <summary>
+    /// Opens the model, places calc points over the Office with the default definition as adding them
+    /// does (the calc points form left aside), then stores a calculation's
+    /// illuminance results on them as the calculation's import does.
+    /// </summary>
+    CalcPointsDefinitionInstance CalcPointsWithResults(double lux = 500)
+    {
+        var doc = revit.Open();
+        var office = BoundaryElement.Create(new ElementInfo(doc.GetElement(new ElementId(3001))));
+        var instance = doc.InvokeTransaction(() =>
+        {
+            var placed = CalcPointsDefinitionInstance.Create(AddEditCalcPoints.PlaceNewLevelHostedInstance(doc, office, doc.ActiveView));
+            placed.CalcPointsDefinition = CalcPointsForm.GetDefaultSimpleDefinition(Metric.Illuminance, ElumToolsSettingsType.DefaultCalcPointsSettings)
+                .WithName(office.Name).WithId(placed.Instance.UniqueId).WithGeometry(new SimpleGeometry(office.Boundary));
+            placed.UpdateCalcPointsLevelHostedGeometry(true, false, null);
+            return placed;
+        }, "Add calc points");
+        var mode = doc.ActiveView.GetCalculationMode().ToString();
+        var series = instance.CalcPointsSeries.Series;
+        var results = series.Select(s => new SeriesResult(s.Positions.Select(_ => lux), "1", s.Id, s.DefinitionId, "calculation", mode, Metric.Illuminance, DateTime.UtcNow)).ToList();
+        doc.InvokeTransaction(() => instance.AddUpdateSeriesResults(doc.ActiveView.GetCalculationMode(), series, results), "Import");
+        return CalcPointsDefinitionInstance.Create(instance.Instance);
+    }
+
+    [Fact]
+    public void ViewResultsShowsThenHidesTheActiveViewsResults()
+    {
+        var instance = CalcPointsWithResults();
+        var doc = instance.Instance.Document;
+        var view = doc.ActiveView;
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewCalculationResultsCommand()));
+        Assert.True(CalcPointsPersistentDisplayManager.FindViewResultsInfo(doc, view.UniqueId).ResultsVisible);
+        Assert.NotEmpty(doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(view, instance).Primitives);
+
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewCalculationResultsCommand()));
+        Assert.False(CalcPointsPersistentDisplayManager.FindViewResultsInfo(doc, view.UniqueId).ResultsVisible);
+        Assert.Null(doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(view, instance));
+    }
+
+    [Fact]
+    public void ToggleResultsSelectTogglesThePickedCalcPointsResults()
+    {
+        var instance = CalcPointsWithResults();
+        var doc = instance.Instance.Document;
+        UIHost.Picks.Enqueue([instance.Instance.Id.ToString()]);
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ToggleResultsSelectCommand()));
+        Assert.NotEmpty(doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, instance).Primitives);
+        Assert.Contains(instance.CalcPointsDefinition.Id, CalcPointsPersistentDisplayManager.FindViewResultsInfo(doc, doc.ActiveView.UniqueId).EnabledCalcPointInstanceIds);
+    }
+
+    [Fact]
+    public void DefaultResultsShowEveryResultOfTheView()
+    {
+        var instance = CalcPointsWithResults();
+        var doc = instance.Instance.Document;
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewCalculationResultsDefaultCommand()));
+        Assert.True(CalcPointsPersistentDisplayManager.FindViewResultsInfo(doc, doc.ActiveView.UniqueId).ResultsVisible);
+        Assert.NotEmpty(doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, instance).Primitives);
+    }
+
+    [Fact]
+    public void ElementViewInfoListsThePickedElementsAgainstTheView()
+    {
+        var doc = revit.Open();
+        UIHost.Picks.Enqueue(["3101"]);
+        var rows = new List<string>();
+        void Read(Form form)
+        {
+            var grid = form.Controls.OfType<System.Windows.Forms.DataGridView>().Single();
+            foreach (System.Windows.Forms.DataGridViewRow row in grid.Rows) rows.Add($"{row.Cells["FamilyName"].Value} {row.Cells["ViewName"].Value} {row.Cells["HiddenInView"].Value}");
+            form.Close();
+        }
+        var result = Result.Failed;
+        RevitSession.Answering(Read, () => result = revit.RunBehindLicence(new ElementViewInfoCommand()));
+        Assert.Equal(Result.Succeeded, result);
+        Assert.Equal([$"LED Troffer {doc.ActiveView.Name} False"], rows);
+    }
+
+    [Fact]
+    public void MetricCommandsSetTheActiveViewsMetric()
+    {
+        var doc = revit.Open();
+        foreach (var command in new ChangeMetricCommand[] { new ChangeMetricIlluminanceCommand(), new ChangeMetricExitanceCommand(), new ChangeMetricDaylightFactorCommand(),
+            new ChangeMetricLuminanceDiffuseCommand(), new ChangeMetricUnifiedGlareRatingCommand(), new ChangeMetricCylindricalIlluminanceCommand(),
+            new ChangeMetricCylindricalIlluminanceToIlluminanceCommand(), new ChangeMetricPhotosyntheticPhotonFluxDensityCommand() })
+        {
+            Assert.Equal(Result.Succeeded, revit.RunBehindLicence(command));
+            Assert.Equal(command.Metric, doc.ActiveView.GetCalcPointsMetric());
+        }
+    }
+
+    [Fact]
+    public void LightComponentCommandsSetAndResetTheActiveViewsComponent()
+    {
+        var doc = revit.Open();
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new DirectOnlyCommand()));
+        Assert.Equal(HR_DisplayComponent.Direct, doc.ActiveView.GetLightComponent());
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new GlobalIlluminationCommand()));
+        Assert.Equal(HR_DisplayComponent.Composite, doc.ActiveView.GetLightComponent());
+
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new EmergencyModeCommand()));
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ResetLightComponentCommand()));
+        Assert.Equal(HR_DisplayComponent.Direct, doc.ActiveView.GetLightComponent());
+    }
+
+    [Fact]
+    public void DaylightingParametersAreStoredInTheProjectOnOK()
+    {
+        var doc = revit.Open();
+        var result = Result.Failed;
+        RevitSession.Answering(form => Press(form, "btnOK"), () => result = revit.RunBehindLicence(new DaylightingParametersCommand()));
+        Assert.Equal(Result.Succeeded, result);
+        Assert.True(doc.ProjectInformationElumTools().ProjectSettings().Daylighting.DaylightEnabled);
+    }
+}
