@@ -15,7 +15,7 @@ public class SchedulePropertyCommand : ElumToolsTestCommand
     public override Result Execute()
     {
         // Throws if no schedule is selected, because First() needs at least one element.
-        List<ViewSchedule> viewSchedules = SelectedElements.OfType<ViewSchedule>().ToList();
+        List<ViewSchedule> viewSchedules = SelectedElements.Select(e => e.Element).OfType<ViewSchedule>().ToList();
         
         ScheduleDefinition def1 = viewSchedules.First().Definition;
 

@@ -23,7 +23,7 @@ public class SelectViewsTestCommand : ElumToolsTestCommand
         // otherwise the message says none are selected.
         if (Doc.ActiveView.ViewType == ViewType.ProjectBrowser)
         {
-            List<View> viewSchedules = SelectedElements.OfType<View>().ToList();
+            List<View> viewSchedules = SelectedElements.Select(e => e.Element).OfType<View>().ToList();
             MessageBox.Show($"{viewSchedules.Count} views selected");
         } else
         {

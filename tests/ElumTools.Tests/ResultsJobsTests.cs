@@ -74,6 +74,25 @@ public class ResultsJobsTests(RevitSession revit)
     }
 
     [Fact]
+    public void CreateScheduleMakesTheNamedScheduleTheActiveView()
+    {
+        var doc = revit.Open();
+        void Create(Form form)
+        {
+            form.Controls.Find("ScheduleNameTxtBox", true).Single().Text = "Office Results";
+            Press(form, "btnCreate");
+        }
+        var result = Result.Failed;
+        RevitSession.Answering(Create, () => result = revit.RunBehindLicence(new CreateScheduleCommand()));
+        Assert.Equal(Result.Succeeded, result);
+        var schedule = Assert.IsType<ViewSchedule>(revit.UIApp.ActiveUIDocument.ActiveView);
+        Assert.Equal("Office Results", schedule.Name);
+
+        revit.UIApp.ActiveUIDocument.Selection.SetElementIds([schedule.Id]);
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new SchedulePropertyCommand()));
+    }
+
+    [Fact]
     public void ElementViewInfoListsThePickedElementsAgainstTheView()
     {
         var doc = revit.Open();

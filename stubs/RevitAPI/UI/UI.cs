@@ -115,7 +115,7 @@ namespace Autodesk.Revit.UI
             get => Document.ActiveView;
             set
             {
-                if (!value.IsGraphical()) throw new Exceptions.ArgumentException("The view can't be activated.");
+                if (!value.IsGraphical() && value is not ViewSchedule) throw new Exceptions.ArgumentException("The view can't be activated.");
                 var previous = Document.ActiveView;
                 Document.ActiveView = value;
                 UIControlledApplication.Current?.RaiseViewActivated(Application, previous, value);
@@ -346,6 +346,7 @@ namespace Autodesk.Revit.UI.Selection
         List<ElementId> selected = new List<ElementId>();
         internal Selection(Document document) { this.document = document; }
         public ICollection<ElementId> GetElementIds() => selected.ToList();
+        public void SetElementIds(ICollection<ElementId> elementIds) => selected = elementIds.ToList();
         public Reference PickObject(ObjectType objectType) => PickObject(objectType, null, "");
         public Reference PickObject(ObjectType objectType, string statusPrompt) => PickObject(objectType, null, statusPrompt);
         public Reference PickObject(ObjectType objectType, ISelectionFilter selectionFilter) => PickObject(objectType, selectionFilter, "");
