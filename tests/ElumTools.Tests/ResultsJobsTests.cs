@@ -74,6 +74,53 @@ public class ResultsJobsTests(RevitSession revit)
     }
 
     [Fact]
+    public void SpatialMapAndPointsModesRedrawTheShownResults()
+    {
+        var instance = CalcPointsWithResults();
+        var doc = instance.Instance.Document;
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewCalculationResultsCommand()));
+        var points = doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, instance).Primitives.ToList();
+
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new SpatialMapModeCommand()));
+        Assert.True(ViewWrapper.Create(doc.ActiveView).SpatialMapMode);
+        var map = doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, instance).Primitives.ToList();
+        Assert.NotEmpty(map);
+        Assert.NotEqual(points, map);
+
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new PointsModeCommand()));
+        Assert.False(ViewWrapper.Create(doc.ActiveView).SpatialMapMode);
+    }
+
+    [Fact]
+    public void RenderingManagerDeletesTheRenderingTheUserDeletes()
+    {
+        var doc = revit.Open();
+        var rendering = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".rsf");
+        File.WriteAllText(rendering, "radiosity solution");
+        var manager = new CalculationManager(doc);
+        doc.InvokeTransaction(() => manager.SaveCalculation(new CalculationInfo { Id = "office", Name = "Office", Mode = CalculationMode.GeneralUse, CalculatedUtc = DateTime.UtcNow }, rendering), "Save calculation");
+        Assert.Single(manager.FindAllCalculationsWithRendering());
+
+        void Delete(Form form)
+        {
+            var grid = form.Controls.Find("grdCalculations", true).Single().Controls.OfType<System.Windows.Forms.DataGridView>().Single();
+            grid.Rows[0].Selected = true;
+            var actions = grid.Columns.Cast<System.Windows.Forms.DataGridViewColumn>().Single(c => c.Name == "ActionsColumn").Index;
+            grid.CurrentCell = grid.Rows[0].Cells[actions];
+            typeof(System.Windows.Forms.DataGridView).GetMethod("OnCellClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)!
+                .Invoke(grid, [new System.Windows.Forms.DataGridViewCellEventArgs(actions, 0)]);
+            grid.Controls.Cast<System.Windows.Forms.Control>().SelectMany(c => c.Controls.Cast<System.Windows.Forms.Control>())
+                .OfType<System.Windows.Forms.Button>().Single(b => b.Text == "Delete").PerformClick();
+            Press(form, "btnOk");
+        }
+        var result = Result.Failed;
+        RevitSession.Answering(Delete, () => result = revit.RunBehindLicence(new RenderingManagerCommand()));
+        Assert.Equal(Result.Succeeded, result);
+        Assert.Empty(manager.FindAllCalculationsWithRendering());
+        Assert.NotNull(manager.FindCalculationInfo("office"));
+    }
+
+    [Fact]
     public void CreateScheduleMakesTheNamedScheduleTheActiveView()
     {
         var doc = revit.Open();
