@@ -115,7 +115,7 @@ namespace Autodesk.Revit.UI
             get => Document.ActiveView;
             set
             {
-                if (!value.IsGraphical()) throw new Exceptions.ArgumentException("The view can't be activated.");
+                if (!value.IsGraphical() && value is not ViewSchedule) throw new Exceptions.ArgumentException("The view can't be activated.");
                 var previous = Document.ActiveView;
                 Document.ActiveView = value;
                 UIControlledApplication.Current?.RaiseViewActivated(Application, previous, value);
