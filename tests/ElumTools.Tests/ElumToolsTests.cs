@@ -83,7 +83,8 @@ public sealed class RevitSession : IDisposable
     /// <summary>Runs the action while answer handles each form that it shows, as a user would.</summary>
     public static void Answering(Action<Form> answer, Action run)
     {
-        var seen = new HashSet<Form>();
+        // Forms already open (a hint of an earlier command fading out) are not the run's own.
+        var seen = new HashSet<Form>(System.Windows.Forms.Application.OpenForms.Cast<Form>());
         void Idle(object sender, EventArgs e)
         {
             foreach (var form in System.Windows.Forms.Application.OpenForms.Cast<Form>().ToList())
