@@ -20,14 +20,14 @@ public class HandlerJobsTests(RevitSession revit)
 {
     static T Ribbon<T>(string name) => (T)typeof(ElumToolsApplication).GetField(name, BindingFlags.NonPublic | BindingFlags.Static)!.GetValue(null);
 
-    Document OpenInitialized()
+    internal static Document OpenInitialized(RevitSession revit)
     {
         var doc = revit.Open();
         Assert.Equal(RevitExtensions.ElumToolsDocumentValidation.Success, doc.ElumToolsValidateDocument());
         return doc;
     }
 
-    static void Change(Document doc, Action change)
+    internal static void Change(Document doc, Action change)
     {
         using var transaction = new Transaction(doc, "Change");
         transaction.Start();
@@ -79,7 +79,7 @@ public class HandlerJobsTests(RevitSession revit)
     [Fact]
     public void DocumentChangedCatchesTheRegionDrawnWhileIdlingCountsDown()
     {
-        var doc = OpenInitialized();
+        var doc = OpenInitialized(revit);
         ElumToolsApplication.CommandWaitingForRegion = 2;
         try
         {
@@ -105,7 +105,7 @@ public class HandlerJobsTests(RevitSession revit)
     [Fact]
     public void DocumentOpenedNotifiesTheViewerAndUpgradesAnInitializedProject()
     {
-        var doc = OpenInitialized();
+        var doc = OpenInitialized(revit);
         Change(doc, () => doc.ProjectInformationElumTools().ProjectVersion(new ElumToolsVersionInfo { Versions = { new() { Version = new Version(1, 0), TimeStampUtc = DateTime.UtcNow } } }));
         doc.SaveAs(Path.GetFullPath("handlers-opened.model.json"), new SaveAsOptions { OverwriteExistingFile = true });
         doc.Close(false);
@@ -124,7 +124,7 @@ public class HandlerJobsTests(RevitSession revit)
     [Fact]
     public void DocumentClosingNotifiesTheViewerAndForgetsTheDocument()
     {
-        var doc = OpenInitialized();
+        var doc = OpenInitialized(revit);
         var id = doc.ElumToolsInfo().ElumToolsDocumentNameId;
         var heard = Listening(() => doc.Close(false));
         Assert.Contains("Closed:" + id, heard);
@@ -134,7 +134,7 @@ public class HandlerJobsTests(RevitSession revit)
     [Fact]
     public void DocumentSavedAsForgetsTheDocumentsInfo()
     {
-        var doc = OpenInitialized();
+        var doc = OpenInitialized(revit);
         Assert.True(ElumToolsDocumentInfo.Exists(doc));
         doc.SaveAs(Path.GetFullPath("handlers-saved.model.json"), new SaveAsOptions { OverwriteExistingFile = true });
         Assert.False(ElumToolsDocumentInfo.Exists(doc));
@@ -143,7 +143,7 @@ public class HandlerJobsTests(RevitSession revit)
     [Fact]
     public void ViewActivatedShowsTheNewViewsMode()
     {
-        var doc = OpenInitialized();
+        var doc = OpenInitialized(revit);
         var plan = (View)doc.GetElement(new ElementId(4002L));
         Change(doc, () => plan.SetCalculationMode(CalculationMode.Emergency));
         Assert.DoesNotContain("Emergency", Ribbon<PulldownButton>("ModeButton").ItemText);
@@ -154,7 +154,7 @@ public class HandlerJobsTests(RevitSession revit)
     [Fact]
     public void RefreshUIShowsTheDaylightingPanelOnlyInDaylightingMode()
     {
-        var doc = OpenInitialized();
+        var doc = OpenInitialized(revit);
         Change(doc, () => doc.ActiveView.SetCalculationMode(CalculationMode.Daylighting));
         ElumToolsApplication.RefreshUI(doc, revit.UIApp.ActiveUIDocument);
         Assert.True(Ribbon<RibbonPanel>("DaylightingPanel").Visible);
@@ -172,38 +172,23 @@ public class HandlerJobsTests(RevitSession revit)
 [Collection("Revit")]
 public class UpdaterJobsTests(RevitSession revit)
 {
-    Document OpenInitialized()
-    {
-        var doc = revit.Open();
-        Assert.Equal(RevitExtensions.ElumToolsDocumentValidation.Success, doc.ElumToolsValidateDocument());
-        return doc;
-    }
-
-    static void Change(Document doc, Action change)
-    {
-        using var transaction = new Transaction(doc, "Change");
-        transaction.Start();
-        change();
-        transaction.Commit();
-    }
-
     /// <summary>A calculation of the office room, as CalculationManager stores one.</summary>
-    static void AddOfficeCalculation(Document doc, string name) => Change(doc, () =>
+    static void AddOfficeCalculation(Document doc) => HandlerJobsTests.Change(doc, () =>
     {
         var office = doc.GetElement(new ElementId(3001L));
-        DataStorage.Create(doc).CalculationInfo = new CalculationInfo { Id = "handlers-calc", Name = name, Mode = CalculationMode.Default, DependencyInfo = new CalculationDependencyInfo { OriginatingElementIds = { office.UniqueId } } };
+        DataStorage.Create(doc).CalculationInfo = new CalculationInfo { Id = "handlers-calc", Name = "Office", Mode = CalculationMode.Default, DependencyInfo = new CalculationDependencyInfo { OriginatingElementIds = { office.UniqueId } } };
         doc.ProjectInformation.CalculationSets = new List<RoomGroup> { new RoomGroup { Name = "Offices", ActiveCalculationId = "handlers-calc" } };
     });
 
     [Fact]
     public void PhotometricFileUpdaterReloadsTheTypeFromANewFile()
     {
-        var doc = OpenInitialized();
+        var doc = HandlerJobsTests.OpenInitialized(revit);
         var symbol = (FamilySymbol)doc.GetElement(new ElementId(1202L));
         Assert.Equal(4000, new LuminaireFamilySymbol(symbol).LampLumens, 0);
         var bytes = Encoding.ASCII.GetBytes(File.ReadAllText("troffer.ies").Replace("1 4000 1", "1 5000 1"));
         if (bytes.Length % 2 == 1) bytes = [.. bytes, 32];
-        Change(doc, () =>
+        HandlerJobsTests.Change(doc, () =>
         {
             symbol.get_Parameter(BuiltInParameter.FILE_PATH_PARAM).Set("troffer-5000.ies");
             symbol.get_Parameter(BuiltInParameter.ELEM_LIGHT_PHOTOMETRIC_WEB_CACHE).Set(Encoding.Unicode.GetString(bytes));
@@ -214,10 +199,10 @@ public class UpdaterJobsTests(RevitSession revit)
     [Fact]
     public void SharedParametersUpdaterInitializesAnAddedLuminaire()
     {
-        var doc = OpenInitialized();
+        var doc = HandlerJobsTests.OpenInitialized(revit);
         FamilyInstance added = null;
         var symbol = (FamilySymbol)doc.GetElement(new ElementId(1202L));
-        Change(doc, () => { symbol.Activate(); added = doc.Create.NewFamilyInstance(new XYZ(6, 6, 8), symbol, Autodesk.Revit.DB.Structure.StructuralType.NonStructural); });
+        HandlerJobsTests.Change(doc, () => { symbol.Activate(); added = doc.Create.NewFamilyInstance(new XYZ(6, 6, 8), symbol, Autodesk.Revit.DB.Structure.StructuralType.NonStructural); });
         Assert.True(added.SharedParameter(SharedParameter.LuminaireInstanceSwitchOn, false).HasValue);
         Assert.Equal(1.0, added.SharedParameter(SharedParameter.LuminaireInstanceDimming, false).AsDouble());
     }
@@ -225,18 +210,18 @@ public class UpdaterJobsTests(RevitSession revit)
     [Fact]
     public void InvalidationUpdaterBlocksTheSetWhoseRoomMoved()
     {
-        var doc = OpenInitialized();
-        AddOfficeCalculation(doc, "Office");
-        Change(doc, () => ElementTransformUtils.MoveElement(doc, new ElementId(3001L), new XYZ(1, 0, 0)));
+        var doc = HandlerJobsTests.OpenInitialized(revit);
+        AddOfficeCalculation(doc);
+        HandlerJobsTests.Change(doc, () => ElementTransformUtils.MoveElement(doc, new ElementId(3001L), new XYZ(1, 0, 0)));
         Assert.Equal("", Assert.Single(doc.ProjectInformation.CalculationSets).ActiveCalculationId);
     }
 
     [Fact]
     public void CalculationElementUpdaterRenamesTheRoomsCalculation()
     {
-        var doc = OpenInitialized();
-        AddOfficeCalculation(doc, "Office");
-        Change(doc, () => doc.GetElement(new ElementId(3001L)).get_Parameter(BuiltInParameter.ROOM_NAME).Set("Studio"));
+        var doc = HandlerJobsTests.OpenInitialized(revit);
+        AddOfficeCalculation(doc);
+        HandlerJobsTests.Change(doc, () => doc.GetElement(new ElementId(3001L)).get_Parameter(BuiltInParameter.ROOM_NAME).Set("Studio"));
         Assert.Contains("Studio", new CalculationManager(doc).FindAllCalculations().Values.Single().Name);
     }
 }
