@@ -218,9 +218,11 @@ public class ProjectJobsTests
     [Fact]
     public void ViewViewerShowsWhatTheActive3DViewShows()
     {
-        revit.Open();
+        var doc = revit.Open();
         var (box, messages) = Viewed(new ViewViewerCommand(), Result.Cancelled);
         Assert.Single(messages);
-        Assert.Equal(32, box.Maximum.X - box.Minimum.X, 0);
+        var shown = new FilteredElementCollector(doc, doc.ActiveView.Id).WhereElementIsNotElementType()
+            .Select(e => e.get_BoundingBox(doc.ActiveView)).Where(b => b != null).ToList();
+        Assert.Equal(shown.Max(b => b.Max.X) - shown.Min(b => b.Min.X), box.Maximum.X - box.Minimum.X, 0);
     }
 }
