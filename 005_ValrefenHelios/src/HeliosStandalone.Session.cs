@@ -374,7 +374,8 @@ public partial class HeliosStandalone
     {
         var task = Task ?? new CalculationTask(CalculationId, CalcPointsLayerId, ParentProductVersion?.ToString(), EnvironmentFilePath, ResultsOutputFolder ?? EnvironmentFolderPath);
         task.Calculation = Calculation;
-        if (Task == null)
+        // A task not run yet (a new one, or the add-in's beside the environment) ends with this calculation.
+        if (task.Status == CalculationTaskStatus.None)
         {
             task.Start();
             task.End(Calculation.ControlState == CalculationControlState.Complete);
@@ -561,10 +562,11 @@ public partial class HeliosStandalone
             CalculationCanceled?.Invoke();
             return;
         }
+        // Complete in both states at once: a caller waiting on the progress state reads the control state next.
+        Calculation.ControlState = CalculationControlState.Complete;
         Calculation.ProgressState = CalculationProgressState.Complete;
         if (AutoFinalize)
             SaveEnvironment();
-        Calculation.ControlState = CalculationControlState.Complete;
         CalculationComplete?.Invoke();
         UpdateDisplayViewers();
     }

@@ -103,8 +103,8 @@ public class HeliosExport
         {
             if (World.Entities.Count == 0 && CalcPointsDefinitions.Count == 0) return false;
             var folder = Path.GetDirectoryName(EnvironmentFilePath);
-            SaveFile(new Valrefen.Core.CalcPoints.DefinitionGroup(CalcPointsDefinitions), Path.Combine(folder, HeliosStandalone.CalcPointsDefinitionsFileName));
-            SaveFile(new SeriesGroup(CalcPointsSeries), Path.Combine(folder, HeliosStandalone.CalcPointsSeriesFileName));
+            SaveFile(new Valrefen.Core.CalcPoints.DefinitionGroup(CalcPointsDefinitions), Path.Combine(folder, HeliosStandalone.CalcPointsDefinitionsFileName), Mode.JsonDotNetJson);
+            SaveFile(new SeriesGroup(CalcPointsSeries), Path.Combine(folder, HeliosStandalone.CalcPointsSeriesFileName), Mode.JsonDotNetJson);
             var settings = new HeliosCalculationSettings
             {
                 Radiosity = ExportSettings.GetRadiosityParameters(),
@@ -125,8 +125,8 @@ public class HeliosExport
         }
     }
 
-    static bool SaveFile<T>(T data, string filepath) =>
-        new ValrefenDataContractSerializer<T>().SaveFile(AssemblyData.AssemblyVersion, data, filepath);
+    static bool SaveFile<T>(T data, string filepath, Mode mode = Mode.DataContractSerializerXml) =>
+        new ValrefenDataContractSerializer<T> { SerializationMode = mode }.SaveFile(AssemblyData.AssemblyVersion, data, filepath);
 
     /// <summary>
     /// A new, empty folder for a calculation of the document, and the world file path in it.
@@ -441,7 +441,15 @@ public class HeliosExport
             if (element != null && !element.Document.IsLinked)
                 doc.InvokeTransaction(() => { element.CalculationOriginatingElementInfo = new CalculationOriginatingElementInfo(id, export.CalculationId); }, "Store calculation origin");
         }
-        AddTask(doc, export.CalculationId, export.CalculationMode, export.EnvironmentFilePath);
+        // The completed task brings its results back into the document under this calculation.
+        ElumToolsCalculationManager.CalculationInfoCache[export.CalculationId] = new CalculationInfo
+        {
+            Id = export.CalculationId,
+            Mode = export.CalculationMode,
+            Name = export.ExportSettings.EnvironmentName,
+            DependencyInfo = { OriginatingElementIds = new HashSet<string>(export.OriginatingElementIds) },
+        };
+        AddTask(doc, export.CalculationId, export.CalculationMode, export.EnvironmentFilePath, layoutAssistant ? CalculationTaskMode.LayoutAssistant : CalculationTaskMode.Radiosity);
         return OpenViewer(doc, export.EnvironmentFilePath, export.CalculationMode, layoutAssistant ? ProgramMode.LayoutAssistant : ProgramMode.CalculationViewer, null);
     }
 
@@ -464,9 +472,9 @@ public class HeliosExport
         return OpenViewer(doc, list[0].EnvironmentFilePath, list[0].CalculationMode, ProgramMode.CalculationExplorer, batchFile);
     }
 
-    static void AddTask(Document doc, string calculationId, CalculationMode mode, string environmentFilePath)
+    static void AddTask(Document doc, string calculationId, CalculationMode mode, string environmentFilePath, CalculationTaskMode taskMode = CalculationTaskMode.Radiosity)
     {
-        var task = new CalculationTask(calculationId, mode.ToString(), doc.ElumToolsInfo().ElumToolsDocumentNameId, environmentFilePath, ApplicationData.FileSystem.UserLocalTemporaryCalculationTasksFolder.FullName);
+        var task = new CalculationTask(calculationId, mode.ToString(), doc.ElumToolsInfo().ElumToolsDocumentNameId, environmentFilePath, ApplicationData.FileSystem.UserLocalTemporaryCalculationTasksFolder.FullName) { Mode = taskMode };
         new ValrefenDataContractSerializer<CalculationTask>().SaveFile(AssemblyData.AssemblyVersion, task, Path.ChangeExtension(environmentFilePath, ".task"));
         ElumToolsCalculationManager.TaskManager?.AddTask(task);
     }

@@ -220,4 +220,32 @@ public class CalculateJobsTests(RevitSession revit)
         Assert.Equal(Result.Succeeded, Calculate(new PostCommand()));
         Assert.EndsWith(PostableCommand.FilledRegion.ToString(), revit.UIApp.Posted.Last().Name);
     }
+
+    [Fact]
+    public void CalculationResultsComeBackIntoTheDocument()
+    {
+        var doc = revit.Open();
+        UIHost.Picks.Enqueue(["3001"]);
+        Assert.Equal(Result.Succeeded, Calculate(new CalculateRoomCommand()));
+        var task = TaskOf(doc.GetElement(new ElementId(3001L)));
+
+        // The viewer's hidden calculation on the environment handed over, as its Main runs it behind its licence check.
+        void Set(string name, object value) => typeof(Valrefen.HeliosViewer.Globals).GetField(name, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static)!.SetValue(null, value);
+        Set("ProgramMode", Valrefen.HeliosViewer.Globals.Mode.HiddenCalculation);
+        Set("CommandFilePath", task.EnvironmentFilePath);
+        Set("AutoCalc", true); Set("AutoSave", true); Set("AutoExit", false); Set("AutoFinalize", true);
+        var helios = new HeliosStandalone();
+        Set("Helios", helios);
+        typeof(Valrefen.HeliosViewer.Globals).GetMethod("RunProgram", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static)!.Invoke(null, null);
+        helios.WriteCalculationTaskUpdateFile();
+
+        // Revit's idle time lets the add-in pick up the completed task.
+        var manager = new CalculationManager(doc);
+        for (var tries = 0; tries < 50 && manager.FindCalculationInfo(task.CalculationId) is null; tries++)
+        {
+            revit.UIControlled.RaiseIdling(revit.UIApp);
+            Thread.Sleep(100);
+        }
+        Assert.NotNull(manager.FindCalculationInfo(task.CalculationId)?.RadiositySolutionFileInfo);
+    }
 }

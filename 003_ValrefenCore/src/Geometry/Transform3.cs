@@ -30,6 +30,7 @@ namespace Valrefen.Core
         private Transform3 _Inverse;
         private int? _hashCodeCache;
 
+        [Newtonsoft.Json.JsonConstructor]
         private Transform3()
             : this(new double[] { 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1 })
         {
