@@ -441,15 +441,7 @@ public class HeliosExport
             if (element != null && !element.Document.IsLinked)
                 doc.InvokeTransaction(() => { element.CalculationOriginatingElementInfo = new CalculationOriginatingElementInfo(id, export.CalculationId); }, "Store calculation origin");
         }
-        // The completed task brings its results back into the document under this calculation.
-        ElumToolsCalculationManager.CalculationInfoCache[export.CalculationId] = new CalculationInfo
-        {
-            Id = export.CalculationId,
-            Mode = export.CalculationMode,
-            Name = export.ExportSettings.EnvironmentName,
-            DependencyInfo = { OriginatingElementIds = new HashSet<string>(export.OriginatingElementIds) },
-        };
-        AddTask(doc, export.CalculationId, export.CalculationMode, export.EnvironmentFilePath, layoutAssistant ? CalculationTaskMode.LayoutAssistant : CalculationTaskMode.Radiosity);
+        AddTask(doc, export, layoutAssistant ? CalculationTaskMode.LayoutAssistant : CalculationTaskMode.Radiosity);
         return OpenViewer(doc, export.EnvironmentFilePath, export.CalculationMode, layoutAssistant ? ProgramMode.LayoutAssistant : ProgramMode.CalculationViewer, null);
     }
 
@@ -464,7 +456,7 @@ public class HeliosExport
         var list = exports.EmptyIfNullValrefen().Where(e => e?.EnvironmentFilePath != null).ToList();
         if (list.Count == 0) return false;
         var doc = list[0].HostDocument;
-        foreach (var export in list) AddTask(doc, export.CalculationId, export.CalculationMode, export.EnvironmentFilePath);
+        foreach (var export in list) AddTask(doc, export, CalculationTaskMode.Radiosity);
         var batch = list.GroupBy(e => e.ExportSettings.EnvironmentName).SelectMany(g => g.Select((e, i) => (name: i == 0 ? g.Key : $"{g.Key} ({i + 1})", e.EnvironmentFilePath)))
             .ToDictionary(x => x.name, x => x.EnvironmentFilePath);
         var batchFile = Path.Combine(ApplicationData.FileSystem.UserLocalTemporaryFolder.FullName, $"Batch{Guid.NewGuid():N}.json");
@@ -472,9 +464,18 @@ public class HeliosExport
         return OpenViewer(doc, list[0].EnvironmentFilePath, list[0].CalculationMode, ProgramMode.CalculationExplorer, batchFile);
     }
 
-    static void AddTask(Document doc, string calculationId, CalculationMode mode, string environmentFilePath, CalculationTaskMode taskMode = CalculationTaskMode.Radiosity)
+    static void AddTask(Document doc, HeliosExport export, CalculationTaskMode taskMode)
     {
+        var (calculationId, mode, environmentFilePath) = (export.CalculationId, export.CalculationMode, export.EnvironmentFilePath);
         var task = new CalculationTask(calculationId, mode.ToString(), doc.ElumToolsInfo().ElumToolsDocumentNameId, environmentFilePath, ApplicationData.FileSystem.UserLocalTemporaryCalculationTasksFolder.FullName) { Mode = taskMode };
+        // The completed task brings its results back into the document under this calculation.
+        ElumToolsCalculationManager.CalculationInfoCache[calculationId] = new CalculationInfo
+        {
+            Id = calculationId,
+            Mode = mode,
+            Name = export.ExportSettings.EnvironmentName,
+            DependencyInfo = { OriginatingElementIds = new HashSet<string>(export.OriginatingElementIds) },
+        };
         new ValrefenDataContractSerializer<CalculationTask>().SaveFile(AssemblyData.AssemblyVersion, task, Path.ChangeExtension(environmentFilePath, ".task"));
         ElumToolsCalculationManager.TaskManager?.AddTask(task);
     }

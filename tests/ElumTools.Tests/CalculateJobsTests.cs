@@ -27,11 +27,15 @@ public class CalculateJobsTests(RevitSession revit)
         var result = Result.Failed;
         try
         {
+            // Progress forms (modeless) are left alone; an error or an unexpected dialog is noted and closed.
             RevitSession.Answering(form =>
             {
-                if (answer != null && form is not Valrefen.UI.ExceptionForm) { answer(form); return; }
-                Errors.Add(string.Join(" ", Controls(form).Select(c => c.Text)));
-                form.Close();
+                if (answer != null && form is not Valrefen.UI.ExceptionForm) answer(form);
+                else if (form.Modal)
+                {
+                    Errors.Add(string.Join(" ", Controls(form).Select(c => c.Text)));
+                    form.Close();
+                }
             }, () => result = revit.RunBehindLicence(command, answers));
         }
         finally
