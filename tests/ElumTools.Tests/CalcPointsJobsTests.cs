@@ -59,6 +59,17 @@ public class CalcPointsJobsTests(RevitSession revit)
     }
 
     [Fact]
+    public void AddingToABoundaryWithPointsEditsThemOrAddsAnotherInstance()
+    {
+        var doc = revit.Open();
+        AddOfficePoints(doc);
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsRoomCommand(), [["3001"]], TaskDialogResult.CommandLink1));
+        Assert.Single(doc.GetCalcPointsDefinitions());
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsRoomCommand(), [["3001"]], TaskDialogResult.CommandLink2));
+        Assert.Equal(2, doc.GetCalcPointsDefinitions().Count);
+    }
+
+    [Fact]
     public void AddCalcPointsBoundaryTakesOnePickedBoundary()
     {
         var doc = revit.Open();
