@@ -158,9 +158,9 @@ public class CalcPointsJobsTests(RevitSession revit)
     public void PointsAndSpatialMapModesSwitchTheActiveView()
     {
         var doc = revit.Open();
-        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new SpatialMapModeCommand()));
+        Assert.Equal(Result.Succeeded, Run(new SpatialMapModeCommand(), []));
         Assert.True(ViewWrapper.Create(doc.ActiveView).SpatialMapMode);
-        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new PointsModeCommand()));
+        Assert.Equal(Result.Succeeded, Run(new PointsModeCommand(), []));
         Assert.False(ViewWrapper.Create(doc.ActiveView).SpatialMapMode);
     }
 
