@@ -59,6 +59,17 @@ public class CalcPointsJobsTests(RevitSession revit)
     }
 
     [Fact]
+    public void AddingToABoundaryWithPointsEditsThemOrAddsAnotherInstance()
+    {
+        var doc = revit.Open();
+        AddOfficePoints(doc);
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsRoomCommand(), [["3001"]], TaskDialogResult.CommandLink1));
+        Assert.Single(doc.GetCalcPointsDefinitions());
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsRoomCommand(), [["3001"]], TaskDialogResult.CommandLink2));
+        Assert.Equal(2, doc.GetCalcPointsDefinitions().Count);
+    }
+
+    [Fact]
     public void AddCalcPointsBoundaryTakesOnePickedBoundary()
     {
         var doc = revit.Open();
@@ -147,9 +158,9 @@ public class CalcPointsJobsTests(RevitSession revit)
     public void PointsAndSpatialMapModesSwitchTheActiveView()
     {
         var doc = revit.Open();
-        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new SpatialMapModeCommand()));
+        Assert.Equal(Result.Succeeded, Run(new SpatialMapModeCommand(), []));
         Assert.True(ViewWrapper.Create(doc.ActiveView).SpatialMapMode);
-        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new PointsModeCommand()));
+        Assert.Equal(Result.Succeeded, Run(new PointsModeCommand(), []));
         Assert.False(ViewWrapper.Create(doc.ActiveView).SpatialMapMode);
     }
 
