@@ -18,7 +18,7 @@ public class ResultsJobsTests(RevitSession revit)
     /// does (the calc points form left aside), then stores a calculation's
     /// illuminance results on them as the calculation's import does.
     /// </summary>
-    CalcPointsDefinitionInstance CalcPointsWithResults(double lux = 500)
+    CalcPointsDefinitionInstance CalcPointsWithResults()
     {
         var doc = revit.Open();
         var office = BoundaryElement.Create(new ElementInfo(doc.GetElement(new ElementId(3001))));
@@ -32,13 +32,13 @@ public class ResultsJobsTests(RevitSession revit)
         }, "Add calc points");
         var mode = doc.ActiveView.GetCalculationMode().ToString();
         var series = instance.CalcPointsSeries.Series;
-        var results = series.Select(s => new SeriesResult(s.Positions.Select(_ => lux), "1", s.Id, s.DefinitionId, "calculation", mode, Metric.Illuminance, DateTime.UtcNow)).ToList();
+        var results = series.Select(s => new SeriesResult(s.Positions.Select(_ => 500.0), "1", s.Id, s.DefinitionId, "calculation", mode, Metric.Illuminance, DateTime.UtcNow)).ToList();
         doc.InvokeTransaction(() => instance.AddUpdateSeriesResults(doc.ActiveView.GetCalculationMode(), series, results), "Import");
         return CalcPointsDefinitionInstance.Create(instance.Instance);
     }
 
     [Fact]
-    public void ViewResultsShowsThenHidesTheActiveViewsResults()
+    public void ViewResultsShowsHidesAndShowsAgainTheActiveViewsResults()
     {
         var instance = CalcPointsWithResults();
         var doc = instance.Instance.Document;
@@ -50,6 +50,9 @@ public class ResultsJobsTests(RevitSession revit)
         Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewCalculationResultsCommand()));
         Assert.False(CalcPointsPersistentDisplayManager.FindViewResultsInfo(doc, view.UniqueId).ResultsVisible);
         Assert.Null(doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(view, instance));
+
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewCalculationResultsCommand()));
+        Assert.NotEmpty(doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(view, instance).Primitives);
     }
 
     [Fact]
