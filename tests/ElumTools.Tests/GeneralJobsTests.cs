@@ -107,17 +107,18 @@ public class GeneralJobsTests(RevitSession revit)
     }
 
     [Fact]
-    public void HelpOpensTheProductTopicInTheLocalHelp()
+    public void HelpHandsTheProductTopicToTheHelpViewer()
     {
-        // The web help first asks wininet.dll whether the machine is online, which Mono lacks; the
-        // local help goes to WinForms' Help, which Mono leaves empty.
-        ApplicationData.Settings.UseLocalHelp = true;
-        try
-        {
-            Assert.Empty(Shown(new HelpCommand(), out var result));
-            Assert.Equal(Result.Cancelled, result);
-        }
-        finally { ApplicationData.Settings.UseLocalHelp = false; }
+        // Online (wininet.dll, stubs/WinINet: an interface up besides loopback), the topic's web address goes
+        // to WinForms' Help, whose viewer can't be started here: Mono shows the failure with the address.
+        // Offline, the local help file goes there, and Mono shows nothing.
+        var messages = new List<string>();
+        Shown(new HelpCommand(), out var result, form => messages.Add((string)form.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)!.GetValue(form)));
+        Assert.Equal(Result.Cancelled, result);
+        if (Valrefen.Utilities.ValrefenWeb.InternetIsConnected())
+            Assert.Contains($"{ApplicationData.HelpWebUrl}#{(int)ElumToolsHelpId.HelpElumToolsProductInfo}", Assert.Single(messages));
+        else
+            Assert.Empty(messages);
     }
 
     [Fact]
