@@ -3,4 +3,5 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 bash stubs/Helios/build.sh
+bash stubs/WinINet/build.sh
 dotnet build ElumTools.sln -nologo -v q -clp:ErrorsOnly "$@"
