@@ -369,6 +369,8 @@ public static partial class Compression7Z
 		try
 		{
 			saveAction.Invoke(tempFile);
+			// Mono's FileInfo keeps the state read by Exists above and MoveTo checks it.
+			tempFile.Refresh();
 
 			try
 			{

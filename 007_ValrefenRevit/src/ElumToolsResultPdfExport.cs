@@ -9,6 +9,9 @@ using System.Web;
 using System.Windows;
 using ArgumentException = System.ArgumentException;
 using ArgumentNullException = System.ArgumentNullException;
+using MessageBox = System.Windows.Forms.MessageBox;
+using MessageBoxButton = System.Windows.Forms.MessageBoxButtons;
+using MessageBoxImage = System.Windows.Forms.MessageBoxIcon;
 
 namespace Valrefen.Revit
 {

@@ -196,4 +196,74 @@ public class ResultsJobsTests(RevitSession revit)
         Assert.Equal(Result.Succeeded, result);
         Assert.True(doc.ProjectInformationElumTools().ProjectSettings().Daylighting.DaylightEnabled);
     }
+
+    [Fact]
+    public void PrintResultWritesThePlansShownResultsToAPdf()
+    {
+        var instance = CalcPointsWithResults();
+        var doc = instance.Instance.Document;
+        var plan = (View)doc.GetElement(new ElementId(4002L));
+        revit.UIApp.ActiveUIDocument.ActiveView = plan;
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewCalculationResultsCommand()));
+        var folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+        void Export(Form form)
+        {
+            form.Controls.Find("txtFolder", true).Single().Text = folder;
+            form.Controls.Find("txtFileName", true).Single().Text = "Results";
+            ((System.Windows.Forms.CheckBox)form.Controls.Find("chkOpenFile", true).Single()).Checked = false;
+            Press(form, "btnOk");
+        }
+        var result = Result.Failed;
+        RevitSession.Answering(Export, () => result = revit.RunBehindLicence(new PrintResultCommand()));
+        Assert.Equal(Result.Succeeded, result);
+        var pdf = File.ReadAllText(Path.Combine(folder, "Results.pdf"));
+        Assert.StartsWith("%PDF", pdf);
+        // A marker and a value label stood at each point while the plan printed; the command rolls them back after.
+        var points = instance.CalcPointsSeries.Series.Sum(s => s.Positions.Count());
+        var printed = int.Parse(System.Text.RegularExpressions.Regex.Match(pdf, "Level 1: ([0-9]+) elements").Groups[1].Value);
+        Assert.Equal(new FilteredElementCollector(doc, plan.Id).GetElementCount() + 2 * points, printed);
+    }
+
+    [Fact]
+    public void ViewRenderingHandsThePickedRoomsRenderingToTheViewer()
+    {
+        var doc = revit.Open();
+        var saved = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+        Directory.CreateDirectory(saved);
+        File.WriteAllText(Path.Combine(saved, "Office.rsf"), "radiosity solution");
+        File.WriteAllText(Path.Combine(saved, "CalcPointsResults.pts"), "calc points results");
+        var info = new CalculationInfo { Id = "office", Name = "Rendered Office", Mode = CalculationMode.GeneralUse, CalculatedUtc = DateTime.UtcNow,
+            CalculationSettings = new HeliosCalculationSettings { CalcPointsLayerId = CalculationMode.GeneralUse.ToString() } };
+        info.DependencyInfo.OriginatingElementIds.Add(doc.GetElement(new ElementId(3001L)).UniqueId);
+        doc.InvokeTransaction(() => new CalculationManager(doc).SaveCalculation(info, Path.Combine(saved, "Office.rsf")), "Save calculation");
+
+        var options = Environment.GetEnvironmentVariable("MONO_ENV_OPTIONS");
+        Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", "--version");
+        var since = DateTime.UtcNow;
+        UIHost.Picks.Enqueue(["3001"]);
+        // An error form is noted and closed rather than left waiting for an answer.
+        var errors = new List<string>();
+        static IEnumerable<string> Texts(System.Windows.Forms.Control c) => c.Controls.Cast<System.Windows.Forms.Control>().SelectMany(x => Texts(x).Prepend(x.Text));
+        try { RevitSession.Answering(form => { errors.Add(string.Join(" ", Texts(form))); form.Close(); }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewRenderingCommand()))); }
+        finally { Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", options); UIHost.Picks.Clear(); }
+
+        Assert.Empty(errors);
+        // The viewer is handed the rendering, the calc points results and the task beside them.
+        var calculations = Path.Combine(ApplicationData.FileSystem.UserLocalTemporaryFolder.FullName, "Calculations");
+        var rendering = Assert.Single(Directory.GetFiles(calculations, "Rendered Office.rsf", SearchOption.AllDirectories), f => File.GetLastWriteTimeUtc(f) >= since);
+        Assert.Equal("radiosity solution", File.ReadAllText(rendering));
+        Assert.Equal("calc points results", File.ReadAllText(Path.Combine(Path.GetDirectoryName(rendering)!, "CalcPointsResults.pts")));
+        Assert.True(File.Exists(Path.ChangeExtension(rendering, ".task")));
+    }
+
+    [Fact]
+    public void SelectViewsTestCommandSaysNoViewsAreSelectedOutsideTheProjectBrowser()
+    {
+        revit.Open();
+        var shown = new List<string>();
+        // Mono's message box keeps its text in a field of its own.
+        RevitSession.Answering(form => { shown.Add((string)form.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)!.GetValue(form)); form.Close(); },
+            () => Assert.Equal(Result.Cancelled, revit.RunBehindLicence(new SelectViewsTestCommand())));
+        Assert.Equal(["No views selected"], shown);
+    }
 }
