@@ -93,7 +93,7 @@ namespace ElumTools
             {
                 if (_CurrentElementExteriorFaces == null)
                 {
-                    if (Export.CalculationMode == CalculationMode.Daylight &&
+                    if (Export.CalculationMode == CalculationMode.Daylighting &&
                        CurrentView.DaylightFunction == Valrefen.Core.SurfaceDaylightType.Interior)
                     {
                         _CurrentElementExteriorFaces = GetExteriorFaces(CurrentElement)?.ToList();

@@ -43,7 +43,7 @@ namespace ElumTools
     [Transaction(TransactionMode.Manual)]
     public class GeneralUseModeCommand : ChangeModeCommand
     {
-        public override CalculationMode Mode => CalculationMode.GeneralUse;
+        public override CalculationMode Mode => CalculationMode.Default;
     }
     [Transaction(TransactionMode.Manual)]
     public class DaylightingModeCommand : ChangeModeCommand

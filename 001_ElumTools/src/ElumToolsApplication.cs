@@ -1199,7 +1199,7 @@ namespace ElumTools
 
 			switch (calculationMode)
 			{
-				case CalculationMode.GeneralUse:
+				case CalculationMode.Default:
 					ModeButton.Image = RevitRibbonUI.GetRibbonButtonImage("GeneralUseModeCommand_Small");
 					ModeButton.LargeImage = RevitRibbonUI.GetRibbonButtonImage("GeneralUseModeCommand_Large");
 					break;
@@ -1220,7 +1220,7 @@ namespace ElumTools
 					break;
 
 				default:
-					ModeButton.ItemText = CalculationMode.GeneralUse.ToString();
+					ModeButton.ItemText = CalculationMode.Default.ToString();
 					ModeButton.Image = RevitRibbonUI.GetRibbonButtonImage("GeneralUseModeCommand_Small");
 					ModeButton.LargeImage = RevitRibbonUI.GetRibbonButtonImage("GeneralUseModeCommand_Large");
 					break;
@@ -1234,13 +1234,13 @@ namespace ElumTools
 			// With no view, global illumination is shown, which matches the Automatic default.
 			HR_DisplayComponent component = view != null ? view.GetLightComponent() : HR_DisplayComponent.Composite;
 			CalculationMode mode = view != null ?
-								view.GetCalculationMode() : CalculationMode.GeneralUse;
+								view.GetCalculationMode() : CalculationMode.Default;
 
 			// The component choice applies only to General Use and Emergency modes, so the button
 			// is hidden in every other mode.
 			switch (mode)
 			{
-				case CalculationMode.GeneralUse:
+				case CalculationMode.Default:
 				case CalculationMode.Emergency:
 					LightComponentButton.Visible = true;
 					break;
@@ -1353,7 +1353,7 @@ namespace ElumTools
 		{
 			if (DaylightingPanel is null) return;
 
-			var mode = view != null ? view.GetCalculationMode() : CalculationMode.GeneralUse;
+			var mode = view != null ? view.GetCalculationMode() : CalculationMode.Default;
 			if (settings is null)
 				settings = new ProjectSettings();
 

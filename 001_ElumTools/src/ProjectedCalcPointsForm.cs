@@ -258,10 +258,10 @@ public partial class ProjectedCalcPointsForm : ValrefenForm
             {
                 {
                     CalcPointsMetricEditor1.UpdateControl(instances.Select(i => i.CalcPointsSimpleDefinition));
-                    UpdateCheckbox(chkDefaultMode, instances.Select(i => i.CalcPointsDefinition.Layers.Contains(CalculationMode.RegularMode.ToString())));
-                    UpdateCheckbox(chkEmergencyMode, instances.Select(i => i.CalcPointsDefinition.Layers.Contains(CalculationMode.EmergencyMode.ToString())));
-                    UpdateCheckbox(chkDaylightingMode, instances.Select(i => i.CalcPointsDefinition.Layers.Contains(CalculationMode.DaylightingMode.ToString())));
-                    UpdateCheckbox(chkHorticultureMode, instances.Select(i => i.CalcPointsDefinition.Layers.Contains(CalculationMode.HorticultureMode.ToString())));
+                    UpdateCheckbox(chkDefaultMode, instances.Select(i => i.CalcPointsDefinition.Layers.Contains(CalculationMode.Default.ToString())));
+                    UpdateCheckbox(chkEmergencyMode, instances.Select(i => i.CalcPointsDefinition.Layers.Contains(CalculationMode.Emergency.ToString())));
+                    UpdateCheckbox(chkDaylightingMode, instances.Select(i => i.CalcPointsDefinition.Layers.Contains(CalculationMode.Daylighting.ToString())));
+                    UpdateCheckbox(chkHorticultureMode, instances.Select(i => i.CalcPointsDefinition.Layers.Contains(CalculationMode.Horticulture.ToString())));
 
                     var simpleOptions = instances.Select(i => i.CalcPointsSimpleDefinition.Options);
                     // A spacing is shown only when every instance has the same region spacing in X

@@ -299,7 +299,7 @@ namespace ElumTools
 
         private string CalcModeDisplay()
         {
-            return _currentGroup.CalculationMode == CalculationMode.GeneralUse
+            return _currentGroup.CalculationMode == CalculationMode.Default
                 ? "General Use"
                 : _currentGroup.CalculationMode.ToString();
         }

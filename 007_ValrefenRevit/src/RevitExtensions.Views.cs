@@ -13,7 +13,7 @@ public static partial class RevitExtensions
     /// The view's mode, from its ElumTools parameter; GeneralUse when the view has none.
     /// </summary>
     public static CalculationMode GetCalculationMode(this View view) =>
-        GetViewEnum(view, SharedParameter.ViewCalculationMode, CalculationMode.GeneralUse);
+        GetViewEnum(view, SharedParameter.ViewCalculationMode, CalculationMode.Default);
 
     /// <summary>
     /// Stores the mode on the view; false when the parameter can't be written (for example

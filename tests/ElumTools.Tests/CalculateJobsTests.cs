@@ -91,7 +91,7 @@ public class CalculateJobsTests(RevitSession revit)
             foreach (var task in picks.Select(p => TaskOf(doc.GetElement(new ElementId(long.Parse(p))))))
             {
                 Assert.True(File.Exists(task.EnvironmentFilePath), command.GetType().Name);
-                Assert.Equal(CalculationMode.GeneralUse.ToString(), task.CalcPointsLayerId);
+                Assert.Equal(CalculationMode.Default.ToString(), task.CalcPointsLayerId);
             }
         }
     }
@@ -251,5 +251,31 @@ public class CalculateJobsTests(RevitSession revit)
             Thread.Sleep(100);
         }
         Assert.NotNull(manager.FindCalculationInfo(task.CalculationId)?.RadiositySolutionFileInfo);
+    }
+
+    [Fact]
+    public void LayoutAssistantCommandHandsTheLayoutTaskToTheViewer()
+    {
+        var doc = revit.Open();
+        Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL = true;
+        // The layout is made for the phase the view shows.
+        revit.UIApp.ActiveUIDocument.ActiveView = (Autodesk.Revit.DB.View)doc.GetElement(new ElementId(98001L));
+        UIHost.Picks.Enqueue(["3001"]);
+        Assert.Equal(Result.Succeeded, Calculate(new AddCalcPointsRoomCommand(), form => Click(form, "btnOK")));
+        var since = DateTime.UtcNow;
+        // The selection form closes for each pick and opens again with what was picked.
+        UIHost.Picks.Enqueue(["3001"]);
+        UIHost.Picks.Enqueue(["3101"]);
+        var buttons = new Queue<string>(["btnSelectBoundary", "btnSelectLuminaire", "btnOK"]);
+        Assert.Equal(Result.Succeeded, Calculate(new LayoutAssistantCommand(), form =>
+        {
+            if (form is LayoutAssistantSelectionForm) Click(form, buttons.Dequeue());
+        }));
+        Assert.Empty(Errors);
+        Assert.Empty(buttons);
+        var task = Assert.Single(TasksSince(since, "101 Office"));
+        Assert.Equal(CalculationTaskMode.LayoutAssistant, task.Mode);
+        // The job names the picked luminaire as the one to lay out.
+        Assert.Contains(doc.GetElement(new ElementId(3101L)).UniqueId, File.ReadAllText(Path.ChangeExtension(task.EnvironmentFilePath, ".layoutassistant")));
     }
 }

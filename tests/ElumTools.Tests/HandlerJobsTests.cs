@@ -161,7 +161,7 @@ public class HandlerJobsTests(RevitSession revit)
         Assert.False(Ribbon<PulldownButton>("LightComponentButton").Visible);
         Assert.False(ElumToolsApplication.InitializeProjectButton.Visible);
 
-        Change(doc, () => doc.ActiveView.SetCalculationMode(CalculationMode.GeneralUse));
+        Change(doc, () => doc.ActiveView.SetCalculationMode(CalculationMode.Default));
         ElumToolsApplication.RefreshUI(doc, revit.UIApp.ActiveUIDocument);
         Assert.False(Ribbon<RibbonPanel>("DaylightingPanel").Visible);
         Assert.True(Ribbon<PulldownButton>("LightComponentButton").Visible);

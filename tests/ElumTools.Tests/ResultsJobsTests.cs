@@ -101,7 +101,7 @@ public class ResultsJobsTests(RevitSession revit)
         var rendering = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".rsf");
         File.WriteAllText(rendering, "radiosity solution");
         var manager = new CalculationManager(doc);
-        doc.InvokeTransaction(() => manager.SaveCalculation(new CalculationInfo { Id = "office", Name = "Office", Mode = CalculationMode.GeneralUse, CalculatedUtc = DateTime.UtcNow }, rendering), "Save calculation");
+        doc.InvokeTransaction(() => manager.SaveCalculation(new CalculationInfo { Id = "office", Name = "Office", Mode = CalculationMode.Default, CalculatedUtc = DateTime.UtcNow }, rendering), "Save calculation");
         Assert.Single(manager.FindAllCalculationsWithRendering());
 
         void Delete(Form form)
