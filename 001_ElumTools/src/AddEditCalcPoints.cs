@@ -824,7 +824,7 @@ public sealed class AddEditCalcPoints
     {
         // The default face-hosted settings are loaded before the face check, so they are loaded
         // even when the face later turns out to be non-planar.
-        SimpleDefinition definition = CalcPointsForm.GetOrLoadDefaultSimpleDefinition(Valrefen.Revit.RevitExtensions.GetCalcPointsMetric(instance.Instance.Document.ActiveView), ElumToolsSettingsType.FaceHostedCalcPointsSettings);
+        SimpleDefinition definition = CalcPointsForm.GetOrLoadDefaultSimpleDefinition(Valrefen.Revit.RevitExtensions.GetCalcPointsMetric(instance.Instance.Document.ActiveView), ElumToolsSettingsType.FaceHostedCalcPointsGrid);
 
         // If the host element is not a planar face, just leave the face hosted instance.
         if (!(instance.HostInfo.HostFace is Autodesk.Revit.DB.PlanarFace pf))

@@ -104,7 +104,7 @@ namespace ElumTools
             // are ignored.
             var options = SelectedInstances.First().CalcPointsSimpleDefinition.Options;
             var definition = SelectedInstances.First().CalcPointsSimpleDefinition.WithOptions(options);
-            provider.Save(definition, Mode.Automatic);
+            provider.Save(definition, Mode.JsonDotNetJson);
 
             Valrefen.UI.BasicHint.Show("Defaults saved".LocalizeOrDefault());
         }
