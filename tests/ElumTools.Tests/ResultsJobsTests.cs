@@ -232,8 +232,8 @@ public class ResultsJobsTests(RevitSession revit)
         Directory.CreateDirectory(saved);
         File.WriteAllText(Path.Combine(saved, "Office.rsf"), "radiosity solution");
         File.WriteAllText(Path.Combine(saved, "CalcPointsResults.pts"), "calc points results");
-        var info = new CalculationInfo { Id = "office", Name = "Rendered Office", Mode = CalculationMode.GeneralUse, CalculatedUtc = DateTime.UtcNow,
-            CalculationSettings = new HeliosCalculationSettings { CalcPointsLayerId = CalculationMode.GeneralUse.ToString() } };
+        var info = new CalculationInfo { Id = "office", Name = "Rendered Office", Mode = CalculationMode.Default, CalculatedUtc = DateTime.UtcNow,
+            CalculationSettings = new HeliosCalculationSettings { CalcPointsLayerId = CalculationMode.Default.ToString() } };
         info.DependencyInfo.OriginatingElementIds.Add(doc.GetElement(new ElementId(3001L)).UniqueId);
         doc.InvokeTransaction(() => new CalculationManager(doc).SaveCalculation(info, Path.Combine(saved, "Office.rsf")), "Save calculation");
 
