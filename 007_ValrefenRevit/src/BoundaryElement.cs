@@ -225,8 +225,6 @@ namespace Valrefen.Revit
                             // by one unit along Z.
                             _Boundary = Element.GetTopBoundingBox()?.Transform(Transform3.CreateTranslation(Vector3.UnitZ));
                         }
-                        // The region carries its element's id: calc points find their boundary elements by it.
-                        _Boundary = _Boundary?.WithId(Element.UniqueLinkId);
                         
                         if (_Boundary == null)
                         {

@@ -66,13 +66,13 @@ public static partial class RevitExtensions
         var loops = element.GetBoundarySegments(new SpatialElementBoundaryOptions());
         if (loops == null || loops.Count == 0) return null;
         var polygons = loops.Select(loop => ToPolygon3(loop.Select(s => s.GetCurve()))).ToList();
-        return new Region3(new Surface3(polygons.First(), polygons.Skip(1)));
+        return new Region3(element.UniqueId, new Surface3(polygons.First(), polygons.Skip(1)));
     }
 
     public static Region3 GetBoundary(this FilledRegion region)
     {
         var polygons = region.GetBoundaries().Select(ToPolygon3).OrderByDescending(p => p.Area).ToList();
-        return polygons.Count == 0 ? null : new Region3(new Surface3(polygons.First(), polygons.Skip(1)));
+        return polygons.Count == 0 ? null : new Region3(region.UniqueId, new Surface3(polygons.First(), polygons.Skip(1)));
     }
 
     public static Vector3 GetCenterPoint(this SpatialElement element) => element.GetBoundary()?.Centroid();
@@ -110,7 +110,7 @@ public static partial class RevitExtensions
         if (box == null) return null;
         var t = info.LinkTransform == null ? box.Transform : info.LinkTransform.Multiply(box.Transform);
         var corners = new[] { new XYZ(box.Min.X, box.Min.Y, box.Max.Z), new XYZ(box.Max.X, box.Min.Y, box.Max.Z), new XYZ(box.Max.X, box.Max.Y, box.Max.Z), new XYZ(box.Min.X, box.Max.Y, box.Max.Z) };
-        return new Region3(new Surface3(new Polygon3(corners.Select(c => t.OfPoint(c).ToVector3()))));
+        return new Region3(info.UniqueLinkId, new Surface3(new Polygon3(corners.Select(c => t.OfPoint(c).ToVector3()))));
     }
 
     public static LineString3 ToLineString3(this Curve curve) => new LineString3(curve.Tessellate().Select(p => p.ToVector3()));

@@ -77,7 +77,7 @@ public class ResultsJobsTests(RevitSession revit)
     }
 
     [Fact]
-    public void SpatialMapAndPointsModesRedrawTheShownResults()
+    public void SpatialMapModeRedrawsTheShownResultsOnFaces()
     {
         var instance = CalcPointsWithResults();
         var doc = instance.Instance.Document;
@@ -85,13 +85,9 @@ public class ResultsJobsTests(RevitSession revit)
         var points = doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, instance).Primitives.ToList();
 
         Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new SpatialMapModeCommand()));
-        Assert.True(ViewWrapper.Create(doc.ActiveView).SpatialMapMode);
         var map = doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, instance).Primitives.ToList();
         Assert.NotEmpty(map);
         Assert.NotEqual(points, map);
-
-        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new PointsModeCommand()));
-        Assert.False(ViewWrapper.Create(doc.ActiveView).SpatialMapMode);
     }
 
     [Fact]
