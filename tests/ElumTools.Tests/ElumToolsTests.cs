@@ -41,6 +41,10 @@ public sealed class RevitSession : IDisposable
     public Document Open()
     {
         foreach (var open in UIApp.Application.Documents.ToList()) open.Close(false);
+        // An undisposed SharedParameterManager's finalizer deletes the shared-parameter file and
+        // resets the application's file name; let it run here, not during the next validation.
+        GC.Collect();
+        GC.WaitForPendingFinalizers();
         var doc = UIApp.Application.OpenDocumentFile("sample.model.json");
         UIApp.ActiveUIDocument = new UIDocument(doc) { App = UIApp };
         return doc;
@@ -65,7 +69,8 @@ public sealed class RevitSession : IDisposable
         try
         {
             if (doc is null || doc.IsFamilyDocument) return command.Execute();
-            if (doc.ElumToolsValidateDocument() != RevitExtensions.ElumToolsDocumentValidation.Success) return Result.Cancelled;
+            var validated = (bool)typeof(ElumToolsCommand).GetProperty("RequiresValidatedDocument", BindingFlags.NonPublic | BindingFlags.Instance)!.GetValue(command);
+            if (validated && doc.ElumToolsValidateDocument() != RevitExtensions.ElumToolsDocumentValidation.Success) return Result.Cancelled;
             using var group = new TransactionGroup(doc, command.GetType().Name);
             group.Start();
             var result = command.Execute();
