@@ -22,27 +22,17 @@ public class CalculateJobsTests(RevitSession revit)
 
     Result Calculate(ElumToolsCommand command, Action<Form>? answer = null, params TaskDialogResult[] answers)
     {
-        var options = Environment.GetEnvironmentVariable("MONO_ENV_OPTIONS");
-        Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", "--version");
         var result = Result.Failed;
-        try
+        // Progress forms (modeless) are left alone; an error or an unexpected dialog is noted and closed.
+        RevitSession.WithoutViewerWindow(() => RevitSession.Answering(form =>
         {
-            // Progress forms (modeless) are left alone; an error or an unexpected dialog is noted and closed.
-            RevitSession.Answering(form =>
+            if (answer != null && form is not Valrefen.UI.ExceptionForm) answer(form);
+            else if (form.Modal)
             {
-                if (answer != null && form is not Valrefen.UI.ExceptionForm) answer(form);
-                else if (form.Modal)
-                {
-                    Errors.Add(string.Join(" ", Controls(form).Select(c => c.Text)));
-                    form.Close();
-                }
-            }, () => result = revit.RunBehindLicence(command, answers));
-        }
-        finally
-        {
-            Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", options);
-            UIHost.Picks.Clear();
-        }
+                Errors.Add(string.Join(" ", RevitSession.Descendants(form).Select(c => c.Text)));
+                form.Close();
+            }
+        }, () => result = revit.RunBehindLicence(command, answers)));
         return result;
     }
 
@@ -67,9 +57,8 @@ public class CalculateJobsTests(RevitSession revit)
 
     /// <summary>Clicks the button named or labelled so, where the form has one.</summary>
     static void Click(Form form, string button) =>
-        Controls(form).OfType<Button>().FirstOrDefault(b => b.Name == button || b.Text.Replace("&", "") == button)?.PerformClick();
+        RevitSession.Descendants(form).OfType<Button>().FirstOrDefault(b => b.Name == button || b.Text.Replace("&", "") == button)?.PerformClick();
 
-    static IEnumerable<Control> Controls(Control c) => c.Controls.Cast<Control>().SelectMany(x => Controls(x).Prepend(x));
 
     [Fact]
     public void CalculateBoundaryCommandsHandTheirEnvironmentToTheViewer()
@@ -129,7 +118,7 @@ public class CalculateJobsTests(RevitSession revit)
             result = Calculate(new BatchCalculationsCommand(), form =>
             {
                 if (form is not EditGroupDialog) return;
-                Controls(form).OfType<TextBox>().First().Text = "Offices";
+                RevitSession.Descendants(form).OfType<TextBox>().First().Text = "Offices";
                 Click(form, "OK");
             });
         }

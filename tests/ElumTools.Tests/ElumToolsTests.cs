@@ -100,6 +100,30 @@ public sealed class RevitSession : IDisposable
         finally { System.Windows.Forms.Application.Idle -= Idle; }
     }
 
+    /// <summary>Every control inside control, depth first.</summary>
+    public static IEnumerable<Control> Descendants(Control control) =>
+        control.Controls.Cast<Control>().SelectMany(c => Descendants(c).Prepend(c));
+
+    /// <summary>The text of Mono's message box, which keeps it in a field of its own rather than in a control.</summary>
+    public static string MessageBoxText(Form form) =>
+        (string)form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance)!.GetValue(form);
+
+    /// <summary>
+    /// Runs the action while a child Mono process (the calculation viewer a job starts) only prints
+    /// Mono's version, so no viewer window opens; the test reads what was handed to it.
+    /// </summary>
+    public static void WithoutViewerWindow(Action run)
+    {
+        var options = Environment.GetEnvironmentVariable("MONO_ENV_OPTIONS");
+        Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", "--version");
+        try { run(); }
+        finally
+        {
+            Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", options);
+            UIHost.Picks.Clear();
+        }
+    }
+
     public void Dispose()
     {
         AddIn.OnShutdown(UIControlled);

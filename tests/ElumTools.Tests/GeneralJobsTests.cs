@@ -113,7 +113,7 @@ public class GeneralJobsTests(RevitSession revit)
         // to WinForms' Help, whose viewer can't be started here: Mono shows the failure with the address.
         // Offline, the local help file goes there, and Mono shows nothing.
         var messages = new List<string>();
-        Shown(new HelpCommand(), out var result, form => messages.Add((string)form.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)!.GetValue(form)));
+        Shown(new HelpCommand(), out var result, form => messages.Add(RevitSession.MessageBoxText(form)));
         Assert.Equal(Result.Cancelled, result);
         if (Valrefen.Utilities.ValrefenWeb.InternetIsConnected())
             Assert.Contains($"{ApplicationData.HelpWebUrl}#{(int)ElumToolsHelpId.HelpElumToolsProductInfo}", Assert.Single(messages));

@@ -268,12 +268,10 @@ public class ProjectCommandJobsTests(RevitSession revit)
     {
         var doc = revit.Open();
         var result = Result.Failed;
-        RevitSession.Answering(form => All(form).OfType<Button>()
+        RevitSession.Answering(form => RevitSession.Descendants(form).OfType<Button>()
             .First(b => b.Text.StartsWith("Proceed") || b.Text == "OK").PerformClick(),
             () => result = revit.RunBehindLicence(new ElumToolsSanitizeProjectCommand()));
         Assert.Equal(Result.Succeeded, result);
         Assert.False(doc.ElumToolsInitialized());
     }
-
-    static IEnumerable<Control> All(Control control) => control.Controls.Cast<Control>().SelectMany(c => All(c).Prepend(c));
 }

@@ -233,15 +233,12 @@ public class ResultsJobsTests(RevitSession revit)
         info.DependencyInfo.OriginatingElementIds.Add(doc.GetElement(new ElementId(3001L)).UniqueId);
         doc.InvokeTransaction(() => new CalculationManager(doc).SaveCalculation(info, Path.Combine(saved, "Office.rsf")), "Save calculation");
 
-        var options = Environment.GetEnvironmentVariable("MONO_ENV_OPTIONS");
-        Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", "--version");
         var since = DateTime.UtcNow;
         UIHost.Picks.Enqueue(["3001"]);
         // An error form is noted and closed rather than left waiting for an answer.
         var errors = new List<string>();
-        static IEnumerable<string> Texts(System.Windows.Forms.Control c) => c.Controls.Cast<System.Windows.Forms.Control>().SelectMany(x => Texts(x).Prepend(x.Text));
-        try { RevitSession.Answering(form => { errors.Add(string.Join(" ", Texts(form))); form.Close(); }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewRenderingCommand()))); }
-        finally { Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", options); UIHost.Picks.Clear(); }
+        RevitSession.WithoutViewerWindow(() => RevitSession.Answering(form => { errors.Add(string.Join(" ", RevitSession.Descendants(form).Select(c => c.Text))); form.Close(); },
+            () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewRenderingCommand()))));
 
         Assert.Empty(errors);
         // The viewer is handed the rendering, the calc points results and the task beside them.
@@ -257,8 +254,7 @@ public class ResultsJobsTests(RevitSession revit)
     {
         revit.Open();
         var shown = new List<string>();
-        // Mono's message box keeps its text in a field of its own.
-        RevitSession.Answering(form => { shown.Add((string)form.GetType().GetField("msgbox_text", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)!.GetValue(form)); form.Close(); },
+        RevitSession.Answering(form => { shown.Add(RevitSession.MessageBoxText(form)); form.Close(); },
             () => Assert.Equal(Result.Cancelled, revit.RunBehindLicence(new SelectViewsTestCommand())));
         Assert.Equal(["No views selected"], shown);
     }
