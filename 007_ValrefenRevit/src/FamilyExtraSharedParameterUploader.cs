@@ -55,11 +55,11 @@ namespace Valrefen.Revit
             // The definition groups are looked up by name in the TM-32 file. The argument true is
             // handed to GetMainSharedParametersFile each time, so this method and the optional one
             // write the files on their own.
-            var sharedParametersFile = _sharedParametersManager.Manager.GetMainSharedParametersFile(true);
+            _sharedParametersManager.Manager.GetMainSharedParametersFile(true);
             var fileCreator = _sharedParametersManager.SharedParameterTM32FileCreator;
             // The TM-32 groups are in the TM-32 file written beside the main file.
             familyDoc.Application.SharedParametersFilename = fileCreator.GetPath();
-            sharedParametersFile = familyDoc.Application.OpenSharedParameterFile();
+            var sharedParametersFile = familyDoc.Application.OpenSharedParameterFile();
 
             // The first argument to AddParameterToFamily picks the definition group in the file.
             // The fourth argument picks the display group in the family editor, and the two need
@@ -119,11 +119,11 @@ namespace Valrefen.Revit
             // Type binding here as well, to match the required fields.
             const bool instanceBinding = false;
 
-            var sharedParametersFile = _sharedParametersManager.Manager.GetMainSharedParametersFile(true);
+            _sharedParametersManager.Manager.GetMainSharedParametersFile(true);
             var fileCreator = _sharedParametersManager.SharedParameterTM32FileCreator;
             // The TM-32 groups are in the TM-32 file written beside the main file.
             familyDoc.Application.SharedParametersFilename = fileCreator.GetPath();
-            sharedParametersFile = familyDoc.Application.OpenSharedParameterFile();
+            var sharedParametersFile = familyDoc.Application.OpenSharedParameterFile();
 
             // In this method groupId stays General from here on and is never reassigned. So every
             // field in the acoustics, electrical, emergency, mechanical and photometric sets lands
