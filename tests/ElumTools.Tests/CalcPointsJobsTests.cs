@@ -10,10 +10,6 @@ namespace ElumTools.Tests;
 [Collection("Revit")]
 public class CalcPointsJobsTests(RevitSession revit)
 {
-    // No shader files ship with the graphics part: the calc points forms' viewer draws in the legacy OpenGL mode
-    // that the application setting LegacyOpenGL selects.
-    static CalcPointsJobsTests() => Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL = true;
-
     /// <summary>The forms the last run showed; an error dialog is closed and listed too.</summary>
     readonly List<Form> Shown = [];
 

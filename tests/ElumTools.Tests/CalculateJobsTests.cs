@@ -246,7 +246,6 @@ public class CalculateJobsTests(RevitSession revit)
     public void LayoutAssistantCommandHandsTheLayoutTaskToTheViewer()
     {
         var doc = revit.Open();
-        Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL = true;
         // The layout is made for the phase the view shows.
         revit.UIApp.ActiveUIDocument.ActiveView = (Autodesk.Revit.DB.View)doc.GetElement(new ElementId(98001L));
         UIHost.Picks.Enqueue(["3001"]);

@@ -13,8 +13,7 @@ using Form = System.Windows.Forms.Form;
 namespace ElumTools.Tests;
 
 /// <summary>
-/// The luminaire, material and test-tab jobs, each run from behind the licence check. The GLSL files of the
-/// modern GL path aren't in the repo, so the viewers draw with the legacy path, as the LegacyOpenGL setting does.
+/// The luminaire, material and test-tab jobs, each run from behind the licence check.
 /// </summary>
 [Collection("Revit")]
 public class ProjectJobsTests
@@ -24,7 +23,6 @@ public class ProjectJobsTests
     public ProjectJobsTests(RevitSession revit)
     {
         this.revit = revit;
-        CanvasOpenGL.LegacyOpenGL = true;
     }
 
     /// <summary>Runs the command, closing each form it shows, and returns the forms with their texts.</summary>

@@ -6,16 +6,10 @@ using Xunit;
 namespace ValrefenGraphics.Tests;
 
 /// <summary>
-/// Drawing through a hidden canvas under Xvfb with Mesa. The GLSL files of the modern GL path
-/// aren't in the repo, so the canvas draws with the legacy path, as the viewer sets it.
+/// Drawing through a hidden canvas under Xvfb with Mesa, on the default (shader) path.
 /// </summary>
 public class RenderingTests
 {
-    public RenderingTests()
-    {
-        CanvasOpenGL.LegacyOpenGL = true;
-    }
-
     private static ViewRenderer CreateView(Renderer renderer)
     {
         var view = new ViewRenderer
@@ -37,11 +31,12 @@ public class RenderingTests
     }
 
     [Fact]
-    public void OffScreenImageShowsEachSurfaceInItsColourWhereItIs()
+    public void OffScreenImageShowsEachSurfaceAndLineInItsColourAndPatternWhereItIs()
     {
         var renderer = new Renderer("Scene");
         renderer.AddSurfaces(new Surface3(Polygon3.CreateRectangle(2, 2, new Vector3(-2, 0, 0))), "Red", new SurfaceStyle(new Color4(1, 0, 0, 1)));
         renderer.AddSurfaces(new Surface3(Polygon3.CreateRectangle(2, 2, new Vector3(2, 0, 0))), "Blue", new SurfaceStyle(new Color4(0, 0, 1, 1)));
+        renderer.AddLines(new LineString3([new Vector3(-3, -2.5, 0), new Vector3(3, -2.5, 0)]), "Dash", new LineStyle(new Color4(0, 1, 0, 1), 3, LinePattern.Dash));
 
         using Bitmap image = Render(CreateView(renderer));
 
@@ -50,6 +45,9 @@ public class RenderingTests
         Assert.True(left.R > 200 && left.G < 60 && left.B < 60, $"left square {left}");
         Assert.True(right.B > 200 && right.R < 60 && right.G < 60, $"right square {right}");
         Assert.True(middle.R > 240 && middle.G > 240 && middle.B > 240, $"background {middle}");
+        // The dashed line below them: dashes and gaps along it.
+        var along = Enumerable.Range(70, 60).Select(x => Enumerable.Range(70, 20).Select(y => image.GetPixel(x, y)).Any(c => c.G > 200 && c.R < 60)).ToList();
+        Assert.True(along.Count(dash => dash) > 15 && along.Count(dash => !dash) > 15, string.Concat(along.Select(dash => dash ? '-' : ' ')));
     }
 
     [Fact]
@@ -68,7 +66,9 @@ public class RenderingTests
         int green = Column(c => c.G > 200 && c.R < 80 && c.B < 80);
         int blue = Column(c => c.B > 200 && c.R < 80 && c.G < 80);
         Assert.True(red >= 0 && red < green && green < blue, $"red {red}, green {green}, blue {blue}");
-        bool labels = Enumerable.Range(0, 200).Any(x => Enumerable.Range(0, 100).Any(y => image.GetPixel(x, y).GetBrightness() < 0.3f));
-        Assert.True(labels, "no dark label pixels");
+        // The labels stand above the bar, whose own colours run dark between red and green.
+        int top = Enumerable.Range(0, 100).First(y => Enumerable.Range(0, 200).Any(x => image.GetPixel(x, y) is { R: > 200, G: < 80, B: < 80 }));
+        bool labels = Enumerable.Range(0, 200).Any(x => Enumerable.Range(0, top).Any(y => image.GetPixel(x, y).GetBrightness() < 0.3f));
+        Assert.True(labels, "no dark label pixels above the bar");
     }
 }

@@ -1,0 +1,19 @@
+#version 330
+// Patterned surface edges (Renderer.InitializeEdgesPatterned): as patterned lines; the camera
+// position and the surface normal are bound but not needed here.
+uniform mat4 ModelViewProjection;
+uniform vec3 CameraPosition;
+uniform vec4 Viewport;
+
+layout(location = 0) in vec3 Position;
+layout(location = 2) in vec3 Normal;
+layout(location = 7) in vec3 PreviousPosition;
+
+out vec2 SegmentStart;
+
+void main()
+{
+    vec4 start = ModelViewProjection * vec4(PreviousPosition, 1.0);
+    SegmentStart = Viewport.xy + (start.xy / start.w * 0.5 + 0.5) * Viewport.zw;
+    gl_Position = ModelViewProjection * vec4(Position, 1.0);
+}
