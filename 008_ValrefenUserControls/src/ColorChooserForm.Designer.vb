@@ -1582,7 +1582,7 @@ Partial Public Class ColorChooserForm
     '
     Me.AcceptButton = Me.btnOK
     Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
-    Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+    Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.None
     Me.CancelButton = Me.btnCancel
     Me.ClientSize = New System.Drawing.Size(919, 508)
     Me.Controls.Add(Me.pnlGreyScalePalette9)
