@@ -12,6 +12,7 @@ Public Class ColorBleedFormSettings
         PositionSettings = New FormPositionSettings
     End Sub
 
+    <DataMember>
     Public Property PositionSettings As FormPositionSettings Implements IFormGeneralSettings.PositionSettings
 
 End Class

@@ -84,5 +84,6 @@ End Class
 Public Class LightLossFactorsFormSettings
     Implements IFormGeneralSettings
 
+    <System.Runtime.Serialization.DataMember> _
     Public Property PositionSettings As New FormPositionSettings Implements Valrefen.Utilities.IFormGeneralSettings.PositionSettings
 End Class

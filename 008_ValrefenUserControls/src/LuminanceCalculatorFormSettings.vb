@@ -11,6 +11,7 @@ Public Class LuminanceCalculatorFormSettings
     ''' <summary>
     ''' Starts as a new instance, so callers get position settings rather than Nothing.
     ''' </summary>
+    <DataMember> _
     Public Property PositionSettings As New FormPositionSettings Implements IFormGeneralSettings.PositionSettings
 
 End Class
