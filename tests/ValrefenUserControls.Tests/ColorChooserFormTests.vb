@@ -1,9 +1,11 @@
 Imports System.IO
 Imports System.Reflection
+Imports System.Threading
 Imports Valrefen.UserControls
 
 ''' <summary>
-''' The colour chooser under Xvfb: pressing the mouse on the hue ring picks the hue under it.
+''' The colour chooser under Xvfb, clicked as a user clicks: each press and release goes to the
+''' visible control under the pointer, and the form repaints between them.
 ''' </summary>
 Public Class ColorChooserFormTests
     Implements IDisposable
@@ -20,37 +22,77 @@ Public Class ColorChooserFormTests
                                     New ValrefenSettingsProviderInfo(company, "Tests", New Version(1, 0), "ColorChooserForm.xml", False), New ValrefenHelpTopicProvider())
     End Function
 
-    Private Shared Sub PressMouse(form As Form, x As Integer, y As Integer)
-        GetType(Control).GetMethod("OnMouseDown", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
-        form.Refresh()
-        Application.DoEvents()
-        GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(form, {New MouseEventArgs(MouseButtons.Left, 1, x, y, 0)})
+    Private Shared Sub Pump()
+        For i = 1 To 10
+            Application.DoEvents()
+            Thread.Sleep(10)
+        Next
     End Sub
 
-    <Fact>
-    Public Sub MouseDownOnTheHueRing_PicksTheHue()
-        Using form = NewForm(ColorChooserMode.Reflectance, New ValrefenColor(0.5, 0.5, 0.5))
-            form.Show()
-            Application.DoEvents()
-            ' The wheel's centre lies half its width from its top left corner; the hue ring is its
-            ' outer 20 pixels. Its top is 90°, its right side 0°.
-            Dim wheel = form.Controls.Find("pnlColorWheel", True)(0).Bounds
-            Dim radius = wheel.Width \ 2
-            PressMouse(form, wheel.Left + radius, wheel.Top + 10)
-            Assert.Equal(60, CInt(form.Color.HueByte))
-            Assert.Equal(CByte(120), form.Color.LuminanceByte)
-            PressMouse(form, wheel.Right - 10, wheel.Top + radius)
-            Assert.Equal(0, CInt(form.Color.HueByte))
+    ''' <summary>
+    ''' A left click at a point of the form, delivered as the window system delivers it.
+    ''' </summary>
+    Private Shared Sub Click(form As Form, at As Point)
+        Dim target As Control = If(form.GetChildAtPoint(at, GetChildAtPointSkip.Invisible), form)
+        Dim p = target.PointToClient(form.PointToScreen(at))
+        Dim wndProc = GetType(Control).GetMethod("WndProc", BindingFlags.NonPublic Or BindingFlags.Instance)
+        For Each msg In {&H201, &H202} ' WM_LBUTTONDOWN, WM_LBUTTONUP
+            wndProc.Invoke(target, {Message.Create(target.Handle, msg, New IntPtr(If(msg = &H201, 1, 0)), New IntPtr(p.Y << 16 Or p.X))})
+            Pump()
+        Next
+    End Sub
+
+    Private Shared Function ScreenPixel(form As Form, at As Point) As Color
+        Using bitmap As New Bitmap(1, 1)
+            Using g = Graphics.FromImage(bitmap)
+                g.CopyFromScreen(form.PointToScreen(at), Point.Empty, New Size(1, 1))
+            End Using
+            Return bitmap.GetPixel(0, 0)
         End Using
+    End Function
+
+    <Theory>
+    <InlineData(ColorChooserMode.Standard)>
+    <InlineData(ColorChooserMode.Reflectance)>
+    Public Sub Clicks_PickTheColourUnderThePointer(mode As ColorChooserMode)
+        Dim errors As New List(Of Exception)
+        Dim onError As ThreadExceptionEventHandler = Sub(sender, e) errors.Add(e.Exception)
+        AddHandler Application.ThreadException, onError
+        Try
+            Using form = NewForm(mode, New ValrefenColor(0.5, 0.5, 0.5))
+                form.Show()
+                Pump()
+                ' The hue ring is the wheel's outer 20 pixels: its top is 90°, its right side
+                ' 0°, its bottom 270°, on the 0..239 hue scale.
+                Dim wheel = form.Controls.Find("pnlColorWheel", True)(0).Bounds
+                Dim centre As New Point(wheel.Left + wheel.Width \ 2, wheel.Top + wheel.Height \ 2)
+                For Each pick In {Tuple.Create(New Point(centre.X, wheel.Top + 10), 60), Tuple.Create(New Point(wheel.Right - 10, centre.Y), 0), Tuple.Create(New Point(centre.X, wheel.Bottom - 10), 179)}
+                    Click(form, pick.Item1)
+                    Assert.Equal(pick.Item2, CInt(form.Color.HueByte))
+                Next
+                ' In the saturation/luminance box the colour picked is the one painted there.
+                Dim box = form.Controls.Find("pnlSatLum", True)(0).Bounds
+                Dim at As New Point(box.Left + box.Width * 3 \ 4, box.Top + box.Height \ 4)
+                Dim painted = ScreenPixel(form, at)
+                Click(form, at)
+                Dim picked = form.Color.Color
+                Assert.InRange(picked.R - painted.R, -2, 2)
+                Assert.InRange(picked.G - painted.G, -2, 2)
+                Assert.InRange(picked.B - painted.B, -2, 2)
+            End Using
+        Finally
+            RemoveHandler Application.ThreadException, onError
+        End Try
+        Assert.Empty(errors)
     End Sub
 
     <Fact>
     Public Sub AddFavorite_SavesTheColourOnce()
         Using form = NewForm(ColorChooserMode.Reflectance, New ValrefenColor(0.5, 0.5, 0.5))
             form.Show()
-            Application.DoEvents()
+            Pump()
             Dim wheel = form.Controls.Find("pnlColorWheel", True)(0).Bounds
-            PressMouse(form, wheel.Left + wheel.Width \ 2, wheel.Top + 10)
+            Click(form, New Point(wheel.Left + wheel.Width \ 2, wheel.Top + 10))
             ' The favourites tab is folded away, so the button's Click is raised directly.
             Dim add = form.Controls.Find("btnAddFavorite", True)(0)
             Dim onClick = GetType(Control).GetMethod("OnClick", BindingFlags.NonPublic Or BindingFlags.Instance)
