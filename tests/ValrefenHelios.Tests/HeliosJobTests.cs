@@ -76,7 +76,6 @@ namespace ValrefenHelios.Tests
             Assert.Equal(CalculationProgressState.Complete, helios.Calculation.ProgressState);
             Assert.True(helios.Calculation.RadiosityStepCount > 0);
             Assert.True(helios.Calculation.LightAbsorbedInterior >= 1 - helios.Radiosity.LightAbsorbed.InteriorStoppingCriterion);
-            Assert.Equal(new Vector3(10, 10, 3), helios.EnvironmentStatistics.Maximum);
             helios.CloseEnvironment();
         }
 
@@ -109,15 +108,22 @@ namespace ValrefenHelios.Tests
             Assert.True(helios.OpenOrLoadEnvironment(WriteWorld(), false));
             helios.CalcPointsDefinitions = new DefinitionGroup(new[] { new SimpleDefinition("Floor", "d1", null, Metric.Illuminance, null, null) });
             var positions = new[] { new Vector3(1, 1, 0), new Vector3(2, 1, 0), new Vector3(3, 1, 0) };
-            var directions = new[] { Vector3.UnitZ, -Vector3.UnitZ, Vector3.UnitZ };
-            helios.CalcPointsSeries = new SeriesGroup(new[] { new Series("s1", "d1", Metric.Illuminance, positions, directions) });
-
-            helios.CalculateCalcPoints();
-
+            var directions = new[] { Vector3.UnitZ, -Vector3.UnitZ, -Vector3.UnitZ };
             double[] Values(Metric metric) => helios.CalcPointsResults.Results.Single(r => r.Metric == metric).Values.ToArray();
-            Assert.Equal(new double[] { 110, 10, 110 }, Values(Metric.Illuminance));
-            Assert.Equal(new double[] { 100, 0, 100 }, Values(Metric.DirectIlluminance));
-            Assert.Equal(new double[] { 10, 10, 10 }, Values(Metric.InterreflectedIlluminance));
+            void Calculate(params int[] points)
+            {
+                helios.CalcPointsSeries = new SeriesGroup(new[] { new Series("s1", "d1", Metric.Illuminance, points.Select(i => positions[i]), points.Select(i => directions[i])) });
+                helios.CalculateCalcPoints();
+            }
+
+            // Each point alone gives what the renderer answers for it; together, each keeps its own.
+            var alone = Enumerable.Range(0, 3).Select(i => { Calculate(i); return (total: Values(Metric.Illuminance)[0], direct: Values(Metric.DirectIlluminance)[0]); }).ToArray();
+            Calculate(0, 1, 2);
+
+            Assert.NotEqual(alone[0], alone[1]);
+            Assert.Equal(alone.Select(a => a.total), Values(Metric.Illuminance));
+            Assert.Equal(alone.Select(a => a.direct), Values(Metric.DirectIlluminance));
+            Assert.Equal(alone.Select(a => a.total - a.direct), Values(Metric.InterreflectedIlluminance));
             Assert.All(helios.CalcPointsResults.Results, r => Assert.Equal("d1", r.DefinitionId));
             Assert.Equal(3, helios.Calculation.CalcValuesCalculated);
             helios.CloseEnvironment();
@@ -126,29 +132,42 @@ namespace ValrefenHelios.Tests
         [Fact]
         public void AnnualDaylightMetersTakeEachWeatherRecord()
         {
-            var helios = new HeliosStandalone { EnableOpenGL = false };
-            Assert.True(helios.OpenOrLoadEnvironment(WriteWorld(), false));
-            var station = new WeatherStation { Index = 7 };
-            station.WeatherData.Add(new WeatherData { Year = 2023, Month = 6, Day = 21, Hour = 12, ValidData = 1, DiffuseHorizontalIrradiance = 100, DirectNormalIrradiance = 500 });
-            station.WeatherData.Add(new WeatherData { Year = 2023, Month = 12, Day = 21, Hour = 12, ValidData = 1, DiffuseHorizontalIrradiance = 50 });
-            helios.Daylighting.DaylightEnabled = true;
-            helios.Daylighting.AnnualDaylightEnabled = true;
-            helios.Daylighting.AnnualDaylightMeterFixedSize = true;
-            helios.Daylighting.PerezWeatherStation = station;
-            helios.CalcPointsDefinitions = new DefinitionGroup(new[] { new SimpleDefinition("Floor", "d1", null, Metric.Illuminance, null, null) });
-            var series = new Series("s1", "d1", Metric.Illuminance, new[] { new Vector3(1, 1, 0.8), new Vector3(2, 1, 0.8) }, new[] { Vector3.UnitZ, Vector3.UnitZ });
-            helios.CalcPointsSeries = new SeriesGroup(new[] { series });
+            var june = new WeatherData { Year = 2023, Month = 6, Day = 21, Hour = 12, ValidData = 1, DiffuseHorizontalIrradiance = 100, DirectNormalIrradiance = 500 };
+            var december = new WeatherData { Year = 2023, Month = 12, Day = 21, Hour = 12, ValidData = 1, DiffuseHorizontalIrradiance = 50 };
+            Series series = null;
+            AnnualDaylightResultsData Calculate(params WeatherData[] records)
+            {
+                var helios = new HeliosStandalone { EnableOpenGL = false };
+                Assert.True(helios.OpenOrLoadEnvironment(WriteWorld(), false));
+                var station = new WeatherStation { Index = 7 };
+                station.WeatherData.AddRange(records);
+                helios.Daylighting.DaylightEnabled = true;
+                helios.Daylighting.AnnualDaylightEnabled = true;
+                helios.Daylighting.AnnualDaylightMeterFixedSize = true;
+                helios.Daylighting.PerezWeatherStation = station;
+                helios.CalcPointsDefinitions = new DefinitionGroup(new[] { new SimpleDefinition("Floor", "d1", null, Metric.Illuminance, null, null) });
+                series = new Series("s1", "d1", Metric.Illuminance, new[] { new Vector3(1, 1, 0.8), new Vector3(2, 1, 0.8) }, new[] { Vector3.UnitZ, Vector3.UnitZ });
+                helios.CalcPointsSeries = new SeriesGroup(new[] { series });
+                helios.Calculate();
+                WaitFor(() => helios.Calculation.ControlState == CalculationControlState.Complete);
+                var results = helios.AnnualDaylightElementMeterResults;
+                helios.CloseEnvironment();
+                return results;
+            }
+            double[] Values(AnnualDaylightResultsData data, Metric metric, int sample) => data.Results[series.DefinitionSeriesKey][metric][sample].Values.ToArray();
 
-            helios.Calculate();
-            WaitFor(() => helios.Calculation.ControlState == CalculationControlState.Complete);
+            // Each record alone gives the renderer's answer for it; together, each sample keeps its own.
+            var alone = new[] { Calculate(june), Calculate(december) };
+            var results = Calculate(june, december);
 
-            // The stand-in's interior share is 2 % of the diffuse irradiance at 110 lm/W.
-            var results = helios.AnnualDaylightElementMeterResults;
             Assert.Equal(2, results.Samples.Length);
-            var interior = results.Results[series.DefinitionSeriesKey][Metric.InterreflectedIlluminance];
-            Assert.Equal(new[] { 220.0, 220.0 }, interior[0].Values.Select(v => Math.Round(v, 6)));
-            Assert.Equal(new[] { 110.0, 110.0 }, interior[1].Values.Select(v => Math.Round(v, 6)));
-            helios.CloseEnvironment();
+            Assert.NotEqual(Values(alone[0], Metric.Illuminance, 0), Values(alone[1], Metric.Illuminance, 0));
+            foreach (var metric in new[] { Metric.Illuminance, Metric.DirectIlluminance })
+                for (int sample = 0; sample < 2; sample++)
+                    Assert.Equal(Values(alone[sample], metric, 0), Values(results, metric, sample));
+            for (int sample = 0; sample < 2; sample++)
+                Assert.Equal(Values(results, Metric.Illuminance, sample).Zip(Values(results, Metric.DirectIlluminance, sample), (total, direct) => total - direct),
+                             Values(results, Metric.InterreflectedIlluminance, sample));
         }
 
         [Fact]

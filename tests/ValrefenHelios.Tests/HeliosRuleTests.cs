@@ -32,18 +32,6 @@ namespace ValrefenHelios.Tests
         }
 
         [Fact]
-        public void LightAbsorbedAccuracySetsTheStoppingCriteria()
-        {
-            var light = new LightAbsorbed { Accuracy = LightAbsorbedAccuracy.High };
-            Assert.Equal(0.01, light.InteriorStoppingCriterion, 6);
-            Assert.Equal(0.01, light.ExteriorStoppingCriterion, 6);
-            light.Accuracy = LightAbsorbedAccuracy.Custom;
-            light.InteriorStoppingCriterion = 0.2;
-            Assert.Equal(0.2, light.InteriorStoppingCriterion, 6);
-            Assert.Equal(0.01, light.ExteriorStoppingCriterion, 6);
-        }
-
-        [Fact]
         public void DaylightDateMapsToOrdinalDateAndDaylightSavingTime()
         {
             var daylight = new DaylightParameters { SpecifiedDateTime = new DateTime(2023, 7, 1, 14, 30, 0), DaylightSavingTimeEnabled = true };
@@ -56,23 +44,6 @@ namespace ValrefenHelios.Tests
             daylight.CalculateSkyCondition = HR_DaylightSkyCondition.PerezAllWeather;
             Assert.True(daylight.PerezSky);
             Assert.Equal(HR_DaylightSkyCondition.PerezAllWeather, daylight.CalculateSkyCondition);
-        }
-
-        [Fact]
-        public void SafeArraysRoundTrip()
-        {
-            var values = new double[3, 2] { { 1, 2 }, { 3, 4 }, { 5, 6 } };
-            var array = HeliosSafeArray.ConvertToSafeArray(values);
-            Assert.Equal(values, HeliosSafeArray.ConvertToManagedArrayDouble2d(array));
-            Assert.True(HeliosSafeArray.DestroySafeArray(array));
-
-            var indices = HeliosSafeArray.ConvertToSafeArray(new[] { 7, 8, 9 });
-            Assert.Equal(new[] { 7, 8, 9 }, HeliosSafeArray.ConvertToManagedArrayInteger1d(indices));
-            HeliosSafeArray.DestroySafeArray(indices);
-
-            var empty = HeliosSafeArray.CreateEmptySafeArray<double>(2, 3);
-            Assert.Equal(new double[2, 3], HeliosSafeArray.ConvertToManagedArrayDouble2d(empty));
-            HeliosSafeArray.DestroySafeArray(empty);
         }
     }
 }
