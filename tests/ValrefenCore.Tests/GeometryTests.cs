@@ -159,10 +159,12 @@ public class GeometryTests
     [Fact]
     public void SimpleGeometryBoundingBoxIgnoresEmptyParts()
     {
-        var geometry = new SimpleGeometry(SquareWithHole());
+        // A region away from the origin beside a missing region, with no lines and no points.
+        var region = new Region3(new Surface3(Polygon3.CreateRectangle(new Vector3(8, 8, 5), 4, 4)));
+        var geometry = new SimpleGeometry(new[] { region, null });
 
-        AssertClose(new Vector3(-2, -2, 0), geometry.BoundingBox.Minimum);
-        AssertClose(new Vector3(2, 2, 0), geometry.BoundingBox.Maximum);
+        AssertClose(new Vector3(8, 8, 5), geometry.BoundingBox.Minimum);
+        AssertClose(new Vector3(12, 12, 5), geometry.BoundingBox.Maximum);
     }
 
     [Fact]

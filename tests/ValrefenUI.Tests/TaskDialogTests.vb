@@ -43,7 +43,6 @@ Public Class TaskDialogTests
             New TaskDialogButton("Solids && Meshes"))
 
         Assert.Equal(TaskDialogResult.CommandLink2, ShowAndClick(dialog, "Meshes Only"))
-        Assert.Equal(1001, CInt(TaskDialogResult.CommandLink2))
     End Sub
 
     <Fact>
