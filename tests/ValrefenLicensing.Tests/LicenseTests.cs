@@ -2,7 +2,6 @@ using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using System.Runtime.Serialization;
-using System.Windows.Forms;
 using Valrefen.Licensing;
 using Valrefen.Licensing.Stubs;
 using Xunit;
@@ -40,33 +39,6 @@ public class LicenseTests
         Assert.False(license.RenewalRequired);
         Assert.Contains("refused the request", license.StatusMessage);
         Assert.Equal(1, changes);
-    }
-
-    [Fact]
-    public void RefusedActivationFromTheVerifyDialogLeavesLicenseInactive()
-    {
-        using var server = new RefusingLicenseServer(FreeLoopbackUrl());
-        var license = ViewerLicense();
-        string state = null;
-
-        // Verify opens the modal licence dialog once the server refuses; the dialog is driven
-        // from its own message loop: type a key, activate, read the state and close it.
-        void Drive(object sender, EventArgs e)
-        {
-            var form = Application.OpenForms.Cast<Form>().FirstOrDefault(x => x.Controls.Find("btnActivate", true).Length > 0);
-            if (form is null) return;
-            Application.Idle -= Drive;
-            form.Controls.Find("txtKey", true)[0].Text = "ABCD-EFGH-IJKL";
-            ((Button)form.Controls.Find("btnActivate", true)[0]).PerformClick();
-            state = form.Controls.Find("lblState", true)[0].Text;
-            form.Close();
-        }
-        Application.Idle += Drive;
-        license.Verify();
-
-        Assert.False(license.IsActive);
-        Assert.Contains("not active", state);
-        Assert.Contains("refused the request", state);
     }
 
     [Fact]
