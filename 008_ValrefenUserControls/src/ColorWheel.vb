@@ -571,10 +571,6 @@ Partial Public Class ColorWheel
         Me.RGB = RGB
         selectedColor = RGB
         fullColor = New ValrefenColor(RGB.HueByte)
-        ' ColorChanged fires only when a region handled the point. Clicks outside and other
-        ' states redraw silently.
-        If updateColorPtr Then OnColorChanged(RGB)
-
         ' A click becomes the matching drag state, so later calls keep feeding moves to the
         ' region first clicked even after the pointer leaves it. Only a return to MouseUp lets
         ' the next point be classified again.
@@ -606,6 +602,10 @@ Partial Public Class ColorWheel
         Me.grayScalePoint = grayScalePoint
 
         UpdateDisplay()
+        ' ColorChanged fires only when a region handled the point. Clicks outside and other
+        ' states redraw silently. It fires once the wheel is drawn: its handler shows or hides the
+        ' saturation warning, which under Mono repaints the form at once and ends this Graphics.
+        If updateColorPtr Then OnColorChanged(RGB)
     End Sub
 
     ''' <summary>
