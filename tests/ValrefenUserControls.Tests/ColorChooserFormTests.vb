@@ -70,15 +70,17 @@ Public Class ColorChooserFormTests
                     Click(form, pick.Item1)
                     Assert.Equal(pick.Item2, CInt(form.Color.HueByte))
                 Next
-                ' In the saturation/luminance box the colour picked is the one painted there.
+                ' In the saturation/luminance box the colour picked is the one painted there, also
+                ' when the first pick shows the high-saturation warning and the next hides it.
                 Dim box = form.Controls.Find("pnlSatLum", True)(0).Bounds
-                Dim at As New Point(box.Left + box.Width * 3 \ 4, box.Top + box.Height \ 4)
-                Dim painted = ScreenPixel(form, at)
-                Click(form, at)
-                Dim picked = form.Color.Color
-                Assert.InRange(picked.R - painted.R, -2, 2)
-                Assert.InRange(picked.G - painted.G, -2, 2)
-                Assert.InRange(picked.B - painted.B, -2, 2)
+                For Each at In {New Point(box.Right - 5, box.Top + box.Height \ 4), New Point(box.Left + box.Width * 3 \ 4, box.Top + box.Height \ 4)}
+                    Dim painted = ScreenPixel(form, at)
+                    Click(form, at)
+                    Dim picked = form.Color.Color
+                    Assert.InRange(picked.R - painted.R, -2, 2)
+                    Assert.InRange(picked.G - painted.G, -2, 2)
+                    Assert.InRange(picked.B - painted.B, -2, 2)
+                Next
             End Using
         Finally
             RemoveHandler Application.ThreadException, onError
