@@ -169,9 +169,10 @@ public class PhotometricDataViewerViewModel : INotifyPropertyChanged, IPhotometr
     public bool CanAssignPhotometry { get; private set; }
 
     /// <summary>
-    /// True while the definition shown is an instance's light source rather than the type's.
+    /// True while the definition shown is a type's own, which the user may edit; false for an
+    /// instance's light source.
     /// </summary>
-    public bool OtherDefinitionExists => SourceDefinitionExists && !CanAssignPhotometry;
+    public bool OtherDefinitionExists => SourceDefinitionExists && CanAssignPhotometry;
 
     public int OriginalLampCount => _OriginalPhotometry?.LampCount ?? 0;
     public double OriginalLampLumens => _OriginalPhotometry?.LampLumens ?? 0;

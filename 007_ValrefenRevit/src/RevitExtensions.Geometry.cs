@@ -149,7 +149,7 @@ public static partial class RevitExtensions
         double Number(string name, double fallback) => (properties.FirstOrDefault(p => p.Name == name) as Autodesk.Revit.DB.Visual.AssetPropertyDouble)?.Value ?? fallback;
         string Text(string name) => (properties.FirstOrDefault(p => p.Name == name) as Autodesk.Revit.DB.Visual.AssetPropertyString)?.Value;
         return new FbxLightSource(node.GetTransform().ToTransform3(), true, true, 0, Number("Initial Color Temperature", 3000), Autodesk.Revit.DB.Lighting.ColorPreset.Custom,
-            new Color4(1, 1, 1, 1), 1, 0, InitialIntensityInputMethod.WattageEfficacy, Number("Wattage", 0), Number("Light Loss Factor", 1), null,
+            new Color4(1, 1, 1, 1), 1, 0, InitialIntensityInputMethod.WattageEfficacy, Number("Wattage", 0), Number("Light Loss Factor", 1), Autodesk.Revit.DB.Lighting.LightDimmingColor.None,
             false, Autodesk.Revit.DB.Lighting.LightShapeStyle.Point, 0, 0, 0, 0, Autodesk.Revit.DB.Lighting.LightDistributionStyle.PhotometricWeb, Text("Photometric Web File"), Text("Photometric Web Cache"));
     }
 

@@ -586,7 +586,9 @@ namespace DevExpress.XtraGrid.Views.Base
             var item = GetEditor(rowHandle, column, false);
             var text = item is not null ? item.GetDisplayText(this, value) : column.DisplayFormat.Format(value);
             if (CustomColumnDisplayText is null) return text;
-            var args = new CustomColumnDisplayTextEventArgs(column, value, text, GetDataSourceRowIndex(rowHandle));
+            // A group row gives the data source index of the first data row after it.
+            var dataRow = IsGroupRow(rowHandle) ? display.Skip(display.IndexOf(rowHandle)).First(h => h >= 0) : rowHandle;
+            var args = new CustomColumnDisplayTextEventArgs(column, value, text, GetDataSourceRowIndex(dataRow));
             CustomColumnDisplayText(this, args);
             return args.DisplayText;
         }

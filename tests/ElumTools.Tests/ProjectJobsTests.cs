@@ -49,22 +49,33 @@ public class ProjectJobsTests
         shown.Where(s => s.Form is Valrefen.UI.GridForm).Select(s => int.Parse(System.Text.RegularExpressions.Regex.Match(s.Text, "rows=([0-9]+)").Groups[1].Value));
 
     [Fact]
-    public void LuminaireManagerStoresAnEditedLampLumensOnTheFamilyType()
+    public void LuminaireManagerShowsTheInstancesAndStoresLampLumensTypedForTheFamilyType()
     {
         var doc = revit.Open();
         var timer = new System.Windows.Forms.Timer { Interval = 500 };
+        Exception painting = null;
         RevitSession.Answering(form =>
         {
             if (form is not LuminaireManagerForm manager) { form.Close(); return; }
-            // The type's row is focused; the user types new lamp lumens, the viewer takes them on its next tick, then OK.
-            var lumens = (Valrefen.UI.ValrefenNumericTextbox)manager.Controls.Find("txtCustomLampLumens", true).Single();
-            lumens.Value = 5000;
-            foreach (System.Windows.Forms.Binding binding in lumens.DataBindings) binding.WriteValue();
-            timer.Tick += (s, e) => { timer.Stop(); ((Button)manager.Controls.Find("btnOk", true).Single()).PerformClick(); };
+            Control Find(string name) => manager.Controls.Find(name, true).Single();
+            var tabs = (TabControl)Find("tabView");
+            // The user looks at the instances, grouped by type and identical instances, then goes back to the types.
+            tabs.SelectedTab = (TabPage)Find("tabFamilyInstances");
+            var grid = Find("grdLuminaires").Controls.OfType<DataGridView>().Single();
+            try { using var bitmap = new System.Drawing.Bitmap(grid.Width, grid.Height); grid.DrawToBitmap(bitmap, grid.ClientRectangle); }
+            catch (Exception e) { painting = e; }
+            tabs.SelectedTab = (TabPage)Find("tabFamilyTypes");
+            // On the type's row the user types new lamp lumens, tabs out, and presses OK once the viewer has taken them.
+            var lumens = Find("txtCustomLampLumens").Controls.OfType<TextBox>().Single();
+            lumens.Select();
+            lumens.Text = "1750";
+            Find("btnOk").Select();
+            timer.Tick += (s, e) => { timer.Stop(); ((Button)Find("btnOk")).PerformClick(); };
             timer.Start();
         }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new LuminaireManagerCommand())));
 
-        Assert.Equal(5000, doc.GetElement(new ElementId(1202L)).SharedParameter(SharedParameter.LuminaireLampLumens).AsDouble());
+        Assert.Null(painting);
+        Assert.Equal(1750, doc.GetElement(new ElementId(1202L)).SharedParameter(SharedParameter.LuminaireLampLumens).AsDouble());
     }
 
     [Fact]

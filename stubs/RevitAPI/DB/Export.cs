@@ -334,5 +334,5 @@ namespace Autodesk.Revit.DB.Lighting
     public enum LightDistributionStyle { Spherical, Hemispherical, Spot, PhotometricWeb }
     public enum ColorPreset { Custom, Incandescent, Halogen, Fluorescent }
 
-    public class LightDimmingColor { }
+    public enum LightDimmingColor { None, Incandescent }
 }
