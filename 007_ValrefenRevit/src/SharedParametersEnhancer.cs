@@ -138,6 +138,7 @@ public class SharedParametersEnhancer : ParameterManagerBase, IDisposable
                 Manager.RemoveParametersMode = true;
                 try { UpdateProjectRequiredParameters(); } catch (Exception ex) { ex.Log("SharedParametersEnhancer.UpdateProjectParameters: Exception updating required parameters in remove mode"); }
                 try { UpdateProjectOptionalParameters(); } catch (Exception ex) { ex.Log("SharedParametersEnhancer.UpdateProjectParameters: Exception updating optional parameters in remove mode"); }
+                try { RemoveMainFileParameters(); } catch (Exception ex) { ex.Log("SharedParametersEnhancer.UpdateProjectParameters: Exception removing main file parameters in remove mode"); }
             }
             else
             {
@@ -166,6 +167,23 @@ public class SharedParametersEnhancer : ParameterManagerBase, IDisposable
         {
             ex.Log("SharedParametersEnhancer.UpdateProjectParameters: Unexpected exception");
         }
+    }
+
+    /// <summary>
+    /// Unbinds the main file's parameters that SharedParameterInitializer binds to views, luminaires
+    /// and calculation boundaries; the lists above name only the TM32 parameters.
+    /// </summary>
+    private void RemoveMainFileParameters()
+    {
+        Document.Application.SharedParametersFilename = Manager.MainSharedParameterPath;
+        var groups = Document.Application.OpenSharedParameterFile()?.Groups;
+        if (groups == null) return;
+        var names = new[] { SharedParameterMainFileCreator.ViewGroupName, SharedParameterMainFileCreator.LuminaireInstanceGroupName, SharedParameterMainFileCreator.LuminaireTypeGroupName, SharedParameterMainFileCreator.CalculationBoundaryElementGroupName };
+        RevitTransactionWrapper.InvokeTransaction(Document, () =>
+        {
+            foreach (var group in names.Select(groups.get_Item).Where(g => g != null))
+                foreach (Definition definition in group.Definitions) Manager.RemoveProjectParameter(definition);
+        }, "Remove parameters");
     }
 
     /// <summary>

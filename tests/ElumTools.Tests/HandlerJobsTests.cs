@@ -266,12 +266,16 @@ public class ProjectCommandJobsTests(RevitSession revit)
     [Fact]
     public void SanitizeProjectCommandRemovesElumToolsOnceConfirmed()
     {
-        var doc = revit.Open();
+        var doc = HandlerJobsTests.OpenInitialized(revit);
+        var (type, instance) = (doc.GetElement(new ElementId(1202L)), doc.GetElement(new ElementId(3101L)));
+        Assert.NotNull(type.SharedParameter(SharedParameter.LuminaireLampLumens, true));
         var result = Result.Failed;
         RevitSession.Answering(form => RevitSession.Descendants(form).OfType<Button>()
             .First(b => b.Text.StartsWith("Proceed") || b.Text == "OK").PerformClick(),
             () => result = revit.RunBehindLicence(new ElumToolsSanitizeProjectCommand()));
         Assert.Equal(Result.Succeeded, result);
         Assert.False(doc.ElumToolsInitialized());
+        Assert.Null(type.SharedParameter(SharedParameter.LuminaireLampLumens, true));
+        Assert.Null(instance.SharedParameter(SharedParameter.LuminaireInstanceSwitchOn, true));
     }
 }
