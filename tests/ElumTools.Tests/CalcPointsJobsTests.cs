@@ -56,6 +56,11 @@ public class CalcPointsJobsTests(RevitSession revit)
         Assert.Equal("101 Office", instance.CalcPointsDefinition.Name);
         Assert.Equal(300, Assert.Single(instance.CalcPointsSimpleDefinition.Geometry.Regions).Area, 3);
         Assert.Equal(3001, Assert.Single(instance.AssociatedElements).Element.Id.Value);
+
+        // The project, saved with the calc points family loaded and its instance placed, opens again with them.
+        doc.SaveAs(Path.GetFullPath("calc-points.model.json"), new SaveAsOptions { OverwriteExistingFile = true });
+        doc.Close(false);
+        Assert.Equal(["101 Office"], Names(revit.UIApp.Application.OpenDocumentFile("calc-points.model.json")));
     }
 
     [Fact]

@@ -210,7 +210,7 @@ namespace Autodesk.Revit.DB
             _ => (object)(double)v
         };
 
-        // Writes back the elements' classes, names, categories, parameters and extensible storage; the rest of an element read from a model file is written as it was read.
+        // Writes back the elements' classes, names, categories, parameters and extensible storage, and the family, type and place of family types and instances; the rest of an element read from a model file is written as it was read.
         internal static void Save(Document doc, string path)
         {
             var elements = new JArray();
@@ -234,6 +234,11 @@ namespace Autodesk.Revit.DB
                 var element = (JObject)e.Source?.DeepClone() ?? new JObject();
                 element.Merge(new JObject { ["id"] = e.Id.Value, ["class"] = cls, ["name"] = e.Name, ["category"] = e.Category?.BuiltInCategory.ToString(), ["parameters"] = parameters, ["entities"] = entities },
                     new JsonMergeSettings { MergeArrayHandling = MergeArrayHandling.Replace });
+                // A type or an instance copied or placed in the session is written with its family, type and place in this document.
+                if (e is FamilySymbol fs) element["family"] = fs.Family.Id.Value;
+                if (e is FamilyInstance fi && fi.Location is LocationPoint lp)
+                    element.Merge(new JObject { ["symbol"] = fi.Symbol.Id.Value, ["host"] = fi.Host?.Id.Value ?? -1, ["level"] = fi.LevelIdValue.Value, ["point"] = new JArray(lp.Point.X, lp.Point.Y, lp.Point.Z), ["rotation"] = lp.Rotation * 180 / Math.PI },
+                        new JsonMergeSettings { MergeArrayHandling = MergeArrayHandling.Replace });
                 elements.Add(element);
             }
             File.WriteAllText(path, new JObject { ["title"] = doc.Title, ["familyDocument"] = doc.IsFamilyDocument, ["elements"] = elements }.ToString());
