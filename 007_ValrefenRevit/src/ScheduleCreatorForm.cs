@@ -86,12 +86,7 @@ public class ScheduleCreatorForm : ValrefenForm
 		chkList_CalculationModes.Items.Add(EnumResourceConverterModule.ToResourceString(CalculationMode.Horticulture));
 		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance));
 		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.LuminanceDiffuse));
-		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.LuminanceDiffuse));
-		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance));
 		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.VerticalIlluminance));
-		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.DaylightFactor));
-		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance));
-		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance));
 		chkList_Metrics.Items.Add(EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.DaylightFactor));
 		// LocalizeResources is a shared static setting, so it must be turned back on here.
 		// Otherwise the lists below, and any later caller, would get unlocalized text.
@@ -120,12 +115,6 @@ public class ScheduleCreatorForm : ValrefenForm
 		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.Maximum));
 		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.Minimum));
 		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.Average));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MaximumToMinimumRatio));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MinimumToAverageRatio));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.Maximum));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.Minimum));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.Average));
-		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MaximumToMinimumRatio));
 		chkList_Statistics.Items.Add(EnumResourceConverterModule.ToResourceString(StatisticType.MinimumToAverageRatio));
 	}
 
@@ -181,16 +170,6 @@ public class ScheduleCreatorForm : ValrefenForm
 				result = result.SetEnumFlag(CalcPoints.Metric.LuminanceDiffuse, bIsOn: true);
 				continue;
 			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance))
-			{
-				result = result.SetEnumFlag(CalcPoints.Metric.Illuminance, bIsOn: true);
-				continue;
-			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.LuminanceDiffuse))
-			{
-				result = result.SetEnumFlag(CalcPoints.Metric.LuminanceDiffuse, bIsOn: true);
-				continue;
-			}
 			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.DaylightFactor))
 			{
 				result = result.SetEnumFlag(CalcPoints.Metric.DaylightFactor, bIsOn: true);
@@ -199,21 +178,6 @@ public class ScheduleCreatorForm : ValrefenForm
 			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.VerticalIlluminance))
 			{
 				result = result.SetEnumFlag(CalcPoints.Metric.VerticalIlluminance, bIsOn: true);
-				continue;
-			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance))
-			{
-				result = result.SetEnumFlag(CalcPoints.Metric.Illuminance, bIsOn: true);
-				continue;
-			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.Illuminance))
-			{
-				result = result.SetEnumFlag(CalcPoints.Metric.Illuminance, bIsOn: true);
-				continue;
-			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalcPoints.Metric.DaylightFactor))
-			{
-				result = result.SetEnumFlag(CalcPoints.Metric.DaylightFactor, bIsOn: true);
 				continue;
 			}
 		}
@@ -265,36 +229,6 @@ public class ScheduleCreatorForm : ValrefenForm
 			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.Average))
 			{
 				result = result.SetEnumFlag(StatisticType.Average);
-				continue;
-			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MaximumToMinimumRatio))
-			{
-				result = result.SetEnumFlag(StatisticType.MaximumToMinimumRatio);
-				continue;
-			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MinimumToAverageRatio))
-			{
-				result = result.SetEnumFlag(StatisticType.MinimumToAverageRatio);
-				continue;
-			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.Maximum))
-			{
-				result = result.SetEnumFlag(StatisticType.Maximum);
-				continue;
-			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.Minimum))
-			{
-				result = result.SetEnumFlag(StatisticType.Minimum);
-				continue;
-			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.Average))
-			{
-				result = result.SetEnumFlag(StatisticType.Average);
-				continue;
-			}
-			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MaximumToMinimumRatio))
-			{
-				result = result.SetEnumFlag(StatisticType.MaximumToMinimumRatio);
 				continue;
 			}
 			if (item.ToString() == EnumResourceConverterModule.ToResourceString(StatisticType.MinimumToAverageRatio))
@@ -419,7 +353,7 @@ public class ScheduleCreatorForm : ValrefenForm
 
 	/// <summary>
 	/// Indices refer to the order in which Initialize added the items. For example, index 2 of the
-	/// metrics list is CandelaPerMeterSquared because it was the third metric added. SetItemChecked
+	/// metrics list is VerticalIlluminance because it was the third metric added. SetItemChecked
 	/// throws if an index is not below the item count.
 	/// </summary>
 	public void InitializeChkBoxes(LightingResultsScheduleDefinition definition)
@@ -432,13 +366,8 @@ public class ScheduleCreatorForm : ValrefenForm
 		chkList_CalculationModes.SetItemChecked(3, definition.CalculationModes.HasFlag(CalculationMode.Horticulture));
 		chkList_Metrics.SetItemChecked(0, definition.Metrics.HasFlag(CalcPoints.Metric.Illuminance));
 		chkList_Metrics.SetItemChecked(1, definition.Metrics.HasFlag(CalcPoints.Metric.LuminanceDiffuse));
-		chkList_Metrics.SetItemChecked(2, definition.Metrics.HasFlag(CalcPoints.Metric.LuminanceDiffuse));
-		chkList_Metrics.SetItemChecked(3, definition.Metrics.HasFlag(CalcPoints.Metric.Illuminance));
-		chkList_Metrics.SetItemChecked(4, definition.Metrics.HasFlag(CalcPoints.Metric.VerticalIlluminance));
-		chkList_Metrics.SetItemChecked(5, definition.Metrics.HasFlag(CalcPoints.Metric.DaylightFactor));
-		chkList_Metrics.SetItemChecked(6, definition.Metrics.HasFlag(CalcPoints.Metric.Illuminance));
-		chkList_Metrics.SetItemChecked(7, definition.Metrics.HasFlag(CalcPoints.Metric.Illuminance));
-		chkList_Metrics.SetItemChecked(8, definition.Metrics.HasFlag(CalcPoints.Metric.DaylightFactor));
+		chkList_Metrics.SetItemChecked(2, definition.Metrics.HasFlag(CalcPoints.Metric.VerticalIlluminance));
+		chkList_Metrics.SetItemChecked(3, definition.Metrics.HasFlag(CalcPoints.Metric.DaylightFactor));
 		chkList_DescriptionFields.SetItemChecked(0, definition.DescriptiveFields.HasFlag(ScheduleDescriptiveFields.CalculationPointsName));
 		chkList_DescriptionFields.SetItemChecked(1, definition.DescriptiveFields.HasFlag(ScheduleDescriptiveFields.Calculated));
 		chkList_DescriptionFields.SetItemChecked(2, definition.DescriptiveFields.HasFlag(ScheduleDescriptiveFields.Updated));
@@ -454,13 +383,7 @@ public class ScheduleCreatorForm : ValrefenForm
 		chkList_Statistics.SetItemChecked(4, definition.StatisticTypes.HasFlag(StatisticType.Maximum));
 		chkList_Statistics.SetItemChecked(5, definition.StatisticTypes.HasFlag(StatisticType.Minimum));
 		chkList_Statistics.SetItemChecked(6, definition.StatisticTypes.HasFlag(StatisticType.Average));
-		chkList_Statistics.SetItemChecked(7, definition.StatisticTypes.HasFlag(StatisticType.MaximumToMinimumRatio));
-		chkList_Statistics.SetItemChecked(8, definition.StatisticTypes.HasFlag(StatisticType.MinimumToAverageRatio));
-		chkList_Statistics.SetItemChecked(9, definition.StatisticTypes.HasFlag(StatisticType.Maximum));
-		chkList_Statistics.SetItemChecked(10, definition.StatisticTypes.HasFlag(StatisticType.Minimum));
-		chkList_Statistics.SetItemChecked(11, definition.StatisticTypes.HasFlag(StatisticType.Average));
-		chkList_Statistics.SetItemChecked(12, definition.StatisticTypes.HasFlag(StatisticType.MaximumToMinimumRatio));
-		chkList_Statistics.SetItemChecked(13, definition.StatisticTypes.HasFlag(StatisticType.MinimumToAverageRatio));
+		chkList_Statistics.SetItemChecked(7, definition.StatisticTypes.HasFlag(StatisticType.MinimumToAverageRatio));
 	}
 
 	/// <summary>
