@@ -120,19 +120,29 @@ public class ResultsJobsTests(RevitSession revit)
     }
 
     [Fact]
-    public void CreateScheduleMakesTheNamedScheduleTheActiveView()
+    public void CreateScheduleMakesTheNamedScheduleOfThePickedResultsTheActiveView()
     {
-        var doc = revit.Open();
+        CalcPointsWithResults();
+        var lists = new Dictionary<string, List<string>>();
         void Create(Form form)
         {
+            // The user ticks the default mode, illuminance and its average, and names the schedule.
+            foreach (var (name, tick) in new[] { ("chkList_CalculationModes", "Default"), ("chkList_Metrics", "Illuminance"), ("chkList_Statistics", "Average") })
+            {
+                var list = (System.Windows.Forms.CheckedListBox)form.Controls.Find(name, true).Single();
+                lists[name] = list.Items.Cast<object>().Select(i => i.ToString()).ToList();
+                list.SetItemChecked(lists[name].IndexOf(tick), true);
+            }
             form.Controls.Find("ScheduleNameTxtBox", true).Single().Text = "Office Results";
             Press(form, "btnCreate");
         }
         var result = Result.Failed;
         RevitSession.Answering(Create, () => result = revit.RunBehindLicence(new CreateScheduleCommand()));
         Assert.Equal(Result.Succeeded, result);
+        Assert.All(lists.Values, items => Assert.Equal(items.Distinct(), items));
         var schedule = Assert.IsType<ViewSchedule>(revit.UIApp.ActiveUIDocument.ActiveView);
         Assert.Equal("Office Results", schedule.Name);
+        Assert.Equal(["Default Illuminance Average"], Enumerable.Range(0, schedule.Definition.GetFieldCount()).Select(i => schedule.Definition.GetField(i).GetName()));
 
         revit.UIApp.ActiveUIDocument.Selection.SetElementIds([schedule.Id]);
         Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new SchedulePropertyCommand()));

@@ -146,11 +146,15 @@ namespace Autodesk.Revit.DB
     public class SharedParameterElement : Element
     {
         public Guid GuidValue { get; internal set; }
-        // The shared parameter bound in the document under this GUID, or null.
+        // The shared parameter that the document binds or a loaded family holds under this GUID, or null; the document keeps one, with an id of its own, for each.
         public static SharedParameterElement Lookup(Document document, Guid guid)
         {
-            var definition = document.Bindings.Select(b => b.Definition).OfType<ExternalDefinition>().FirstOrDefault(d => d.GUID == guid);
-            return definition == null ? null : new SharedParameterElement { Document = document, Id = definition.Id, Name = definition.Name, GuidValue = guid };
+            var definition = document.Bindings.Select(b => b.Definition).Concat(document.Elements.OfType<Family>().SelectMany(f => f.InstanceParameters.Select(p => p.Definition)))
+                .OfType<ExternalDefinition>().FirstOrDefault(d => d.GUID == guid);
+            if (definition == null) return null;
+            if (!document.SharedParameterElements.TryGetValue(guid, out var element))
+                document.SharedParameterElements[guid] = element = new SharedParameterElement { Document = document, Id = document.NextId(), Name = definition.Name, GuidValue = guid };
+            return element;
         }
     }
 
