@@ -799,14 +799,14 @@ public sealed class ViewResults
         switch (metric)
         {
             case Core.CalcPoints.Metric.Illuminance:
-            case Core.CalcPoints.Metric.DaylightFactor:
             case Core.CalcPoints.Metric.VerticalIlluminance:
                 resultsSchema.SetUnits([ProjectUnits.Illuminance(document).Abbreviation()], [1]);
                 break;
 
-            // Unlisted metrics get no schema, and RegisterResult would then receive null.
+            // Other metrics are labelled in the display units their values are converted to.
             default:
-                return null;
+                resultsSchema.SetUnits([metric.DisplayUnits(ProjectUnits.Illuminance(document)).Abbreviation()], [1]);
+                break;
         }
 
         return resultsSchema;

@@ -167,16 +167,26 @@ public class ResultsJobsTests(RevitSession revit)
     }
 
     [Fact]
-    public void MetricCommandsSetTheActiveViewsMetric()
+    public void MetricCommandsSetTheActiveViewsMetricWhileItsResultsAreShown()
     {
-        var doc = revit.Open();
-        foreach (var command in new ChangeMetricCommand[] { new ChangeMetricIlluminanceCommand(), new ChangeMetricExitanceCommand(), new ChangeMetricDaylightFactorCommand(),
+        var instance = CalcPointsWithResults();
+        var doc = instance.Instance.Document;
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewCalculationResultsCommand()));
+        var shown = new List<string>();
+        foreach (var command in new ChangeMetricCommand[] { new ChangeMetricExitanceCommand(), new ChangeMetricDaylightFactorCommand(),
             new ChangeMetricLuminanceDiffuseCommand(), new ChangeMetricUnifiedGlareRatingCommand(), new ChangeMetricCylindricalIlluminanceCommand(),
-            new ChangeMetricCylindricalIlluminanceToIlluminanceCommand(), new ChangeMetricPhotosyntheticPhotonFluxDensityCommand() })
+            new ChangeMetricCylindricalIlluminanceToIlluminanceCommand(), new ChangeMetricPhotosyntheticPhotonFluxDensityCommand(), new ChangeMetricIlluminanceCommand() })
         {
-            Assert.Equal(Result.Succeeded, revit.RunBehindLicence(command));
+            RevitSession.Answering(form => { shown.Add(string.Join(" ", RevitSession.Descendants(form).Select(c => c.Text).Prepend(form.Text))); form.Close(); },
+                () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(command)));
             Assert.Equal(command.Metric, doc.ActiveView.GetCalcPointsMetric());
         }
+        Assert.Empty(shown);
+        // The illuminance results show again; daylight factors are labelled in percent, as their values are shown.
+        Assert.NotEmpty(doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, instance).Primitives);
+        var manager = Autodesk.Revit.DB.Analysis.SpatialFieldManager.GetSpatialFieldManager(doc.ActiveView);
+        var daylightFactor = manager.GetRegisteredResults().Select(manager.GetResultSchema).Single(r => r.Name == ViewResults.ResultsSchemaName(CalculationMode.Default, Metric.DaylightFactor));
+        Assert.Equal(["%"], (IList<string>)typeof(Autodesk.Revit.DB.Analysis.AnalysisResultSchema).GetField("UnitNames", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)!.GetValue(daylightFactor));
     }
 
     [Fact]
