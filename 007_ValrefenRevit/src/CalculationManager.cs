@@ -590,9 +590,8 @@ public class CalculationManager
 
         // Serialize calculation points if present
         var calcPointsElement = GetCalculationPointsElement(calculation);
-        // Because this name is a non-null constant, the copy branch below always runs and the
-        // serialization branch is never reached. calcPointsElement is used even when
-        // GetCalculationPointsElement returned null.
+        // The files stored with the calculation are copied when there are any; otherwise the
+        // calc points of the calculation are serialized from the document.
         var calcPointsFileName = "CalcPointsResults.pts"; // Assume new style - everything inside one CalcPointsResults.pts
         var existingCalcPoints = calcPointsElement.GetCalculationPointsFile();
         // These property reads are done only for their side effects, and their values are
@@ -601,7 +600,7 @@ public class CalculationManager
         _ = calcPointsElement.CalcPointsDefinition;
         var calcPointsPackage = GetCalcPoints(calculation);
 
-        if (calcPointsFileName is not null)
+        if (existingCalcPoints is not null)
         {
             // Existing calc points from ElumRevit!
             // Copy over existing calc points files

@@ -241,16 +241,17 @@ public class ResultsJobsTests(RevitSession revit)
     }
 
     [Fact]
-    public void ViewRenderingHandsThePickedRoomsRenderingToTheViewer()
+    public void ViewRenderingHandsThePickedRoomsRenderingAndCalcPointsToTheViewer()
     {
-        var doc = revit.Open();
+        var instance = CalcPointsWithResults();
+        var doc = instance.Instance.Document;
         var saved = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
         Directory.CreateDirectory(saved);
         File.WriteAllText(Path.Combine(saved, "Office.rsf"), "radiosity solution");
-        File.WriteAllText(Path.Combine(saved, "CalcPointsResults.pts"), "calc points results");
         var info = new CalculationInfo { Id = "office", Name = "Rendered Office", Mode = CalculationMode.Default, CalculatedUtc = DateTime.UtcNow,
             CalculationSettings = new HeliosCalculationSettings { CalcPointsLayerId = CalculationMode.Default.ToString() } };
         info.DependencyInfo.OriginatingElementIds.Add(doc.GetElement(new ElementId(3001L)).UniqueId);
+        info.DependencyInfo.CalcPointsInstanceIds.Add(instance.Instance.UniqueId);
         doc.InvokeTransaction(() => new CalculationManager(doc).SaveCalculation(info, Path.Combine(saved, "Office.rsf")), "Save calculation");
 
         var since = DateTime.UtcNow;
@@ -261,11 +262,12 @@ public class ResultsJobsTests(RevitSession revit)
             () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewRenderingCommand()))));
 
         Assert.Empty(errors);
-        // The viewer is handed the rendering, the calc points results and the task beside them.
+        // The viewer is handed the rendering, the task and, as no calc points file was stored with the calculation,
+        // the room's calc points results beside them.
         var calculations = Path.Combine(ApplicationData.FileSystem.UserLocalTemporaryFolder.FullName, "Calculations");
         var rendering = Assert.Single(Directory.GetFiles(calculations, "Rendered Office.rsf", SearchOption.AllDirectories), f => File.GetLastWriteTimeUtc(f) >= since);
         Assert.Equal("radiosity solution", File.ReadAllText(rendering));
-        Assert.Equal("calc points results", File.ReadAllText(Path.Combine(Path.GetDirectoryName(rendering)!, "CalcPointsResults.pts")));
+        Assert.Contains(instance.CalcPointsDefinition.Id, File.ReadAllText(Path.Combine(Path.GetDirectoryName(rendering)!, "CalcPointsResults.pts")));
         Assert.True(File.Exists(Path.ChangeExtension(rendering, ".task")));
     }
 
