@@ -120,19 +120,29 @@ public class ResultsJobsTests(RevitSession revit)
     }
 
     [Fact]
-    public void CreateScheduleMakesTheNamedScheduleTheActiveView()
+    public void CreateScheduleMakesTheNamedScheduleOfThePickedResultsTheActiveView()
     {
-        var doc = revit.Open();
+        CalcPointsWithResults();
+        var lists = new Dictionary<string, List<string>>();
         void Create(Form form)
         {
+            // The user ticks the default mode, illuminance and its average, and names the schedule.
+            foreach (var (name, tick) in new[] { ("chkList_CalculationModes", "Default"), ("chkList_Metrics", "Illuminance"), ("chkList_Statistics", "Average") })
+            {
+                var list = (System.Windows.Forms.CheckedListBox)form.Controls.Find(name, true).Single();
+                lists[name] = list.Items.Cast<object>().Select(i => i.ToString()).ToList();
+                list.SetItemChecked(lists[name].IndexOf(tick), true);
+            }
             form.Controls.Find("ScheduleNameTxtBox", true).Single().Text = "Office Results";
             Press(form, "btnCreate");
         }
         var result = Result.Failed;
         RevitSession.Answering(Create, () => result = revit.RunBehindLicence(new CreateScheduleCommand()));
         Assert.Equal(Result.Succeeded, result);
+        Assert.All(lists.Values, items => Assert.Equal(items.Distinct(), items));
         var schedule = Assert.IsType<ViewSchedule>(revit.UIApp.ActiveUIDocument.ActiveView);
         Assert.Equal("Office Results", schedule.Name);
+        Assert.Equal(["Default Illuminance Average"], Enumerable.Range(0, schedule.Definition.GetFieldCount()).Select(i => schedule.Definition.GetField(i).GetName()));
 
         revit.UIApp.ActiveUIDocument.Selection.SetElementIds([schedule.Id]);
         Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new SchedulePropertyCommand()));
@@ -157,16 +167,26 @@ public class ResultsJobsTests(RevitSession revit)
     }
 
     [Fact]
-    public void MetricCommandsSetTheActiveViewsMetric()
+    public void MetricCommandsSetTheActiveViewsMetricWhileItsResultsAreShown()
     {
-        var doc = revit.Open();
-        foreach (var command in new ChangeMetricCommand[] { new ChangeMetricIlluminanceCommand(), new ChangeMetricExitanceCommand(), new ChangeMetricDaylightFactorCommand(),
+        var instance = CalcPointsWithResults();
+        var doc = instance.Instance.Document;
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewCalculationResultsCommand()));
+        var shown = new List<string>();
+        foreach (var command in new ChangeMetricCommand[] { new ChangeMetricExitanceCommand(), new ChangeMetricDaylightFactorCommand(),
             new ChangeMetricLuminanceDiffuseCommand(), new ChangeMetricUnifiedGlareRatingCommand(), new ChangeMetricCylindricalIlluminanceCommand(),
-            new ChangeMetricCylindricalIlluminanceToIlluminanceCommand(), new ChangeMetricPhotosyntheticPhotonFluxDensityCommand() })
+            new ChangeMetricCylindricalIlluminanceToIlluminanceCommand(), new ChangeMetricPhotosyntheticPhotonFluxDensityCommand(), new ChangeMetricIlluminanceCommand() })
         {
-            Assert.Equal(Result.Succeeded, revit.RunBehindLicence(command));
+            RevitSession.Answering(form => { shown.Add(string.Join(" ", RevitSession.Descendants(form).Select(c => c.Text).Prepend(form.Text))); form.Close(); },
+                () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(command)));
             Assert.Equal(command.Metric, doc.ActiveView.GetCalcPointsMetric());
         }
+        Assert.Empty(shown);
+        // The illuminance results show again; daylight factors are labelled in percent, as their values are shown.
+        Assert.NotEmpty(doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, instance).Primitives);
+        var manager = Autodesk.Revit.DB.Analysis.SpatialFieldManager.GetSpatialFieldManager(doc.ActiveView);
+        var daylightFactor = manager.GetRegisteredResults().Select(manager.GetResultSchema).Single(r => r.Name == ViewResults.ResultsSchemaName(CalculationMode.Default, Metric.DaylightFactor));
+        Assert.Equal(["%"], (IList<string>)typeof(Autodesk.Revit.DB.Analysis.AnalysisResultSchema).GetField("UnitNames", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)!.GetValue(daylightFactor));
     }
 
     [Fact]
@@ -221,16 +241,17 @@ public class ResultsJobsTests(RevitSession revit)
     }
 
     [Fact]
-    public void ViewRenderingHandsThePickedRoomsRenderingToTheViewer()
+    public void ViewRenderingHandsThePickedRoomsRenderingAndCalcPointsToTheViewer()
     {
-        var doc = revit.Open();
+        var instance = CalcPointsWithResults();
+        var doc = instance.Instance.Document;
         var saved = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
         Directory.CreateDirectory(saved);
         File.WriteAllText(Path.Combine(saved, "Office.rsf"), "radiosity solution");
-        File.WriteAllText(Path.Combine(saved, "CalcPointsResults.pts"), "calc points results");
         var info = new CalculationInfo { Id = "office", Name = "Rendered Office", Mode = CalculationMode.Default, CalculatedUtc = DateTime.UtcNow,
             CalculationSettings = new HeliosCalculationSettings { CalcPointsLayerId = CalculationMode.Default.ToString() } };
         info.DependencyInfo.OriginatingElementIds.Add(doc.GetElement(new ElementId(3001L)).UniqueId);
+        info.DependencyInfo.CalcPointsInstanceIds.Add(instance.Instance.UniqueId);
         doc.InvokeTransaction(() => new CalculationManager(doc).SaveCalculation(info, Path.Combine(saved, "Office.rsf")), "Save calculation");
 
         var since = DateTime.UtcNow;
@@ -241,11 +262,12 @@ public class ResultsJobsTests(RevitSession revit)
             () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewRenderingCommand()))));
 
         Assert.Empty(errors);
-        // The viewer is handed the rendering, the calc points results and the task beside them.
+        // The viewer is handed the rendering, the task and, as no calc points file was stored with the calculation,
+        // the room's calc points results beside them.
         var calculations = Path.Combine(ApplicationData.FileSystem.UserLocalTemporaryFolder.FullName, "Calculations");
         var rendering = Assert.Single(Directory.GetFiles(calculations, "Rendered Office.rsf", SearchOption.AllDirectories), f => File.GetLastWriteTimeUtc(f) >= since);
         Assert.Equal("radiosity solution", File.ReadAllText(rendering));
-        Assert.Equal("calc points results", File.ReadAllText(Path.Combine(Path.GetDirectoryName(rendering)!, "CalcPointsResults.pts")));
+        Assert.Contains(instance.CalcPointsDefinition.Id, File.ReadAllText(Path.Combine(Path.GetDirectoryName(rendering)!, "CalcPointsResults.pts")));
         Assert.True(File.Exists(Path.ChangeExtension(rendering, ".task")));
     }
 
