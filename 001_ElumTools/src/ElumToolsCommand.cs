@@ -145,6 +145,10 @@ public abstract class ElumToolsCommand : IExternalCommand, IExternalCommandAvail
             if (!ApplicationData.License.IsActive)
                 return Result.Cancelled;
         }
+        return ExecuteAfterLicenseCheck(ref message, elements);
+    }
+    private Result ExecuteAfterLicenseCheck(ref string message, ElementSet elements)
+    {
         if(!ValidateActiveGraphicalView())
             return Result.Cancelled;
         else if (RequiresValidatedDocument && !Doc!.IsFamilyDocument)

@@ -56,27 +56,22 @@ public sealed class RevitSession : IDisposable
         return command.Execute(new ExternalCommandData(UIApp), ref message, new ElementSet());
     }
 
+    delegate Result AfterLicenseCheck(ref string message, ElementSet elements);
+
     /// <summary>
-    /// Runs a licensed command from behind the licence check, as the base command goes on once the
-    /// licence is active: its own data, the document's validation, one transaction group, Execute.
+    /// Runs a licensed command from behind the licence check: its own data, then the base command's
+    /// own step after the check, as it goes on once the licence is active.
     /// </summary>
     public Result RunBehindLicence(ElumToolsCommand command, params TaskDialogResult[] answers)
     {
         foreach (var answer in answers) UIHost.Answers.Enqueue(answer);
         typeof(ElumToolsCommand).GetMethod("InitializeCommandData", BindingFlags.NonPublic | BindingFlags.Instance)!
             .Invoke(command, [new ExternalCommandData(UIApp)]);
+        var afterCheck = (AfterLicenseCheck)Delegate.CreateDelegate(typeof(AfterLicenseCheck), command,
+            typeof(ElumToolsCommand).GetMethod("ExecuteAfterLicenseCheck", BindingFlags.NonPublic | BindingFlags.Instance)!);
         var doc = UIApp.ActiveUIDocument?.Document;
-        try
-        {
-            if (doc is null || doc.IsFamilyDocument) return command.Execute();
-            var validated = (bool)typeof(ElumToolsCommand).GetProperty("RequiresValidatedDocument", BindingFlags.NonPublic | BindingFlags.Instance)!.GetValue(command);
-            if (validated && doc.ElumToolsValidateDocument() != RevitExtensions.ElumToolsDocumentValidation.Success) return Result.Cancelled;
-            using var group = new TransactionGroup(doc, command.GetType().Name);
-            group.Start();
-            var result = command.Execute();
-            if (result == Result.Succeeded) group.Assimilate();
-            return result;
-        }
+        string message = "";
+        try { return afterCheck(ref message, new ElementSet()); }
         finally
         {
             UIHost.Answers.Clear();
