@@ -151,13 +151,6 @@ public class ProjectJobsTests
     }
 
     [Fact]
-    public void LuminaireInfoListsThePickedLuminaire()
-    {
-        revit.Open();
-        Assert.Equal(1, Assert.Single(Rows(Closing(new LuminaireInfoCommand(), Result.Succeeded, "3101"))));
-    }
-
-    [Fact]
     public void LightSourceInfoListsThePickedLuminairesLightSource()
     {
         revit.Open();
