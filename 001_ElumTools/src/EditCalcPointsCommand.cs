@@ -29,7 +29,7 @@ namespace ElumTools
             // An empty pre-selection falls back to a single pick; a cancelled pick yields no
             // element and is filtered out, ending in Cancelled.
             if (selectedElements.IsNullOrEmptyValrefen())
-                selectedElements = new[] { new ElementInfo(SelectionExtensions.SelectElementWithCalcPoints(UIDoc)) }.WhereNotNullValrefen().ToList();
+                selectedElements = new[] { SelectionExtensions.SelectElementWithCalcPoints(UIDoc) }.WhereNotNullValrefen().Select(e => new ElementInfo(e)).ToList();
             if (selectedElements.IsNullOrEmptyValrefen())
                 return Autodesk.Revit.UI.Result.Cancelled;
 

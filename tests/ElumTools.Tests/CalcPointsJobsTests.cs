@@ -17,6 +17,9 @@ public class CalcPointsJobsTests(RevitSession revit)
     /// <summary>The forms the last run showed; an error dialog is closed and listed too.</summary>
     readonly List<Form> Shown = [];
 
+    /// <summary>What the user changes on a form before pressing OK.</summary>
+    Action<Form> Edit = _ => { };
+
     /// <summary>
     /// Runs the command from behind the licence check with the given picks and task dialog answers,
     /// pressing OK on each form it shows and closing a list.
@@ -30,6 +33,7 @@ public class CalcPointsJobsTests(RevitSession revit)
         {
             if (form.GetType().Name == "ElumToolsProgressForm") return;
             Shown.Add(form);
+            Edit(form);
             if (form.Controls.Find("btnOK", true).FirstOrDefault() is System.Windows.Forms.Button ok) ok.PerformClick();
             else form.Close();
         }, () => result = revit.RunBehindLicence(command, answers));
@@ -134,24 +138,38 @@ public class CalcPointsJobsTests(RevitSession revit)
         Assert.Equal([1.0, 3.0], tops.Select(z => Math.Round(z, 6)));
     }
 
+    /// <summary>Doubles the point spacing on the calc points form, as a user types it.</summary>
+    static void DoubleTheSpacing(Form form)
+    {
+        if (form.Controls.Find("txtPointsSpacing", true).SingleOrDefault() is Valrefen.UI.ValrefenNumericTextbox spacing) spacing.Value *= 2;
+    }
+
+    static double Spacing(Document doc) => Assert.Single(doc.GetCalcPointsDefinitions()).CalcPointsSimpleDefinition.Options.RegionOptions.PointSpacing.X;
+
     [Fact]
-    public void EditCalcPointsOpensThePickedElementsPoints()
+    public void EditCalcPointsStoresTheEditOfThePickedElementsPointsAndEndsWhenThePickIsCancelled()
     {
         var doc = revit.Open();
-        var instance = AddOfficePoints(doc);
+        AddOfficePoints(doc);
+        var spacing = Spacing(doc);
+        Edit = DoubleTheSpacing;
+        Assert.Equal(Result.Cancelled, Run(new EditCalcPointsCommand(), []));
+        Assert.Empty(ShownForms);
         Assert.Equal(Result.Succeeded, Run(new EditCalcPointsCommand(), [["3001"]]));
         Assert.Equal(["CalcPointsForm"], ShownForms);
-        Assert.Equal(instance.Instance.Id, Assert.Single(doc.GetCalcPointsDefinitions()).Instance.Id);
+        Assert.Equal(2 * spacing, Spacing(doc), 6);
     }
 
     [Fact]
-    public void EditCalcPointsMultipleOpensThePickedInstances()
+    public void EditCalcPointsMultipleStoresTheEditOfThePickedInstances()
     {
         var doc = revit.Open();
         var instance = AddOfficePoints(doc);
+        var spacing = Spacing(doc);
+        Edit = DoubleTheSpacing;
         Assert.Equal(Result.Succeeded, Run(new EditCalcPointsMultipleCommand(), [[instance.Instance.Id.Value.ToString()]]));
         Assert.Equal(["CalcPointsForm"], ShownForms);
-        Assert.Single(doc.GetCalcPointsDefinitions());
+        Assert.Equal(2 * spacing, Spacing(doc), 6);
     }
 
     [Fact]
