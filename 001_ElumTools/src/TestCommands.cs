@@ -94,8 +94,6 @@ public class CustomExporterTestCommand : ElumToolsTestCommand
 [Transaction(TransactionMode.Manual)]
 public class CalculationStatusCommand : ElumToolsTestCommand
 {
-    protected override bool RequiresLicense => false;
-
     public override Result Execute()
     {
         ElumToolsCalculationManager.TaskManager.ShowForm();

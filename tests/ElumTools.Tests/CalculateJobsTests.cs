@@ -179,7 +179,7 @@ public class CalculateJobsTests(RevitSession revit)
     public void CalculationStatusCommandShowsTheTaskManagersStatus()
     {
         revit.Open();
-        Assert.Equal(Result.Succeeded, revit.Run(new CalculationStatusCommand()));
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new CalculationStatusCommand()));
         var form = System.Windows.Forms.Application.OpenForms.OfType<CalculationStatusForm>().Single();
         Assert.Contains("ArrayOfCalculationTask", form.Controls.Find("txtCalcStatus", true).Single().Text);
         form.Close();
