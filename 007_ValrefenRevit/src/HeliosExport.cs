@@ -65,6 +65,8 @@ public class HeliosExport
     readonly List<Definition> CalcPointsDefinitions = new List<Definition>();
     readonly List<Series> CalcPointsSeries = new List<Series>();
     readonly List<string> OriginatingElementIds = new List<string>();
+    readonly HashSet<string> CalcPointsInstanceIds = new HashSet<string>();
+    readonly HashSet<ElumToolsElementId> IncludedElementIds = new HashSet<ElumToolsElementId>();
 
     Element CurrentElement;
     List<Surface3> CurrentSurfaces;
@@ -157,6 +159,7 @@ public class HeliosExport
         var list = boundaries.EmptyIfNullValrefen().Where(b => b?.ExtrusionDefinition != null).ToList();
         if (list.Count == 0) return null;
         foreach (var boundary in list) AddDependencyOriginatingElement(boundary.Element.Element);
+        foreach (var instance in list.SelectMany(b => b.CalcPointsDefinitions)) ExportCalcPoints(instance);
 
         var surfaces = list.SelectMany(b => b.SolidGeometry.Surfaces).Select(s => s.WithMaterialId(AddMaterial(CategoryMap.SurfacesWithoutMaterial))).ToList();
         var boundaryEntity = AddEntity("Boundaries", surfaces, false);
@@ -187,6 +190,7 @@ public class HeliosExport
                 ExportCalcPoints(instance);
                 continue;
             }
+            IncludedElementIds.Add(new ElumToolsElementId(element, info.Link));
             ExportElement(element, info.LinkTransform);
         }
     }
@@ -366,6 +370,7 @@ public class HeliosExport
     public void FinalizeExportElement(Element element, bool writeSurfaces)
     {
         if (CurrentElement == null) return;
+        IncludedElementIds.Add(new ElumToolsElementId(element));
         if (CurrentLuminaire != null)
         {
             AddLuminaire(CurrentLuminaire, null);
@@ -384,6 +389,7 @@ public class HeliosExport
         var definition = instance.CalcPointsDefinition;
         if (definition == null || CalcPointsDefinitions.Any(d => d.Id == definition.Id)) return;
         CalcPointsDefinitions.Add(definition);
+        CalcPointsInstanceIds.Add(instance.Instance.UniqueId);
         CalcPointsSeries.AddRange(instance.CalcPointsSeries?.Series ?? Enumerable.Empty<Series>());
     }
 
@@ -474,7 +480,12 @@ public class HeliosExport
             Id = calculationId,
             Mode = mode,
             Name = export.ExportSettings.EnvironmentName,
-            DependencyInfo = { OriginatingElementIds = new HashSet<string>(export.OriginatingElementIds) },
+            DependencyInfo =
+            {
+                OriginatingElementIds = new HashSet<string>(export.OriginatingElementIds),
+                CalcPointsInstanceIds = export.CalcPointsInstanceIds,
+                IncludedElementIds = export.IncludedElementIds,
+            },
         };
         new ValrefenDataContractSerializer<CalculationTask>().SaveFile(AssemblyData.AssemblyVersion, task, Path.ChangeExtension(environmentFilePath, ".task"));
         ElumToolsCalculationManager.TaskManager?.AddTask(task);

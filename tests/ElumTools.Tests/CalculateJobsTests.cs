@@ -215,12 +215,21 @@ public class CalculateJobsTests(RevitSession revit)
     }
 
     [Fact]
-    public void CalculationResultsComeBackIntoTheDocument()
+    public void RoomCalculationBringsItsCalcPointResultsBackAndAMovedLuminaireResetsThem()
     {
         var doc = revit.Open();
+        Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL = true;
+        UIHost.Picks.Enqueue(["3001"]);
+        Assert.Equal(Result.Succeeded, Calculate(new AddCalcPointsRoomCommand(), form => Click(form, "btnOK")));
+        var points = Assert.Single(doc.GetCalcPointsDefinitions());
         UIHost.Picks.Enqueue(["3001"]);
         Assert.Equal(Result.Succeeded, Calculate(new CalculateRoomCommand()));
+        Assert.Empty(Errors);
         var task = TaskOf(doc.GetElement(new ElementId(3001L)));
+        // The viewer is handed the room's points beside the environment.
+        var handed = new ValrefenDataContractSerializer<Valrefen.Core.CalcPoints.DefinitionGroup>()
+            .LoadFile(Path.Combine(Path.GetDirectoryName(task.EnvironmentFilePath)!, HeliosStandalone.CalcPointsDefinitionsFileName), null).DataObject;
+        Assert.Equal(points.CalcPointsDefinition.Id, Assert.Single(handed.Definitions).Id);
 
         // The viewer's hidden calculation on the environment handed over, as its Main runs it behind its licence check.
         void Set(string name, object value) => typeof(Valrefen.HeliosViewer.Globals).GetField(name, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static)!.SetValue(null, value);
@@ -232,7 +241,7 @@ public class CalculateJobsTests(RevitSession revit)
         typeof(Valrefen.HeliosViewer.Globals).GetMethod("RunProgram", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static)!.Invoke(null, null);
         helios.WriteCalculationTaskUpdateFile();
 
-        // Revit's idle time lets the add-in pick up the completed task.
+        // Revit's idle time lets the add-in pick up the completed task and its calc point results.
         var manager = new CalculationManager(doc);
         for (var tries = 0; tries < 50 && manager.FindCalculationInfo(task.CalculationId) is null; tries++)
         {
@@ -240,6 +249,16 @@ public class CalculateJobsTests(RevitSession revit)
             Thread.Sleep(100);
         }
         Assert.NotNull(manager.FindCalculationInfo(task.CalculationId)?.RadiositySolutionFileInfo);
+        Assert.Contains(task.CalculationId, Assert.Single(doc.GetCalcPointsDefinitions()).CalcPointsResults.Results.Select(r => r.CalculationId));
+
+        // Moving the room's luminaire afterwards resets the results (the dialog's default answer).
+        using (var transaction = new Transaction(doc, "Move"))
+        {
+            transaction.Start();
+            ElementTransformUtils.MoveElement(doc, new ElementId(3101L), new XYZ(1, 0, 0));
+            transaction.Commit();
+        }
+        Assert.Null(Assert.Single(doc.GetCalcPointsDefinitions()).CalcPointsResults);
     }
 
     [Fact]
