@@ -45,10 +45,11 @@ public class PDFExportModelPreparationHandler
                 PrepareTextTypeForStyle(analysisStyle);
                 ApplyTextTypeToDisplayStyle(analysisStyle);
 
-                // Throws KeyNotFoundException when a style had no valid text type, because nothing
-                // was stored for it. With several styles, the last one's original text type is
-                // passed to the value family.
-                textTypeId = originalTextTypeIds[analysisStyle.OriginalDisplayStyleId];
+                // A view without a display style or valid text type stored nothing and is skipped.
+                // With several styles, the last one's original text type is passed to the value
+                // family.
+                if (analysisStyle.OriginalDisplayStyleId != null && originalTextTypeIds.TryGetValue(analysisStyle.OriginalDisplayStyleId, out var originalTextTypeId))
+                    textTypeId = originalTextTypeId;
             }
         }, "Prepare text annotation types for PDF export");
 

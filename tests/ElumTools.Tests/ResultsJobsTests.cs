@@ -194,7 +194,7 @@ public class ResultsJobsTests(RevitSession revit)
     }
 
     [Fact]
-    public void PrintResultWritesThePlansShownResultsToAPdf()
+    public void PrintResultWritesAPlansShownResultsAndAViewWithoutResultsToOnePdf()
     {
         var instance = CalcPointsWithResults();
         var doc = instance.Instance.Document;
@@ -202,18 +202,24 @@ public class ResultsJobsTests(RevitSession revit)
         revit.UIApp.ActiveUIDocument.ActiveView = plan;
         Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewCalculationResultsCommand()));
         var folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+        var others = new List<string>();
         void Export(Form form)
         {
+            if (form is not PDFExportOptionsForm) { others.Add(form.Text); form.Close(); return; }
             form.Controls.Find("txtFolder", true).Single().Text = folder;
             form.Controls.Find("txtFileName", true).Single().Text = "Results";
             ((System.Windows.Forms.CheckBox)form.Controls.Find("chkOpenFile", true).Single()).Checked = false;
+            var views = (System.Windows.Forms.CheckedListBox)form.Controls.Find("chkListViews", true).Single();
+            views.SetItemChecked(views.Items.IndexOf("Level 1 Ceiling"), true);
             Press(form, "btnOk");
         }
         var result = Result.Failed;
         RevitSession.Answering(Export, () => result = revit.RunBehindLicence(new PrintResultCommand()));
         Assert.Equal(Result.Succeeded, result);
+        Assert.Empty(others);
         var pdf = File.ReadAllText(Path.Combine(folder, "Results.pdf"));
         Assert.StartsWith("%PDF", pdf);
+        Assert.Contains("Level 1 Ceiling: ", pdf);
         // A marker and a value label stood at each point while the plan printed; the command rolls them back after.
         var points = instance.CalcPointsSeries.Series.Sum(s => s.Positions.Count());
         var printed = int.Parse(System.Text.RegularExpressions.Regex.Match(pdf, "Level 1: ([0-9]+) elements").Groups[1].Value);
