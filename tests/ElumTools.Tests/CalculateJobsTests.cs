@@ -218,7 +218,6 @@ public class CalculateJobsTests(RevitSession revit)
     public void RoomCalculationBringsItsCalcPointResultsBackAndAMovedLuminaireResetsThem()
     {
         var doc = revit.Open();
-        Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL = true;
         UIHost.Picks.Enqueue(["3001"]);
         Assert.Equal(Result.Succeeded, Calculate(new AddCalcPointsRoomCommand(), form => Click(form, "btnOK")));
         var points = Assert.Single(doc.GetCalcPointsDefinitions());
