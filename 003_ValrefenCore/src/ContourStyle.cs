@@ -12,8 +12,10 @@ namespace Valrefen.Core;
 [ImmutableObject(true)]
 public class ContourStyle : IEquatable<ContourStyle>
 {
-    [DataMember(Name = "ContourSettings")]
     private ImmutableArray<ContourSettings> _ContourSettings;
+    // Stored as a plain array: the DataContract serializer can't fill an ImmutableArray.
+    [DataMember(Name = "ContourSettings")]
+    private ContourSettings[] _ContourSettingsArray { get => _ContourSettings.ToArray(); set => _ContourSettings = value.ToImmutableArray(); }
     [DataMember(Name = "IsolineOpacity")]
     private double _IsolineOpacity;
     [DataMember(Name = "SpatialMapOpacity")]

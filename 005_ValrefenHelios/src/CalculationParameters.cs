@@ -28,8 +28,19 @@ namespace Valrefen.Helios
             LightAbsorbedExterior = 1;
         }
 
-        [DataMember] public CalculationProgressState ProgressState { get; set; }
-        [DataMember] public CalculationControlState ControlState { get; set; }
+        private CalculationProgressState _ProgressState;
+        private CalculationControlState _ControlState;
+        [DataMember] public CalculationProgressState ProgressState { get => _ProgressState; set { _ProgressState = value; OnStateChanged(); } }
+        [DataMember] public CalculationControlState ControlState { get => _ControlState; set { _ControlState = value; OnStateChanged(); } }
+
+        // A change of state changes what the commands may do; controls bound to them follow these events.
+        public event EventHandler CalculateAllowedChanged, PauseResumeAllowedChanged, NextCalculationStepAllowedChanged, CancelAllowedChanged, RaytraceAllowedChanged, ChangeSettingsAllowedChanged;
+
+        private void OnStateChanged()
+        {
+            foreach (var handler in new[] { CalculateAllowedChanged, PauseResumeAllowedChanged, NextCalculationStepAllowedChanged, CancelAllowedChanged, RaytraceAllowedChanged, ChangeSettingsAllowedChanged })
+                handler?.Invoke(this, EventArgs.Empty);
+        }
 
         // What the viewer's commands may do in the current state.
         private bool Running => ControlState == CalculationControlState.InProgress || ControlState == CalculationControlState.Paused;

@@ -400,6 +400,7 @@ public partial class HeliosStandalone
             ControlState = CalculationControlState.InProgress,
             ProgressState = CalculationProgressState.InitializingCalculation
         };
+        CalculationParametersInitialized?.Invoke();
         LastRadiosityStepCount = 0;
         CalculationStepRequested = false;
         CalculationTimer = Stopwatch.StartNew();

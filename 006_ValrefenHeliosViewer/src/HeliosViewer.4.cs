@@ -352,6 +352,11 @@ public partial class HeliosViewer : UserControl
 		// The daylighting button shows when daylighting is enabled or the extra commands are
 		// visible.
 		btnDaylighting.Visible = Helios.Daylighting.DaylightEnabled || ExtraneousCommandsVisible;
+		// The new environment is drawn before the view fits it.
+		if (Helios.EnvironmentInitialized)
+		{
+			UpdateDisplay();
+		}
 		ZoomExtents();
 	}
 
@@ -391,13 +396,13 @@ public partial class HeliosViewer : UserControl
 	}
 
 	/// <summary>
-	/// Rebuilds the metric list after calc points are computed. An empty result set clears the
-	/// combo box. The selected metric is reset to the first available one when it is no longer
-	/// offered, and this check happens before the direct-only substitution below.
+	/// Rebuilds the metric list after calc points are computed. A missing or empty result set
+	/// clears the combo box. The selected metric is reset to the first available one when it is no
+	/// longer offered, and this check happens before the direct-only substitution below.
 	/// </summary>
 	private void Helios_CalcPointsCalculated()
 	{
-		if (Helios?.CalcPointsResults?.Results.IsNullOrEmptyValrefen() == true)
+		if (Helios?.CalcPointsResults?.Results.IsNullOrEmptyValrefen() != false)
 		{
 			mnuCalcPointsMetric.ComboBox.ComboBox.DataSource = null;
 			return;

@@ -176,7 +176,7 @@ namespace Valrefen.HeliosViewer
                 }
 
                 // بارگذاری محیط و انجام محاسبه در صورت نیاز
-                if (this.Helios.OpenOrLoadEnvironment(this.EnvironmentFilePath, this.AutoSave))
+                if (this.Helios.OpenOrLoadEnvironment(this.EnvironmentFilePath, true))
                 {
                     // The default view is applied only after the environment loads, because it
                     // depends on the loaded geometry. When no settings file exists, or the saved

@@ -234,8 +234,10 @@ namespace Valrefen.HeliosViewer
             var destRect = new System.Drawing.Rectangle(0, 0, width, height);
             var destImage = new System.Drawing.Bitmap(width, height);
 
-            // Keeps the source DPI, so the resized copy reports the same resolution.
-            destImage.SetResolution(image.HorizontalResolution, image.VerticalResolution);
+            // Keeps the source DPI, so the resized copy reports the same resolution; a bitmap made
+            // on a pixel buffer has none under libgdiplus, and the copy then keeps its own.
+            if (image.HorizontalResolution > 0 && image.VerticalResolution > 0)
+                destImage.SetResolution(image.HorizontalResolution, image.VerticalResolution);
 
             using (var graphics = System.Drawing.Graphics.FromImage(destImage))
             {

@@ -73,10 +73,11 @@ Public Class SettingsForm(Of T As New)
     End Sub
 
     ''' <summary>
-    ''' A deep copy through the data contract serializer.
+    ''' A deep copy through the data contract serializer; a type that is no data contract (a summary,
+    ''' only shown) is shown itself.
     ''' </summary>
     Private Shared Function Copy(settings As T) As T
-        If settings Is Nothing Then Return settings
+        If settings Is Nothing OrElse Not GetType(T).IsDefined(GetType(DataContractAttribute), True) Then Return settings
         Dim serializer As New DataContractSerializer(GetType(T))
         Using stream As New IO.MemoryStream()
             serializer.WriteObject(stream, settings)
