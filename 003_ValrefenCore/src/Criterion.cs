@@ -66,12 +66,15 @@ namespace Valrefen.Core
       }
 
       /// <summary>
-      /// MemberwiseClone shares the Children array and copies both caches. The action must only
-      /// assign fields, because the original instance must stay unchanged.
+      /// MemberwiseClone shares the Children array; both caches are dropped, so the copy computes
+      /// them from its own values. The action must only assign fields, because the original
+      /// instance must stay unchanged.
       /// </summary>
       private Criterion ShallowCopyWith(Action<Criterion> action)
       {
          Criterion copy = (Criterion)this.MemberwiseClone();
+         copy._ComparisonTargetValue = null;
+         copy._hashCodeCache = null;
          action(copy);
          return copy;
       }
@@ -104,9 +107,8 @@ namespace Valrefen.Core
       /// </summary>
       private double? _ComparisonTargetValue;
       /// <summary>
-      /// Computed once from TargetValue, PrecisionMode and Precision, then cached. MemberwiseClone
-      /// copies this cache, so a clone from WithTargetValue, WithPrecisionMode or WithPrecision
-      /// keeps the old rounded target unless the cache is still empty.
+      /// Computed once from TargetValue, PrecisionMode and Precision, then cached; a copy made by
+      /// a With method computes its own.
       /// </summary>
       public double ComparisonTargetValue => _ComparisonTargetValue ?? (double)(_ComparisonTargetValue = ComparisonValue(this.TargetValue));
 
@@ -265,8 +267,8 @@ namespace Valrefen.Core
             return _hashCodeCache.Value;
 
          // Children are left out of the hash but included in Equals. Equal criteria still hash
-         // alike; criteria that differ only in children collide. The cache is copied by
-         // ShallowCopyWith in the same way as the comparison target.
+         // alike; criteria that differ only in children collide. ShallowCopyWith drops the cache
+         // as it does the comparison target.
          return (int)(_hashCodeCache = HashCodeCreator.Create(
             _TargetValue.GetHashCode(),
             _Mode.GetHashCode(),

@@ -357,9 +357,9 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         // ".layoutassistant" extension. For example, "room.env" becomes "room.layoutassistant".
         string fn = Path.ChangeExtension(EnvironmentFilePath, ".layoutassistant");
         ValrefenDataContractSerializer<LuminaireLayoutAssistant> serializer = new ValrefenDataContractSerializer<LuminaireLayoutAssistant>();
-        this.Assistant = serializer.LoadFile(fn).DataObject;
-        // When no file was loaded, LoadFile yields a null DataObject, and the assistant falls back
-        // to LuminaireLayoutAssistant.Test().
+        this.Assistant = serializer.LoadFile(fn)?.DataObject;
+        // When no file was loaded, LoadFile yields a null DataObject (and no result when the file
+        // can't be read), and the assistant falls back to LuminaireLayoutAssistant.Test().
         Assistant = Assistant ?? LuminaireLayoutAssistant.Test();
         Updating = false;
         UpdateForm();

@@ -44,6 +44,11 @@ namespace Valrefen.Core
 
         private int? _hashCodeCache;
 
+        [Newtonsoft.Json.JsonConstructor]
+        private Color4()
+        {
+        }
+
         public Color4(double r, double g, double b, double a)
         {
             _R = r;
