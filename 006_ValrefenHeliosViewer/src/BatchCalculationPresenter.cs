@@ -656,9 +656,10 @@ namespace Valrefen.HeliosViewer
             if (_model.Rows == null) return null;
             foreach (var row in _model.Rows)
             {
-                // Ordinal, case-insensitive comparison; the first match wins. A null path matches
-                // a row whose FilePath is also null.
-                if (string.Equals(row.FilePath, filePath, StringComparison.OrdinalIgnoreCase)) return row;
+                // Ordinal, case-insensitive comparison without the extension, so a row's world
+                // (.wld) matches the environment (.env) its worker reports; the first match wins. A
+                // null path matches a row whose FilePath is also null.
+                if (string.Equals(Path.ChangeExtension(row.FilePath, null), Path.ChangeExtension(filePath, null), StringComparison.OrdinalIgnoreCase)) return row;
             }
             return null;
         }

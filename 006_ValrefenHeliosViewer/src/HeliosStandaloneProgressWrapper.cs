@@ -90,7 +90,7 @@ namespace Valrefen.HeliosViewer
                             string message = $"Calculation completed in {elapsedTime} seconds";
 
                             // AutoFinalize picks between the "completed" message and the
-                            // "completed without export" message.
+                            // "completed without export" message, which carries that state.
                             if (_helios.AutoFinalize)
                             {
                                 await _progressSender.SendCalculationCompletedAsync(
@@ -106,7 +106,7 @@ namespace Valrefen.HeliosViewer
                                     _helios.EnvironmentFilePath,
                                     message,
                                     calculationId,
-                                    controlState,
+                                    CalculationControlState.CompleteWithoutExport.ToString(),
                                     progressState);
                             }
                         }
