@@ -83,9 +83,18 @@ namespace Valrefen.HeliosViewer
                 return;
             }
 
+            OpenEnvironment();
+        }
+
+        /// <summary>
+        /// Opens the environment with its calc points, the annual daylight meters, in the viewer,
+        /// and its saved views.
+        /// </summary>
+        internal void OpenEnvironment()
+        {
             Helios.ThreadSyncronizingObject = this;
             HeliosViewer1.Initialize(Helios, HeliosViewerSettings, Globals.Mode.AnnualDaylight);
-            if (Helios.OpenOrLoadEnvironment(EnvironmentFilePath, false))
+            if (Helios.OpenOrLoadEnvironment(EnvironmentFilePath, true))
             {
                 LoadData();
             }
