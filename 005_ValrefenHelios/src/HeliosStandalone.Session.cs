@@ -538,8 +538,8 @@ public partial class HeliosStandalone
     }
 
     /// <summary>
-    /// After radiosity: annual daylight meters, then calc points, then the summary and, with
-    /// AutoFinalize, the solution.
+    /// After radiosity: annual daylight meters, then calc points, then, with AutoFinalize, the
+    /// solution and its summary, and then the completion.
     /// </summary>
     private void CompleteCalculation()
     {
@@ -563,11 +563,13 @@ public partial class HeliosStandalone
             CalculationCanceled?.Invoke();
             return;
         }
+        // Saved before either state says Complete: a caller waiting on them saves it next, and the
+        // two saves must not write the same files at once.
+        if (AutoFinalize)
+            SaveEnvironment();
         // Complete in both states at once: a caller waiting on the progress state reads the control state next.
         Calculation.ControlState = CalculationControlState.Complete;
         Calculation.ProgressState = CalculationProgressState.Complete;
-        if (AutoFinalize)
-            SaveEnvironment();
         CalculationComplete?.Invoke();
         UpdateDisplayViewers();
     }
