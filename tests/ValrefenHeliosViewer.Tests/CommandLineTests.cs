@@ -25,7 +25,7 @@ public class CommandLineTests
     /// <summary>
     /// Parses the arguments as the process's command line; returns the UI culture parsing set.
     /// </summary>
-    private static string HandleCommandLine(params string[] arguments)
+    internal static string HandleCommandLine(params string[] arguments)
     {
         var original = Environment.GetCommandLineArgs();
         var culture = Thread.CurrentThread.CurrentUICulture;

@@ -2,20 +2,28 @@ using System.Net;
 using System.Net.Http;
 using System.Net.Sockets;
 using System.Reflection;
+using System.Runtime.ExceptionServices;
 using System.Text;
 using System.Windows.Forms;
+using Newtonsoft.Json;
+using Valrefen.Core;
+using Valrefen.Core.CalcPoints;
 using Valrefen.Core.Serialization;
+using Valrefen.Graphics.OpenGL;
 using Valrefen.Helios;
 using Valrefen.HeliosViewer;
 using Valrefen.Licensing;
 using Valrefen.Licensing.Stubs;
+using Valrefen.UI;
+using Valrefen.WeatherData;
 using Xunit;
+using Globals = Valrefen.HeliosViewer.Globals;
 
 namespace ValrefenHeliosViewer.Tests;
 
 /// <summary>
-/// The viewer's jobs, run as Globals.Main runs them: its state is set as the command line sets it,
-/// and each job starts from the step that follows the licence check.
+/// The viewer's jobs, run as Globals.Main runs them: its command line is parsed and each job starts
+/// from the step that follows the licence check, on environments written by the project's own writers.
 /// </summary>
 public class ViewerTests
 {
@@ -23,34 +31,103 @@ public class ViewerTests
 
     private static void Set(string name, object value) => typeof(Globals).GetField(name, Hidden).SetValue(null, value);
 
+    private static object Get(string name) => typeof(Globals).GetField(name, Hidden).GetValue(null);
+
     private static object Run(string name) => typeof(Globals).GetMethod(name, Hidden).Invoke(null, null);
 
+    private static object Field(object owner, string name) => owner.GetType().GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(owner);
+
+    private static string Folder() => Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName;
+
+    private static void Save<T>(T data, string filePath, Mode mode = Mode.JsonDotNetJson) =>
+        Assert.True(new ValrefenDataContractSerializer<T> { SerializationMode = mode }.SaveFile(new Version(1, 0, 0, 0), data, filePath));
+
     /// <summary>
-    /// A copy of the example environment in its own folder, as the calculation writes beside it.
+    /// An office 12 x 8 m, written as the add-in's export writes it: the world with its luminaires,
+    /// calc points on the workplane (facing up) and on a wall; returns the world (.wld).
     /// </summary>
-    private static string ExampleEnvironment()
+    private static string Office(int luminaires = 6)
     {
-        var folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())).FullName;
-        foreach (var file in Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "example")))
+        var folder = Folder();
+        var world = new HeliosWorld { Name = "Office" };
+        for (var i = 0; i < luminaires; i++)
         {
-            File.Copy(file, Path.Combine(folder, Path.GetFileName(file)));
+            var luminaire = new HeliosEntity { GroupId = "Troffer", IsLuminaire = true, FileData = "ENTITY Troffer" };
+            luminaire.SetTransform(new Vector3(1, 1, 1), new Vector3(0, 0, 0), new Vector3(2 + 4 * (i % 3), 2 + 4 * (i / 3), 3.5));
+            world.Entities.Add(luminaire);
         }
-        return Path.Combine(folder, "room.wld");
+        var worldFilePath = Path.Combine(folder, "Office.wld");
+        Assert.True(world.WriteWorldFiles(worldFilePath));
+        var wall = Enumerable.Range(1, 5).Select(i => new Vector3(2 * i, 0, 1.5)).ToList();
+        var definitions = new DefinitionGroup(new Definition[]
+        {
+            new SimpleDefinition("Workplane", "workplane", null, Metric.Illuminance, new SimpleGeometry(new Region3(new Surface3(Polygon3.CreateRectangle(11, 7, new Vector3(6, 4, 0.8))))), new SimpleOptions(new RegionOptions(new Vector2(1, 1)))),
+            new SimpleDefinition("Wall", "wall", null, Metric.Illuminance, new SimpleGeometry(wall, wall.Select(_ => Vector3.UnitY)), new SimpleOptions(new PointOptions()))
+        });
+        Save(definitions, Path.Combine(folder, HeliosStandalone.CalcPointsDefinitionsFileName));
+        Save(new SeriesGroup(definitions.Definitions), Path.Combine(folder, HeliosStandalone.CalcPointsSeriesFileName));
+        return worldFilePath;
     }
 
-    private static void StartHiddenCalculation(string environment, bool progressCommunication)
+    /// <summary>
+    /// Main up to the licence check (command line, product, settings, file system), then the steps
+    /// that follow it, up to the program's run.
+    /// </summary>
+    private static void Main(params string[] arguments)
     {
-        Set("ProgramMode", Globals.Mode.HiddenCalculation);
-        Set("CommandFilePath", environment);
-        Set("AutoCalc", true);
-        Set("AutoSave", true);
-        Set("AutoExit", false);
-        Set("AutoFinalize", true);
-        Set("ProgressCommunicationEnabled", progressCommunication);
-        Set("ProgressCommunicationUrl", "http://localhost:9877");
-        Set("ProgressInstanceId", Guid.NewGuid().ToString());
-        Set("Helios", new HeliosStandalone());
+        CommandLineTests.HandleCommandLine(arguments);
+        Run("InitializeProductAndVersion");
+        Run("LoadHeliosViewerSettings");
+        Run("InitializeSettings");
+        Run("InitializeHelios");
+        Run("InitializeOpenGL");
+    }
+
+    /// <summary>
+    /// Runs the program's mode while the user's steps play on its UI thread, one a tick; when they
+    /// end (or after half a minute) the open forms are closed, as the user closes them, until the
+    /// mode returns.
+    /// </summary>
+    private static void RunProgram(IEnumerable<object> user)
+    {
+        ExceptionDispatchInfo failure = null;
+        var done = false;
+        var steps = user.GetEnumerator();
+        var deadline = DateTime.UtcNow.AddSeconds(30);
+        using var timer = new System.Windows.Forms.Timer { Interval = 50 };
+        timer.Tick += (sender, e) =>
+        {
+            timer.Stop();
+            if (steps is null) return;
+            try
+            {
+                if (!done && DateTime.UtcNow > deadline) throw new TimeoutException("The user's steps did not end.");
+                done = done || !steps.MoveNext();
+            }
+            catch (Exception ex)
+            {
+                failure = ExceptionDispatchInfo.Capture(ex);
+                done = true;
+            }
+            if (done) Application.OpenForms.Cast<Form>().LastOrDefault()?.Close();
+            timer.Start();
+        };
+        timer.Start();
         Run("RunProgram");
+        steps = null;
+        failure?.Throw();
+    }
+
+    private static T Open<T>() where T : Form => Application.OpenForms.OfType<T>().FirstOrDefault();
+
+    /// <summary>
+    /// The value labels the viewer draws, those of its latest calc-points renderer.
+    /// </summary>
+    private static string[] Labels(Renderer scene)
+    {
+        object Of(Renderer renderer, string name) => typeof(Renderer).GetField(name, BindingFlags.NonPublic | BindingFlags.Instance).GetValue(renderer);
+        var points = ((List<Renderer>)Of(scene, "Renderers")).Last(x => x.Name == "Calc Points Renderer");
+        return ((List<TextCell>)Of(points, "TextCells")).Select(x => x.Text).ToArray();
     }
 
     private static IEnumerable<string> Texts(Control parent) => parent.Controls.Cast<Control>().SelectMany(x => new[] { x.Text }.Concat(Texts(x)));
@@ -85,44 +162,141 @@ public class ViewerTests
     }
 
     [Fact]
-    public void HiddenCalculation_CalculatesAndSavesTheSolution()
+    public void HiddenCalculation_SavesASolutionThatReadsBackWithItsCalcPointResults()
     {
-        var environment = ExampleEnvironment();
+        var world = Office();
+        Main(world, "ProgramMode=HiddenCalculation");
 
-        StartHiddenCalculation(environment, false);
+        Run("RunProgram");
 
-        Assert.True(File.Exists(Path.ChangeExtension(environment, ".rsf")));
+        static IEnumerable<string> Values(ResultGroup results) => results.Results.Select(x => $"{x.SeriesId} {x.Metric}: {string.Join(" ", x.Values)}");
+        var calculated = ((HeliosStandalone)Get("Helios")).CalcPointsResults;
+        var solution = new HeliosStandalone { EnableOpenGL = false };
+        Assert.True(solution.OpenOrLoadEnvironment(Path.ChangeExtension(world, ".rsf"), true));
+        Assert.Equal(CalculationProgressState.Complete, solution.Calculation.ProgressState);
+        Assert.Equal(Values(calculated), Values(solution.CalcPointsResults));
+        Assert.All(solution.CalcPointsSeries.Series, x => Assert.Contains(solution.CalcPointsResults.Results, r => r.SeriesId == x.Id && r.Values.Length == x.CalcPointsCount));
+        solution.CloseEnvironment();
     }
 
     [Fact]
-    public void HiddenCalculation_ReportsStartAndCompletionToTheProgressListener()
+    public void CalculationViewer_CalculatesShowsTheValuesSummaryAndRaytrace_AndReopensItsFolder()
     {
-        var environment = ExampleEnvironment();
-        var received = new List<ICalculationProgress>();
-        var listener = new CalculationProgressHttpListener();
-        listener.ProgressReceived += (sender, e) => { lock (received) received.Add(e); };
-        listener.StartListening("Example");
-        try
-        {
-            StartHiddenCalculation(environment, true);
+        var world = Office();
+        Main(world, "ProgramMode=CalculationViewer");
+        var helios = (HeliosStandalone)Get("Helios");
+        string[] labels = null;
+        string summary = null;
+        RaytraceViewerForm raytrace = null;
 
-            // AutoFinalize on: the worker reports a completion with export.
-            var deadline = DateTime.UtcNow.AddSeconds(20);
-            while (DateTime.UtcNow < deadline && !received.OfType<CalculationCompleted>().Any())
-            {
-                Thread.Sleep(100);
-            }
-            lock (received)
-            {
-                Assert.IsType<CalculationStarted>(received.First());
-                Assert.Equal(Path.ChangeExtension(environment, ".env"), received.OfType<CalculationCompleted>().Single().FilePath);
-                Assert.Empty(received.OfType<CalculationCompletedWithoutExport>());
-            }
-        }
-        finally
+        IEnumerable<object> User()
         {
-            listener.StopListening();
+            while (helios.Calculation.ControlState != CalculationControlState.Complete) yield return null;
+            var viewer = Open<HeliosViewerForm>().HeliosViewer1;
+            labels = Labels(viewer.Viewer.ViewRenderer.Renderer);
+            viewer.mnuCalculate.ShowDropDown();
+            viewer.BeginInvoke((Action)viewer.btnCalculationSummary.PerformClick);
+            SettingsForm<CalculationSummary> form;
+            while ((form = Open<SettingsForm<CalculationSummary>>()) is null) yield return null;
+            summary = form.Text;
+            form.Close();
+            viewer.mnuCalculate.HideDropDown();
+            viewer.mnuRaytrace.PerformButtonClick();
+            while ((raytrace = Open<RaytraceViewerForm>()) is null || !raytrace.btnSave.Enabled) yield return null;
+            viewer.mnuRaytrace.HideDropDown();
         }
+        RunProgram(User());
+
+        Assert.Equal(helios.CalcPointsSeries.Series.Sum(x => x.CalcPointsCount), labels.Length);
+        Assert.DoesNotContain("?", labels);
+        Assert.Equal("Calculation Summary", summary);
+        Assert.NotNull(raytrace);
+
+        // The solution in its folder again, as Open Rendering opens it (no calculation, nothing
+        // saved), with the display the viewer saved there on closing.
+        Main(Path.ChangeExtension(world, ".rsf"), "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
+        IEnumerable<object> Reopen()
+        {
+            while (Open<HeliosViewerForm>()?.HeliosViewer1 is not { Initialized: true } || !((HeliosStandalone)Get("Helios")).EnvironmentInitialized) yield return null;
+            labels = Labels(Open<HeliosViewerForm>().HeliosViewer1.Viewer.ViewRenderer.Renderer);
+        }
+        RunProgram(Reopen());
+        Assert.Equal(helios.CalcPointsSeries.Series.Sum(x => x.CalcPointsCount), labels.Length);
+        Assert.DoesNotContain("?", labels);
+    }
+
+    [Fact]
+    public void LayoutAssistant_ReadsTheSavedAssistantAndEstimatesTheLayoutsOfItsTarget()
+    {
+        var world = Office(1);
+        // As the add-in's layout assistant writes it: the sample luminaire, the room's layout and a
+        // target of 500 lx on the workplane.
+        Region3 Rectangle(double length, double width) => new Region3(new Surface3(Polygon3.CreateRectangle(length, width, new Vector3(6, 4, 3.5))));
+        var info = new LuminaireLayoutAssistantInfo(Path.ChangeExtension(world, ".env"), "Troffer_0.ent", "luminaire", new LuminaireLayoutAssistantLuminaireDefinition(40, new[] { new Color4(1, 0.9, 0.8) }, true), new[] { "workplane" }, null, false);
+        var criteria = new LuminaireLayoutAssistantCriteria(Metric.Illuminance);
+        criteria = criteria.WithType(LuminaireLayoutAssistantCriterionType.Primary).WithPrimary(criteria.Primary.WithTargetValue(500).WithUnits(Units.Lux));
+        var layout = new RegionLayout(Rectangle(12, 8), Rectangle(0.6, 1.2), new Vector3(6, 4, 3.5), 0, null, new Criterion(6, CriterionMode.Target, StatisticType.Count, Metric.Quantity, Units.Unitless),
+            new RectangularLayout(Vector2.Origin, Vector2.Origin, false, false, null, Vector2.Origin, Vector2.Origin, false, false, 0, CriterionMode.MaximumInclusive, null), 0, 0, 0, null, StaggerSpacing.None, RegionLayoutCalculationDepth.High);
+        Save(new LuminaireLayoutAssistant(info, criteria, layout), Path.ChangeExtension(world, ".layoutassistant"));
+        Main(world, "ProgramMode=LayoutAssistant");
+        LuminaireLayoutAssistant assistant = null;
+        double shown = 0;
+
+        IEnumerable<object> User()
+        {
+            while (Open<HeliosLayoutAssistantForm>() is not { } form || !form.Enabled || !(bool)Field(form, "Initialized")) yield return null;
+            assistant = (LuminaireLayoutAssistant)Field(Open<HeliosLayoutAssistantForm>(), "Assistant");
+            shown = Open<HeliosLayoutAssistantForm>().txtEstimatedLuminaireCount0.Value;
+        }
+        RunProgram(User());
+
+        Assert.Equal(500, assistant.Criteria.Primary.TargetValue);
+        Assert.Equal(6, assistant.CalculatedResult.LuminaireCount);
+        Assert.Equal(Math.Round(assistant.TargetLuminaireCount), assistant.BestEstimate.LuminaireCount);
+        Assert.NotEqual(assistant.CalculatedResult.LuminaireCount, assistant.BestEstimate.LuminaireCount);
+        Assert.Equal(assistant.BestEstimate.LuminaireCount, shown);
+    }
+
+    [Fact]
+    public void CalculationExplorer_ListsTheBatch_AndARowShowsItsWorkersCompletion()
+    {
+        // As the add-in's batch export writes it: each environment with its task, and their list.
+        var batch = new Dictionary<string, string>();
+        foreach (var name in new[] { "Office 1", "Office 2" })
+        {
+            batch[name] = Office();
+            Save(new CalculationTask("calc " + name, "Illuminance", "Project X", batch[name], Path.GetDirectoryName(batch[name])), Path.ChangeExtension(batch[name], ".task"), Mode.DataContractSerializerXml);
+        }
+        var list = Path.Combine(Folder(), "batch.json");
+        File.WriteAllText(list, JsonConvert.SerializeObject(batch));
+        Main(batch["Office 1"], "ProgramMode=CalculationExplorer", $"EnvironmentFilePathsJsonFile={list}");
+        string title = null;
+        IList<IHeliosCalculationBatchRow> rows = null;
+
+        IEnumerable<object> User()
+        {
+            HeliosCalculationManager manager;
+            while ((manager = Open<HeliosCalculationManager>()) is null) yield return null;
+            title = manager.Text;
+            rows = ((BatchCalculationPresenter)Field(manager, "__presenter")).Model.Rows;
+            // A worker as the manager starts one (hidden, reporting to the manager's listener,
+            // without export), on its own thread of this process.
+            manager.CalculationProgressListener.StartListening("Project X");
+            var worker = new Thread(() =>
+            {
+                Main(batch["Office 1"], "ProgramMode=HiddenCalculation", "AutoFinalize=False", "ProgressCommunicationEnabled=True", "SingleThreadedCalcPoints=True");
+                Run("RunProgram");
+            });
+            worker.Start();
+            while (worker.IsAlive || rows[0].Task.Calculation.ControlState != CalculationControlState.CompleteWithoutExport) yield return null;
+            manager.CalculationProgressListener.StopListening();
+        }
+        RunProgram(User());
+
+        Assert.Equal("Calculation Manager - Project X", title);
+        Assert.Equal(batch.Keys, rows.Select(x => x.Name));
+        Assert.StartsWith("⚠", rows[0].CalculationProgress);
+        Assert.DoesNotContain("⚠", rows[1].CalculationProgress);
     }
 
     [Fact]
@@ -150,31 +324,54 @@ public class ViewerTests
     }
 
     [Fact]
-    public void CalculationManager_ListsTheBatchAndClearsOnlyWaitingRows()
+    public void AnnualDaylight_LoadsTheCalcPointsAsMeters_AndCalculatesEachWeatherRecord()
     {
-        var environment = ExampleEnvironment();
-        var task = new CalculationTask("calc-1", "layer-1", "Example Project", Path.ChangeExtension(environment, ".env"), Path.GetDirectoryName(environment));
-        new ValrefenDataContractSerializer<CalculationTask>().SaveFile(new Version(1, 0, 0, 0), task, Path.ChangeExtension(environment, ".task"));
-        var groups = new Dictionary<string, string> { ["Room"] = environment, ["Room copy"] = environment };
+        var world = Office();
+        var folder = Path.GetDirectoryName(world);
+        // Two days of weather, loaded into the site and weather databases as the station manager loads a file.
+        var weather = new StringBuilder("LOCATION,Testville,TS,USA,TMY3,724940,40.000,-75.000,-5.0,10.0\nDESIGN CONDITIONS,0\nTYPICAL/EXTREME PERIODS,0\nGROUND TEMPERATURES,0\nHOLIDAYS/DAYLIGHT SAVINGS,No,0,0,0\nCOMMENTS 1,Test\nCOMMENTS 2,Two days\nDATA PERIODS,1,1,Data,Sunday, 6/21,6/22\n");
+        foreach (var hour in Enumerable.Range(0, 48))
+        {
+            var sun = Math.Max(0, 700 - 100 * Math.Abs(hour % 24 + 1 - 13));
+            weather.Append($"1999,6,{21 + hour / 24},{hour % 24 + 1},60,?9?9?9?9E0?9?9?9?9*9?9?9?9?9?9?9?9?9?9*_*9*9*9?9?9,20.0,10.1,70,101300,0,0,330,{sun},{sun / 2},{sun / 3},0,0,0,0,200,2.0,0,0,16.1,77777,9,999999999,0,0.1,0,88,0.0,0.0,0.0\n");
+        }
+        File.WriteAllText(Path.Combine(folder, "Testville.epw"), weather.ToString());
+        var settings = new HeliosViewerSettings { SiteDatabaseFilePath = Path.Combine(folder, "Sites.db"), WeatherDatabaseFilePath = Path.Combine(folder, "Weather.db") };
+        var database = new WeatherDatabase(settings.SiteDatabaseFilePath, settings.WeatherDatabaseFilePath) { Verbose = false };
+        Assert.Equal(DbTransactionStatus.Ok, database.LoadEnergyPlusWeatherFile(Path.Combine(folder, "Testville.epw"), null));
+        var records = database.GetStation(724940, true).ValidOrderedDaylightingWeatherData.Count;
+        var calculation = new HeliosCalculationSettings();
+        calculation.Daylighting.DaylightEnabled = true;
+        calculation.Daylighting.AnnualDaylightEnabled = true;
+        calculation.Daylighting.PerezWeatherStation = database.GetStation(724940, false);
+        database.CloseConnection();
+        Save(calculation, Path.Combine(folder, HeliosStandalone.CalculationSettingsFileName), Mode.DataContractSerializerXml);
+        Save(settings, Path.Combine(folder, "Settings.settings"), Mode.DataContractSerializerXml);
+        Main(world, "ProgramMode=AnnualDaylight", $"HeliosViewerSettingsPath={Path.Combine(folder, "Settings.settings")}");
+        var helios = (HeliosStandalone)Get("Helios");
 
-        using var manager = new HeliosCalculationManager(groups, new HeliosViewerSettings(), null);
-        var rows = ((BatchCalculationPresenter)typeof(HeliosCalculationManager).GetField("__presenter", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(manager)).Model.Rows;
-        var states = new RowStateManager(manager);
-        states.UpdateQueueStatus(rows[0], 1, 2);
-        states.UpdateStarting(rows[1], 2, 2);
-        states.ClearQueueStatusIfWaiting(rows);
+        // RunProgram opens the form, whose licence check comes first once it is shown; then it
+        // opens the environment. Calculate is the viewer's command.
+        using var form = new AnnualDaylightForm(helios, (string)Get("CommandFilePath"), (HeliosViewerSettings)Get("HeliosViewerSettings"));
+        form.OpenEnvironment();
+        form.HeliosViewer1.btnCalculate.PerformClick();
+        var deadline = DateTime.UtcNow.AddSeconds(20);
+        while (DateTime.UtcNow < deadline && helios.Calculation.ControlState != CalculationControlState.Complete)
+        {
+            Application.DoEvents();
+            Thread.Sleep(20);
+        }
 
-        Assert.Equal("Calculation Manager - Example Project", manager.Text);
-        Assert.Equal(new[] { "Room", "Room copy" }, rows.Select(x => x.Name));
-        Assert.DoesNotContain("Waiting", rows[0].CalculationProgress);
-        Assert.Equal("Starting... (2 of 2)", rows[1].CalculationState);
+        Assert.Equal(CalculationControlState.Complete, helios.Calculation.ControlState);
+        Assert.Equal(helios.CalcPointsSeries.Series.Length, helios.AnnualDaylightCalcPointsSeries.Series.Length);
+        Assert.Equal(records, helios.AnnualDaylightElementMeterResults.Samples.Length);
     }
 
     [Fact]
     public void AnnualDaylight_KeepsNamedViewsAndImportsThoseOfAnotherEnvironment()
     {
         Run("InitializeOpenGL");
-        var first = ExampleEnvironment();
+        var first = Office();
         using (var form = new AnnualDaylightForm(new HeliosStandalone(), first, new HeliosViewerSettings()))
         {
             form.RenameView(form.AddView(), "Entrance");
@@ -182,7 +379,7 @@ public class ViewerTests
             new ValrefenDataContractSerializer<AnnualDaylightData> { SerializationMode = Mode.JsonDotNetJson }.SaveFile(new Version(1, 0, 0, 0), form.Data, form.DataFilePath);
         }
 
-        using var other = new AnnualDaylightForm(new HeliosStandalone(), ExampleEnvironment(), new HeliosViewerSettings());
+        using var other = new AnnualDaylightForm(new HeliosStandalone(), Office(), new HeliosViewerSettings());
         other.AddView();
         other.ImportSettings(Path.Combine(Path.GetDirectoryName(first), "AnnualDaylightData.settings"), true, false);
 
