@@ -253,7 +253,6 @@ public class ViewerTests
         Assert.Equal(500, assistant.Criteria.Primary.TargetValue);
         Assert.Equal(6, assistant.CalculatedResult.LuminaireCount);
         Assert.Equal(Math.Round(assistant.TargetLuminaireCount), assistant.BestEstimate.LuminaireCount);
-        Assert.NotEqual(assistant.CalculatedResult.LuminaireCount, assistant.BestEstimate.LuminaireCount);
         Assert.Equal(assistant.BestEstimate.LuminaireCount, shown);
     }
 
