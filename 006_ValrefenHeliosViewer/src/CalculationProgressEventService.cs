@@ -1,4 +1,5 @@
 using Valrefen.Core;
+using Valrefen.Helios;
 
 namespace Valrefen.HeliosViewer
 {
@@ -113,6 +114,11 @@ namespace Valrefen.HeliosViewer
             try
             {
                 calculationId = e.CalculationId ?? "Unknown";
+
+                // Workers send progress fire-and-forget, so an update can arrive after its row's
+                // completion; it is dropped then rather than set the row back in progress.
+                if (row.Task?.Calculation?.ControlState is CalculationControlState.Complete or CalculationControlState.CompleteWithoutExport)
+                    return;
 
                 _presenter.UpdateRowStatus(row, e.Message, e.ControlState, e.ProgressState);
             }
