@@ -12,8 +12,8 @@ namespace ElumTools.Tests;
 /// <summary>
 /// The calculate jobs, from behind the licence check: each exports its environment, writes the
 /// calculation task beside it and hands both to the calculation viewer, a program of its own. Here
-/// the child process that starts the viewer only prints Mono's version (MONO_ENV_OPTIONS), so no
-/// viewer window opens; the test reads what was handed over.
+/// the child process that starts the viewer is ended before its Main (RevitSession.WithoutViewerWindow),
+/// so no viewer window opens; the test reads what was handed over.
 /// </summary>
 [Collection("Revit")]
 public class CalculateJobsTests(RevitSession revit)
@@ -54,6 +54,10 @@ public class CalculateJobsTests(RevitSession revit)
         return Directory.GetFiles(calculations, environmentName + ".task", SearchOption.AllDirectories).Where(f => File.GetLastWriteTimeUtc(f) >= since)
             .Select(f => new ValrefenDataContractSerializer<CalculationTask>().LoadFile(f, null).DataObject).ToList();
     }
+
+    // Mono's embedding API: sets the arguments Environment.GetCommandLineArgs returns.
+    [System.Runtime.InteropServices.DllImport("__Internal")]
+    static extern int mono_runtime_set_main_args(int argc, string[] argv);
 
     /// <summary>Clicks the button named or labelled so, where the form has one.</summary>
     static void Click(Form form, string button) =>
@@ -230,15 +234,33 @@ public class CalculateJobsTests(RevitSession revit)
             .LoadFile(Path.Combine(Path.GetDirectoryName(task.EnvironmentFilePath)!, HeliosStandalone.CalcPointsDefinitionsFileName), null).DataObject;
         Assert.Equal(points.CalcPointsDefinition.Id, Assert.Single(handed.Definitions).Id);
 
-        // The viewer's hidden calculation on the environment handed over, as its Main runs it behind its licence check.
-        void Set(string name, object value) => typeof(Valrefen.HeliosViewer.Globals).GetField(name, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static)!.SetValue(null, value);
-        Set("ProgramMode", Valrefen.HeliosViewer.Globals.Mode.HiddenCalculation);
-        Set("CommandFilePath", task.EnvironmentFilePath);
-        Set("AutoCalc", true); Set("AutoSave", true); Set("AutoExit", false); Set("AutoFinalize", true);
-        var helios = new HeliosStandalone();
-        Set("Helios", helios);
-        typeof(Valrefen.HeliosViewer.Globals).GetMethod("RunProgram", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static)!.Invoke(null, null);
-        helios.WriteCalculationTaskUpdateFile();
+        // The viewer the job started, on the command line handed to it, as its Main runs it behind its licence check:
+        // it calculates on opening, and the user closes it once it shows the results.
+        var started = Assert.Single(RevitSession.ViewerStarts);
+        Assert.Contains("ProgramMode=CalculationViewer", started);
+        const System.Reflection.BindingFlags hidden = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static;
+        void Step(string name) => typeof(Valrefen.HeliosViewer.Globals).GetMethod(name, hidden)!.Invoke(null, null);
+        var (arguments, culture, legacy) = (Environment.GetCommandLineArgs(), Thread.CurrentThread.CurrentUICulture, Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL);
+        using var user = new System.Windows.Forms.Timer { Interval = 100 };
+        user.Tick += (sender, e) =>
+        {
+            var helios = (HeliosStandalone?)typeof(Valrefen.HeliosViewer.Globals).GetField("Helios", hidden)!.GetValue(null);
+            if (helios?.Calculation.ControlState == CalculationControlState.Complete) System.Windows.Forms.Application.OpenForms.OfType<Valrefen.HeliosViewer.HeliosViewerForm>().SingleOrDefault()?.Close();
+        };
+        mono_runtime_set_main_args(started.Length, started);
+        user.Start();
+        try
+        {
+            // Main's steps, but for the licence check between InitializeSettings and InitializeHelios.
+            foreach (var step in new[] { "HandleCommandLineArguments", "InitializeProductAndVersion", "LoadHeliosViewerSettings", "InitializeSettings", "InitializeHelios", "InitializeOpenGL", "RunProgram" }) Step(step);
+        }
+        finally
+        {
+            // Steps of a program of its own: this process's command line, culture and drawing path stay the add-in's.
+            mono_runtime_set_main_args(arguments.Length, arguments);
+            Thread.CurrentThread.CurrentUICulture = culture;
+            Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL = legacy;
+        }
 
         // Revit's idle time lets the add-in pick up the completed task and its calc point results.
         var manager = new CalculationManager(doc);

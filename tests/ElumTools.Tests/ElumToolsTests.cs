@@ -1,3 +1,4 @@
+using System.Diagnostics;
 using System.Net;
 using System.Reflection;
 using System.Net.Sockets;
@@ -103,19 +104,36 @@ public sealed class RevitSession : IDisposable
     public static string MessageBoxText(Form form) =>
         (string)form.GetType().GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance)!.GetValue(form);
 
+    /// <summary>The command lines (program first) of the calculation viewers the last run started.</summary>
+    public static readonly List<string[]> ViewerStarts = new();
+
     /// <summary>
-    /// Runs the action while a child Mono process (the calculation viewer a job starts) only prints
-    /// Mono's version, so no viewer window opens; the test reads what was handed to it.
+    /// Runs the action while a child Mono process (the calculation viewer a job starts) waits for a
+    /// debugger (a minute at most) before its Main, so no viewer window opens: its command line is kept
+    /// in ViewerStarts, then it is ended. The test reads what was handed to it.
     /// </summary>
     public static void WithoutViewerWindow(Action run)
     {
         var options = Environment.GetEnvironmentVariable("MONO_ENV_OPTIONS");
-        Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", "--version");
+        Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", "--debugger-agent=transport=dt_socket,address=127.0.0.1:0,server=y,suspend=y,timeout=60000");
+        ViewerStarts.Clear();
         try { run(); }
         finally
         {
             Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", options);
             UIHost.Picks.Clear();
+            // A child not yet past its exec still shows this process's command line; one ended already shows none.
+            static string Read(string path) { try { return File.ReadAllText(path); } catch (IOException) { return ""; } }
+            var self = Read("/proc/self/cmdline");
+            List<(string pid, string line)> children;
+            for (var tries = 0; (children = Directory.GetDirectories("/proc/self/task").SelectMany(t => Read(t + "/children").Split([' '], StringSplitOptions.RemoveEmptyEntries))
+                .Select(pid => (pid, line: Read($"/proc/{pid}/cmdline"))).ToList()).Any(c => c.line == self) && tries < 100; tries++)
+                Thread.Sleep(50);
+            foreach (var (pid, line) in children.Where(c => c.line.Contains(Path.GetFileName(typeof(Valrefen.HeliosViewer.Globals).Assembly.Location))))
+            {
+                ViewerStarts.Add(line.TrimEnd('\0').Split('\0').Skip(1).ToArray());
+                Process.GetProcessById(int.Parse(pid)).Kill();
+            }
         }
     }
 
