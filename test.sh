@@ -15,7 +15,14 @@ for proj in tests/*/*.csproj tests/*/*.vbproj; do
   xml="$dir/bin/results.xml"
   rm -f "$xml"
   echo "== $name"
-  (cd "$dir/bin/Debug" && xvfb-run -a mono "$runner" "$name.dll" -noshadow -parallel none -xml "../results.xml")
+  # Mono can deadlock unloading the test AppDomain after the last test (its timer thread is aborted
+  # mid-sort); the runner then writes no results, and the project is run once more.
+  for try in 1 2; do
+    (cd "$dir/bin/Debug" && timeout -k 10 600 xvfb-run -a mono "$runner" "$name.dll" -noshadow -parallel none -xml "../results.xml")
+    [ -s "$xml" ] && break
+    pkill -9 -f "xunit.console.exe $name.dll" 2>/dev/null
+    echo "$name: the runner ended without results (try $try)"
+  done
   if [ ! -s "$xml" ]; then
     echo "$name: the test project could not run"; broken=$((broken + 1)); continue
   fi
