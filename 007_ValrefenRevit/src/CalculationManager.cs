@@ -592,7 +592,6 @@ public class CalculationManager
         var calcPointsElement = GetCalculationPointsElement(calculation);
         // The files stored with the calculation are copied when there are any; otherwise the
         // calc points of the calculation are serialized from the document.
-        var calcPointsFileName = "CalcPointsResults.pts"; // Assume new style - everything inside one CalcPointsResults.pts
         var existingCalcPoints = calcPointsElement.GetCalculationPointsFile();
         // These property reads are done only for their side effects, and their values are
         // discarded.
