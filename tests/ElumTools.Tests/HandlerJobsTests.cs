@@ -102,11 +102,14 @@ public class HandlerJobsTests(RevitSession revit)
         finally { created.Close(false); }
     }
 
+    /// <summary>The project is saved with calc points on the office room; reopened, it keeps their link and its luminaires' parameters.</summary>
     [Fact]
     public void DocumentOpenedNotifiesTheViewerAndUpgradesAnInitializedProject()
     {
         var doc = OpenInitialized(revit);
         Change(doc, () => doc.ProjectInformationElumTools().ProjectVersion(new ElumToolsVersionInfo { Versions = { new() { Version = new Version(1, 0), TimeStampUtc = DateTime.UtcNow } } }));
+        UIHost.Picks.Enqueue(["3001"]);
+        RevitSession.Answering(form => (form as CalcPointsForm)?.AcceptButton.PerformClick(), () => revit.RunBehindLicence(new AddCalcPointsRoomCommand()));
         doc.SaveAs(Path.GetFullPath("handlers-opened.model.json"), new SaveAsOptions { OverwriteExistingFile = true });
         doc.Close(false);
 
@@ -117,6 +120,11 @@ public class HandlerJobsTests(RevitSession revit)
             Assert.Contains("Opened:" + opened.ElumToolsInfo().ElumToolsDocumentNameId, heard);
             Assert.Equal(typeof(ElumToolsApplication).Assembly.GetName().Version, opened.ElumToolsVersion());
             Assert.NotNull(opened.ProjectInformation.get_CalculationSets());
+            Assert.Equal(3001L, Assert.Single(Assert.Single(opened.GetCalcPointsDefinitions()).AssociatedElements).Element.Id.Value);
+            revit.UIApp.ActiveUIDocument = new UIDocument(opened) { App = revit.UIApp };
+            var shown = new List<Form>();
+            RevitSession.Answering(form => { shown.Add(form); form.Close(); }, () => revit.RunBehindLicence(new LuminaireManagerCommand()));
+            Assert.IsType<LuminaireManagerForm>(Assert.Single(shown));
         }
         finally { opened.Close(false); }
     }

@@ -32,6 +32,12 @@ namespace Autodesk.Revit.DB
             var items = ((JArray)json["elements"] ?? new JArray()).Cast<JObject>().ToList();
             var made = items.Select(o => (Json: o, Element: Create(doc, o))).ToList();
             foreach (var (o, e) in made) Fill(doc, o, e, definitions, Path.GetDirectoryName(Path.GetFullPath(path)));
+            foreach (var b in (json["bindings"] ?? new JArray()).Cast<JObject>())
+            {
+                var categories = new CategorySet();
+                foreach (var c in b["categories"]) categories.Insert(doc.Settings.Categories.get_Item((BuiltInCategory)Enum.Parse(typeof(BuiltInCategory), (string)c)));
+                doc.Bindings.Add((Definition((string)b["name"], b, definitions), (bool)b["instance"] ? new InstanceBinding(categories) : new TypeBinding(categories)));
+            }
             doc.ActiveView = doc.GetElement(new ElementId((long?)json["activeView"] ?? -1)) as View ?? doc.Elements.OfType<View3D>().FirstOrDefault();
             doc.Loading = false;
             return doc;
@@ -45,7 +51,9 @@ namespace Autodesk.Revit.DB
             e.Name = (string)o["name"] ?? cls;
             e.Source = o;
             var category = (string)o["category"] is string name ? (BuiltInCategory)Enum.Parse(typeof(BuiltInCategory), name) : c.Category;
-            return doc.AddElement(e, category, (long?)o["id"] ?? 0);
+            doc.AddElement(e, category, (long?)o["id"] ?? 0);
+            e.UniqueId = (string)o["uniqueId"] ?? e.UniqueId;
+            return e;
         }
 
         static ElementId Id(JToken t) => t == null ? ElementId.InvalidElementId : new ElementId((long)t);
@@ -187,9 +195,8 @@ namespace Autodesk.Revit.DB
         static Definition Definition(string name, JToken value, Dictionary<string, Definition> definitions)
         {
             if (definitions.TryGetValue(name, out var d)) return d;
-            var v = Value(value is JObject j && j["value"] != null ? j["value"] : value);
             var type = value is JObject t && t["type"] != null ? DefinitionFile.Types[(string)t["type"]]
-                : v switch { string => SpecTypeId.String.Text, int => SpecTypeId.Int.Integer, ElementId => SpecTypeId.Reference.Material, _ => SpecTypeId.Number };
+                : Value(value is JObject j && j["value"] != null ? j["value"] : value) switch { string => SpecTypeId.String.Text, int => SpecTypeId.Int.Integer, ElementId => SpecTypeId.Reference.Material, _ => SpecTypeId.Number };
             if (value is JObject s && s["guid"] != null)
             {
                 var guid = (string)s["guid"];
@@ -210,9 +217,16 @@ namespace Autodesk.Revit.DB
             _ => (object)(double)v
         };
 
-        // Writes back the elements' classes, names, categories, parameters and extensible storage, and the family, type and place of family types and instances; the rest of an element read from a model file is written as it was read.
+        // Writes back the project parameter bindings, the elements' classes, unique ids, names, categories, parameters and extensible storage, and the family, type and place of family types and instances; the rest of an element read from a model file is written as it was read.
         internal static void Save(Document doc, string path)
         {
+            var bindings = new JArray();
+            foreach (var (d, b) in doc.Bindings)
+            {
+                var binding = new JObject { ["name"] = d.Name, ["type"] = DefinitionFile.Types.FirstOrDefault(t => t.Value == d.GetDataType()).Key, ["instance"] = b is InstanceBinding, ["categories"] = new JArray(b.Categories.Select(c => c.BuiltInCategory.ToString())) };
+                if (d is ExternalDefinition x) binding["guid"] = x.GUID.ToString();
+                bindings.Add(binding);
+            }
             var elements = new JArray();
             foreach (var e in doc.Elements)
             {
@@ -232,7 +246,7 @@ namespace Autodesk.Revit.DB
                     entities[entity.Schema.GUID.ToString()] = values;
                 }
                 var element = (JObject)e.Source?.DeepClone() ?? new JObject();
-                element.Merge(new JObject { ["id"] = e.Id.Value, ["class"] = cls, ["name"] = e.Name, ["category"] = e.Category?.BuiltInCategory.ToString(), ["parameters"] = parameters, ["entities"] = entities },
+                element.Merge(new JObject { ["id"] = e.Id.Value, ["uniqueId"] = e.UniqueId, ["class"] = cls, ["name"] = e.Name, ["category"] = e.Category?.BuiltInCategory.ToString(), ["parameters"] = parameters, ["entities"] = entities },
                     new JsonMergeSettings { MergeArrayHandling = MergeArrayHandling.Replace });
                 // A type or an instance copied or placed in the session is written with its family, type and place in this document.
                 if (e is FamilySymbol fs) element["family"] = fs.Family.Id.Value;
@@ -241,7 +255,7 @@ namespace Autodesk.Revit.DB
                         new JsonMergeSettings { MergeArrayHandling = MergeArrayHandling.Replace });
                 elements.Add(element);
             }
-            File.WriteAllText(path, new JObject { ["title"] = doc.Title, ["familyDocument"] = doc.IsFamilyDocument, ["elements"] = elements }.ToString());
+            File.WriteAllText(path, new JObject { ["title"] = doc.Title, ["familyDocument"] = doc.IsFamilyDocument, ["bindings"] = bindings, ["elements"] = elements }.ToString());
         }
 
         // Loads the families and types of a model file into the document under new ids.
