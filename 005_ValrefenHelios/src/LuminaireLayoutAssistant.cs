@@ -176,7 +176,8 @@ namespace Valrefen.Helios
 
         /// <summary>
         /// Calculates a layout: writes the environment's world with a luminaire at each layout
-        /// item, calculates it with Helios and keeps its calc-point statistics as the result.
+        /// item, calculates it with Helios and keeps its calc-point statistics as the result, in
+        /// the units the viewer's form holds its values in (lux, or per square meter).
         /// </summary>
         public LuminaireLayoutAssistant Calculate(RegionLayoutResult layout)
         {
@@ -199,6 +200,7 @@ namespace Valrefen.Helios
             var results = Helios.CalcPointsResults?.Results
                 .Where(r => r.Metric == criterion.Metric)
                 .Where(r => Info.CalcPointsIds == null || Info.CalcPointsIds.IsEmpty || Info.CalcPointsIds.Contains(r.DefinitionId))
+                .Select(r => r.ConvertToDisplayUnits(Units.Lux))
                 .ToList() ?? new List<SeriesResult>();
             var statistics = new Statistics(results);
             double count = layout.ValidItems.Count;

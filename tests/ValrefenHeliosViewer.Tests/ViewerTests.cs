@@ -229,31 +229,36 @@ public class ViewerTests
     public void LayoutAssistant_ReadsTheSavedAssistantAndEstimatesTheLayoutsOfItsTarget()
     {
         var world = Office(1);
-        // As the add-in's layout assistant writes it: the sample luminaire, the room's layout and a
-        // target of 500 lx on the workplane.
+        // As the add-in's layout assistant writes it: the sample luminaire, the room's layout and the
+        // criteria it starts with.
         Region3 Rectangle(double length, double width) => new Region3(new Surface3(Polygon3.CreateRectangle(length, width, new Vector3(6, 4, 3.5))));
         var info = new LuminaireLayoutAssistantInfo(Path.ChangeExtension(world, ".env"), "Troffer_0.ent", "luminaire", new LuminaireLayoutAssistantLuminaireDefinition(40, new[] { new Color4(1, 0.9, 0.8) }, true), new[] { "workplane" }, null, false);
-        var criteria = new LuminaireLayoutAssistantCriteria(Metric.Illuminance);
-        criteria = criteria.WithType(LuminaireLayoutAssistantCriterionType.Primary).WithPrimary(criteria.Primary.WithTargetValue(500).WithUnits(Units.Lux));
         var layout = new RegionLayout(Rectangle(12, 8), Rectangle(0.6, 1.2), new Vector3(6, 4, 3.5), 0, null, new Criterion(6, CriterionMode.Target, StatisticType.Count, Metric.Quantity, Units.Unitless),
             new RectangularLayout(Vector2.Origin, Vector2.Origin, false, false, null, Vector2.Origin, Vector2.Origin, false, false, 0, CriterionMode.MaximumInclusive, null), 0, 0, 0, null, StaggerSpacing.None, RegionLayoutCalculationDepth.High);
-        Save(new LuminaireLayoutAssistant(info, criteria, layout), Path.ChangeExtension(world, ".layoutassistant"));
+        Save(new LuminaireLayoutAssistant(info, new LuminaireLayoutAssistantCriteria(Metric.Illuminance), layout), Path.ChangeExtension(world, ".layoutassistant"));
         Main(world, "ProgramMode=LayoutAssistant");
-        LuminaireLayoutAssistant assistant = null;
-        double shown = 0;
+        string calculated = null;
+        string[] labels = null;
+        double count = 0, shown = 0;
 
+        // The user reads the calculated average beside the viewer's values, then types a target of 50
+        // in the display units (footcandles).
         IEnumerable<object> User()
         {
-            while (Open<HeliosLayoutAssistantForm>() is not { } form || !form.Enabled || !(bool)Field(form, "Initialized")) yield return null;
-            assistant = (LuminaireLayoutAssistant)Field(Open<HeliosLayoutAssistantForm>(), "Assistant");
-            shown = Open<HeliosLayoutAssistantForm>().txtEstimatedLuminaireCount0.Value;
+            HeliosLayoutAssistantForm form;
+            while ((form = Open<HeliosLayoutAssistantForm>()) is null || !form.Enabled || !(bool)Field(form, "Initialized")) yield return null;
+            calculated = form.txtCalculatedAverage.Controls.OfType<TextBox>().Single().Text;
+            count = form.txtCalculatedLuminaireCount.Value;
+            labels = Labels(form.HeliosViewer1.Viewer.ViewRenderer.Renderer);
+            form.txtDesiredAverage.Controls.OfType<TextBox>().Single().Text = "50";
+            while (((LuminaireLayoutAssistant)Field(form, "Assistant")).Criteria.Type != LuminaireLayoutAssistantCriterionType.Primary) yield return null;
+            shown = form.txtEstimatedLuminaireCount0.Value;
         }
         RunProgram(User());
 
-        Assert.Equal(500, assistant.Criteria.Primary.TargetValue);
-        Assert.Equal(6, assistant.CalculatedResult.LuminaireCount);
-        Assert.Equal(Math.Round(assistant.TargetLuminaireCount), assistant.BestEstimate.LuminaireCount);
-        Assert.Equal(assistant.BestEstimate.LuminaireCount, shown);
+        Assert.Equal(6, count);
+        Assert.Contains(calculated, labels);
+        Assert.Equal(Math.Round(50 / (double.Parse(calculated) / count)), shown);
     }
 
     [Fact]
