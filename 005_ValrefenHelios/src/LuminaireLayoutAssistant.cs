@@ -55,9 +55,13 @@ namespace Valrefen.Helios
         }
 
         /// <summary>
-        /// An assistant with default settings, for a viewer opened without a saved one.
+        /// A test assistant, for a viewer opened on an environment without a saved one: a 2 x 4
+        /// luminaire laid out in the test region, with the criteria the add-in starts with.
         /// </summary>
-        public static LuminaireLayoutAssistant Test() => new LuminaireLayoutAssistant();
+        public static LuminaireLayoutAssistant Test(string environmentFilePath) => new LuminaireLayoutAssistant(
+            new LuminaireLayoutAssistantInfo(environmentFilePath, null, null, null, null, null, false),
+            new LuminaireLayoutAssistantCriteria(Metric.Illuminance),
+            new RegionLayout(Region3.TestRegion(), new Region3(new Surface3(Polygon3.CreateRectangle(2, 4, Vector3.Origin))), Vector3.Origin, 0, null, new Criterion(6, CriterionMode.Target, StatisticType.Count, Metric.Quantity, Units.Unitless), new RectangularLayout(), 0, 0, 0, null, StaggerSpacing.None, RegionLayoutCalculationDepth.Default));
 
         private LuminaireLayoutAssistant ShallowCopyWith(Action<LuminaireLayoutAssistant> action)
         {

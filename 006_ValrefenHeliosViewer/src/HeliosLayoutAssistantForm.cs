@@ -359,8 +359,9 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         ValrefenDataContractSerializer<LuminaireLayoutAssistant> serializer = new ValrefenDataContractSerializer<LuminaireLayoutAssistant>();
         this.Assistant = serializer.LoadFile(fn)?.DataObject;
         // When no file was loaded, LoadFile yields a null DataObject (and no result when the file
-        // can't be read), and the assistant falls back to LuminaireLayoutAssistant.Test().
-        Assistant = Assistant ?? LuminaireLayoutAssistant.Test();
+        // can't be read), and the assistant falls back to LuminaireLayoutAssistant.Test() on the
+        // environment.
+        Assistant = Assistant ?? LuminaireLayoutAssistant.Test(EnvironmentFilePath);
         Updating = false;
         UpdateForm();
     }

@@ -262,6 +262,25 @@ public class ViewerTests
     }
 
     [Fact]
+    public void LayoutAssistant_WithoutASavedAssistant_CalculatesTheTestLayoutOnTheEnvironment()
+    {
+        Main(Office(1), "ProgramMode=LayoutAssistant");
+        LuminaireLayoutAssistant assistant = null;
+
+        IEnumerable<object> User()
+        {
+            HeliosLayoutAssistantForm form;
+            while ((form = Open<HeliosLayoutAssistantForm>()) is null || !form.Enabled || !(bool)Field(form, "Initialized")) yield return null;
+            assistant = (LuminaireLayoutAssistant)Field(form, "Assistant");
+        }
+        RunProgram(User());
+
+        Assert.True(assistant.CalculatedResult.IsCalculated);
+        Assert.NotEqual(0, assistant.CalculatedResult.LuminaireCount);
+        Assert.NotEqual(0, assistant.CalculatedResult.Result);
+    }
+
+    [Fact]
     public void CalculationExplorer_ListsTheBatch_AndARowShowsItsWorkersCompletion()
     {
         // As the add-in's batch export writes it: each environment with its task, and their list.
