@@ -55,9 +55,13 @@ namespace Valrefen.Helios
         }
 
         /// <summary>
-        /// An assistant with default settings, for a viewer opened without a saved one.
+        /// A test assistant, for a viewer opened on an environment without a saved one: a 2 x 4
+        /// luminaire laid out in the test region, with the criteria the add-in starts with.
         /// </summary>
-        public static LuminaireLayoutAssistant Test() => new LuminaireLayoutAssistant();
+        public static LuminaireLayoutAssistant Test(string environmentFilePath) => new LuminaireLayoutAssistant(
+            new LuminaireLayoutAssistantInfo(environmentFilePath, null, null, null, null, null, false),
+            new LuminaireLayoutAssistantCriteria(Metric.Illuminance),
+            new RegionLayout(Region3.TestRegion(), new Region3(new Surface3(Polygon3.CreateRectangle(2, 4, Vector3.Origin))), Vector3.Origin, 0, null, new Criterion(6, CriterionMode.Target, StatisticType.Count, Metric.Quantity, Units.Unitless), new RectangularLayout(), 0, 0, 0, null, StaggerSpacing.None, RegionLayoutCalculationDepth.Default));
 
         private LuminaireLayoutAssistant ShallowCopyWith(Action<LuminaireLayoutAssistant> action)
         {
@@ -176,7 +180,8 @@ namespace Valrefen.Helios
 
         /// <summary>
         /// Calculates a layout: writes the environment's world with a luminaire at each layout
-        /// item, calculates it with Helios and keeps its calc-point statistics as the result.
+        /// item, calculates it with Helios and keeps its calc-point statistics as the result, in
+        /// the units the viewer's form holds its values in (lux, or per square meter).
         /// </summary>
         public LuminaireLayoutAssistant Calculate(RegionLayoutResult layout)
         {
@@ -199,6 +204,7 @@ namespace Valrefen.Helios
             var results = Helios.CalcPointsResults?.Results
                 .Where(r => r.Metric == criterion.Metric)
                 .Where(r => Info.CalcPointsIds == null || Info.CalcPointsIds.IsEmpty || Info.CalcPointsIds.Contains(r.DefinitionId))
+                .Select(r => r.ConvertToDisplayUnits(Units.Lux))
                 .ToList() ?? new List<SeriesResult>();
             var statistics = new Statistics(results);
             double count = layout.ValidItems.Count;
