@@ -6,8 +6,8 @@ Partial Public Class ColorWheel
     ' Constants used to draw the color wheel
     Const DEGREES_PER_RADIAN As Double = 180.0 / Math.PI
     ''' <summary>
-    ''' 6 × 256 points and colours around the wheel. GetPoints and GetColors arrays must both
-    ''' have this length for the path brush.
+    ''' 6 × 256 points and colours around the wheel. GetPoints and GetColors arrays both have
+    ''' this length; the ring is painted one wedge per colour.
     ''' </summary>
     Const ColorCount As Integer = 6 * 256 ' 1536
     Private g As Graphics
@@ -372,23 +372,21 @@ Partial Public Class ColorWheel
         Dim gL As Graphics = Nothing
         Dim G2 As Graphics = Nothing
         Dim gH As Graphics = Nothing
-        Dim brush As Drawing2D.PathGradientBrush = Nothing
         Try
-
-            ' Specify the center point and surrounding colors of the gradient
-            Dim pgBrush As New Drawing2D.PathGradientBrush(GetPoints(radius, New Point(radius, radius)))
-            pgBrush.CenterColor = Color.Gray
-            pgBrush.CenterPoint = New Point(radius, radius)
-            pgBrush.SurroundColors = GetColors()
-            brush = pgBrush
 
             ' Create the color image
             colorImage = New Bitmap(colorRectangle.Width, colorRectangle.Height, Imaging.PixelFormat.Format32bppArgb)
             g = Graphics.FromImage(colorImage)
 
-            ' Draw the colors image by first filling it with the gradient brush
-            ' and then drawing a filled ellipse on top of the image
-            g.FillEllipse(brush, 2, 2, colorRectangle.Width - 4, colorRectangle.Height - 4)
+            ' Draw the colors image by first filling it with a wedge per hue, counter-clockwise
+            ' from 0 degrees as the pick reads it (libgdiplus paints a path gradient brush in its
+            ' centre colour only), and then drawing a filled ellipse on top of the image
+            Dim colors = GetColors()
+            For c = 0 To ColorCount - 1
+                Using wedge As New SolidBrush(colors(c))
+                    g.FillPie(wedge, 2.0F, 2.0F, colorRectangle.Width - 4.0F, colorRectangle.Height - 4.0F, -(c + 1) * 360.0F / ColorCount, 360.0F / ColorCount)
+                End Using
+            Next
             Dim myBrush As New SolidBrush(SystemColors.Control)
             Try
                 ' Fixed coordinates not derived from radius punch the centre back to the
@@ -456,7 +454,6 @@ Partial Public Class ColorWheel
             pLum = New Point(CInt(LumLabelRectangle.Height / 2 - CInt(sLum.Width / 2)), 5)
             gH.DrawString(lumLabel, lblLuminance.Font, New SolidBrush(lblLuminance.ForeColor), pLum)
         Finally
-            If Not brush Is Nothing Then brush.Dispose()
             If Not g Is Nothing Then g.Dispose()
             If Not G2 Is Nothing Then G2.Dispose()
             If Not gL Is Nothing Then gL.Dispose()

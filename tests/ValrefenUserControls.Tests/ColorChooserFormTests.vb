@@ -63,12 +63,18 @@ Public Class ColorChooserFormTests
                 form.Show()
                 Pump()
                 ' The hue ring is the wheel's outer 20 pixels: its top is 90°, its right side
-                ' 0°, its bottom 270°, on the 0..239 hue scale.
+                ' 0°, its bottom 270°, on the 0..239 hue scale. The pixel picked shows the hue
+                ' returned at full saturation, to within a hue step.
                 Dim wheel = form.Controls.Find("pnlColorWheel", True)(0).Bounds
                 Dim centre As New Point(wheel.Left + wheel.Width \ 2, wheel.Top + wheel.Height \ 2)
                 For Each pick In {Tuple.Create(New Point(centre.X, wheel.Top + 10), 60), Tuple.Create(New Point(wheel.Right - 10, centre.Y), 0), Tuple.Create(New Point(centre.X, wheel.Bottom - 10), 179)}
+                    Dim painted = ScreenPixel(form, pick.Item1)
                     Click(form, pick.Item1)
                     Assert.Equal(pick.Item2, CInt(form.Color.HueByte))
+                    Dim hue = ValrefenColor.PrimaryColor(form.Color.HueByte, 239, 239)
+                    Assert.InRange(CInt(painted.R) - hue.R, -7, 7)
+                    Assert.InRange(CInt(painted.G) - hue.G, -7, 7)
+                    Assert.InRange(CInt(painted.B) - hue.B, -7, 7)
                 Next
                 ' In the saturation/luminance box the colour picked is the one painted there, also
                 ' when the first pick shows the high-saturation warning and the next hides it.
