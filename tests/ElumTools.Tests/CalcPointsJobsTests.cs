@@ -41,6 +41,23 @@ public class CalcPointsJobsTests(RevitSession revit)
 
     List<string> ShownForms => Shown.Select(f => f.GetType().Name).ToList();
 
+    /// <summary>
+    /// Whether the form's preview, once drawn on opening, shows the whole calc points boundary (its orange
+    /// region edges clear of the canvas's sides) with dark points inside it.
+    /// </summary>
+    static bool PreviewShowsTheBoundaryAndPoints(Form form)
+    {
+        var canvas = RevitSession.Descendants(form).OfType<Valrefen.Graphics.OpenGL.CanvasOpenGL>().Single();
+        for (var i = 0; i < 20; i++) { System.Windows.Forms.Application.DoEvents(); Thread.Sleep(20); }
+        using var shot = new System.Drawing.Bitmap(canvas.Width, canvas.Height);
+        using (var g = System.Drawing.Graphics.FromImage(shot)) g.CopyFromScreen(canvas.PointToScreen(System.Drawing.Point.Empty), System.Drawing.Point.Empty, canvas.Size);
+        var pixels = (from x in Enumerable.Range(0, shot.Width) from y in Enumerable.Range(0, shot.Height) select (at: new System.Drawing.Point(x, y), c: shot.GetPixel(x, y))).ToList();
+        var edges = pixels.Where(p => p.c.R > 200 && p.c.G is > 90 and < 170 && p.c.B < 60).Select(p => p.at).ToList();
+        if (edges.Count == 0) return false;
+        var boundary = System.Drawing.Rectangle.FromLTRB(edges.Min(p => p.X), edges.Min(p => p.Y), edges.Max(p => p.X), edges.Max(p => p.Y));
+        return new System.Drawing.Rectangle(2, 2, shot.Width - 4, shot.Height - 4).Contains(boundary) && pixels.Any(p => p.c.R + p.c.G + p.c.B < 150 && boundary.Contains(p.at));
+    }
+
     CalcPointsDefinitionInstance AddOfficePoints(Document doc)
     {
         Assert.Equal(Result.Succeeded, Run(new AddCalcPointsRoomCommand(), [["3001"]]));
@@ -51,8 +68,11 @@ public class CalcPointsJobsTests(RevitSession revit)
     public void AddCalcPointsRoomPlacesAnInstanceHoldingTheRoomsDefinition()
     {
         var doc = revit.Open();
+        var previewed = false;
+        Edit = form => previewed = PreviewShowsTheBoundaryAndPoints(form);
         var instance = AddOfficePoints(doc);
         Assert.Equal(["CalcPointsForm"], ShownForms);
+        Assert.True(previewed);
         Assert.Equal("101 Office", instance.CalcPointsDefinition.Name);
         Assert.Equal(300, Assert.Single(instance.CalcPointsSimpleDefinition.Geometry.Regions).Area, 3);
         Assert.Equal(3001, Assert.Single(instance.AssociatedElements).Element.Id.Value);
@@ -118,8 +138,11 @@ public class CalcPointsJobsTests(RevitSession revit)
     public void AddCalcPointsProjectedProjectsFromPickedRegions()
     {
         var doc = revit.Open();
+        var previewed = false;
+        Edit = form => previewed = PreviewShowsTheBoundaryAndPoints(form);
         Assert.Equal(Result.Succeeded, Run(new AddCalcPointsProjectedCommand(), [["5001"]], TaskDialogResult.CommandLink1));
         Assert.Equal(["ProjectedCalcPointsForm"], ShownForms);
+        Assert.True(previewed);
         var instance = Assert.Single(doc.GetCalcPointsDefinitions());
         Assert.Equal("Task Area", Assert.IsType<ProjectedDefinition>(instance.CalcPointsDefinition).Name);
         var points = instance.CalcPointsSeries.Series.SelectMany(s => s.Positions).ToList();
@@ -153,11 +176,13 @@ public class CalcPointsJobsTests(RevitSession revit)
         var doc = revit.Open();
         AddOfficePoints(doc);
         var spacing = Spacing(doc);
-        Edit = DoubleTheSpacing;
+        var previewed = false;
+        Edit = form => { previewed = PreviewShowsTheBoundaryAndPoints(form); DoubleTheSpacing(form); };
         Assert.Equal(Result.Cancelled, Run(new EditCalcPointsCommand(), []));
         Assert.Empty(ShownForms);
         Assert.Equal(Result.Succeeded, Run(new EditCalcPointsCommand(), [["3001"]]));
         Assert.Equal(["CalcPointsForm"], ShownForms);
+        Assert.True(previewed);
         Assert.Equal(2 * spacing, Spacing(doc), 6);
     }
 

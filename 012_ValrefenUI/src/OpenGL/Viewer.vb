@@ -31,6 +31,7 @@ Namespace OpenGL
         Private _Projection As ViewProjection = ViewProjection.Perspective
         Private _Transform As Transform3 = Transform3.Identity
         Private LastMouse As Point
+        Private FitPending As Boolean
         Private Const ZoomPadding As Double = 0.05
 
         Public Sub New()
@@ -75,6 +76,7 @@ Namespace OpenGL
         Private Sub Canvas_Paint(sender As Object, e As PaintEventArgs)
             If DisableDrawing OrElse Canvas Is Nothing OrElse Canvas.Width <= 0 OrElse Canvas.Height <= 0 Then Return
             Canvas.MakeCurrent()
+            If FitPending AndAlso View <> DefaultView.None AndAlso SceneBox IsNot Nothing Then ApplyDefaultView(View)
             ViewRenderer.Viewport = Viewport
             ViewRenderer.Viewpoint = Viewpoint.WithAspectRatio(Viewport.AspectRatio)
             ViewRenderer.Draw()
@@ -184,12 +186,14 @@ Namespace OpenGL
         End Sub
 
         ''' <summary>
-        ''' Puts the camera at the preset view of the scene, fitted to it.
+        ''' Puts the camera at the preset view of the scene, fitted to it; before the viewer has a
+        ''' scene, it is fitted when first drawn with one.
         ''' </summary>
         Public Sub ApplyDefaultView(view As DefaultView)
             Dim box = SceneBox
             Viewpoint = Viewpoint.PresetView(view, Viewport.AspectRatio, Projection, Viewport, box, If(CustomClipBoundingBox, box), ZoomPadding)
             _View = view
+            FitPending = box Is Nothing
         End Sub
 
         ''' <summary>
