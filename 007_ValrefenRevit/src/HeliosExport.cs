@@ -390,7 +390,8 @@ public class HeliosExport
         if (definition == null || CalcPointsDefinitions.Any(d => d.Id == definition.Id)) return;
         CalcPointsDefinitions.Add(definition);
         CalcPointsInstanceIds.Add(instance.Instance.UniqueId);
-        CalcPointsSeries.AddRange(instance.CalcPointsSeries?.Series ?? Enumerable.Empty<Series>());
+        // The stored series keep the metrics they were made with; a metric added since is calculated too.
+        CalcPointsSeries.AddRange((instance.CalcPointsSeries?.Series ?? Enumerable.Empty<Series>()).Select(s => s.WithMetrics(instance.CalcPointsSimpleDefinition.Metrics)));
     }
 
     #endregion

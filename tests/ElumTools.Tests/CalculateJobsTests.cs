@@ -223,7 +223,13 @@ public class CalculateJobsTests(RevitSession revit)
     {
         var doc = revit.Open();
         UIHost.Picks.Enqueue(["3001"]);
-        Assert.Equal(Result.Succeeded, Calculate(new AddCalcPointsRoomCommand(), form => Click(form, "btnOK")));
+        // The user ticks every metric before OK.
+        Assert.Equal(Result.Succeeded, Calculate(new AddCalcPointsRoomCommand(), form =>
+        {
+            var editor = RevitSession.Descendants(form).OfType<Valrefen.UI.CalcPointsMetricEditor>().Single();
+            foreach (var check in RevitSession.Descendants(editor).OfType<CheckBox>().Where(c => Enum.IsDefined(typeof(Valrefen.Core.CalcPoints.Metric), c.Text))) check.Checked = true;
+            Click(form, "btnOK");
+        }));
         var points = Assert.Single(doc.GetCalcPointsDefinitions());
         UIHost.Picks.Enqueue(["3001"]);
         Assert.Equal(Result.Succeeded, Calculate(new CalculateRoomCommand()));
@@ -270,7 +276,17 @@ public class CalculateJobsTests(RevitSession revit)
             Thread.Sleep(100);
         }
         Assert.NotNull(manager.FindCalculationInfo(task.CalculationId)?.RadiositySolutionFileInfo);
-        Assert.Contains(task.CalculationId, Assert.Single(doc.GetCalcPointsDefinitions()).CalcPointsResults.Results.Select(r => r.CalculationId));
+        var calculated = Assert.Single(doc.GetCalcPointsDefinitions());
+        Assert.Contains(task.CalculationId, calculated.CalcPointsResults.Results.Select(r => r.CalculationId));
+        // Each ticked metric that the default mode calculates comes back finite and draws in View Results.
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewCalculationResultsCommand()));
+        foreach (var command in new ChangeMetricCommand[] { new ChangeMetricExitanceCommand(), new ChangeMetricLuminanceDiffuseCommand(), new ChangeMetricCylindricalIlluminanceCommand() })
+        {
+            Assert.All(calculated.CalcPointsResults.Results.Where(r => r.Metric == command.Metric).SelectMany(r => r.Values).DefaultIfEmpty(double.NaN), v => Assert.False(double.IsNaN(v) || double.IsInfinity(v), command.Metric.ToString()));
+            var shown = doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, calculated).Primitives.ToList();
+            Assert.Equal(Result.Succeeded, revit.RunBehindLicence(command));
+            Assert.NotEqual(shown, doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, calculated).Primitives);
+        }
 
         // Moving the room's luminaire afterwards resets the results (the dialog's default answer).
         using (var transaction = new Transaction(doc, "Move"))
