@@ -3,8 +3,10 @@ Imports System.Runtime.InteropServices
 Imports System.ComponentModel
 
 Namespace Valrefen.WeatherData
+' Json.NET writes a type with a TypeConverter as its text and can't read it back, so it is told to write the members.
 <DataContract(Namespace:="")> _
 <ClassInterface(ClassInterfaceType.AutoDual)> _
+<Newtonsoft.Json.JsonObject(Newtonsoft.Json.MemberSerialization.OptIn)> _
 <TypeConverter(GetType(ExpandableObjectConverter))> _
 Public Class WeatherSite
 

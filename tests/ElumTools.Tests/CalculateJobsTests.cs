@@ -219,7 +219,7 @@ public class CalculateJobsTests(RevitSession revit)
     }
 
     [Fact]
-    public void RoomCalculationBringsItsCalcPointResultsBackAndAMovedLuminaireResetsThem()
+    public void RoomCalculationBringsItsCalcPointResultsBackViewRenderingReopensThemAndAMovedLuminaireResetsThem()
     {
         var doc = revit.Open();
         UIHost.Picks.Enqueue(["3001"]);
@@ -242,31 +242,43 @@ public class CalculateJobsTests(RevitSession revit)
 
         // The viewer the job started, on the command line handed to it, as its Main runs it behind its licence check:
         // it calculates on opening, and the user closes it once it shows the results.
-        var started = Assert.Single(RevitSession.ViewerStarts);
-        Assert.Contains("ProgramMode=CalculationViewer", started);
         const System.Reflection.BindingFlags hidden = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static;
-        void Step(string name) => typeof(Valrefen.HeliosViewer.Globals).GetMethod(name, hidden)!.Invoke(null, null);
-        var (arguments, culture, legacy) = (Environment.GetCommandLineArgs(), Thread.CurrentThread.CurrentUICulture, Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL);
-        using var user = new System.Windows.Forms.Timer { Interval = 100 };
-        user.Tick += (sender, e) =>
+        HeliosStandalone? Viewer(string[] started)
         {
-            var helios = (HeliosStandalone?)typeof(Valrefen.HeliosViewer.Globals).GetField("Helios", hidden)!.GetValue(null);
-            if (helios?.Calculation.ControlState == CalculationControlState.Complete) System.Windows.Forms.Application.OpenForms.OfType<Valrefen.HeliosViewer.HeliosViewerForm>().SingleOrDefault()?.Close();
-        };
-        mono_runtime_set_main_args(started.Length, started);
-        user.Start();
-        try
-        {
-            // Main's steps, but for the licence check between InitializeSettings and InitializeHelios.
-            foreach (var step in new[] { "HandleCommandLineArguments", "InitializeProductAndVersion", "LoadHeliosViewerSettings", "InitializeSettings", "InitializeHelios", "InitializeOpenGL", "RunProgram" }) Step(step);
+            Assert.Contains("ProgramMode=CalculationViewer", started);
+            void Step(string name) => typeof(Valrefen.HeliosViewer.Globals).GetMethod(name, hidden)!.Invoke(null, null);
+            var (arguments, culture, legacy) = (Environment.GetCommandLineArgs(), Thread.CurrentThread.CurrentUICulture, Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL);
+            HeliosStandalone? helios = null;
+            using var user = new System.Windows.Forms.Timer { Interval = 100 };
+            user.Tick += (sender, e) =>
+            {
+                helios = (HeliosStandalone?)typeof(Valrefen.HeliosViewer.Globals).GetField("Helios", hidden)!.GetValue(null);
+                // An error the viewer shows is noted and closed.
+                foreach (var error in System.Windows.Forms.Application.OpenForms.OfType<Valrefen.UI.ExceptionForm>().ToList())
+                {
+                    Errors.Add(string.Join(" ", RevitSession.Descendants(error).Select(c => c.Text)));
+                    error.Close();
+                }
+                if (helios?.Calculation.ControlState == CalculationControlState.Complete) System.Windows.Forms.Application.OpenForms.OfType<Valrefen.HeliosViewer.HeliosViewerForm>().SingleOrDefault()?.Close();
+            };
+            mono_runtime_set_main_args(started.Length, started);
+            user.Start();
+            try
+            {
+                // Main's steps, but for the licence check between InitializeSettings and InitializeHelios.
+                foreach (var step in new[] { "HandleCommandLineArguments", "InitializeProductAndVersion", "LoadHeliosViewerSettings", "InitializeSettings", "InitializeHelios", "InitializeOpenGL", "RunProgram" }) Step(step);
+            }
+            finally
+            {
+                // Steps of a program of its own: this process's command line, culture and drawing path stay the add-in's.
+                mono_runtime_set_main_args(arguments.Length, arguments);
+                Thread.CurrentThread.CurrentUICulture = culture;
+                Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL = legacy;
+            }
+            return helios;
         }
-        finally
-        {
-            // Steps of a program of its own: this process's command line, culture and drawing path stay the add-in's.
-            mono_runtime_set_main_args(arguments.Length, arguments);
-            Thread.CurrentThread.CurrentUICulture = culture;
-            Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL = legacy;
-        }
+        Viewer(Assert.Single(RevitSession.ViewerStarts));
+        Assert.Empty(Errors);
 
         // Revit's idle time lets the add-in pick up the completed task and its calc point results.
         var manager = new CalculationManager(doc);
@@ -287,6 +299,14 @@ public class CalculateJobsTests(RevitSession revit)
             Assert.Equal(Result.Succeeded, revit.RunBehindLicence(command));
             Assert.NotEqual(shown, doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, calculated).Primitives);
         }
+
+        // View Rendering hands the stored rendering to a viewer, which opens it with its site and results.
+        UIHost.Picks.Enqueue(["3001"]);
+        Assert.Equal(Result.Succeeded, Calculate(new ViewRenderingCommand()));
+        var viewed = Viewer(Assert.Single(RevitSession.ViewerStarts));
+        Assert.Empty(Errors);
+        Assert.NotNull(viewed?.Daylighting.Site);
+        Assert.Contains(task.CalculationId, viewed!.CalcPointsResults.Results.Select(r => r.CalculationId));
 
         // Moving the room's luminaire afterwards resets the results (the dialog's default answer).
         using (var transaction = new Transaction(doc, "Move"))
