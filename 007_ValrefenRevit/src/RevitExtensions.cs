@@ -51,7 +51,7 @@ public static partial class RevitExtensions
 
     public static ProjectInfo ProjectInformation(this Document doc) => doc.ProjectInformation;
 
-    public static bool ElumToolsInitialized(this Document doc) => doc.ProjectInformationElumTools()?.ProjectVersion() != null;
+    public static bool ElumToolsInitialized(this Document doc) => doc?.ProjectInformationElumTools()?.ProjectVersion() != null;
 
     /// <summary>
     /// The newest ElumTools version that saved the document, or null when none did.

@@ -55,6 +55,8 @@ public class HandlerJobsTests(RevitSession revit)
     [Fact]
     public void IdlingHandsOnACompletedCalculationTask()
     {
+        // With no active document, an idle pass does nothing.
+        revit.UIControlled.RaiseIdling(new UIApplication(revit.UIApp.Application));
         revit.Open();
         var manager = ElumToolsCalculationManager.TaskManager;
         var folder = ApplicationData.FileSystem.UserLocalTemporaryCalculationTasksFolder.FullName;
