@@ -9,6 +9,7 @@
  *   - radiosity converges by halves on each progress poll, until both stopping criteria or the
  *     step limit are met;
  *   - a meter facing up gets 100 lx direct plus 10 lx inter-reflected, one facing down 10 lx;
+ *   - the scene is a fixed box (BoxMin, BoxMax): a point's ray meets its floor or ceiling, whatever the model;
  *   - annual meters get 2 % of the weather record's horizontal and normal irradiance (x 110 lm/W);
  *   - a ray-traced image is a vertical grey ramp, written as Radiance RGBE by HDR_Write;
  *   - a saved environment is a small text file that names the opened environment.
