@@ -560,6 +560,7 @@ public partial class HeliosStandalone
         if (Calculation.CalculationCanceled)
         {
             Calculation.ControlState = CalculationControlState.Canceled;
+            TryUpdateProgress();
             CalculationCanceled?.Invoke();
             return;
         }
@@ -570,6 +571,7 @@ public partial class HeliosStandalone
         // Complete in both states at once: a caller waiting on the progress state reads the control state next.
         Calculation.ControlState = CalculationControlState.Complete;
         Calculation.ProgressState = CalculationProgressState.Complete;
+        TryUpdateProgress();
         CalculationComplete?.Invoke();
         UpdateDisplayViewers();
     }

@@ -274,7 +274,9 @@ namespace Valrefen.HeliosViewer
                 {
                     progressMessage = JsonConvert.DeserializeObject<CalculationFailed>(requestBody);
                 }
-                else if ((requestBody.Contains("\"ControlState\":\"Complete\"") || requestBody.Contains("\"ControlState\":\"CompleteWithoutExport\"")) &&
+                // A progress update (it carries ProgressTotal) raised at Complete has both states
+                // Complete too; only the worker's own completion message counts as one.
+                else if (!requestBody.Contains("\"ProgressTotal\"") && (requestBody.Contains("\"ControlState\":\"Complete\"") || requestBody.Contains("\"ControlState\":\"CompleteWithoutExport\"")) &&
                          requestBody.Contains("\"ProgressState\":\"Complete\""))
                 {
                     // Distinguish based on ControlState or export status mentions

@@ -118,6 +118,18 @@ public class ViewerTests
         failure?.Throw();
     }
 
+    /// <summary>
+    /// Main's steps and the program's run on the command line handed over, in the worker's domain.
+    /// </summary>
+    private class Worker : MarshalByRefObject
+    {
+        public void Run(object arguments)
+        {
+            Main((string[])arguments);
+            ViewerTests.Run("RunProgram");
+        }
+    }
+
     private static T Open<T>() where T : Form => Application.OpenForms.OfType<T>().FirstOrDefault();
 
     /// <summary>
@@ -188,12 +200,14 @@ public class ViewerTests
         string[] labels = null;
         string summary = null;
         RaytraceViewerForm raytrace = null;
+        var progressShown = true;
 
         IEnumerable<object> User()
         {
             while (helios.Calculation.ControlState != CalculationControlState.Complete) yield return null;
             var viewer = Open<HeliosViewerForm>().HeliosViewer1;
             labels = Labels(viewer.Viewer.ViewRenderer.Renderer);
+            progressShown = viewer.Viewer.ProgressVisible || viewer.Viewer.ProgressTotalVisible;
             viewer.mnuCalculate.ShowDropDown();
             viewer.BeginInvoke((Action)viewer.btnCalculationSummary.PerformClick);
             SettingsForm<CalculationSummary> form;
@@ -209,6 +223,7 @@ public class ViewerTests
 
         Assert.Equal(helios.CalcPointsSeries.Series.Sum(x => x.CalcPointsCount), labels.Length);
         Assert.DoesNotContain("?", labels);
+        Assert.False(progressShown);
         Assert.Equal("Calculation Summary", summary);
         Assert.NotNull(raytrace);
 
@@ -271,6 +286,7 @@ public class ViewerTests
         Main(batch["Office 1"], "ProgramMode=CalculationExplorer", $"EnvironmentFilePathsJsonFile={list}");
         string title = null;
         IList<IHeliosCalculationBatchRow> rows = null;
+        var exported = 0;
 
         IEnumerable<object> User()
         {
@@ -278,16 +294,18 @@ public class ViewerTests
             while ((manager = Open<HeliosCalculationManager>()) is null) yield return null;
             title = manager.Text;
             rows = ((BatchCalculationPresenter)Field(manager, "__presenter")).Model.Rows;
-            // A worker as the manager starts one (hidden, reporting to the manager's listener,
-            // without export), on its own thread of this process.
+            // Workers as the manager starts them (hidden, reporting to the manager's listener), the
+            // first without export, the second with Auto Export: each in a domain of its own, as in
+            // a process of its own, where exiting ends its own run only.
+            manager.CalculationProgressListener.CalculationCompleted += (sender, e) => exported++;
             manager.CalculationProgressListener.StartListening("Project X");
-            var worker = new Thread(() =>
+            foreach (var (row, export) in new[] { (0, false), (1, true) })
             {
-                Main(batch["Office 1"], "ProgramMode=HiddenCalculation", "AutoFinalize=False", "ProgressCommunicationEnabled=True", "SingleThreadedCalcPoints=True");
-                Run("RunProgram");
-            });
-            worker.Start();
-            while (worker.IsAlive || rows[0].Task.Calculation.ControlState != CalculationControlState.CompleteWithoutExport) yield return null;
+                var domain = AppDomain.CreateDomain(rows[row].Name, null, AppDomain.CurrentDomain.SetupInformation);
+                var worker = new Thread(((Worker)domain.CreateInstanceAndUnwrap(typeof(Worker).Assembly.FullName, typeof(Worker).FullName)).Run);
+                worker.Start(new[] { batch[rows[row].Name], "ProgramMode=HiddenCalculation", "AutoExit=True", $"AutoFinalize={export}", "ProgressCommunicationEnabled=True", "SingleThreadedCalcPoints=True" });
+                while (worker.IsAlive || rows[row].CalculationProgress is not ['✓' or '⚠', ..]) yield return null;
+            }
             manager.CalculationProgressListener.StopListening();
         }
         RunProgram(User());
@@ -295,7 +313,9 @@ public class ViewerTests
         Assert.Equal("Calculation Manager - Project X", title);
         Assert.Equal(batch.Keys, rows.Select(x => x.Name));
         Assert.StartsWith("⚠", rows[0].CalculationProgress);
-        Assert.DoesNotContain("⚠", rows[1].CalculationProgress);
+        Assert.StartsWith("✓", rows[1].CalculationProgress);
+        // Only the worker with export reports a completion with export.
+        Assert.Equal(1, exported);
     }
 
     [Fact]
