@@ -138,7 +138,8 @@ namespace Valrefen.HeliosViewer
         }
 
         /// <summary>
-        /// Saves the viewer's current viewpoint as a new view.
+        /// Saves the viewer's current viewpoint as a new view, which shows the annual meters'
+        /// illuminance at its display settings' sample.
         /// </summary>
         internal string AddView()
         {
@@ -149,7 +150,7 @@ namespace Valrefen.HeliosViewer
             }
 
             var name = $"View {number}";
-            Data = Data.WithViewSettings(Data.ViewSettings.Add(name, new AnnualDaylightViewSettings(HeliosViewer1.Viewer.Viewpoint, null)));
+            Data = Data.WithViewSettings(Data.ViewSettings.Add(name, new AnnualDaylightViewSettings(HeliosViewer1.Viewer.Viewpoint, new AnnualDaylightResultsDisplaySettings().WithMetric(DaylightMetric.Illuminance))));
             UpdateViews(name);
             return name;
         }
@@ -181,6 +182,14 @@ namespace Valrefen.HeliosViewer
             {
                 HeliosViewer1.Viewer.Viewpoint = viewpoint;
                 HeliosViewer1.Viewer.Redraw(false);
+            }
+
+            // The view's sample and metric are the viewer's display's, so the annual meter values
+            // of that sample are drawn.
+            if (Data.ViewSettings[name].DisplaySettings is { } display && HeliosViewer1.Initialized)
+            {
+                HeliosViewer1.Display.Sample = display.Sample;
+                HeliosViewer1.Display.CalcPointsMetric = display.Metric.ToMetric();
             }
         }
 

@@ -396,12 +396,18 @@ public partial class HeliosViewer : UserControl
 	}
 
 	/// <summary>
-	/// Rebuilds the metric list after calc points are computed. A missing or empty result set
-	/// clears the combo box. The selected metric is reset to the first available one when it is no
-	/// longer offered, and this check happens before the direct-only substitution below.
+	/// Rebuilds the metric list after calc points are computed; with annual daylight results the
+	/// daylight metrics stay listed. A missing or empty result set clears the combo box. The
+	/// selected metric is reset to the first available one when it is no longer offered, and this
+	/// check happens before the direct-only substitution below.
 	/// </summary>
 	private void Helios_CalcPointsCalculated()
 	{
+		if (Helios?.AnnualDaylightElementMeterResults != null)
+		{
+			Helios_AnnualDaylightResultsCalculated();
+			return;
+		}
 		if (Helios?.CalcPointsResults?.Results.IsNullOrEmptyValrefen() != false)
 		{
 			mnuCalcPointsMetric.ComboBox.ComboBox.DataSource = null;

@@ -348,11 +348,11 @@ public class ViewerTests
         var world = Office();
         var folder = Path.GetDirectoryName(world);
         // Two days of weather, loaded into the site and weather databases as the station manager loads a file.
-        var weather = new StringBuilder("LOCATION,Testville,TS,USA,TMY3,724940,40.000,-75.000,-5.0,10.0\nDESIGN CONDITIONS,0\nTYPICAL/EXTREME PERIODS,0\nGROUND TEMPERATURES,0\nHOLIDAYS/DAYLIGHT SAVINGS,No,0,0,0\nCOMMENTS 1,Test\nCOMMENTS 2,Two days\nDATA PERIODS,1,1,Data,Sunday, 6/21,6/22\n");
+        var weather = new StringBuilder("LOCATION,Testville,TS,USA,TMY3,724940,40.000,-75.000,-5.0,10.0\nDESIGN CONDITIONS,0\nTYPICAL/EXTREME PERIODS,0\nGROUND TEMPERATURES,0\nHOLIDAYS/DAYLIGHT SAVINGS,No,0,0,0\nCOMMENTS 1,Test\nCOMMENTS 2,Two days\nDATA PERIODS,1,1,Data,Sunday, 12/21,12/22\n");
         foreach (var hour in Enumerable.Range(0, 48))
         {
             var sun = Math.Max(0, 700 - 100 * Math.Abs(hour % 24 + 1 - 13));
-            weather.Append($"1999,6,{21 + hour / 24},{hour % 24 + 1},60,?9?9?9?9E0?9?9?9?9*9?9?9?9?9?9?9?9?9?9*_*9*9*9?9?9,20.0,10.1,70,101300,0,0,330,{sun},{sun / 2},{sun / 3},0,0,0,0,200,2.0,0,0,16.1,77777,9,999999999,0,0.1,0,88,0.0,0.0,0.0\n");
+            weather.Append($"1999,12,{21 + hour / 24},{hour % 24 + 1},30,?9?9?9?9E0?9?9?9?9*9?9?9?9?9?9?9?9?9?9*_*9*9*9?9?9,20.0,10.1,70,101300,0,0,330,{sun},{sun / 2},{sun / 3},0,0,0,0,200,2.0,0,0,16.1,77777,9,999999999,0,0.1,0,88,0.0,0.0,0.0\n");
         }
         File.WriteAllText(Path.Combine(folder, "Testville.epw"), weather.ToString());
         var settings = new HeliosViewerSettings { SiteDatabaseFilePath = Path.Combine(folder, "Sites.db"), WeatherDatabaseFilePath = Path.Combine(folder, "Weather.db") };
@@ -369,10 +369,14 @@ public class ViewerTests
         Main(world, "ProgramMode=AnnualDaylight", $"HeliosViewerSettingsPath={Path.Combine(folder, "Settings.settings")}");
         var helios = (HeliosStandalone)Get("Helios");
 
-        // RunProgram opens the form, whose licence check comes first once it is shown; then it
-        // opens the environment. Calculate is the viewer's command.
+        // RunProgram opens the form (its window, on whose thread the calculation reports), whose
+        // licence check comes first once it is shown; then it opens the environment. The user adds
+        // a view, which shows the annual meters at its sample, and calculates with the viewer's command.
         using var form = new AnnualDaylightForm(helios, (string)Get("CommandFilePath"), (HeliosViewerSettings)Get("HeliosViewerSettings"));
+        _ = form.Handle;
         form.OpenEnvironment();
+        var view = form.AddView();
+        var sample = form.Data.ViewSettings[view].DisplaySettings.Sample;
         form.HeliosViewer1.btnCalculate.PerformClick();
         var deadline = DateTime.UtcNow.AddSeconds(20);
         while (DateTime.UtcNow < deadline && helios.Calculation.ControlState != CalculationControlState.Complete)
@@ -384,6 +388,9 @@ public class ViewerTests
         Assert.Equal(CalculationControlState.Complete, helios.Calculation.ControlState);
         Assert.Equal(helios.CalcPointsSeries.Series.Length, helios.AnnualDaylightCalcPointsSeries.Series.Length);
         Assert.Equal(records, helios.AnnualDaylightElementMeterResults.Samples.Length);
+        var annual = helios.AnnualDaylightElementMeterResults.GetResults(sample).Where(x => x?.Metric == Metric.Illuminance).SelectMany(x => x.ConvertToDisplayUnits(form.HeliosViewer1.Display.IlluminanceUnits).Values);
+        Assert.Equal(annual.Select(x => Math.Round(x)), Labels(form.HeliosViewer1.Viewer.ViewRenderer.Renderer).Select(x => Math.Round(double.Parse(x))));
+        Assert.Contains(Metric.BasicDaylightAutonomy, (IEnumerable<Metric>)form.HeliosViewer1.mnuCalcPointsMetric.ComboBox.ComboBox.DataSource);
     }
 
     [Fact]

@@ -15,6 +15,9 @@ public class FontSettings : IEquatable<FontSettings>
     [DataMember(Name = "GdiCharSet")] private byte _GdiCharSet;
     [DataMember(Name = "GdiVerticalFont")] private bool _GdiVerticalFont;
 
+    [Newtonsoft.Json.JsonConstructor]
+    private FontSettings() { }
+
     public FontSettings(string name, double size) : this(name, size, FontStyle.Regular, GraphicsUnit.Point, 1, false) { }
 
     public FontSettings(string name, double size, FontStyle style, GraphicsUnit unit, byte gdiCharSet, bool gdiVerticalFont)

@@ -29,6 +29,7 @@ namespace Valrefen.Core
         {
         }
 
+        [Newtonsoft.Json.JsonConstructor]
         private DaylightSample(DateTime value)
         {
             _Value = value;
