@@ -347,7 +347,8 @@ public class ViewerTests
     {
         var world = Office();
         var folder = Path.GetDirectoryName(world);
-        // Two days of weather, loaded into the site and weather databases as the station manager loads a file.
+        // Two days of weather, a record at half past each hour (so a new view's sample, 21 December
+        // 11:30, is one), loaded into the site and weather databases as the station manager loads a file.
         var weather = new StringBuilder("LOCATION,Testville,TS,USA,TMY3,724940,40.000,-75.000,-5.0,10.0\nDESIGN CONDITIONS,0\nTYPICAL/EXTREME PERIODS,0\nGROUND TEMPERATURES,0\nHOLIDAYS/DAYLIGHT SAVINGS,No,0,0,0\nCOMMENTS 1,Test\nCOMMENTS 2,Two days\nDATA PERIODS,1,1,Data,Sunday, 12/21,12/22\n");
         foreach (var hour in Enumerable.Range(0, 48))
         {
