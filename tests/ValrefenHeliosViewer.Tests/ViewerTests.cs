@@ -118,6 +118,18 @@ public class ViewerTests
         failure?.Throw();
     }
 
+    /// <summary>
+    /// Main's steps and the program's run on the command line handed over, in the worker's domain.
+    /// </summary>
+    private class Worker : MarshalByRefObject
+    {
+        public void Run(object arguments)
+        {
+            Main((string[])arguments);
+            ViewerTests.Run("RunProgram");
+        }
+    }
+
     private static T Open<T>() where T : Form => Application.OpenForms.OfType<T>().FirstOrDefault();
 
     /// <summary>
@@ -188,12 +200,14 @@ public class ViewerTests
         string[] labels = null;
         string summary = null;
         RaytraceViewerForm raytrace = null;
+        var progressShown = true;
 
         IEnumerable<object> User()
         {
             while (helios.Calculation.ControlState != CalculationControlState.Complete) yield return null;
             var viewer = Open<HeliosViewerForm>().HeliosViewer1;
             labels = Labels(viewer.Viewer.ViewRenderer.Renderer);
+            progressShown = viewer.Viewer.ProgressVisible || viewer.Viewer.ProgressTotalVisible;
             viewer.mnuCalculate.ShowDropDown();
             viewer.BeginInvoke((Action)viewer.btnCalculationSummary.PerformClick);
             SettingsForm<CalculationSummary> form;
@@ -209,6 +223,7 @@ public class ViewerTests
 
         Assert.Equal(helios.CalcPointsSeries.Series.Sum(x => x.CalcPointsCount), labels.Length);
         Assert.DoesNotContain("?", labels);
+        Assert.False(progressShown);
         Assert.Equal("Calculation Summary", summary);
         Assert.NotNull(raytrace);
 
@@ -295,6 +310,7 @@ public class ViewerTests
         Main(batch["Office 1"], "ProgramMode=CalculationExplorer", $"EnvironmentFilePathsJsonFile={list}");
         string title = null;
         IList<IHeliosCalculationBatchRow> rows = null;
+        var exported = 0;
 
         IEnumerable<object> User()
         {
@@ -302,16 +318,18 @@ public class ViewerTests
             while ((manager = Open<HeliosCalculationManager>()) is null) yield return null;
             title = manager.Text;
             rows = ((BatchCalculationPresenter)Field(manager, "__presenter")).Model.Rows;
-            // A worker as the manager starts one (hidden, reporting to the manager's listener,
-            // without export), on its own thread of this process.
+            // Workers as the manager starts them (hidden, reporting to the manager's listener), the
+            // first without export, the second with Auto Export: each in a domain of its own, as in
+            // a process of its own, where exiting ends its own run only.
+            manager.CalculationProgressListener.CalculationCompleted += (sender, e) => exported++;
             manager.CalculationProgressListener.StartListening("Project X");
-            var worker = new Thread(() =>
+            foreach (var (row, export) in new[] { (0, false), (1, true) })
             {
-                Main(batch["Office 1"], "ProgramMode=HiddenCalculation", "AutoFinalize=False", "ProgressCommunicationEnabled=True", "SingleThreadedCalcPoints=True");
-                Run("RunProgram");
-            });
-            worker.Start();
-            while (worker.IsAlive || rows[0].Task.Calculation.ControlState != CalculationControlState.CompleteWithoutExport) yield return null;
+                var domain = AppDomain.CreateDomain(rows[row].Name, null, AppDomain.CurrentDomain.SetupInformation);
+                var worker = new Thread(((Worker)domain.CreateInstanceAndUnwrap(typeof(Worker).Assembly.FullName, typeof(Worker).FullName)).Run);
+                worker.Start(new[] { batch[rows[row].Name], "ProgramMode=HiddenCalculation", "AutoExit=True", $"AutoFinalize={export}", "ProgressCommunicationEnabled=True", "SingleThreadedCalcPoints=True" });
+                while (worker.IsAlive || rows[row].CalculationProgress is not ['✓' or '⚠', ..]) yield return null;
+            }
             manager.CalculationProgressListener.StopListening();
         }
         RunProgram(User());
@@ -319,7 +337,9 @@ public class ViewerTests
         Assert.Equal("Calculation Manager - Project X", title);
         Assert.Equal(batch.Keys, rows.Select(x => x.Name));
         Assert.StartsWith("⚠", rows[0].CalculationProgress);
-        Assert.DoesNotContain("⚠", rows[1].CalculationProgress);
+        Assert.StartsWith("✓", rows[1].CalculationProgress);
+        // Only the worker with export reports a completion with export.
+        Assert.Equal(1, exported);
     }
 
     [Fact]
@@ -351,12 +371,13 @@ public class ViewerTests
     {
         var world = Office();
         var folder = Path.GetDirectoryName(world);
-        // Two days of weather, loaded into the site and weather databases as the station manager loads a file.
-        var weather = new StringBuilder("LOCATION,Testville,TS,USA,TMY3,724940,40.000,-75.000,-5.0,10.0\nDESIGN CONDITIONS,0\nTYPICAL/EXTREME PERIODS,0\nGROUND TEMPERATURES,0\nHOLIDAYS/DAYLIGHT SAVINGS,No,0,0,0\nCOMMENTS 1,Test\nCOMMENTS 2,Two days\nDATA PERIODS,1,1,Data,Sunday, 6/21,6/22\n");
+        // Two days of weather, a record at half past each hour (so a new view's sample, 21 December
+        // 11:30, is one), loaded into the site and weather databases as the station manager loads a file.
+        var weather = new StringBuilder("LOCATION,Testville,TS,USA,TMY3,724940,40.000,-75.000,-5.0,10.0\nDESIGN CONDITIONS,0\nTYPICAL/EXTREME PERIODS,0\nGROUND TEMPERATURES,0\nHOLIDAYS/DAYLIGHT SAVINGS,No,0,0,0\nCOMMENTS 1,Test\nCOMMENTS 2,Two days\nDATA PERIODS,1,1,Data,Sunday, 12/21,12/22\n");
         foreach (var hour in Enumerable.Range(0, 48))
         {
             var sun = Math.Max(0, 700 - 100 * Math.Abs(hour % 24 + 1 - 13));
-            weather.Append($"1999,6,{21 + hour / 24},{hour % 24 + 1},60,?9?9?9?9E0?9?9?9?9*9?9?9?9?9?9?9?9?9?9*_*9*9*9?9?9,20.0,10.1,70,101300,0,0,330,{sun},{sun / 2},{sun / 3},0,0,0,0,200,2.0,0,0,16.1,77777,9,999999999,0,0.1,0,88,0.0,0.0,0.0\n");
+            weather.Append($"1999,12,{21 + hour / 24},{hour % 24 + 1},30,?9?9?9?9E0?9?9?9?9*9?9?9?9?9?9?9?9?9?9*_*9*9*9?9?9,20.0,10.1,70,101300,0,0,330,{sun},{sun / 2},{sun / 3},0,0,0,0,200,2.0,0,0,16.1,77777,9,999999999,0,0.1,0,88,0.0,0.0,0.0\n");
         }
         File.WriteAllText(Path.Combine(folder, "Testville.epw"), weather.ToString());
         var settings = new HeliosViewerSettings { SiteDatabaseFilePath = Path.Combine(folder, "Sites.db"), WeatherDatabaseFilePath = Path.Combine(folder, "Weather.db") };
@@ -373,10 +394,14 @@ public class ViewerTests
         Main(world, "ProgramMode=AnnualDaylight", $"HeliosViewerSettingsPath={Path.Combine(folder, "Settings.settings")}");
         var helios = (HeliosStandalone)Get("Helios");
 
-        // RunProgram opens the form, whose licence check comes first once it is shown; then it
-        // opens the environment. Calculate is the viewer's command.
+        // RunProgram opens the form (its window, on whose thread the calculation reports), whose
+        // licence check comes first once it is shown; then it opens the environment. The user adds
+        // a view, which shows the annual meters at its sample, and calculates with the viewer's command.
         using var form = new AnnualDaylightForm(helios, (string)Get("CommandFilePath"), (HeliosViewerSettings)Get("HeliosViewerSettings"));
+        _ = form.Handle;
         form.OpenEnvironment();
+        var view = form.AddView();
+        var sample = form.Data.ViewSettings[view].DisplaySettings.Sample;
         form.HeliosViewer1.btnCalculate.PerformClick();
         var deadline = DateTime.UtcNow.AddSeconds(20);
         while (DateTime.UtcNow < deadline && helios.Calculation.ControlState != CalculationControlState.Complete)
@@ -388,6 +413,9 @@ public class ViewerTests
         Assert.Equal(CalculationControlState.Complete, helios.Calculation.ControlState);
         Assert.Equal(helios.CalcPointsSeries.Series.Length, helios.AnnualDaylightCalcPointsSeries.Series.Length);
         Assert.Equal(records, helios.AnnualDaylightElementMeterResults.Samples.Length);
+        var annual = helios.AnnualDaylightElementMeterResults.GetResults(sample).Where(x => x?.Metric == Metric.Illuminance).SelectMany(x => x.ConvertToDisplayUnits(form.HeliosViewer1.Display.IlluminanceUnits).Values);
+        Assert.Equal(annual.Select(x => Math.Round(x)), Labels(form.HeliosViewer1.Viewer.ViewRenderer.Renderer).Select(x => Math.Round(double.Parse(x))));
+        Assert.Contains(Metric.BasicDaylightAutonomy, (IEnumerable<Metric>)form.HeliosViewer1.mnuCalcPointsMetric.ComboBox.ComboBox.DataSource);
     }
 
     [Fact]
