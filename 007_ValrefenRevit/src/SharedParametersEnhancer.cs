@@ -175,8 +175,7 @@ public class SharedParametersEnhancer : ParameterManagerBase, IDisposable
     /// </summary>
     private void RemoveMainFileParameters()
     {
-        Document.Application.SharedParametersFilename = Manager.MainSharedParameterPath;
-        var groups = Document.Application.OpenSharedParameterFile()?.Groups;
+        var groups = Manager.GetMainSharedParametersFile()?.Groups;
         if (groups == null) return;
         var names = new[] { SharedParameterMainFileCreator.ViewGroupName, SharedParameterMainFileCreator.LuminaireInstanceGroupName, SharedParameterMainFileCreator.LuminaireTypeGroupName, SharedParameterMainFileCreator.CalculationBoundaryElementGroupName };
         RevitTransactionWrapper.InvokeTransaction(Document, () =>

@@ -276,16 +276,25 @@ public class ProjectCommandJobsTests(RevitSession revit)
     [Fact]
     public void SanitizeProjectCommandRemovesElumToolsOnceConfirmed()
     {
-        var doc = HandlerJobsTests.OpenInitialized(revit);
+        var doc = revit.Open();
         var (type, instance) = (doc.GetElement(new ElementId(1202L)), doc.GetElement(new ElementId(3101L)));
+        var parameters = type.Parameters.Size;
+        Assert.Equal(RevitExtensions.ElumToolsDocumentValidation.Success, doc.ElumToolsValidateDocument());
         Assert.NotNull(type.SharedParameter(SharedParameter.LuminaireLampLumens, true));
+        // The main shared-parameter file goes missing during the removal, as when an undisposed manager's finalizer deletes it.
+        void DeleteMainFile(object sender, Autodesk.Revit.DB.Events.DocumentChangedEventArgs e) => File.Delete(ApplicationData.SharedParametersFileInfo.FullName);
+        doc.Application.DocumentChanged += DeleteMainFile;
         var result = Result.Failed;
-        RevitSession.Answering(form => RevitSession.Descendants(form).OfType<Button>()
-            .First(b => b.Text.StartsWith("Proceed") || b.Text == "OK").PerformClick(),
-            () => result = revit.RunBehindLicence(new ElumToolsSanitizeProjectCommand()));
+        try
+        {
+            RevitSession.Answering(form => RevitSession.Descendants(form).OfType<Button>()
+                .First(b => b.Text.StartsWith("Proceed") || b.Text == "OK").PerformClick(),
+                () => result = revit.RunBehindLicence(new ElumToolsSanitizeProjectCommand()));
+        }
+        finally { doc.Application.DocumentChanged -= DeleteMainFile; }
         Assert.Equal(Result.Succeeded, result);
         Assert.False(doc.ElumToolsInitialized());
-        Assert.Null(type.SharedParameter(SharedParameter.LuminaireLampLumens, true));
+        Assert.Equal(parameters, type.Parameters.Size);
         Assert.Null(instance.SharedParameter(SharedParameter.LuminaireInstanceSwitchOn, true));
     }
 }
