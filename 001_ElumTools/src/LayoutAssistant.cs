@@ -112,7 +112,7 @@ namespace ElumTools
 
 			var exclusion = GetExclusionMask(boundary);
 
-			var surfaces = GeometryParser.CreateSurfacesFromElement(LayoutLuminaire.Instance, LayoutLuminaire.Instance.GetTransform().ToTransform(), false, false, true, false);
+			var surfaces = GeometryParser.CreateSurfacesFromElement(LayoutLuminaire.Instance, GetOrientationTransform().ToTransform(), true, false, true, false);
 			var luminaire = Surface3.Flatten(surfaces.Surfaces);
 
 			// Create RectangularLayout

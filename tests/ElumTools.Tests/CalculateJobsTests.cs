@@ -218,6 +218,48 @@ public class CalculateJobsTests(RevitSession revit)
         Assert.EndsWith(PostableCommand.FilledRegion.ToString(), revit.UIApp.Posted.Last().Name);
     }
 
+    /// <summary>
+    /// The viewer the job started, on the command line handed to it, as its Main runs it behind its licence check:
+    /// the calculation viewer calculates on opening, and the user closes it once it shows the results; in another
+    /// mode the user's steps run each tick.
+    /// </summary>
+    HeliosStandalone? Viewer(string[] started, string mode = "CalculationViewer", Action? steps = null)
+    {
+        const System.Reflection.BindingFlags hidden = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static;
+        Assert.Contains("ProgramMode=" + mode, started);
+        void Step(string name) => typeof(Valrefen.HeliosViewer.Globals).GetMethod(name, hidden)!.Invoke(null, null);
+        var (arguments, culture, legacy) = (Environment.GetCommandLineArgs(), Thread.CurrentThread.CurrentUICulture, Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL);
+        HeliosStandalone? helios = null;
+        using var user = new System.Windows.Forms.Timer { Interval = 100 };
+        user.Tick += (sender, e) =>
+        {
+            helios = (HeliosStandalone?)typeof(Valrefen.HeliosViewer.Globals).GetField("Helios", hidden)!.GetValue(null);
+            // An error the viewer shows is noted and closed.
+            foreach (var error in System.Windows.Forms.Application.OpenForms.OfType<Valrefen.UI.ExceptionForm>().ToList())
+            {
+                Errors.Add(string.Join(" ", RevitSession.Descendants(error).Select(c => c.Text)));
+                error.Close();
+            }
+            if (steps != null) steps();
+            else if (helios?.Calculation.ControlState == CalculationControlState.Complete) System.Windows.Forms.Application.OpenForms.OfType<Valrefen.HeliosViewer.HeliosViewerForm>().SingleOrDefault()?.Close();
+        };
+        mono_runtime_set_main_args(started.Length, started);
+        user.Start();
+        try
+        {
+            // Main's steps, but for the licence check between InitializeSettings and InitializeHelios.
+            foreach (var step in new[] { "HandleCommandLineArguments", "InitializeProductAndVersion", "LoadHeliosViewerSettings", "InitializeSettings", "InitializeHelios", "InitializeOpenGL", "RunProgram" }) Step(step);
+        }
+        finally
+        {
+            // Steps of a program of its own: this process's command line, culture and drawing path stay the add-in's.
+            mono_runtime_set_main_args(arguments.Length, arguments);
+            Thread.CurrentThread.CurrentUICulture = culture;
+            Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL = legacy;
+        }
+        return helios;
+    }
+
     [Fact]
     public void RoomCalculationBringsItsCalcPointResultsBackViewRenderingReopensThemAndAMovedLuminaireResetsThem()
     {
@@ -240,43 +282,6 @@ public class CalculateJobsTests(RevitSession revit)
             .LoadFile(Path.Combine(Path.GetDirectoryName(task.EnvironmentFilePath)!, HeliosStandalone.CalcPointsDefinitionsFileName), null).DataObject;
         Assert.Equal(points.CalcPointsDefinition.Id, Assert.Single(handed.Definitions).Id);
 
-        // The viewer the job started, on the command line handed to it, as its Main runs it behind its licence check:
-        // it calculates on opening, and the user closes it once it shows the results.
-        const System.Reflection.BindingFlags hidden = System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Static;
-        HeliosStandalone? Viewer(string[] started)
-        {
-            Assert.Contains("ProgramMode=CalculationViewer", started);
-            void Step(string name) => typeof(Valrefen.HeliosViewer.Globals).GetMethod(name, hidden)!.Invoke(null, null);
-            var (arguments, culture, legacy) = (Environment.GetCommandLineArgs(), Thread.CurrentThread.CurrentUICulture, Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL);
-            HeliosStandalone? helios = null;
-            using var user = new System.Windows.Forms.Timer { Interval = 100 };
-            user.Tick += (sender, e) =>
-            {
-                helios = (HeliosStandalone?)typeof(Valrefen.HeliosViewer.Globals).GetField("Helios", hidden)!.GetValue(null);
-                // An error the viewer shows is noted and closed.
-                foreach (var error in System.Windows.Forms.Application.OpenForms.OfType<Valrefen.UI.ExceptionForm>().ToList())
-                {
-                    Errors.Add(string.Join(" ", RevitSession.Descendants(error).Select(c => c.Text)));
-                    error.Close();
-                }
-                if (helios?.Calculation.ControlState == CalculationControlState.Complete) System.Windows.Forms.Application.OpenForms.OfType<Valrefen.HeliosViewer.HeliosViewerForm>().SingleOrDefault()?.Close();
-            };
-            mono_runtime_set_main_args(started.Length, started);
-            user.Start();
-            try
-            {
-                // Main's steps, but for the licence check between InitializeSettings and InitializeHelios.
-                foreach (var step in new[] { "HandleCommandLineArguments", "InitializeProductAndVersion", "LoadHeliosViewerSettings", "InitializeSettings", "InitializeHelios", "InitializeOpenGL", "RunProgram" }) Step(step);
-            }
-            finally
-            {
-                // Steps of a program of its own: this process's command line, culture and drawing path stay the add-in's.
-                mono_runtime_set_main_args(arguments.Length, arguments);
-                Thread.CurrentThread.CurrentUICulture = culture;
-                Valrefen.Graphics.OpenGL.CanvasOpenGL.LegacyOpenGL = legacy;
-            }
-            return helios;
-        }
         Viewer(Assert.Single(RevitSession.ViewerStarts));
         Assert.Empty(Errors);
 
@@ -339,7 +344,26 @@ public class CalculateJobsTests(RevitSession revit)
         Assert.Empty(buttons);
         var task = Assert.Single(TasksSince(since, "101 Office"));
         Assert.Equal(CalculationTaskMode.LayoutAssistant, task.Mode);
-        // The job names the picked luminaire as the one to lay out.
+        // The job names the picked luminaire as the one to lay out, with its footprint (its type's 2 x 4 box) where it stands.
         Assert.Contains(doc.GetElement(new ElementId(3101L)).UniqueId, File.ReadAllText(Path.ChangeExtension(task.EnvironmentFilePath, ".layoutassistant")));
+        var footprint = new ValrefenDataContractSerializer<LuminaireLayoutAssistant>().LoadFile(Path.ChangeExtension(task.EnvironmentFilePath, ".layoutassistant"))!.DataObject.LayoutSettings.ItemShape.BoundingBox;
+        Assert.Equal([5.67, 5.5, 7.67, 9.5], new[] { footprint.Minimum.X, footprint.Minimum.Y, footprint.Maximum.X, footprint.Maximum.Y }.Select(v => Math.Round(v, 2)));
+
+        // In the viewer the job started, the user types target luminaire counts and reads the best estimated layout's.
+        var laidOut = new List<double>();
+        Valrefen.UI.ValrefenNumericTextbox Box(Form form, string name) => RevitSession.Descendants(form).OfType<Valrefen.UI.ValrefenNumericTextbox>().Single(c => c.Name == name);
+        Viewer(Assert.Single(RevitSession.ViewerStarts), "LayoutAssistant", () =>
+        {
+            var form = System.Windows.Forms.Application.OpenForms.OfType<Valrefen.HeliosViewer.HeliosLayoutAssistantForm>().SingleOrDefault();
+            if (form is not { Enabled: true } || !(bool)form.GetType().GetField("Initialized", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)!.GetValue(form)) return;
+            foreach (var count in new[] { 4, 9 })
+            {
+                Box(form, "txtDesiredLuminaireCount").Value = count;
+                laidOut.Add(Box(form, "txtEstimatedLuminaireCount0").Value);
+            }
+            form.Close();
+        });
+        Assert.Empty(Errors);
+        Assert.Equal([4, 9], laidOut);
     }
 }
