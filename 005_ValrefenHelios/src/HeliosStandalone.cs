@@ -91,9 +91,9 @@ namespace Valrefen.Helios
                     CalcPointsRenderer = new Renderer("Calc Points Renderer");
                     display.Renderer.AddRenderer(CalcPointsRenderer);
                     // Annual daylight meter results are shown only for horizontal illuminance with
-                    // annual daylight on and a sample chosen. Every other case draws the regular
-                    // calc-point results.
-                    if (display.CalcPoints && Daylighting.DaylightEnabled && Daylighting.AnnualDaylightEnabled && AnnualDaylightSample != null && display.CalcPointsMetric == CalcPoints.Metric.Illuminance)
+                    // annual daylight on, a sample chosen and the annual results calculated. Every
+                    // other case draws the regular calc-point results.
+                    if (display.CalcPoints && Daylighting.DaylightEnabled && Daylighting.AnnualDaylightEnabled && AnnualDaylightSample != null && AnnualDaylightElementMeterResults != null && display.CalcPointsMetric == CalcPoints.Metric.Illuminance)
                     {
                         // Null entries for the chosen sample are dropped, so the result group
                         // holds only meters that have a value at that sample.

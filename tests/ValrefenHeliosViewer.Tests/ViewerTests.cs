@@ -402,20 +402,42 @@ public class ViewerTests
         form.OpenEnvironment();
         var view = form.AddView();
         var sample = form.Data.ViewSettings[view].DisplaySettings.Sample;
-        form.HeliosViewer1.btnCalculate.PerformClick();
-        var deadline = DateTime.UtcNow.AddSeconds(20);
-        while (DateTime.UtcNow < deadline && helios.Calculation.ControlState != CalculationControlState.Complete)
-        {
-            Application.DoEvents();
-            Thread.Sleep(20);
-        }
-
+        Calculate(form);
         Assert.Equal(CalculationControlState.Complete, helios.Calculation.ControlState);
         Assert.Equal(helios.CalcPointsSeries.Series.Length, helios.AnnualDaylightCalcPointsSeries.Series.Length);
         Assert.Equal(records, helios.AnnualDaylightElementMeterResults.Samples.Length);
         var annual = helios.AnnualDaylightElementMeterResults.GetResults(sample).Where(x => x?.Metric == Metric.Illuminance).SelectMany(x => x.ConvertToDisplayUnits(form.HeliosViewer1.Display.IlluminanceUnits).Values);
         Assert.Equal(annual.Select(x => Math.Round(x)), Labels(form.HeliosViewer1.Viewer.ViewRenderer.Renderer).Select(x => Math.Round(double.Parse(x))));
         Assert.Contains(Metric.BasicDaylightAutonomy, (IEnumerable<Metric>)form.HeliosViewer1.mnuCalcPointsMetric.ComboBox.ComboBox.DataSource);
+
+        // The user closes the form, which keeps the view, and opens the environment again as a new
+        // run of the program: the view is selected with no error shown (the program shows errors in
+        // a dialog, here they are listed), and after Calculate the view's annual values are drawn.
+        form.Close();
+        Main(world, "ProgramMode=AnnualDaylight", $"HeliosViewerSettingsPath={Path.Combine(folder, "Settings.settings")}");
+        helios = (HeliosStandalone)Get("Helios");
+        var errors = new List<string>();
+        ValrefenExceptionSettings.ShowCallback = x => errors.Add(x.ExceptionString);
+        using var reopened = new AnnualDaylightForm(helios, (string)Get("CommandFilePath"), (HeliosViewerSettings)Get("HeliosViewerSettings"));
+        _ = reopened.Handle;
+        reopened.OpenEnvironment();
+        ValrefenExceptionSettings.ShowCallback = null;
+        Assert.Empty(errors);
+        Assert.Equal(view, reopened.lstViews.SelectedItem);
+        Calculate(reopened);
+        annual = helios.AnnualDaylightElementMeterResults.GetResults(sample).Where(x => x?.Metric == Metric.Illuminance).SelectMany(x => x.ConvertToDisplayUnits(reopened.HeliosViewer1.Display.IlluminanceUnits).Values);
+        Assert.Equal(annual.Select(x => Math.Round(x)), Labels(reopened.HeliosViewer1.Viewer.ViewRenderer.Renderer).Select(x => Math.Round(double.Parse(x))));
+
+        void Calculate(AnnualDaylightForm viewer)
+        {
+            viewer.HeliosViewer1.btnCalculate.PerformClick();
+            var deadline = DateTime.UtcNow.AddSeconds(20);
+            while (DateTime.UtcNow < deadline && helios.Calculation.ControlState != CalculationControlState.Complete)
+            {
+                Application.DoEvents();
+                Thread.Sleep(20);
+            }
+        }
     }
 
     [Fact]
