@@ -32,6 +32,18 @@ Public Class ValrefenLabelComboBox
         LabelWidth = CInt(LabelWidth * factor)
         ValueWidth = CInt(ValueWidth * factor)
     End Sub
+
+    ''' <summary>
+    ''' The base validates the combo box on each choice, which writes the choice to its bindings'
+    ''' data source; Mono's validation writes back OnValidation bindings only, so the
+    ''' OnPropertyChanged ones are written here.
+    ''' </summary>
+    Private Sub WriteChoice(sender As Object, e As EventArgs) Handles MyBase.SelectedIndexChanged
+        If ComboBox.SelectedItem Is Nothing Then Return
+        For Each b As Binding In ComboBox.DataBindings
+            If b.DataSourceUpdateMode = DataSourceUpdateMode.OnPropertyChanged Then b.WriteValue()
+        Next
+    End Sub
 End Class
 
 ''' <summary>

@@ -197,9 +197,10 @@ public class ViewerTests
         var world = Office();
         Main(world, "ProgramMode=CalculationViewer");
         var helios = (HeliosStandalone)Get("Helios");
-        string[] labels = null;
+        string[] labels = null, direct = null;
         string summary = null;
         RaytraceViewerForm raytrace = null;
+        ToolStripDropDown calcPoints = null;
         var progressShown = true;
 
         IEnumerable<object> User()
@@ -208,6 +209,13 @@ public class ViewerTests
             var viewer = Open<HeliosViewerForm>().HeliosViewer1;
             labels = Labels(viewer.Viewer.ViewRenderer.Renderer);
             progressShown = viewer.Viewer.ProgressVisible || viewer.Viewer.ProgressTotalVisible;
+            // The user picks direct illuminance in Calculation Points > Metric.
+            viewer.btnCalculationPoints.ShowDropDown();
+            viewer.mnuCalcPointsMetric.ComboBox.ComboBox.SelectedItem = Metric.DirectIlluminance;
+            viewer.btnCalculationPoints.HideDropDown();
+            calcPoints = viewer.btnCalculationPoints.DropDown;
+            yield return null;
+            direct = Labels(viewer.Viewer.ViewRenderer.Renderer);
             viewer.mnuCalculate.ShowDropDown();
             viewer.BeginInvoke((Action)viewer.btnCalculationSummary.PerformClick);
             SettingsForm<CalculationSummary> form;
@@ -220,9 +228,14 @@ public class ViewerTests
             viewer.mnuRaytrace.HideDropDown();
         }
         RunProgram(User());
+        // Mono disposes no drop-down with its item: the one the user opened is disposed here, while the
+        // display is open, not by a finalizer after it has closed.
+        calcPoints.Dispose();
 
         Assert.Equal(helios.CalcPointsSeries.Series.Sum(x => x.CalcPointsCount), labels.Length);
         Assert.DoesNotContain("?", labels);
+        // The labels then show the direct illuminance results.
+        Assert.Equal(helios.CalcPointsResults.Results.Where(x => x.Metric == Metric.DirectIlluminance).SelectMany(x => x.Values), direct.Select(x => x == NumericExtensions.ExactlyZeroSymbol ? 0 : double.Parse(x)));
         Assert.False(progressShown);
         Assert.Equal("Calculation Summary", summary);
         Assert.NotNull(raytrace);
