@@ -80,9 +80,10 @@ namespace Valrefen.HeliosViewer
                 // Initialize event queue and processor
                 eventQueue = new BlockingCollection<ICalculationProgress>(maxQueueSize);
                 eventProcessorCancellation = new CancellationTokenSource();
-                // ProcessEventQueue itself wraps the work in Task.Run, so this task finishes once
-                // the inner task is started and not when the queue drains.
-                eventProcessorTask = Task.Run(() => ProcessEventQueue(eventProcessorCancellation.Token));
+                // ProcessEventQueue itself wraps the work in Task.Run, and StartNew (unlike Task.Run)
+                // does not unwrap it, so this task finishes once the inner task is started and not
+                // when the queue drains.
+                eventProcessorTask = Task.Factory.StartNew(() => ProcessEventQueue(eventProcessorCancellation.Token));
 
                 // The flag is set before the accept loop starts, so that StopListening called
                 // during startup still tears the listener down.
@@ -122,7 +123,8 @@ namespace Valrefen.HeliosViewer
                 try
                 {
                     // Because eventProcessorTask finishes as soon as the inner task is started,
-                    // this wait returns almost at once and does not wait for the remaining events.
+                    // this wait returns almost at once and does not wait for the remaining events,
+                    // nor for a consumer that waits on the UI thread calling this.
                     if (eventProcessorTask?.Wait(TimeSpan.FromMinutes(5)) != true)
                     {
                         eventProcessorCancellation?.Cancel();

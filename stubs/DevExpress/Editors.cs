@@ -522,6 +522,9 @@ namespace DevExpress.XtraEditors
         }
 
         public override void SelectAll() => spin.Select(0, spin.Text.Length);
+
+        // A designer sets EditValue before the range and decimals; all are set once the handle is made.
+        protected override void OnHandleCreated(EventArgs e) { base.OnHandleCreated(e); SetInitialValue(EditValue); }
     }
 
     public class CheckEdit : BaseEdit

@@ -311,12 +311,15 @@ public class ViewerTests
         string title = null;
         IList<IHeliosCalculationBatchRow> rows = null;
         var exported = 0;
+        string maxParallel = null;
+        var closing = new System.Diagnostics.Stopwatch();
 
         IEnumerable<object> User()
         {
             HeliosCalculationManager manager;
             while ((manager = Open<HeliosCalculationManager>()) is null) yield return null;
             title = manager.Text;
+            maxParallel = manager.SpinEditMaxConcurrent.Controls.OfType<NumericUpDown>().Single().Text;
             rows = ((BatchCalculationPresenter)Field(manager, "__presenter")).Model.Rows;
             // Workers as the manager starts them (hidden, reporting to the manager's listener), the
             // first without export, the second with Auto Export: each in a domain of its own, as in
@@ -330,10 +333,18 @@ public class ViewerTests
                 worker.Start(new[] { batch[rows[row].Name], "ProgramMode=HiddenCalculation", "AutoExit=True", $"AutoFinalize={export}", "ProgressCommunicationEnabled=True", "SingleThreadedCalcPoints=True" });
                 while (worker.IsAlive || rows[row].CalculationProgress is not ['✓' or '⚠', ..]) yield return null;
             }
-            manager.CalculationProgressListener.StopListening();
+            // The user closes while a worker's progress message arrives and the UI thread is busy.
+            var posted = Task.Run(() => new CalculationProgressSender().SendProgressUpdateAsync(batch[rows[0].Name], 1, 2, "Calculating"));
+            Assert.True(posted.Wait(TimeSpan.FromSeconds(10)));
+            Thread.Sleep(500);
+            closing.Start();
+            manager.Close();
+            closing.Stop();
         }
         RunProgram(User());
 
+        Assert.Equal("4", maxParallel);
+        Assert.True(closing.Elapsed < TimeSpan.FromSeconds(5), $"Closing took {closing.Elapsed}.");
         Assert.Equal("Calculation Manager - Project X", title);
         Assert.Equal(batch.Keys, rows.Select(x => x.Name));
         Assert.StartsWith("⚠", rows[0].CalculationProgress);
