@@ -85,9 +85,11 @@ namespace Valrefen.Helios
                 // renderer.
                 if (Calculation.ProgressState == CalculationProgressState.NotStarted || Calculation.ProgressState == CalculationProgressState.Complete && Calculation.CalcPointsCanceled == false)
                 {
-                    // The previous calc-point renderer frees its resources before it is replaced.
-                    // Otherwise each redisplay would leave its GPU resources behind.
+                    // The previous calc-point renderer frees its resources and leaves the display
+                    // before it is replaced. Otherwise each redisplay would leave its GPU resources
+                    // and its labels behind.
                     CalcPointsRenderer?.CleanUpResources();
+                    display.Renderer.RemoveRenderer(CalcPointsRenderer);
                     CalcPointsRenderer = new Renderer("Calc Points Renderer");
                     display.Renderer.AddRenderer(CalcPointsRenderer);
                     // Annual daylight meter results are shown only for horizontal illuminance with

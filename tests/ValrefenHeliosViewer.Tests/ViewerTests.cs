@@ -197,7 +197,7 @@ public class ViewerTests
         var world = Office();
         Main(world, "ProgramMode=CalculationViewer");
         var helios = (HeliosStandalone)Get("Helios");
-        string[] labels = null, direct = null;
+        string[] labels = null, direct = null, interreflected = null;
         string summary = null;
         RaytraceViewerForm raytrace = null;
         ToolStripDropDown calcPoints = null;
@@ -216,6 +216,12 @@ public class ViewerTests
             calcPoints = viewer.btnCalculationPoints.DropDown;
             yield return null;
             direct = Labels(viewer.Viewer.ViewRenderer.Renderer);
+            // Then interreflected illuminance: the labels of every calc-points renderer the view draws.
+            viewer.btnCalculationPoints.ShowDropDown();
+            viewer.mnuCalcPointsMetric.ComboBox.ComboBox.SelectedItem = Metric.InterreflectedIlluminance;
+            viewer.btnCalculationPoints.HideDropDown();
+            yield return null;
+            interreflected = ((List<Renderer>)Field(viewer.Viewer.ViewRenderer.Renderer, "Renderers")).Where(x => x.Name == "Calc Points Renderer").SelectMany(x => (List<TextCell>)Field(x, "TextCells")).Select(x => x.Text).ToArray();
             viewer.mnuCalculate.ShowDropDown();
             viewer.BeginInvoke((Action)viewer.btnCalculationSummary.PerformClick);
             SettingsForm<CalculationSummary> form;
@@ -234,8 +240,11 @@ public class ViewerTests
 
         Assert.Equal(helios.CalcPointsSeries.Series.Sum(x => x.CalcPointsCount), labels.Length);
         Assert.DoesNotContain("?", labels);
-        // The labels then show the direct illuminance results.
-        Assert.Equal(helios.CalcPointsResults.Results.Where(x => x.Metric == Metric.DirectIlluminance).SelectMany(x => x.Values), direct.Select(x => x == NumericExtensions.ExactlyZeroSymbol ? 0 : double.Parse(x)));
+        // The labels then show the direct illuminance results, and then the interreflected ones alone.
+        IEnumerable<double> Results(Metric metric) => helios.CalcPointsResults.Results.Where(x => x.Metric == metric).SelectMany(x => x.Values);
+        IEnumerable<double> Shown(string[] shown) => shown.Select(x => x == NumericExtensions.ExactlyZeroSymbol ? 0 : double.Parse(x));
+        Assert.Equal(Results(Metric.DirectIlluminance), Shown(direct));
+        Assert.Equal(Results(Metric.InterreflectedIlluminance), Shown(interreflected));
         Assert.False(progressShown);
         Assert.Equal("Calculation Summary", summary);
         Assert.NotNull(raytrace);

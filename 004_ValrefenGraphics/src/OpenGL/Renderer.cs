@@ -139,6 +139,10 @@ namespace Valrefen.Graphics.OpenGL
         {
             renderers.EmptyIfNullValrefen().ForEach(r => AddRenderer(r));
         }
+        public void RemoveRenderer(Renderer renderer)
+        {
+            Renderers.Remove(renderer);
+        }
         public void Clear()
         {
             // Only geometry and styles are cleared here; GL objects are released by
