@@ -10,6 +10,22 @@ End Class
 ''' </summary>
 Public Class ValrefenComboBox
     Inherits Valrefen.UserControls.ValrefenComboBox
+
+    ''' <summary>
+    ''' The base moves the focus on on each choice, which validates the combo box and writes the
+    ''' choice to its bindings' data source; Mono's validation writes back OnValidation bindings
+    ''' only, so the OnPropertyChanged ones are written here.
+    ''' </summary>
+    Private Sub WriteChoice(sender As Object, e As EventArgs) Handles MyBase.SelectedIndexChanged
+        WriteChoice(Me)
+    End Sub
+
+    Friend Shared Sub WriteChoice(comboBox As ComboBox)
+        If comboBox.SelectedItem Is Nothing Then Return
+        For Each b As Binding In comboBox.DataBindings
+            If b.DataSourceUpdateMode = DataSourceUpdateMode.OnPropertyChanged Then b.WriteValue()
+        Next
+    End Sub
 End Class
 
 ''' <summary>
@@ -39,10 +55,7 @@ Public Class ValrefenLabelComboBox
     ''' OnPropertyChanged ones are written here.
     ''' </summary>
     Private Sub WriteChoice(sender As Object, e As EventArgs) Handles MyBase.SelectedIndexChanged
-        If ComboBox.SelectedItem Is Nothing Then Return
-        For Each b As Binding In ComboBox.DataBindings
-            If b.DataSourceUpdateMode = DataSourceUpdateMode.OnPropertyChanged Then b.WriteValue()
-        Next
+        ValrefenComboBox.WriteChoice(ComboBox)
     End Sub
 End Class
 

@@ -251,6 +251,33 @@ public class ViewerTests
         RunProgram(Reopen());
         Assert.Equal(helios.CalcPointsSeries.Series.Sum(x => x.CalcPointsCount), labels.Length);
         Assert.DoesNotContain("?", labels);
+
+        // The environment again, with daylight on and not calculated: the user picks an overcast sky
+        // in Calculate > Daylighting, OKs the form and calculates.
+        var calculation = new HeliosCalculationSettings();
+        calculation.Daylighting.DaylightEnabled = true;
+        Save(calculation, Path.Combine(Path.GetDirectoryName(world), HeliosStandalone.CalculationSettingsFileName), Mode.DataContractSerializerXml);
+        Main(world, "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
+        helios = (HeliosStandalone)Get("Helios");
+        var sky = HR_DaylightSkyCondition.NotApplicable;
+        IEnumerable<object> Daylight()
+        {
+            while (Open<HeliosViewerForm>()?.HeliosViewer1 is not { Initialized: true } || !helios.EnvironmentInitialized) yield return null;
+            var viewer = Open<HeliosViewerForm>().HeliosViewer1;
+            viewer.mnuCalculate.ShowDropDown();
+            viewer.BeginInvoke((Action)viewer.btnDaylighting.PerformClick);
+            DaylightParametersForm form;
+            while ((form = Open<DaylightParametersForm>()) is null || !form.Visible) yield return null;
+            form.cbxGeneralSkyCondition.SelectedItem = HR_DaylightSkyCondition.Overcast;
+            form.btnOK.PerformClick();
+            while (Field(viewer, "ChildForm") is not null) yield return null;
+            viewer.mnuCalculate.HideDropDown();
+            viewer.btnCalculate.PerformClick();
+            while (helios.Calculation.ControlState != CalculationControlState.Complete) yield return null;
+            sky = helios.Daylighting.CalculateSkyCondition;
+        }
+        RunProgram(Daylight());
+        Assert.Equal(HR_DaylightSkyCondition.Overcast, sky);
     }
 
     [Fact]
