@@ -40,6 +40,7 @@ namespace Valrefen.Helios
             _PerezDateTimeRetrievalMode = WeatherDataMatchFlag.Closest;
             _AnnualDaylightMeterRadius = 0.5;
             _SkyDomeRadiusFactor = 10;
+            _SkyDomeCenter = Vector3.Origin;
             _SkylightColorEnabled = true;
         }
 
@@ -354,7 +355,7 @@ namespace Valrefen.Helios
 
         // Sky dome and sun, as the engine reports them
 
-        private Vector3 _SkyDomeCenter = Vector3.Origin;
+        private Vector3 _SkyDomeCenter;
         public Vector3 SkyDomeCenter { get => _SkyDomeCenter; set => SetProperty(ref _SkyDomeCenter, value); }
 
         private double _SkyDomeRadius;

@@ -266,6 +266,9 @@ public class ViewerTests
         var calculation = new HeliosCalculationSettings();
         calculation.Daylighting.DaylightEnabled = true;
         Save(calculation, Path.Combine(Path.GetDirectoryName(world), HeliosStandalone.CalculationSettingsFileName), Mode.DataContractSerializerXml);
+        // The program shows errors in a dialog; here they are listed.
+        var errors = new List<string>();
+        ValrefenExceptionSettings.ShowCallback = x => errors.Add(x.ExceptionString);
         Main(world, "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
         helios = (HeliosStandalone)Get("Helios");
         var sky = HR_DaylightSkyCondition.NotApplicable;
@@ -286,6 +289,8 @@ public class ViewerTests
             sky = helios.Daylighting.CalculateSkyCondition;
         }
         RunProgram(Daylight());
+        ValrefenExceptionSettings.ShowCallback = null;
+        Assert.Empty(errors);
         Assert.Equal(HR_DaylightSkyCondition.Overcast, sky);
     }
 
