@@ -12,7 +12,7 @@ Public Class ValrefenComboBox
     Inherits Valrefen.UserControls.ValrefenComboBox
 
     ''' <summary>
-    ''' The base moves the focus on on each choice, which validates the combo box and writes the
+    ''' On each choice the base moves the focus on, which validates the combo box and writes the
     ''' choice to its bindings' data source; Mono's validation writes back OnValidation bindings
     ''' only, so the OnPropertyChanged ones are written here.
     ''' </summary>
