@@ -317,6 +317,9 @@ namespace DevExpress.XtraEditors
         public override bool AutoSize { get => base.AutoSize && AutoSizeMode != LabelAutoSizeMode.None; set => base.AutoSize = value; }
         public override Size GetPreferredSize(Size proposedSize) => TextRenderer.MeasureText(Text, Font) + new Size(2, 2);
 
+        // An auto-sized label keeps its measured size when the form scales to its font; only its place scales.
+        protected override void ScaleControl(SizeF factor, BoundsSpecified specified) => base.ScaleControl(factor, AutoSize ? specified & BoundsSpecified.Location : specified);
+
         protected override void OnTextChanged(EventArgs e)
         {
             base.OnTextChanged(e);

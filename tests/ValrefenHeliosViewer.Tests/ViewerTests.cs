@@ -366,6 +366,7 @@ public class ViewerTests
         IList<IHeliosCalculationBatchRow> rows = null;
         var exported = 0;
         string maxParallel = null;
+        var labelClear = false;
         var closing = new System.Diagnostics.Stopwatch();
 
         IEnumerable<object> User()
@@ -373,7 +374,9 @@ public class ViewerTests
             HeliosCalculationManager manager;
             while ((manager = Open<HeliosCalculationManager>()) is null) yield return null;
             title = manager.Text;
+            // Its value, and its label ends before the field.
             maxParallel = manager.SpinEditMaxConcurrent.Controls.OfType<NumericUpDown>().Single().Text;
+            labelClear = manager.LabelMaxConcurrent.Right <= manager.SpinEditMaxConcurrent.Left;
             rows = ((BatchCalculationPresenter)Field(manager, "__presenter")).Model.Rows;
             // Workers as the manager starts them (hidden, reporting to the manager's listener), the
             // first without export, the second with Auto Export: each in a domain of its own, as in
@@ -398,6 +401,7 @@ public class ViewerTests
         RunProgram(User());
 
         Assert.Equal("4", maxParallel);
+        Assert.True(labelClear);
         Assert.True(closing.Elapsed < TimeSpan.FromSeconds(5), $"Closing took {closing.Elapsed}.");
         Assert.Equal("Calculation Manager - Project X", title);
         Assert.Equal(batch.Keys, rows.Select(x => x.Name));
