@@ -27,6 +27,17 @@ Public Module ControlBindingsCollectionExtensions
         End If
         b.DataSourceUpdateMode = dataSourceUpdateMode
         bindings.Add(b)
+        ' Mono's binding follows a data source's XChanged events only: as on .NET, the control also
+        ' re-reads the member when the source announces it (an empty name announces every member),
+        ' while the binding is in the collection, until the control is disposed.
+        Dim source = TryCast(dataSource, System.ComponentModel.INotifyPropertyChanged)
+        If source Is Nothing Then Return
+        Dim reread As System.ComponentModel.PropertyChangedEventHandler =
+            Sub(sender, e)
+                If b.IsBinding AndAlso bindings.Cast(Of Binding).Contains(b) AndAlso (String.IsNullOrEmpty(e.PropertyName) OrElse String.Equals(e.PropertyName, dataMember, StringComparison.OrdinalIgnoreCase)) Then b.ReadValue()
+            End Sub
+        AddHandler source.PropertyChanged, reread
+        AddHandler b.BindableComponent.Disposed, Sub() RemoveHandler source.PropertyChanged, reread
     End Sub
 
     ''' <summary>

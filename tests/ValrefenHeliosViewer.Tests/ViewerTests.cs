@@ -261,10 +261,11 @@ public class ViewerTests
         Assert.Equal(helios.CalcPointsSeries.Series.Sum(x => x.CalcPointsCount), labels.Length);
         Assert.DoesNotContain("?", labels);
 
-        // The environment again, with daylight on and not calculated: the user picks an overcast sky
-        // in Calculate > Daylighting, OKs the form and calculates.
+        // The environment again, with daylight on under a Perez sky and not calculated: the user picks
+        // a general, overcast sky in Calculate > Daylighting, OKs the form and calculates.
         var calculation = new HeliosCalculationSettings();
         calculation.Daylighting.DaylightEnabled = true;
+        calculation.Daylighting.PerezSky = true;
         Save(calculation, Path.Combine(Path.GetDirectoryName(world), HeliosStandalone.CalculationSettingsFileName), Mode.DataContractSerializerXml);
         // The program shows errors in a dialog; here they are listed.
         var errors = new List<string>();
@@ -272,6 +273,7 @@ public class ViewerTests
         Main(world, "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
         helios = (HeliosStandalone)Get("Helios");
         var sky = HR_DaylightSkyCondition.NotApplicable;
+        bool[] enabled = null;
         IEnumerable<object> Daylight()
         {
             while (Open<HeliosViewerForm>()?.HeliosViewer1 is not { Initialized: true } || !helios.EnvironmentInitialized) yield return null;
@@ -280,6 +282,9 @@ public class ViewerTests
             viewer.BeginInvoke((Action)viewer.btnDaylighting.PerformClick);
             DaylightParametersForm form;
             while ((form = Open<DaylightParametersForm>()) is null || !form.Visible) yield return null;
+            // General Sky enables the sky type and disables the Perez controls.
+            form.optGeneralSky.PerformClick();
+            enabled = new[] { form.pnlGeneralSky.Enabled, form.pnlPerezSky.Enabled };
             form.cbxGeneralSkyCondition.SelectedItem = HR_DaylightSkyCondition.Overcast;
             form.btnOK.PerformClick();
             while (Field(viewer, "ChildForm") is not null) yield return null;
@@ -291,6 +296,7 @@ public class ViewerTests
         RunProgram(Daylight());
         ValrefenExceptionSettings.ShowCallback = null;
         Assert.Empty(errors);
+        Assert.Equal(new[] { true, false }, enabled);
         Assert.Equal(HR_DaylightSkyCondition.Overcast, sky);
     }
 
