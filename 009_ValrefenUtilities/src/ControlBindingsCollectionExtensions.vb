@@ -34,7 +34,7 @@ Public Module ControlBindingsCollectionExtensions
         If source Is Nothing Then Return
         Dim reread As System.ComponentModel.PropertyChangedEventHandler =
             Sub(sender, e)
-                If b.IsBinding AndAlso bindings.Cast(Of Binding).Contains(b) AndAlso (String.IsNullOrEmpty(e.PropertyName) OrElse String.Equals(e.PropertyName, dataMember, StringComparison.OrdinalIgnoreCase)) Then b.ReadValue()
+                If (String.IsNullOrEmpty(e.PropertyName) OrElse String.Equals(e.PropertyName, dataMember, StringComparison.OrdinalIgnoreCase)) AndAlso b.IsBinding AndAlso bindings.Cast(Of Binding).Contains(b) Then b.ReadValue()
             End Sub
         AddHandler source.PropertyChanged, reread
         AddHandler b.BindableComponent.Disposed, Sub() RemoveHandler source.PropertyChanged, reread

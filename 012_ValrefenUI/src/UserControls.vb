@@ -50,9 +50,7 @@ Public Class ValrefenLabelComboBox
     End Sub
 
     ''' <summary>
-    ''' The base validates the combo box on each choice, which writes the choice to its bindings'
-    ''' data source; Mono's validation writes back OnValidation bindings only, so the
-    ''' OnPropertyChanged ones are written here.
+    ''' Writes each choice back as ValrefenComboBox does.
     ''' </summary>
     Private Sub WriteChoice(sender As Object, e As EventArgs) Handles MyBase.SelectedIndexChanged
         ValrefenComboBox.WriteChoice(ComboBox)
