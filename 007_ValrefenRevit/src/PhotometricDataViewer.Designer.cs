@@ -1425,7 +1425,7 @@ namespace Valrefen.Revit
 			this._txtCustomLuminousLength.Value = 0.0;
 			this._txtCustomLuminousLength.ValueBold = false;
 			this._txtCustomLuminousLength.ValueMode = global::Valrefen.UI.NumericTextboxValueMode.Text;
-			this._txtCustomLuminousLength.ValueUnits = global::Valrefen.Core.Units.Millimeters;
+			this._txtCustomLuminousLength.ValueUnits = global::Valrefen.Core.Units.Feet;
 			this._txtCustomLuminousLength.ValueUpdateDelayInterval = 1000;
 			this._txtCustomLuminousLength.ValueUpdateMode = global::Valrefen.UI.ValueUpdateMode.Delayed;
 			this._txtCustomLuminousLength.ValueVisible = true;
@@ -1468,7 +1468,7 @@ namespace Valrefen.Revit
 			this._txtCustomLuminousWidth.Value = 0.0;
 			this._txtCustomLuminousWidth.ValueBold = false;
 			this._txtCustomLuminousWidth.ValueMode = global::Valrefen.UI.NumericTextboxValueMode.Text;
-			this._txtCustomLuminousWidth.ValueUnits = global::Valrefen.Core.Units.Millimeters;
+			this._txtCustomLuminousWidth.ValueUnits = global::Valrefen.Core.Units.Feet;
 			this._txtCustomLuminousWidth.ValueUpdateDelayInterval = 1000;
 			this._txtCustomLuminousWidth.ValueUpdateMode = global::Valrefen.UI.ValueUpdateMode.Delayed;
 			this._txtCustomLuminousWidth.ValueVisible = true;
@@ -1511,7 +1511,7 @@ namespace Valrefen.Revit
 			this.txtOriginalLuminousHeight.Value = 0.0;
 			this.txtOriginalLuminousHeight.ValueBold = false;
 			this.txtOriginalLuminousHeight.ValueMode = global::Valrefen.UI.NumericTextboxValueMode.Text;
-			this.txtOriginalLuminousHeight.ValueUnits = global::Valrefen.Core.Units.Millimeters;
+			this.txtOriginalLuminousHeight.ValueUnits = global::Valrefen.Core.Units.Feet;
 			this.txtOriginalLuminousHeight.ValueUpdateDelayInterval = 1000;
 			this.txtOriginalLuminousHeight.ValueUpdateMode = global::Valrefen.UI.ValueUpdateMode.Delayed;
 			this.txtOriginalLuminousHeight.ValueVisible = true;
@@ -1554,7 +1554,7 @@ namespace Valrefen.Revit
 			this._txtCustomLuminousHeight.Value = 0.0;
 			this._txtCustomLuminousHeight.ValueBold = false;
 			this._txtCustomLuminousHeight.ValueMode = global::Valrefen.UI.NumericTextboxValueMode.Text;
-			this._txtCustomLuminousHeight.ValueUnits = global::Valrefen.Core.Units.Millimeters;
+			this._txtCustomLuminousHeight.ValueUnits = global::Valrefen.Core.Units.Feet;
 			this._txtCustomLuminousHeight.ValueUpdateDelayInterval = 1000;
 			this._txtCustomLuminousHeight.ValueUpdateMode = global::Valrefen.UI.ValueUpdateMode.Delayed;
 			this._txtCustomLuminousHeight.ValueVisible = true;
@@ -1597,7 +1597,7 @@ namespace Valrefen.Revit
 			this.txtOriginalLuminousWidth.Value = 0.0;
 			this.txtOriginalLuminousWidth.ValueBold = false;
 			this.txtOriginalLuminousWidth.ValueMode = global::Valrefen.UI.NumericTextboxValueMode.Text;
-			this.txtOriginalLuminousWidth.ValueUnits = global::Valrefen.Core.Units.Millimeters;
+			this.txtOriginalLuminousWidth.ValueUnits = global::Valrefen.Core.Units.Feet;
 			this.txtOriginalLuminousWidth.ValueUpdateDelayInterval = 1000;
 			this.txtOriginalLuminousWidth.ValueUpdateMode = global::Valrefen.UI.ValueUpdateMode.Delayed;
 			this.txtOriginalLuminousWidth.ValueVisible = true;
@@ -1640,7 +1640,7 @@ namespace Valrefen.Revit
 			this.txtOriginalLuminousLength.Value = 0.0;
 			this.txtOriginalLuminousLength.ValueBold = false;
 			this.txtOriginalLuminousLength.ValueMode = global::Valrefen.UI.NumericTextboxValueMode.Text;
-			this.txtOriginalLuminousLength.ValueUnits = global::Valrefen.Core.Units.Millimeters;
+			this.txtOriginalLuminousLength.ValueUnits = global::Valrefen.Core.Units.Feet;
 			this.txtOriginalLuminousLength.ValueUpdateDelayInterval = 1000;
 			this.txtOriginalLuminousLength.ValueUpdateMode = global::Valrefen.UI.ValueUpdateMode.Delayed;
 			this.txtOriginalLuminousLength.ValueVisible = true;

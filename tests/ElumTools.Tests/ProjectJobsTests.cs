@@ -50,6 +50,7 @@ public class ProjectJobsTests
     public void LuminaireManagerShowsTheInstancesAndStoresLampLumensTypedForTheFamilyType()
     {
         var doc = revit.Open();
+        string sizes = null;
         var timer = new System.Windows.Forms.Timer { Interval = 500 };
         Exception painting = null;
         RevitSession.Answering(form =>
@@ -67,10 +68,19 @@ public class ProjectJobsTests
             var lumens = Find("txtCustomLampLumens").Controls.OfType<TextBox>().Single();
             lumens.Select();
             lumens.Text = "1750";
+            // On Light Source > Size the user reads the file's 2 x 4 ft luminous area and types a custom length in feet.
+            ((TabControl)Find("tabLuminaireDefinition")).SelectedTab = (TabPage)Find("tabLightSource");
+            string Shown(string box) => Find(box).Controls.OfType<TextBox>().Single().Text;
+            sizes = Shown("txtOriginalLuminousLength") + " x " + Shown("txtOriginalLuminousWidth");
+            var length = Find("txtCustomLuminousLength").Controls.OfType<TextBox>().Single();
+            length.Select();
+            length.Text = "4.5";
             Find("btnOk").Select();
             timer.Tick += (s, e) => { timer.Stop(); ((Button)Find("btnOk")).PerformClick(); };
             timer.Start();
         }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new LuminaireManagerCommand())));
+        Assert.Equal("4.00 x 2.00", sizes);
+        Assert.Equal(4.5, doc.GetElement(new ElementId(1202L)).SharedParameter(SharedParameter.LengthofLuminousArea).AsDouble(), 6);
 
         Assert.Null(painting);
         Assert.Equal(1750, doc.GetElement(new ElementId(1202L)).SharedParameter(SharedParameter.LuminaireLampLumens).AsDouble());
