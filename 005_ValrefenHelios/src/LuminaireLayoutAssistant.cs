@@ -181,7 +181,7 @@ namespace Valrefen.Helios
         /// <summary>
         /// Calculates a layout: writes the environment's world with a luminaire at each layout
         /// item, calculates it with Helios and keeps its calc-point statistics as the result, in
-        /// the units the viewer's form holds its values in (lux, or per square meter).
+        /// the units the viewer's form holds its illumination values in (lux, or per square meter).
         /// </summary>
         public LuminaireLayoutAssistant Calculate(RegionLayoutResult layout)
         {

@@ -22,7 +22,7 @@ public partial class HeliosLayoutAssistantForm : Valrefen.UI.ValrefenForm
         public Core.Units IlluminationDisplayUnits { get; private set; }
         public Core.Units IlluminationValueUnits { get; private set; }
         public Core.Units PowerDensityDisplayUnits { get; private set; }
-        public Core.Units PowerDensityValueUnits { get; private set; } = Core.Units.WattsPerSquareMeter;
+        public Core.Units PowerDensityValueUnits { get; private set; } = Core.Units.WattsPerSquareFoot;
 
         public Core.DisplayPrecisionMode IlluminanceDisplayPrecisionMode { get; private set; }
         public int IlluminanceDisplayPrecision { get; private set; }

@@ -434,7 +434,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtSpacingY.Value = 0.0;
         this.txtSpacingY.ValueBold = false;
         this.txtSpacingY.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtSpacingY.ValueUnits = Core.Units.Meters;
+        this.txtSpacingY.ValueUnits = Core.Units.Feet;
         this.txtSpacingY.ValueUpdateDelayInterval = 750;
         this.txtSpacingY.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtSpacingY.ValueVisible = true;
@@ -480,7 +480,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtSpacingX.Value = 0.0;
         this.txtSpacingX.ValueBold = false;
         this.txtSpacingX.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtSpacingX.ValueUnits = Core.Units.Meters;
+        this.txtSpacingX.ValueUnits = Core.Units.Feet;
         this.txtSpacingX.ValueUpdateDelayInterval = 750;
         this.txtSpacingX.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtSpacingX.ValueVisible = true;
@@ -526,7 +526,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtCalculatedLightingPowerDensity.Value = 0.0;
         this.txtCalculatedLightingPowerDensity.ValueBold = false;
         this.txtCalculatedLightingPowerDensity.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtCalculatedLightingPowerDensity.ValueUnits = Core.Units.WattsPerSquareMeter;
+        this.txtCalculatedLightingPowerDensity.ValueUnits = Core.Units.WattsPerSquareFoot;
         this.txtCalculatedLightingPowerDensity.ValueUpdateDelayInterval = 1000;
         this.txtCalculatedLightingPowerDensity.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtCalculatedLightingPowerDensity.ValueVisible = true;
@@ -572,7 +572,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtDesiredLightingPowerDensity.Value = 0.0;
         this.txtDesiredLightingPowerDensity.ValueBold = false;
         this.txtDesiredLightingPowerDensity.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtDesiredLightingPowerDensity.ValueUnits = Core.Units.WattsPerSquareMeter;
+        this.txtDesiredLightingPowerDensity.ValueUnits = Core.Units.WattsPerSquareFoot;
         this.txtDesiredLightingPowerDensity.ValueUpdateDelayInterval = 750;
         this.txtDesiredLightingPowerDensity.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtDesiredLightingPowerDensity.ValueVisible = true;
@@ -802,7 +802,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtGridOffsetY.Value = 0.0;
         this.txtGridOffsetY.ValueBold = false;
         this.txtGridOffsetY.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtGridOffsetY.ValueUnits = Core.Units.Meters;
+        this.txtGridOffsetY.ValueUnits = Core.Units.Feet;
         this.txtGridOffsetY.ValueUpdateDelayInterval = 750;
         this.txtGridOffsetY.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtGridOffsetY.ValueVisible = true;
@@ -848,7 +848,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtGridOffsetX.Value = 0.0;
         this.txtGridOffsetX.ValueBold = false;
         this.txtGridOffsetX.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtGridOffsetX.ValueUnits = Core.Units.Meters;
+        this.txtGridOffsetX.ValueUnits = Core.Units.Feet;
         this.txtGridOffsetX.ValueUpdateDelayInterval = 750;
         this.txtGridOffsetX.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtGridOffsetX.ValueVisible = true;
@@ -894,7 +894,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtOffsetY.Value = 0.0;
         this.txtOffsetY.ValueBold = false;
         this.txtOffsetY.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtOffsetY.ValueUnits = Core.Units.Meters;
+        this.txtOffsetY.ValueUnits = Core.Units.Feet;
         this.txtOffsetY.ValueUpdateDelayInterval = 750;
         this.txtOffsetY.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtOffsetY.ValueVisible = true;
@@ -940,7 +940,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtOffsetX.Value = 0.0;
         this.txtOffsetX.ValueBold = false;
         this.txtOffsetX.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtOffsetX.ValueUnits = Core.Units.Meters;
+        this.txtOffsetX.ValueUnits = Core.Units.Feet;
         this.txtOffsetX.ValueUpdateDelayInterval = 750;
         this.txtOffsetX.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtOffsetX.ValueVisible = true;
@@ -1032,7 +1032,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtBoundaryOffset.Value = 0.0;
         this.txtBoundaryOffset.ValueBold = false;
         this.txtBoundaryOffset.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtBoundaryOffset.ValueUnits = Core.Units.Meters;
+        this.txtBoundaryOffset.ValueUnits = Core.Units.Feet;
         this.txtBoundaryOffset.ValueUpdateDelayInterval = 750;
         this.txtBoundaryOffset.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtBoundaryOffset.ValueVisible = true;
@@ -1078,7 +1078,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtGridSizeY.Value = 0.0;
         this.txtGridSizeY.ValueBold = false;
         this.txtGridSizeY.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtGridSizeY.ValueUnits = Core.Units.Meters;
+        this.txtGridSizeY.ValueUnits = Core.Units.Feet;
         this.txtGridSizeY.ValueUpdateDelayInterval = 750;
         this.txtGridSizeY.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtGridSizeY.ValueVisible = true;
@@ -1124,7 +1124,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtGridSizeX.Value = 0.0;
         this.txtGridSizeX.ValueBold = false;
         this.txtGridSizeX.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtGridSizeX.ValueUnits = Core.Units.Meters;
+        this.txtGridSizeX.ValueUnits = Core.Units.Feet;
         this.txtGridSizeX.ValueUpdateDelayInterval = 750;
         this.txtGridSizeX.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtGridSizeX.ValueVisible = true;
@@ -1279,7 +1279,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLightingPowerDensity0.Value = 0.0;
         this.txtEstimatedLightingPowerDensity0.ValueBold = false;
         this.txtEstimatedLightingPowerDensity0.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtEstimatedLightingPowerDensity0.ValueUnits = Core.Units.WattsPerSquareMeter;
+        this.txtEstimatedLightingPowerDensity0.ValueUnits = Core.Units.WattsPerSquareFoot;
         this.txtEstimatedLightingPowerDensity0.ValueUpdateDelayInterval = 1000;
         this.txtEstimatedLightingPowerDensity0.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtEstimatedLightingPowerDensity0.ValueVisible = true;
@@ -1460,7 +1460,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLightingPowerDensity2.Value = 0.0;
         this.txtEstimatedLightingPowerDensity2.ValueBold = false;
         this.txtEstimatedLightingPowerDensity2.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtEstimatedLightingPowerDensity2.ValueUnits = Core.Units.WattsPerSquareMeter;
+        this.txtEstimatedLightingPowerDensity2.ValueUnits = Core.Units.WattsPerSquareFoot;
         this.txtEstimatedLightingPowerDensity2.ValueUpdateDelayInterval = 1000;
         this.txtEstimatedLightingPowerDensity2.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtEstimatedLightingPowerDensity2.ValueVisible = true;
@@ -1598,7 +1598,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtEstimatedLightingPowerDensity1.Value = 0.0;
         this.txtEstimatedLightingPowerDensity1.ValueBold = false;
         this.txtEstimatedLightingPowerDensity1.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtEstimatedLightingPowerDensity1.ValueUnits = Core.Units.WattsPerSquareMeter;
+        this.txtEstimatedLightingPowerDensity1.ValueUnits = Core.Units.WattsPerSquareFoot;
         this.txtEstimatedLightingPowerDensity1.ValueUpdateDelayInterval = 1000;
         this.txtEstimatedLightingPowerDensity1.ValueUpdateMode = ValueUpdateMode.Always;
         this.txtEstimatedLightingPowerDensity1.ValueVisible = true;
@@ -1850,7 +1850,7 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         this.txtMaskOffset.Value = 0.0;
         this.txtMaskOffset.ValueBold = false;
         this.txtMaskOffset.ValueMode = NumericTextboxValueMode.DisplayValue;
-        this.txtMaskOffset.ValueUnits = Core.Units.Meters;
+        this.txtMaskOffset.ValueUnits = Core.Units.Feet;
         this.txtMaskOffset.ValueUpdateDelayInterval = 750;
         this.txtMaskOffset.ValueUpdateMode = ValueUpdateMode.AfterDelay;
         this.txtMaskOffset.ValueVisible = true;

@@ -468,8 +468,8 @@ public partial class HeliosLayoutAssistantForm : ValrefenForm
         txtEstimatedAverage1.DisplayUnits = IlluminationDisplayUnits;
         txtEstimatedAverage2.DisplayUnits = IlluminationDisplayUnits;
 
-        // Power density and length fields set only their display units here; their value units are
-        // left as they are.
+        // Power density and length fields set only their display units here; their value units stay
+        // the designer's, those of the layout's values (watts per square foot, feet).
         txtDesiredLightingPowerDensity.DisplayUnits = HeliosViewerSettings.PowerDensityDisplayUnits;
         txtCalculatedLightingPowerDensity.DisplayUnits = HeliosViewerSettings.PowerDensityDisplayUnits;
         txtEstimatedLightingPowerDensity0.DisplayUnits = HeliosViewerSettings.PowerDensityDisplayUnits;

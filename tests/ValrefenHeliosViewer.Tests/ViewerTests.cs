@@ -43,7 +43,7 @@ public class ViewerTests
         Assert.True(new ValrefenDataContractSerializer<T> { SerializationMode = mode }.SaveFile(new Version(1, 0, 0, 0), data, filePath));
 
     /// <summary>
-    /// An office 12 x 8 m, written as the add-in's export writes it: the world with its luminaires,
+    /// An office 12 x 8 ft, written as the add-in's export writes it: the world with its luminaires,
     /// calc points on the workplane (facing up) and on a wall; returns the world (.wld).
     /// </summary>
     private static string Office(int luminaires = 6)
@@ -312,28 +312,43 @@ public class ViewerTests
             new RectangularLayout(Vector2.Origin, Vector2.Origin, false, false, null, Vector2.Origin, Vector2.Origin, false, false, 0, CriterionMode.MaximumInclusive, null), 0, 0, 0, null, StaggerSpacing.None, RegionLayoutCalculationDepth.High);
         Save(new LuminaireLayoutAssistant(info, new LuminaireLayoutAssistantCriteria(Metric.Illuminance), layout), Path.ChangeExtension(world, ".layoutassistant"));
         Main(world, "ProgramMode=LayoutAssistant");
-        string calculated = null;
+        string calculated = null, powerDensity = null, history = null;
         string[] labels = null;
         double count = 0, shown = 0;
+        Vector2 spacing = null, shownSpacing = null;
+        string Text(ValrefenNumericTextbox box) => box.Controls.OfType<TextBox>().Single().Text;
 
-        // The user reads the calculated average beside the viewer's values, then types a target of 50
-        // in the display units (footcandles).
+        // The user reads the calculated average beside the viewer's values and its power density beside
+        // the history list's, then types a target of 50 in the display units (footcandles) and reads the
+        // spacing of the layout it selects. Lengths and power density show in feet and W/ft², as the
+        // layout holds them.
         IEnumerable<object> User()
         {
             HeliosLayoutAssistantForm form;
             while ((form = Open<HeliosLayoutAssistantForm>()) is null || !form.Enabled || !(bool)Field(form, "Initialized")) yield return null;
-            calculated = form.txtCalculatedAverage.Controls.OfType<TextBox>().Single().Text;
+            calculated = Text(form.txtCalculatedAverage);
             count = form.txtCalculatedLuminaireCount.Value;
             labels = Labels(form.HeliosViewer1.Viewer.ViewRenderer.Renderer);
+            powerDensity = Text(form.txtCalculatedLightingPowerDensity);
+            var list = form.cbxHistory.Controls.OfType<ComboBox>().Single();
+            list.DroppedDown = true;
+            history = list.GetItemText(list.Items[0]);
+            list.DroppedDown = false;
             form.txtDesiredAverage.Controls.OfType<TextBox>().Single().Text = "50";
             while (((LuminaireLayoutAssistant)Field(form, "Assistant")).Criteria.Type != LuminaireLayoutAssistantCriterionType.Primary) yield return null;
             shown = form.txtEstimatedLuminaireCount0.Value;
+            spacing = ((LuminaireLayoutAssistant)Field(form, "Assistant")).SelectedResult.Layout.RectangularLayout.Final.Spacing;
+            shownSpacing = new Vector2(double.Parse(Text(form.txtSpacingX)), double.Parse(Text(form.txtSpacingY)));
         }
         RunProgram(User());
 
         Assert.Equal(6, count);
         Assert.Contains(calculated, labels);
         Assert.Equal(Math.Round(50 / (double.Parse(calculated) / count)), shown);
+        Assert.Equal(count * 40 / (12 * 8), double.Parse(powerDensity), 2);
+        Assert.Contains($"    {count * 40 / (12 * 8)} W/ft²", history);
+        Assert.Equal(spacing.X, shownSpacing.X, 3);
+        Assert.Equal(spacing.Y, shownSpacing.Y, 3);
     }
 
     [Fact]
