@@ -268,6 +268,14 @@ namespace Valrefen.Revit
             }
         }
 
+        /// <summary>
+        /// The form's designer sets this control's size in the form's design units, after the control has
+        /// scaled its own parts to its font; so when the form scales to its font, the size scales with the
+        /// place, as on .NET. Mono's Control.Scale hands a nested container the place alone.
+        /// </summary>
+        protected override void ScaleControl(SizeF factor, BoundsSpecified specified) =>
+            base.ScaleControl(factor, specified == BoundsSpecified.Location ? BoundsSpecified.All : specified);
+
         private void OnViewModelChanged(object sender, PropertyChangedEventArgs e)
         {
             // Changes raised while a definition is being loaded or while an update is already

@@ -70,7 +70,6 @@ Public Class ValrefenNumericTextbox
     Private _TextOverrideEnabled As Boolean
     Private _HideText As Boolean
     Private _ReadOnly As Boolean
-    Private _Writeable As Boolean = True
     Private _LabelMode As NumericTextboxLabelMode
     Private _LabelVisible As Boolean = True
     Private _LabelWidth As Integer = 100
@@ -414,19 +413,21 @@ Public Class ValrefenNumericTextbox
         End Set
     End Property
 
+    ''' <summary>
+    ''' The other name of Not ReadOnly: the designers set the two as opposites, and a binding to Writeable unlocks the box.
+    ''' </summary>
     Public Property Writeable As Boolean
         Get
-            Return _Writeable
+            Return Not _ReadOnly
         End Get
         Set(value As Boolean)
-            _Writeable = value
-            UpdateEditable()
+            [ReadOnly] = Not value
         End Set
     End Property
 
     Private ReadOnly Property IsEditable As Boolean
         Get
-            Return Not _ReadOnly AndAlso _Writeable AndAlso (_LabelMode <> NumericTextboxLabelMode.OnSet OrElse chkLabel.Checked)
+            Return Not _ReadOnly AndAlso (_LabelMode <> NumericTextboxLabelMode.OnSet OrElse chkLabel.Checked)
         End Get
     End Property
 

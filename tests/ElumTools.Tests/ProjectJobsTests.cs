@@ -53,6 +53,7 @@ public class ProjectJobsTests
         string sizes = null;
         var timer = new System.Windows.Forms.Timer { Interval = 500 };
         Exception painting = null;
+        string clipped = null;
         RevitSession.Answering(form =>
         {
             if (form is not LuminaireManagerForm manager) { form.Close(); return; }
@@ -76,6 +77,16 @@ public class ProjectJobsTests
             length.Select();
             length.Text = "4.5";
             Find("btnOk").Select();
+            // On Light Source > Luminous Area & Color the user ticks the colour factor's override, inside each of its parents, and types 0.85.
+            ((TabControl)Find("tabSourceInfo")).SelectedTab = (TabPage)Find("tabSourceLuminousArea");
+            var box = (CheckBox)Find("chkColorFactorOverride");
+            for (var parent = box.Parent; parent != null; parent = parent.Parent)
+                clipped ??= parent.RectangleToScreen(parent.ClientRectangle).Contains(box.RectangleToScreen(box.ClientRectangle)) ? null : parent.Name;
+            box.Select();
+            box.Checked = true;
+            var factor = Find("txtColorFactor").Controls.OfType<TextBox>().Single();
+            if (!factor.ReadOnly) factor.Text = "0.85"; // a read-only box takes no typing
+            Find("btnOk").Select();
             timer.Tick += (s, e) => { timer.Stop(); ((Button)Find("btnOk")).PerformClick(); };
             timer.Start();
         }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new LuminaireManagerCommand())));
@@ -84,6 +95,8 @@ public class ProjectJobsTests
 
         Assert.Null(painting);
         Assert.Equal(1750, doc.GetElement(new ElementId(1202L)).SharedParameter(SharedParameter.LuminaireLampLumens).AsDouble());
+        Assert.Null(clipped);
+        Assert.Equal(0.85, doc.GetElement(new ElementId(1202L)).SharedParameter(SharedParameter.LuminaireColorOutputFactor).AsDouble(), 6);
     }
 
     [Fact]
