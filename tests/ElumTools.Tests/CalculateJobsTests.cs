@@ -326,9 +326,8 @@ public class CalculateJobsTests(RevitSession revit)
     [Fact]
     public void LayoutAssistantCommandHandsTheLayoutTaskToTheViewer()
     {
+        // From the sample's default view, which shows the document's last phase, as every model view does.
         var doc = revit.Open();
-        // The layout is made for the phase the view shows.
-        revit.UIApp.ActiveUIDocument.ActiveView = (Autodesk.Revit.DB.View)doc.GetElement(new ElementId(98001L));
         UIHost.Picks.Enqueue(["3001"]);
         Assert.Equal(Result.Succeeded, Calculate(new AddCalcPointsRoomCommand(), form => Click(form, "btnOK")));
         var since = DateTime.UtcNow;
@@ -344,8 +343,10 @@ public class CalculateJobsTests(RevitSession revit)
         Assert.Empty(buttons);
         var task = Assert.Single(TasksSince(since, "101 Office"));
         Assert.Equal(CalculationTaskMode.LayoutAssistant, task.Mode);
-        // The job names the picked luminaire as the one to lay out, with its footprint (its type's 2 x 4 box) where it stands.
-        Assert.Contains(doc.GetElement(new ElementId(3101L)).UniqueId, File.ReadAllText(Path.ChangeExtension(task.EnvironmentFilePath, ".layoutassistant")));
+        // The job names the picked luminaire as the one to lay out, with its footprint (its type's 2 x 4 box) where it stands, and the view's phase.
+        var job = File.ReadAllText(Path.ChangeExtension(task.EnvironmentFilePath, ".layoutassistant"));
+        Assert.Contains(doc.GetElement(new ElementId(3101L)).UniqueId, job);
+        Assert.Contains(doc.GetElement(new ElementId(1003L)).UniqueId, job);
         var footprint = new ValrefenDataContractSerializer<LuminaireLayoutAssistant>().LoadFile(Path.ChangeExtension(task.EnvironmentFilePath, ".layoutassistant"))!.DataObject.LayoutSettings.ItemShape.BoundingBox;
         Assert.Equal([5.67, 5.5, 7.67, 9.5], new[] { footprint.Minimum.X, footprint.Minimum.Y, footprint.Maximum.X, footprint.Maximum.Y }.Select(v => Math.Round(v, 2)));
 

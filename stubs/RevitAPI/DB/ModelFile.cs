@@ -64,7 +64,9 @@ namespace Autodesk.Revit.DB
         static void Fill(Document doc, JObject o, Element e, Dictionary<string, Definition> definitions, string folder)
         {
             e.LevelIdValue = Id(o["level"]);
-            e.PhaseCreated = Id(o["phaseCreated"]);
+            // Every model element and model view has a phase, as in Revit: one the file gives none has the document's last phase, the phase of new views.
+            var lastPhase = doc.Phases.Cast<Phase>().LastOrDefault();
+            e.PhaseCreated = o["phaseCreated"] == null && (e is HostObject or FamilyInstance or Stairs || e.GetType() == typeof(Element)) ? lastPhase?.Id ?? ElementId.InvalidElementId : Id(o["phaseCreated"]);
             e.PhaseDemolished = Id(o["phaseDemolished"]);
             foreach (var v in o["hiddenIn"] ?? new JArray()) e.HiddenInViews.Add((long)v);
             var level = doc.GetElement(e.LevelIdValue) as Level;
@@ -159,6 +161,8 @@ namespace Autodesk.Revit.DB
                 foreach (var p in parameters.Properties())
                     e.AddParameter(Definition(p.Name, p.Value, definitions), p.Name == "ELEM_LIGHT_PHOTOMETRIC_WEB_CACHE" && (string)p.Value == "" ? WebCache(folder, (string)parameters["FILE_PATH_PARAM"])
                         : Value(p.Value is JObject v && v["value"] != null ? v["value"] : p.Value));
+            if (e is View3D or ViewPlan && e.get_Parameter(BuiltInParameter.VIEW_PHASE) == null && lastPhase != null)
+                e.AddParameter(Definition(nameof(BuiltInParameter.VIEW_PHASE), new JObject { ["id"] = lastPhase.Id.Value }, definitions), lastPhase.Id);
             foreach (var entity in (o["entities"] as JObject)?.Properties() ?? Enumerable.Empty<JProperty>())
             {
                 var schema = ExtensibleStorage.Schema.Lookup(new Guid(entity.Name));
