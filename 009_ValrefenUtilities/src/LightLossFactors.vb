@@ -64,10 +64,9 @@ Public Class LightLossFactors
         End Get
         Set(value As Boolean)
             _AdvancedMode = value
-            ' The field is written directly, so no PropertyChanged is raised for
-            ' TotalLightLossFactor on a mode switch. Turning advanced mode off keeps the last
-            ' total.
-            If _AdvancedMode Then _TotalLightLossFactor = Calculate()
+            ' Turning advanced mode on sets the total to the factors' product through the property,
+            ' so a bound total shows it. Turning advanced mode off keeps the last total.
+            If _AdvancedMode Then TotalLightLossFactor = Calculate()
 
             ' Both flags follow the mode: in advanced mode the total is read-only and the factors
             ' are editable.

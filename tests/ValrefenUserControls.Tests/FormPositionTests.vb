@@ -15,7 +15,11 @@ Public Class FormPositionTests
         Select Case name
             Case "LuminanceCalculatorForm" : Return New LuminanceCalculatorForm(100.0, info, New ValrefenHelpTopicProvider())
             Case "ColorBleedForm" : Return New ColorBleedForm(0.5, info, New ValrefenHelpTopicProvider())
-            Case Else : Return New LightLossFactorsForm(New LightLossFactors(0.8), info, New ValrefenHelpTopicProvider())
+            Case Else
+                ' A total typed in simple mode, with a ballast factor of 0.9 kept from before.
+                Dim factors As New LightLossFactors(0.8)
+                factors.BallastFactor.Value = 0.9
+                Return New LightLossFactorsForm(factors, info, New ValrefenHelpTopicProvider())
         End Select
     End Function
 
@@ -42,6 +46,13 @@ Public Class FormPositionTests
             Using second = NewForm(name)
                 second.Show()
                 Assert.Equal(New Point(123, 87), second.DesktopLocation)
+                If TypeOf second Is LightLossFactorsForm Then
+                    ' Ticking Advanced shows the factors' product in place of the total typed, and OK hands it on.
+                    DirectCast(second.Controls.Find("chkAdvanced", True)(0), CheckBox).Checked = True
+                    Assert.Equal(0.9, CDbl(second.Controls.Find("stpTotalLightLossFactor", True)(0).Text))
+                    DirectCast(second.Controls.Find("btnOk", True)(0), Button).PerformClick()
+                    Assert.Equal(0.9, DirectCast(second, LightLossFactorsForm).LightLossFactors.TotalLightLossFactor)
+                End If
                 second.Close()
             End Using
         End Using
