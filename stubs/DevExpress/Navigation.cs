@@ -183,8 +183,6 @@ namespace DevExpress.XtraBars.Navigation
 
         internal void OnExpandedChanged(AccordionControlElement element)
         {
-            if (element.Expanded && ExpandElementMode == ExpandElementMode.Single)
-                foreach (var sibling in (Parent(element)?.Elements ?? Elements).Where(e => e != element && e.Expanded)) sibling.Expanded = false;
             ExpandStateChanged?.Invoke(this, new ExpandStateChangedEventArgs(element));
             LayoutElements();
         }
@@ -249,7 +247,13 @@ namespace DevExpress.XtraBars.Navigation
             }
         }
 
-        void OnHeaderClick(AccordionControlElement element) => element.Expanded = !element.Expanded;
+        // Single mode applies to the user's clicks: code may open several elements, as the forms' designers do.
+        void OnHeaderClick(AccordionControlElement element)
+        {
+            element.Expanded = !element.Expanded;
+            if (element.Expanded && ExpandElementMode == ExpandElementMode.Single)
+                foreach (var sibling in (Parent(element)?.Elements ?? Elements).Where(e => e != element && e.Expanded)) sibling.Expanded = false;
+        }
 
         public override void Refresh() { LayoutElements(); base.Refresh(); }
     }

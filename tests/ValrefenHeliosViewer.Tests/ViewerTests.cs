@@ -316,12 +316,13 @@ public class ViewerTests
         string[] labels = null;
         double count = 0, shown = 0;
         Vector2 spacing = null, shownSpacing = null;
+        var layoutOpen = false;
         string Text(ValrefenNumericTextbox box) => box.Controls.OfType<TextBox>().Single().Text;
 
         // The user reads the calculated average beside the viewer's values and its power density beside
         // the history list's, then types a target of 50 in the display units (footcandles) and reads the
-        // spacing of the layout it selects. Lengths and power density show in feet and W/ft², as the
-        // layout holds them.
+        // spacing of the layout it selects in the Layout group, which the form opens beside Specify.
+        // Lengths and power density show in feet and W/ft², as the layout holds them.
         IEnumerable<object> User()
         {
             HeliosLayoutAssistantForm form;
@@ -339,6 +340,7 @@ public class ViewerTests
             shown = form.txtEstimatedLuminaireCount0.Value;
             spacing = ((LuminaireLayoutAssistant)Field(form, "Assistant")).SelectedResult.Layout.RectangularLayout.Final.Spacing;
             shownSpacing = new Vector2(double.Parse(Text(form.txtSpacingX)), double.Parse(Text(form.txtSpacingY)));
+            layoutOpen = form.txtSpacingX.Visible && form.txtDesiredAverage.Visible;
         }
         RunProgram(User());
 
@@ -347,6 +349,7 @@ public class ViewerTests
         Assert.Equal(Math.Round(50 / (double.Parse(calculated) / count)), shown);
         Assert.Equal(count * 40 / (12 * 8), double.Parse(powerDensity), 2);
         Assert.Contains($"    {count * 40 / (12 * 8)} W/ft²", history);
+        Assert.True(layoutOpen);
         Assert.Equal(spacing.X, shownSpacing.X, 3);
         Assert.Equal(spacing.Y, shownSpacing.Y, 3);
     }
