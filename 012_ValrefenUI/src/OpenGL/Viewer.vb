@@ -32,7 +32,7 @@ Namespace OpenGL
         Private _Transform As Transform3 = Transform3.Identity
         Private LastMouse As Point
         Private FitPending As Boolean
-        Private Const ZoomPadding As Double = 0.05
+        Private Const ZoomPadding As Double = 20 ' the margin, in pixels, that a fitted view keeps clear of the canvas's sides
 
         Public Sub New()
             Commands = New Dictionary(Of ViewerCommand, ToolStripItem) From {
