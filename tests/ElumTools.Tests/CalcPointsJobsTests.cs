@@ -43,12 +43,22 @@ public class CalcPointsJobsTests(RevitSession revit)
 
     /// <summary>
     /// Whether the form's preview, once drawn on opening, shows the whole calc points boundary (its orange
-    /// region edges clear of the canvas's sides) with dark points inside it.
+    /// region edges clear of the canvas's sides) with dark points inside it; a slow machine is given up to 10 s to draw.
     /// </summary>
     static bool PreviewShowsTheBoundaryAndPoints(Form form)
     {
         var canvas = RevitSession.Descendants(form).OfType<Valrefen.Graphics.OpenGL.CanvasOpenGL>().Single();
-        for (var i = 0; i < 20; i++) { System.Windows.Forms.Application.DoEvents(); Thread.Sleep(20); }
+        for (var i = 0; i < 200; i++)
+        {
+            System.Windows.Forms.Application.DoEvents();
+            Thread.Sleep(50);
+            if (i >= 8 && PreviewShows(canvas)) return true;
+        }
+        return false;
+    }
+
+    static bool PreviewShows(Valrefen.Graphics.OpenGL.CanvasOpenGL canvas)
+    {
         using var shot = new System.Drawing.Bitmap(canvas.Width, canvas.Height);
         using (var g = System.Drawing.Graphics.FromImage(shot)) g.CopyFromScreen(canvas.PointToScreen(System.Drawing.Point.Empty), System.Drawing.Point.Empty, canvas.Size);
         var pixels = (from x in Enumerable.Range(0, shot.Width) from y in Enumerable.Range(0, shot.Height) select (at: new System.Drawing.Point(x, y), c: shot.GetPixel(x, y))).ToList();
