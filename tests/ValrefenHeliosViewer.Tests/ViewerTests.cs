@@ -305,8 +305,8 @@ public class ViewerTests
     {
         var world = Office(1);
         // As the add-in's layout assistant writes it: the sample luminaire, the room's layout and the
-        // criteria it starts with.
-        Region3 Rectangle(double length, double width) => new Region3(new Surface3(Polygon3.CreateRectangle(length, width, new Vector3(6, 4, 3.5))));
+        // criteria it starts with; the boundary and the luminaire's outline are flattened onto z = 0.
+        Region3 Rectangle(double length, double width) => new Region3(new Surface3(Polygon3.CreateRectangle(length, width, new Vector3(6, 4, 0))));
         var info = new LuminaireLayoutAssistantInfo(Path.ChangeExtension(world, ".env"), "Troffer_0.ent", "luminaire", new LuminaireLayoutAssistantLuminaireDefinition(40, new[] { new Color4(1, 0.9, 0.8) }, true), new[] { "workplane" }, null, false);
         var layout = new RegionLayout(Rectangle(12, 8), Rectangle(0.6, 1.2), new Vector3(6, 4, 3.5), 0, null, new Criterion(6, CriterionMode.Target, StatisticType.Count, Metric.Quantity, Units.Unitless),
             new RectangularLayout(Vector2.Origin, Vector2.Origin, false, false, null, Vector2.Origin, Vector2.Origin, false, false, 0, CriterionMode.MaximumInclusive, null), 0, 0, 0, null, StaggerSpacing.None, RegionLayoutCalculationDepth.High);
@@ -317,6 +317,8 @@ public class ViewerTests
         double count = 0, shown = 0;
         Vector2 spacing = null, shownSpacing = null;
         var layoutOpen = false;
+        (System.Drawing.Bitmap Image, Viewport Viewport, Viewpoint Viewpoint, Renderer Renderer) frame = default;
+        RegionLayoutResult selected = null;
         string Text(ValrefenNumericTextbox box) => box.Controls.OfType<TextBox>().Single().Text;
 
         // The user reads the calculated average beside the viewer's values and its power density beside
@@ -327,6 +329,8 @@ public class ViewerTests
         {
             HeliosLayoutAssistantForm form;
             while ((form = Open<HeliosLayoutAssistantForm>()) is null || !form.Enabled || !(bool)Field(form, "Initialized")) yield return null;
+            var view = form.LayoutViewer.ViewRenderer;
+            view.AfterDraw += (sender, e) => frame = (((CanvasOpenGL)Field(form.LayoutViewer, "Canvas")).ReadImageFromBackBuffer(), view.Viewport, view.Viewpoint, view.Renderer);
             calculated = Text(form.txtCalculatedAverage);
             count = form.txtCalculatedLuminaireCount.Value;
             labels = Labels(form.HeliosViewer1.Viewer.ViewRenderer.Renderer);
@@ -341,6 +345,9 @@ public class ViewerTests
             spacing = ((LuminaireLayoutAssistant)Field(form, "Assistant")).SelectedResult.Layout.RectangularLayout.Final.Spacing;
             shownSpacing = new Vector2(double.Parse(Text(form.txtSpacingX)), double.Parse(Text(form.txtSpacingY)));
             layoutOpen = form.txtSpacingX.Visible && form.txtDesiredAverage.Visible;
+            // The Layout tab's preview as drawn with the selected layout.
+            selected = ((LuminaireLayoutAssistant)Field(form, "Assistant")).SelectedResult.Layout;
+            while (frame.Renderer != view.Renderer) yield return null;
         }
         RunProgram(User());
 
@@ -352,6 +359,15 @@ public class ViewerTests
         Assert.True(layoutOpen);
         Assert.Equal(spacing.X, shownSpacing.X, 3);
         Assert.Equal(spacing.Y, shownSpacing.Y, 3);
+        var matrix = Transform3.CalculateViewProjectionMatrix(frame.Viewport, frame.Viewpoint, Vector2.Origin);
+        Vector2 Pixel(Vector3 point) => frame.Viewport.CalculateViewportPosition(point, matrix);
+        // A valid cell shows its green over the boundary's grey, a quarter inside its corner (clear of
+        // its edges and its arrow); the whole layout, its label below the boundary included, is in view.
+        var cell = selected.ValidItems.First().Geometry.BoundingBox;
+        var inside = Pixel(cell.Minimum + (cell.Maximum - cell.Minimum) / 4);
+        var color = frame.Image.GetPixel((int)inside.X, (int)inside.Y);
+        Assert.True(color.G > color.R + 20 && color.G > color.B + 20, $"{color} at {inside}");
+        Assert.All(frame.Renderer.BoundingBox.Nodes().Select(Pixel), x => Assert.True(x.X > -2 && x.Y > -2 && x.X < frame.Viewport.Size.X + 2 && x.Y < frame.Viewport.Size.Y + 2, $"{x} in {frame.Viewport.Size}"));
     }
 
     [Fact]

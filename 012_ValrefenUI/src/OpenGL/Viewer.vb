@@ -27,6 +27,7 @@ Namespace OpenGL
         Private ReadOnly Commands As Dictionary(Of ViewerCommand, ToolStripItem)
 
         Private Canvas As CanvasOpenGL
+        Private FittedRenderer As Renderer
         Private _Viewpoint As New Viewpoint()
         Private _Projection As ViewProjection = ViewProjection.Perspective
         Private _Transform As Transform3 = Transform3.Identity
@@ -76,7 +77,7 @@ Namespace OpenGL
         Private Sub Canvas_Paint(sender As Object, e As PaintEventArgs)
             If DisableDrawing OrElse Canvas Is Nothing OrElse Canvas.Width <= 0 OrElse Canvas.Height <= 0 Then Return
             Canvas.MakeCurrent()
-            If FitPending AndAlso View <> DefaultView.None AndAlso SceneBox IsNot Nothing Then ApplyDefaultView(View)
+            If (FitPending OrElse ViewRenderer.Renderer IsNot FittedRenderer) AndAlso View <> DefaultView.None AndAlso SceneBox IsNot Nothing Then ApplyDefaultView(View)
             ViewRenderer.Viewport = Viewport
             ViewRenderer.Viewpoint = Viewpoint.WithAspectRatio(Viewport.AspectRatio)
             ViewRenderer.Draw()
@@ -187,13 +188,15 @@ Namespace OpenGL
 
         ''' <summary>
         ''' Puts the camera at the preset view of the scene, fitted to it; before the viewer has a
-        ''' scene, it is fitted when first drawn with one.
+        ''' scene, it is fitted when first drawn with one, and so is a scene handed over later while
+        ''' the camera is still at a preset view.
         ''' </summary>
         Public Sub ApplyDefaultView(view As DefaultView)
             Dim box = SceneBox
             Viewpoint = Viewpoint.PresetView(view, Viewport.AspectRatio, Projection, Viewport, box, If(CustomClipBoundingBox, box), ZoomPadding)
             _View = view
             FitPending = box Is Nothing
+            FittedRenderer = ViewRenderer.Renderer
         End Sub
 
         ''' <summary>
