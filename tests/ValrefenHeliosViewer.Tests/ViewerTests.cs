@@ -317,7 +317,7 @@ public class ViewerTests
         double count = 0, shown = 0;
         Vector2 spacing = null, shownSpacing = null;
         var layoutOpen = false;
-        (System.Drawing.Bitmap Image, Viewport Viewport, Viewpoint Viewpoint, Renderer Renderer) frame = default;
+        (System.Drawing.Bitmap Image, Viewport Viewport, Viewpoint Viewpoint, Renderer Renderer) frame = default, fitted = default;
         RegionLayoutResult selected = null;
         string Text(ValrefenNumericTextbox box) => box.Controls.OfType<TextBox>().Single().Text;
 
@@ -348,6 +348,11 @@ public class ViewerTests
             // The Layout tab's preview as drawn with the selected layout.
             selected = ((LuminaireLayoutAssistant)Field(form, "Assistant")).SelectedResult.Layout;
             while (frame.Renderer != view.Renderer) yield return null;
+            // The user zooms in with the wheel, and the layout is drawn closer.
+            fitted = frame;
+            var canvas = (CanvasOpenGL)Field(form.LayoutViewer, "Canvas");
+            typeof(Control).GetMethod("OnMouseWheel", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(canvas, new object[] { new MouseEventArgs(MouseButtons.None, 0, canvas.Width / 2, canvas.Height / 2, 120) });
+            while (frame.Image == fitted.Image) yield return null;
         }
         RunProgram(User());
 
@@ -359,15 +364,24 @@ public class ViewerTests
         Assert.True(layoutOpen);
         Assert.Equal(spacing.X, shownSpacing.X, 3);
         Assert.Equal(spacing.Y, shownSpacing.Y, 3);
+        var zoomed = frame;
+        frame = fitted;
         var matrix = Transform3.CalculateViewProjectionMatrix(frame.Viewport, frame.Viewpoint, Vector2.Origin);
         Vector2 Pixel(Vector3 point) => frame.Viewport.CalculateViewportPosition(point, matrix);
         // A valid cell shows its green over the boundary's grey, a quarter inside its corner (clear of
         // its edges and its arrow); the whole layout, its label below the boundary included, is in view.
-        var cell = selected.ValidItems.First().Geometry.BoundingBox;
+        var cell = selected.ValidItems.Select(x => x.Geometry.BoundingBox).OrderBy(x => (x.Center - layout.Boundary.BoundingBox.Center).Magnitude()).First();
         var inside = Pixel(cell.Minimum + (cell.Maximum - cell.Minimum) / 4);
         var color = frame.Image.GetPixel((int)inside.X, (int)inside.Y);
         Assert.True(color.G > color.R + 20 && color.G > color.B + 20, $"{color} at {inside}");
         Assert.All(frame.Renderer.BoundingBox.Nodes().Select(Pixel), x => Assert.True(x.X > -2 && x.Y > -2 && x.X < frame.Viewport.Size.X + 2 && x.Y < frame.Viewport.Size.Y + 2, $"{x} in {frame.Viewport.Size}"));
+        // Zoomed in, the same cell's spot shows its green further out from the canvas's centre.
+        frame = zoomed;
+        matrix = Transform3.CalculateViewProjectionMatrix(frame.Viewport, frame.Viewpoint, Vector2.Origin);
+        var closer = Pixel(cell.Minimum + (cell.Maximum - cell.Minimum) / 4);
+        color = frame.Image.GetPixel((int)closer.X, (int)closer.Y);
+        Assert.True(color.G > color.R + 20 && color.G > color.B + 20, $"{color} at {closer}");
+        Assert.True((closer - frame.Viewport.Size / 2).Magnitude() > (inside - frame.Viewport.Size / 2).Magnitude());
     }
 
     [Fact]

@@ -79,7 +79,9 @@ Namespace OpenGL
             Canvas.MakeCurrent()
             If (FitPending OrElse ViewRenderer.Renderer IsNot FittedRenderer) AndAlso View <> DefaultView.None AndAlso SceneBox IsNot Nothing Then ApplyDefaultView(View)
             ViewRenderer.Viewport = Viewport
-            ViewRenderer.Viewpoint = Viewpoint.WithAspectRatio(Viewport.AspectRatio)
+            ' The clip distances follow the camera the user moves, unless they are set by hand.
+            Dim clipBox = If(CustomClipBoundingBox, SceneBox), drawn = Viewpoint.WithAspectRatio(Viewport.AspectRatio)
+            ViewRenderer.Viewpoint = If(clipBox Is Nothing, drawn, drawn.WithOptimumClipDistances(clipBox, Not drawn.ManualClippingPlaneNear, Not drawn.ManualClippingPlaneFar))
             ViewRenderer.Draw()
             Canvas.SwapBuffers()
         End Sub
