@@ -22,8 +22,15 @@ Public Class ValrefenComboBox
 
     Friend Shared Sub WriteChoice(comboBox As ComboBox)
         If comboBox.SelectedItem Is Nothing Then Return
-        For Each b As Binding In comboBox.DataBindings
-            If b.DataSourceUpdateMode = DataSourceUpdateMode.OnPropertyChanged Then b.WriteValue()
+        WriteBindings(comboBox, DataSourceUpdateMode.OnPropertyChanged)
+    End Sub
+
+    ''' <summary>
+    ''' Writes the control's bindings of the given update mode to their data source.
+    ''' </summary>
+    Friend Shared Sub WriteBindings(control As Control, mode As DataSourceUpdateMode)
+        For Each b As Binding In control.DataBindings
+            If b.DataSourceUpdateMode = mode Then b.WriteValue()
         Next
     End Sub
 End Class

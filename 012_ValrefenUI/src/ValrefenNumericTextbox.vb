@@ -79,6 +79,7 @@ Public Class ValrefenNumericTextbox
     Private _UnitsWidth As Integer
     Private _DpiAware As Boolean
     Private Updating As Boolean
+    Private Typed As Boolean
 
     Public Event ValueChanged As EventHandler
     Public Event ValueClick As EventHandler
@@ -89,6 +90,7 @@ Public Class ValrefenNumericTextbox
         tmrUpdate.Interval = 1000
         AddHandler txtValue.TextChanged, AddressOf Value_TextChanged
         AddHandler txtValue.Leave, Sub() CommitText(True)
+        AddHandler txtValue.LostFocus, Sub() If TypeOf Parent Is ToolStripDropDown Then CommitHosted()
         AddHandler txtValue.KeyDown, AddressOf Value_KeyDown
         AddHandler txtValue.Click, Sub() RaiseEvent ValueClick(Me, EventArgs.Empty)
         AddHandler chkLabel.CheckedChanged, AddressOf Label_CheckedChanged
@@ -347,6 +349,7 @@ Public Class ValrefenNumericTextbox
 
     Private Sub CommitText(reformat As Boolean)
         tmrUpdate.Stop()
+        Typed = False
         If Not IsEditable Then Return
         Dim display = ParseDisplayValue(txtValue.Text)
         Dim bounded = If(display.HasValue, BoundValue(display.Value.ConvertUnits(_DisplayUnits, _ValueUnits)), Nothing)
@@ -362,8 +365,22 @@ Public Class ValrefenNumericTextbox
         End If
     End Sub
 
+    ''' <summary>
+    ''' Takes typed text as leaving the box does, for a box on a drop-down: under Mono it gets no
+    ''' Leave, Return or validation there, so it takes the text on losing the focus and when the
+    ''' drop-down closes (ValrefenToolStripNumericTextbox), and writes a changed value to its
+    ''' OnValidation bindings.
+    ''' </summary>
+    Friend Sub CommitHosted()
+        If Not Typed Then Return
+        Dim previous = _Value
+        CommitText(True)
+        If Not _Value.Equals(previous) Then ValrefenComboBox.WriteBindings(Me, DataSourceUpdateMode.OnValidation)
+    End Sub
+
     Private Sub Value_TextChanged(sender As Object, e As EventArgs)
         If Updating Then Return
+        Typed = True
         Select Case ValueUpdateMode
             Case ValueUpdateMode.Immediate, ValueUpdateMode.OnInput, ValueUpdateMode.OnChange, ValueUpdateMode.OnValueChanged, ValueUpdateMode.Always
                 CommitText(False)
@@ -634,6 +651,11 @@ Public Class ValrefenToolStripNumericTextbox
 
     Public Sub New()
         MyBase.New(New ValrefenNumericTextbox())
+    End Sub
+
+    Protected Overrides Sub OnOwnerChanged(e As EventArgs)
+        MyBase.OnOwnerChanged(e)
+        If TypeOf Owner Is ToolStripDropDown Then AddHandler DirectCast(Owner, ToolStripDropDown).Closed, Sub() Textbox.CommitHosted()
     End Sub
 
     Public ReadOnly Property Textbox As ValrefenNumericTextbox

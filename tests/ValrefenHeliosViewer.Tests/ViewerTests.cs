@@ -250,16 +250,27 @@ public class ViewerTests
         Assert.NotNull(raytrace);
 
         // The solution in its folder again, as Open Rendering opens it (no calculation, nothing
-        // saved), with the display the viewer saved there on closing.
+        // saved), with the display the viewer saved there on closing. The user types an exposure
+        // into Display Options' box and closes the drop-down: the display and the view take it.
         Main(Path.ChangeExtension(world, ".rsf"), "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
+        double[] exposure = null;
         IEnumerable<object> Reopen()
         {
             while (Open<HeliosViewerForm>()?.HeliosViewer1 is not { Initialized: true } || !((HeliosStandalone)Get("Helios")).EnvironmentInitialized) yield return null;
-            labels = Labels(Open<HeliosViewerForm>().HeliosViewer1.Viewer.ViewRenderer.Renderer);
+            var viewer = Open<HeliosViewerForm>().HeliosViewer1;
+            labels = Labels(viewer.Viewer.ViewRenderer.Renderer);
+            viewer.Viewer.mnuDisplayOptions.ShowDropDown();
+            var box = ((ValrefenToolStripNumericTextbox)viewer.Viewer.mnuDisplayOptions.DropDownItems[viewer.mnuExposure.Name]).Textbox.Controls.OfType<TextBox>().Single();
+            box.Focus();
+            box.Text = "2.5";
+            viewer.Viewer.mnuDisplayOptions.HideDropDown();
+            yield return null;
+            exposure = new[] { viewer.Display.Exposure, (double)typeof(Valrefen.Helios.Helios.HeliosWrapper).GetProperty("DisplayExposure", Hidden).GetValue(null) };
         }
         RunProgram(Reopen());
         Assert.Equal(helios.CalcPointsSeries.Series.Sum(x => x.CalcPointsCount), labels.Length);
         Assert.DoesNotContain("?", labels);
+        Assert.Equal(new[] { 2.5, 2.5 }, exposure);
 
         // The environment again, with daylight on under a Perez sky and not calculated: the user picks
         // a general, overcast sky in Calculate > Daylighting, OKs the form and calculates.
