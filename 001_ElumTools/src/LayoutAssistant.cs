@@ -468,9 +468,9 @@ namespace ElumTools
 			// mask is passed to the layout.
 			var compositeBuffer = aggregate.Buffer2D(0);
 			compositeBuffer?.RemoveInvalidOpenings();
-			// The normalised mask is combined with the composite boundary region before it is
-			// handed to RegionLayout.
-			var combined = compositeBuffer == null ? null : Region3.Merge(compositeBuffer, boundary, GeometryBooleanOperation.Or);
+			// The normalised mask is clipped to the composite boundary region (their intersection)
+			// before it is handed to RegionLayout, which takes it out of the boundary.
+			var combined = compositeBuffer == null ? null : Region3.Merge(compositeBuffer, boundary, GeometryBooleanOperation.And);
 			return combined;
 		}
 

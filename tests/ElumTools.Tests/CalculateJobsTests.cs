@@ -350,21 +350,37 @@ public class CalculateJobsTests(RevitSession revit)
         var footprint = new ValrefenDataContractSerializer<LuminaireLayoutAssistant>().LoadFile(Path.ChangeExtension(task.EnvironmentFilePath, ".layoutassistant"))!.DataObject.LayoutSettings.ItemShape.BoundingBox;
         Assert.Equal([5.67, 5.5, 7.67, 9.5], new[] { footprint.Minimum.X, footprint.Minimum.Y, footprint.Maximum.X, footprint.Maximum.Y }.Select(v => Math.Round(v, 2)));
 
-        // In the viewer the job started, the user types target luminaire counts and reads the best estimated layout's.
+        // In the viewer the job started, the user types target luminaire counts, reads the best estimated layout's
+        // (nine's row of nine loses the place over the panel of another type at the room's centre) and OKs the last,
+        // confirming that it is not calculated.
         var laidOut = new List<double>();
         Valrefen.UI.ValrefenNumericTextbox Box(Form form, string name) => RevitSession.Descendants(form).OfType<Valrefen.UI.ValrefenNumericTextbox>().Single(c => c.Name == name);
         Viewer(Assert.Single(RevitSession.ViewerStarts), "LayoutAssistant", () =>
         {
+            var confirm = System.Windows.Forms.Application.OpenForms.OfType<Form>().FirstOrDefault(f => f.GetType().Name == "MessageBoxForm");
+            if (confirm != null) Click(confirm, "OK");
             var form = System.Windows.Forms.Application.OpenForms.OfType<Valrefen.HeliosViewer.HeliosLayoutAssistantForm>().SingleOrDefault();
-            if (form is not { Enabled: true } || !(bool)form.GetType().GetField("Initialized", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)!.GetValue(form)) return;
-            foreach (var count in new[] { 4, 9 })
+            if (form is not { Enabled: true } || laidOut.Any() || !(bool)form.GetType().GetField("Initialized", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)!.GetValue(form)) return;
+            foreach (var count in new[] { 9, 4 })
             {
                 Box(form, "txtDesiredLuminaireCount").Value = count;
                 laidOut.Add(Box(form, "txtEstimatedLuminaireCount0").Value);
             }
-            form.Close();
+            // Posted, so that a later tick answers the confirmation that OK shows.
+            form.BeginInvoke(new Action(() => Click(form, "btnOK")));
         });
         Assert.Empty(Errors);
-        Assert.Equal([4, 9], laidOut);
+        Assert.Equal([8, 4], laidOut);
+
+        // Revit's idle time lets the add-in place the layout: four troffers, none over the panel of another type between them.
+        List<BoundingBoxXYZ> Troffers() => new FilteredElementCollector(doc).OfClass(typeof(FamilyInstance)).Cast<FamilyInstance>().Where(i => i.Symbol.Id.Value == 1202L).Select(i => i.get_BoundingBox(null)).ToList();
+        for (var tries = 0; tries < 50 && Troffers().Count != 4; tries++)
+        {
+            revit.UIControlled.RaiseIdling(revit.UIApp);
+            Thread.Sleep(100);
+        }
+        var other = doc.GetElement(new ElementId(3103L)).get_BoundingBox(null);
+        Assert.Equal(4, Troffers().Count);
+        Assert.All(Troffers(), t => Assert.True(t.Max.X <= other.Min.X || t.Min.X >= other.Max.X || t.Max.Y <= other.Min.Y || t.Min.Y >= other.Max.Y));
     }
 }

@@ -179,7 +179,7 @@ public class ProjectJobsTests
     public void LuminaireParserListsEveryLuminaire()
     {
         revit.Open();
-        Assert.Equal(2, Assert.Single(Rows(Closing(new LuminaireParserCommand(), Result.Succeeded))));
+        Assert.Equal(3, Assert.Single(Rows(Closing(new LuminaireParserCommand(), Result.Succeeded))));
     }
 
     [Fact]
