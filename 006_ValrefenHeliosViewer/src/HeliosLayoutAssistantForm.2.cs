@@ -71,6 +71,7 @@ namespace Valrefen.HeliosViewer
                     }
                 }
                 renderer.AddSurfaces(valid, "validArrows", new SurfaceStyle(System.Drawing.Color.DarkGreen.ToColor4(0.25d), System.Drawing.Color.Black.ToColor4()));
+                renderer.AddSurfaces(invalid, "invalidArrows", new SurfaceStyle(System.Drawing.Color.DarkRed.ToColor4(0.25d), System.Drawing.Color.Black.ToColor4()));
 
                 // Text
                 int minRow = result.Items.Count() > 0 ? result.Items.Min(x => x.Row) : 0;
