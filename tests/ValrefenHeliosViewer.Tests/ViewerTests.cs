@@ -254,12 +254,14 @@ public class ViewerTests
         // into Display Options' box and closes the drop-down: the display and the view take it.
         Main(Path.ChangeExtension(world, ".rsf"), "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
         double[] exposure = null;
+        ToolStripDropDown options = null;
         IEnumerable<object> Reopen()
         {
             while (Open<HeliosViewerForm>()?.HeliosViewer1 is not { Initialized: true } || !((HeliosStandalone)Get("Helios")).EnvironmentInitialized) yield return null;
             var viewer = Open<HeliosViewerForm>().HeliosViewer1;
             labels = Labels(viewer.Viewer.ViewRenderer.Renderer);
             viewer.Viewer.mnuDisplayOptions.ShowDropDown();
+            options = viewer.Viewer.mnuDisplayOptions.DropDown;
             var box = ((ValrefenToolStripNumericTextbox)viewer.Viewer.mnuDisplayOptions.DropDownItems[viewer.mnuExposure.Name]).Textbox.Controls.OfType<TextBox>().Single();
             box.Focus();
             box.Text = "2.5";
@@ -268,6 +270,7 @@ public class ViewerTests
             exposure = new[] { viewer.Display.Exposure, (double)typeof(Valrefen.Helios.Helios.HeliosWrapper).GetProperty("DisplayExposure", Hidden).GetValue(null) };
         }
         RunProgram(Reopen());
+        options.Dispose();
         Assert.Equal(helios.CalcPointsSeries.Series.Sum(x => x.CalcPointsCount), labels.Length);
         Assert.DoesNotContain("?", labels);
         Assert.Equal(new[] { 2.5, 2.5 }, exposure);
