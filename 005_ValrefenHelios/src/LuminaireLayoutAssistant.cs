@@ -35,6 +35,9 @@ namespace Valrefen.Helios
         private ImmutableList<LuminaireLayoutAssistantResult> _CalculatedResults;
         [DataMember(Name = "SupplementalValue")]
         private double _SupplementalValue;
+        // The estimates of this state, kept so that each read gives the same results, the selected one
+        // among them; a copy drops them, unless only the selection changes.
+        private IReadOnlyList<LuminaireLayoutAssistantResult> _EstimatedResults;
 
         /// <summary>
         /// The session that calculates layouts; the viewer sets it before the first calculation.
@@ -66,6 +69,7 @@ namespace Valrefen.Helios
         private LuminaireLayoutAssistant ShallowCopyWith(Action<LuminaireLayoutAssistant> action)
         {
             var copy = (LuminaireLayoutAssistant)MemberwiseClone();
+            copy._EstimatedResults = null;
             action(copy);
             return copy;
         }
@@ -79,7 +83,7 @@ namespace Valrefen.Helios
         public LuminaireLayoutAssistant WithLayoutSettings(RegionLayout value) => ShallowCopyWith(copy => copy._LayoutSettings = value);
 
         public LuminaireLayoutAssistantResult SelectedResult => _SelectedResult;
-        public LuminaireLayoutAssistant WithSelectedResult(LuminaireLayoutAssistantResult value) => ShallowCopyWith(copy => copy._SelectedResult = value);
+        public LuminaireLayoutAssistant WithSelectedResult(LuminaireLayoutAssistantResult value) => ShallowCopyWith(copy => (copy._SelectedResult, copy._EstimatedResults) = (value, _EstimatedResults));
         public LuminaireLayoutAssistant WithSelectedResultBestEstimate() => WithSelectedResult(BestEstimate);
 
         public ImmutableList<LuminaireLayoutAssistantResult> CalculatedResults => _CalculatedResults ?? ImmutableList<LuminaireLayoutAssistantResult>.Empty;
@@ -137,7 +141,7 @@ namespace Valrefen.Helios
                 if (LayoutSettings == null)
                     return new List<LuminaireLayoutAssistantResult>();
                 var layout = LayoutSettings.WithItemCount((LayoutSettings.ItemCount ?? new Criterion()).WithTargetValue(Math.Round(TargetLuminaireCount)));
-                return layout.FindTheBestResults(EstimatedResultsCount).Select(Estimate).ToList();
+                return _EstimatedResults ??= layout.FindTheBestResults(EstimatedResultsCount).Select(Estimate).ToList();
             }
         }
 

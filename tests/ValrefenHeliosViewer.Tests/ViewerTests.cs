@@ -328,9 +328,10 @@ public class ViewerTests
         Main(world, "ProgramMode=LayoutAssistant");
         string calculated = null, powerDensity = null, history = null;
         string[] labels = null;
-        double count = 0, shown = 0;
+        double count = 0, shown = 0, picked = 0, selectedCount = 0;
         Vector2 spacing = null, shownSpacing = null;
         var layoutOpen = false;
+        bool[] ticked = null, pickedTicked = null;
         (System.Drawing.Bitmap Image, Viewport Viewport, Viewpoint Viewpoint, Renderer Renderer) frame = default, fitted = default;
         RegionLayoutResult selected = null;
         string Text(ValrefenNumericTextbox box) => box.Controls.OfType<TextBox>().Single().Text;
@@ -356,6 +357,7 @@ public class ViewerTests
             form.txtDesiredAverage.Controls.OfType<TextBox>().Single().Text = "50";
             while (((LuminaireLayoutAssistant)Field(form, "Assistant")).Criteria.Type != LuminaireLayoutAssistantCriterionType.Primary) yield return null;
             shown = form.txtEstimatedLuminaireCount0.Value;
+            ticked = new[] { form.chkEstimatedLayout0.Checked, form.chkEstimatedLayout1.Checked, form.chkEstimatedLayout2.Checked };
             spacing = ((LuminaireLayoutAssistant)Field(form, "Assistant")).SelectedResult.Layout.RectangularLayout.Final.Spacing;
             shownSpacing = new Vector2(double.Parse(Text(form.txtSpacingX)), double.Parse(Text(form.txtSpacingY)));
             layoutOpen = form.txtSpacingX.Visible && form.txtDesiredAverage.Visible;
@@ -367,12 +369,20 @@ public class ViewerTests
             var canvas = (CanvasOpenGL)Field(form.LayoutViewer, "Canvas");
             typeof(Control).GetMethod("OnMouseWheel", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(canvas, new object[] { new MouseEventArgs(MouseButtons.None, 0, canvas.Width / 2, canvas.Height / 2, 120) });
             while (frame.Image == fitted.Image) yield return null;
+            // The user ticks the second estimate's box: it stays ticked, alone, and its layout is the selected one.
+            form.chkEstimatedLayout1.Checked = true;
+            pickedTicked = new[] { form.chkEstimatedLayout0.Checked, form.chkEstimatedLayout1.Checked, form.chkEstimatedLayout2.Checked };
+            picked = form.txtEstimatedLuminaireCount1.Value;
+            selectedCount = ((LuminaireLayoutAssistant)Field(form, "Assistant")).SelectedResult.LuminaireCount;
         }
         RunProgram(User());
 
         Assert.Equal(6, count);
         Assert.Contains(calculated, labels);
         Assert.Equal(Math.Round(50 / (double.Parse(calculated) / count)), shown);
+        Assert.Equal(new[] { true, false, false }, ticked);
+        Assert.Equal(new[] { false, true, false }, pickedTicked);
+        Assert.Equal(picked, selectedCount);
         Assert.Equal(count * 40 / (12 * 8), double.Parse(powerDensity), 2);
         Assert.Contains($"    {count * 40 / (12 * 8)} W/ft²", history);
         Assert.True(layoutOpen);
