@@ -77,6 +77,13 @@ Public Class ValrefenToolStripComboBox
         AddHandler ComboBox.SelectedIndexChanged, Sub(sender, e) RaiseEvent SelectedIndexChanged(Me, e)
     End Sub
 
+    ''' <summary>
+    ''' The combo box takes its own keys, as ValrefenToolStripNumericTextbox does.
+    ''' </summary>
+    Protected Overrides Function ProcessDialogKey(keyData As Keys) As Boolean
+        Return False
+    End Function
+
     Public ReadOnly Property ComboBox As ValrefenLabelComboBox
         Get
             Return DirectCast(Control, ValrefenLabelComboBox)

@@ -4,6 +4,10 @@ Imports Valrefen.Core
 
 Public Enum NumericTextboxLabelMode
     [Default]
+    ''' <summary>
+    ''' The label is a check box (LabelChecked) that leaves the value editable: the calculation
+    ''' viewer's maximum choices (Default, Custom, Interior, Exterior) are toggled by it.
+    ''' </summary>
     None
     Normal
     Standard
@@ -367,7 +371,7 @@ Public Class ValrefenNumericTextbox
 
     ''' <summary>
     ''' Takes typed text as leaving the box does, for a box on a drop-down: under Mono it gets no
-    ''' Leave, Return or validation there, so it takes the text on losing the focus and when the
+    ''' Leave or validation there, so it takes the text on Return, on losing the focus and when the
     ''' drop-down closes (ValrefenToolStripNumericTextbox), and writes a changed value to its
     ''' OnValidation bindings.
     ''' </summary>
@@ -394,7 +398,7 @@ Public Class ValrefenNumericTextbox
     Private Sub Value_KeyDown(sender As Object, e As KeyEventArgs)
         Select Case e.KeyCode
             Case Keys.Enter
-                CommitText(True)
+                If TypeOf Parent Is ToolStripDropDown Then CommitHosted() Else CommitText(True)
                 e.SuppressKeyPress = True
             Case Keys.Up, Keys.Down
                 If DisplayValueIncrement = 0 OrElse Not IsEditable Then Return
@@ -613,8 +617,8 @@ Public Class ValrefenNumericTextbox
         Dim factor = If(_DpiAware AndAlso IsHandleCreated, ControlExtensions.CalculateDpiFactor(Me), 1.0F)
         Dim height = txtValue.Height
         Dim left = 0
-        Dim labelShown = _LabelVisible AndAlso _LabelMode <> NumericTextboxLabelMode.None
-        Dim label As Control = If(_LabelMode = NumericTextboxLabelMode.OnSet, CType(chkLabel, Control), lblLabel)
+        Dim labelShown = _LabelVisible
+        Dim label As Control = If(_LabelMode = NumericTextboxLabelMode.OnSet OrElse _LabelMode = NumericTextboxLabelMode.None, CType(chkLabel, Control), lblLabel)
         lblLabel.Visible = labelShown AndAlso label Is lblLabel
         chkLabel.Visible = labelShown AndAlso label Is chkLabel
         If labelShown Then
@@ -651,12 +655,23 @@ Public Class ValrefenToolStripNumericTextbox
 
     Public Sub New()
         MyBase.New(New ValrefenNumericTextbox())
+        ' The designers also place the box by Location; the item keeps it within its bounds.
+        AddHandler Control.LocationChanged, Sub() OnHostedControlResize(EventArgs.Empty)
     End Sub
 
     Protected Overrides Sub OnOwnerChanged(e As EventArgs)
         MyBase.OnOwnerChanged(e)
         If TypeOf Owner Is ToolStripDropDown Then AddHandler DirectCast(Owner, ToolStripDropDown).Closed, Sub() Textbox.CommitHosted()
     End Sub
+
+    ''' <summary>
+    ''' The box takes its own keys: Mono's item would take Return as a click of the item, whose
+    ''' cancelled close (the viewer keeps its drop-downs open on item clicks) still drops the
+    ''' drop-down's keyboard capture, so it stays open past outside clicks and Escape.
+    ''' </summary>
+    Protected Overrides Function ProcessDialogKey(keyData As Keys) As Boolean
+        Return False
+    End Function
 
     Public ReadOnly Property Textbox As ValrefenNumericTextbox
         Get

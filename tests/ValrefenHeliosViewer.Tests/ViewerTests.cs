@@ -1,3 +1,4 @@
+using System.Drawing;
 using System.Net;
 using System.Net.Http;
 using System.Net.Sockets;
@@ -67,6 +68,28 @@ public class ViewerTests
         Save(definitions, Path.Combine(folder, HeliosStandalone.CalcPointsDefinitionsFileName));
         Save(new SeriesGroup(definitions.Definitions), Path.Combine(folder, HeliosStandalone.CalcPointsSeriesFileName));
         return worldFilePath;
+    }
+
+    private static readonly Type XplatUI = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI");
+
+    /// <summary>
+    /// Input as the X server brings it, through the program's message loop: a key to the window with
+    /// the focus, a click to the deepest visible window under a point of a control.
+    /// </summary>
+    private static void Post(object window, int message, int wParam, int lParam)
+    {
+        var msg = typeof(Control).Assembly.GetType("System.Windows.Forms.Msg");
+        XplatUI.GetMethod("PostMessage", Hidden, null, new[] { typeof(IntPtr), msg, typeof(IntPtr), typeof(IntPtr) }, null).Invoke(null, new[] { window, Enum.ToObject(msg, message), (IntPtr)wParam, (IntPtr)lParam });
+    }
+
+    private static void Press(Keys key) => Post(XplatUI.GetMethod("GetFocus", Hidden).Invoke(null, null), 0x100, (int)key, 0);
+
+    private static void Click(Control control, Point point)
+    {
+        for (Control child; (child = control.GetChildAtPoint(point, GetChildAtPointSkip.Invisible)) is not null; control = child)
+            point = child.PointToClient(control.PointToScreen(point));
+        Post(control.Handle, 0x201, 1, point.Y << 16 | point.X);
+        Post(control.Handle, 0x202, 0, point.Y << 16 | point.X);
     }
 
     /// <summary>
@@ -250,27 +273,70 @@ public class ViewerTests
         Assert.NotNull(raytrace);
 
         // The solution in its folder again, as Open Rendering opens it (no calculation, nothing
-        // saved), with the display the viewer saved there on closing. The user types an exposure
-        // into Display Options' box and closes the drop-down: the display and the view take it.
+        // saved), with the display the viewer saved there on closing. In Display Options the user
+        // picks a custom colour temperature, types 4000 and ends it with Return, types an exposure
+        // and closes the drop-down; then checks Custom among the colour mode's maximums (each in
+        // its row), types a custom maximum, ends it with Return and closes that drop-down with
+        // Escape: the display and the view take each, and Escape closes a drop-down after Return
+        // in a box of it, also in a combo box of Calculation Points.
         Main(Path.ChangeExtension(world, ".rsf"), "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
-        double[] exposure = null;
+        double[] display = null;
+        bool[] open = null;
+        var maximumsInTheirItems = false;
+        var opened = new List<ToolStripDropDown>();
         IEnumerable<object> Reopen()
         {
             while (Open<HeliosViewerForm>()?.HeliosViewer1 is not { Initialized: true } || !((HeliosStandalone)Get("Helios")).EnvironmentInitialized) yield return null;
             var viewer = Open<HeliosViewerForm>().HeliosViewer1;
             labels = Labels(viewer.Viewer.ViewRenderer.Renderer);
             viewer.Viewer.mnuDisplayOptions.ShowDropDown();
-            var box = ((ValrefenToolStripNumericTextbox)viewer.Viewer.mnuDisplayOptions.DropDownItems[viewer.mnuExposure.Name]).Textbox.Controls.OfType<TextBox>().Single();
+            TextBox Box(ToolStripItem item) => ((ValrefenToolStripNumericTextbox)item).Textbox.Controls.OfType<TextBox>().Single();
+            ((ValrefenToolStripComboBox)viewer.Viewer.mnuDisplayOptions.DropDownItems[viewer.mnuColorTemperatureMode.Name]).ComboBox.ComboBox.SelectedItem = ColorTemperatureMode.Custom;
+            var box = Box(viewer.Viewer.mnuDisplayOptions.DropDownItems[viewer.mnuColorTemperature.Name]);
+            box.Focus();
+            box.Text = "4000";
+            Press(Keys.Enter);
+            yield return null;
+            box = Box(viewer.Viewer.mnuDisplayOptions.DropDownItems[viewer.mnuExposure.Name]);
             box.Focus();
             box.Text = "2.5";
             viewer.Viewer.mnuDisplayOptions.HideDropDown();
             yield return null;
-            exposure = new[] { viewer.Display.Exposure, (double)typeof(Valrefen.Helios.Helios.HeliosWrapper).GetProperty("DisplayExposure", Hidden).GetValue(null) };
+            viewer.btnColorMode.ShowDropDown();
+            maximumsInTheirItems = new[] { viewer.mnuDefault, viewer.mnuCustomMaximum, viewer.mnuInteriorMaximum, viewer.mnuExteriorMaximum }.All(x => x.Bounds.Contains(x.Control.Bounds));
+            // A click on the left of the custom maximum's item, where its label is.
+            Click(viewer.btnColorMode.DropDown, viewer.mnuCustomMaximum.Control.Location + new Size(8, viewer.mnuCustomMaximum.Control.Height / 2));
+            yield return null;
+            // The pointer over the item selects it; the user clicks into its box.
+            viewer.mnuCustomMaximum.Select();
+            box = Box(viewer.mnuCustomMaximum);
+            box.Focus();
+            box.Text = "420";
+            Press(Keys.Enter);
+            yield return null;
+            Press(Keys.Escape);
+            yield return null;
+            // And Return in the Calculation Points' metric, then Escape.
+            viewer.btnCalculationPoints.ShowDropDown();
+            viewer.mnuCalcPointsMetric.Select();
+            viewer.mnuCalcPointsMetric.ComboBox.ComboBox.Focus();
+            Press(Keys.Enter);
+            yield return null;
+            Press(Keys.Escape);
+            yield return null;
+            open = new[] { viewer.btnColorMode.DropDown.Visible, viewer.btnCalculationPoints.DropDown.Visible };
+            double Wrapper(string name) => (double)typeof(Valrefen.Helios.Helios.HeliosWrapper).GetProperty(name, Hidden).GetValue(null);
+            display = new[] { viewer.Display.ColorTemperature, Wrapper("DisplayCorelatedColorTemperature"), viewer.Display.Exposure, Wrapper("DisplayExposure"), viewer.Display.MaximumLuminance, Math.Round(ValrefenUnitConversion.ToCandelaPerSquareMeter(Wrapper("MaximumDisplayLuminance")), 6) };
+            opened.AddRange(new[] { viewer.Viewer.mnuDisplayOptions.DropDown, viewer.btnColorMode.DropDown, viewer.btnCalculationPoints.DropDown });
         }
         RunProgram(Reopen());
+        // As above, the drop-downs the user opened are disposed while the display is open.
+        opened.ForEach(x => x.Dispose());
         Assert.Equal(helios.CalcPointsSeries.Series.Sum(x => x.CalcPointsCount), labels.Length);
         Assert.DoesNotContain("?", labels);
-        Assert.Equal(new[] { 2.5, 2.5 }, exposure);
+        Assert.Equal(new[] { 4000, 4000, 2.5, 2.5, 420, 420 }, display);
+        Assert.True(maximumsInTheirItems);
+        Assert.Equal(new[] { false, false }, open);
 
         // The environment again, with daylight on under a Perez sky and not calculated: the user picks
         // a general, overcast sky in Calculate > Daylighting, OKs the form and calculates.
