@@ -73,8 +73,8 @@ public class ViewerTests
     private static readonly Type XplatUI = typeof(Control).Assembly.GetType("System.Windows.Forms.XplatUI");
 
     /// <summary>
-    /// Input as the X server brings it, through the program's message loop: a key to the window with
-    /// the focus, a click to the deepest visible window under a point of a control.
+    /// Input as the X server brings it, through the program's message loop: a key or a wheel notch to
+    /// the window with the focus, a click to the deepest visible window under a point of a control.
     /// </summary>
     private static void Post(object window, int message, int wParam, int lParam)
     {
@@ -83,6 +83,8 @@ public class ViewerTests
     }
 
     private static void Press(Keys key) => Post(XplatUI.GetMethod("GetFocus", Hidden).Invoke(null, null), 0x100, (int)key, 0);
+
+    private static void Wheel(int delta) => Post(XplatUI.GetMethod("GetFocus", Hidden).Invoke(null, null), 0x20A, delta << 16, 0);
 
     private static void Click(Control control, Point point)
     {
@@ -278,10 +280,13 @@ public class ViewerTests
         // and closes the drop-down; then checks Custom among the colour mode's maximums (each in
         // its row), types a custom maximum, ends it with Return and closes that drop-down with
         // Escape: the display and the view take each, and Escape closes a drop-down after Return
-        // in a box of it, also in a combo box of Calculation Points.
+        // in a box of it, also in a combo box of Calculation Points; then a click on the view and the
+        // wheel zoom the view and leave the metric as it is.
         Main(Path.ChangeExtension(world, ".rsf"), "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
         double[] display = null;
         bool[] open = null;
+        object[] metrics = null;
+        var zoomed = false;
         var maximumsInTheirItems = false;
         var opened = new List<ToolStripDropDown>();
         IEnumerable<object> Reopen()
@@ -324,6 +329,14 @@ public class ViewerTests
             yield return null;
             Press(Keys.Escape);
             yield return null;
+            var camera = viewer.Viewer.Viewpoint.Camera.Position;
+            metrics = new[] { viewer.mnuCalcPointsMetric.ComboBox.ComboBox.SelectedItem, null };
+            Click(viewer.Viewer, new Point(viewer.Viewer.Width / 2, viewer.Viewer.Height / 2));
+            yield return null;
+            Wheel(120);
+            yield return null;
+            metrics[1] = viewer.mnuCalcPointsMetric.ComboBox.ComboBox.SelectedItem;
+            zoomed = viewer.Viewer.Viewpoint.Camera.Position != camera;
             open = new[] { viewer.btnColorMode.DropDown.Visible, viewer.btnCalculationPoints.DropDown.Visible };
             double Wrapper(string name) => (double)typeof(Valrefen.Helios.Helios.HeliosWrapper).GetProperty(name, Hidden).GetValue(null);
             display = new[] { viewer.Display.ColorTemperature, Wrapper("DisplayCorelatedColorTemperature"), viewer.Display.Exposure, Wrapper("DisplayExposure"), viewer.Display.MaximumLuminance, Math.Round(ValrefenUnitConversion.ToCandelaPerSquareMeter(Wrapper("MaximumDisplayLuminance")), 6) };
@@ -337,6 +350,8 @@ public class ViewerTests
         Assert.Equal(new[] { 4000, 4000, 2.5, 2.5, 420, 420 }, display);
         Assert.True(maximumsInTheirItems);
         Assert.Equal(new[] { false, false }, open);
+        Assert.Equal(metrics[0], metrics[1]);
+        Assert.True(zoomed);
 
         // The environment again, with daylight on under a Perez sky and not calculated: the user picks
         // a general, overcast sky in Calculate > Daylighting, OKs the form and calculates.

@@ -67,7 +67,11 @@ Namespace OpenGL
             ViewRenderer.Parent = Canvas
             AddHandler Canvas.Paint, AddressOf Canvas_Paint
             AddHandler Canvas.Resize, Sub() RepaintCanvas()
-            AddHandler Canvas.MouseDown, Sub(sender, args) LastMouse = args.Location
+            ' A click on the view takes the focus, and under Mono the wheel with it, also from a box of a closed drop-down.
+            AddHandler Canvas.MouseDown, Sub(sender, args)
+                                             LastMouse = args.Location
+                                             Canvas.Focus()
+                                         End Sub
             AddHandler Canvas.MouseMove, AddressOf Canvas_MouseMove
             AddHandler Canvas.MouseWheel, AddressOf Canvas_MouseWheel
             Controls.Add(Canvas)
