@@ -6,7 +6,8 @@ Public Enum NumericTextboxLabelMode
     [Default]
     ''' <summary>
     ''' The label is a check box (LabelChecked) that leaves the value editable: the calculation
-    ''' viewer's maximum choices (Default, Custom, Interior, Exterior) are toggled by it.
+    ''' viewer's maximum choices (Default, Custom, Interior, Exterior) are toggled by it. On a
+    ''' read-only box, which has nothing to toggle, it is a plain label.
     ''' </summary>
     None
     Normal
@@ -431,6 +432,7 @@ Public Class ValrefenNumericTextbox
         Set(value As Boolean)
             _ReadOnly = value
             UpdateEditable()
+            LayoutControls()
         End Set
     End Property
 
@@ -618,7 +620,7 @@ Public Class ValrefenNumericTextbox
         Dim height = txtValue.Height
         Dim left = 0
         Dim labelShown = _LabelVisible
-        Dim label As Control = If(_LabelMode = NumericTextboxLabelMode.OnSet OrElse _LabelMode = NumericTextboxLabelMode.None, CType(chkLabel, Control), lblLabel)
+        Dim label As Control = If(_LabelMode = NumericTextboxLabelMode.OnSet OrElse (_LabelMode = NumericTextboxLabelMode.None AndAlso Not _ReadOnly), CType(chkLabel, Control), lblLabel)
         lblLabel.Visible = labelShown AndAlso label Is lblLabel
         chkLabel.Visible = labelShown AndAlso label Is chkLabel
         If labelShown Then

@@ -335,12 +335,17 @@ public class CalculateJobsTests(RevitSession revit)
         UIHost.Picks.Enqueue(["3001"]);
         UIHost.Picks.Enqueue(["3101"]);
         var buttons = new Queue<string>(["btnSelectBoundary", "btnSelectLuminaire", "btnOK"]);
+        var checkBoxes = new List<string>();
         Assert.Equal(Result.Succeeded, Calculate(new LayoutAssistantCommand(), form =>
         {
-            if (form is LayoutAssistantSelectionForm) Click(form, buttons.Dequeue());
+            if (form is not LayoutAssistantSelectionForm) return;
+            // Its read-only boxes (grid size, rotation) show their labels plainly, with no check box to tick.
+            checkBoxes.AddRange(RevitSession.Descendants(form).OfType<Valrefen.UI.ValrefenNumericTextbox>().Where(b => b.ReadOnly).SelectMany(b => b.Controls.OfType<CheckBox>()).Where(c => c.Visible).Select(c => c.Text));
+            Click(form, buttons.Dequeue());
         }));
         Assert.Empty(Errors);
         Assert.Empty(buttons);
+        Assert.Empty(checkBoxes);
         var task = Assert.Single(TasksSince(since, "101 Office"));
         Assert.Equal(CalculationTaskMode.LayoutAssistant, task.Mode);
         // The job names the picked luminaire as the one to lay out, with its footprint (its type's 2 x 4 box) where it stands, and the view's phase.
