@@ -83,9 +83,11 @@ Namespace OpenGL
             Canvas.MakeCurrent()
             If (FitPending OrElse ViewRenderer.Renderer IsNot FittedRenderer) AndAlso View <> DefaultView.None AndAlso SceneBox IsNot Nothing Then ApplyDefaultView(View)
             ViewRenderer.Viewport = Viewport
-            ' The clip distances follow the camera the user moves, unless they are set by hand.
-            Dim clipBox = If(CustomClipBoundingBox, SceneBox), drawn = Viewpoint.WithAspectRatio(Viewport.AspectRatio)
-            ViewRenderer.Viewpoint = If(clipBox Is Nothing, drawn, drawn.WithOptimumClipDistances(clipBox, Not drawn.ManualClippingPlaneNear, Not drawn.ManualClippingPlaneFar))
+            ' The clip distances follow the camera the user moves, unless they are set by hand; the
+            ' viewpoint keeps them, as raytraces and saved views take it.
+            Dim clipBox = If(CustomClipBoundingBox, SceneBox)
+            If clipBox IsNot Nothing Then _Viewpoint = _Viewpoint.WithOptimumClipDistances(clipBox, Not _Viewpoint.ManualClippingPlaneNear, Not _Viewpoint.ManualClippingPlaneFar)
+            ViewRenderer.Viewpoint = Viewpoint.WithAspectRatio(Viewport.AspectRatio)
             ViewRenderer.Draw()
             Canvas.SwapBuffers()
         End Sub
