@@ -466,24 +466,21 @@ public class ViewerTests
         Assert.True(layoutOpen);
         Assert.Equal(spacing.X, shownSpacing.X, 3);
         Assert.Equal(spacing.Y, shownSpacing.Y, 3);
-        var zoomed = frame;
-        frame = fitted;
-        var matrix = Transform3.CalculateViewProjectionMatrix(frame.Viewport, frame.Viewpoint, Vector2.Origin);
-        Vector2 Pixel(Vector3 point) => frame.Viewport.CalculateViewportPosition(point, matrix);
+        Vector2 Pixel((System.Drawing.Bitmap Image, Viewport Viewport, Viewpoint Viewpoint, Renderer Renderer) drawn, Vector3 point) =>
+            drawn.Viewport.CalculateViewportPosition(point, Transform3.CalculateViewProjectionMatrix(drawn.Viewport, drawn.Viewpoint, Vector2.Origin));
         // A valid cell shows its green over the boundary's grey, a quarter inside its corner (clear of
         // its edges and its arrow); the whole layout, its label below the boundary included, is in view.
-        var cell = selected.ValidItems.Select(x => x.Geometry.BoundingBox).OrderBy(x => (x.Center - layout.Boundary.BoundingBox.Center).Magnitude()).First();
-        var inside = Pixel(cell.Minimum + (cell.Maximum - cell.Minimum) / 4);
-        var color = frame.Image.GetPixel((int)inside.X, (int)inside.Y);
-        Assert.True(color.G > color.R + 20 && color.G > color.B + 20, $"{color} at {inside}");
-        Assert.All(frame.Renderer.BoundingBox.Nodes().Select(Pixel), x => Assert.True(x.X > -2 && x.Y > -2 && x.X < frame.Viewport.Size.X + 2 && x.Y < frame.Viewport.Size.Y + 2, $"{x} in {frame.Viewport.Size}"));
         // Zoomed in, the same cell's spot shows its green further out from the canvas's centre.
-        frame = zoomed;
-        matrix = Transform3.CalculateViewProjectionMatrix(frame.Viewport, frame.Viewpoint, Vector2.Origin);
-        var closer = Pixel(cell.Minimum + (cell.Maximum - cell.Minimum) / 4);
-        color = frame.Image.GetPixel((int)closer.X, (int)closer.Y);
-        Assert.True(color.G > color.R + 20 && color.G > color.B + 20, $"{color} at {closer}");
-        Assert.True((closer - frame.Viewport.Size / 2).Magnitude() > (inside - frame.Viewport.Size / 2).Magnitude());
+        var cell = selected.ValidItems.Select(x => x.Geometry.BoundingBox).OrderBy(x => (x.Center - layout.Boundary.BoundingBox.Center).Magnitude()).First();
+        var spot = cell.Minimum + (cell.Maximum - cell.Minimum) / 4;
+        foreach (var drawn in new[] { fitted, frame })
+        {
+            var at = Pixel(drawn, spot);
+            var color = drawn.Image.GetPixel((int)at.X, (int)at.Y);
+            Assert.True(color.G > color.R + 20 && color.G > color.B + 20, $"{color} at {at}");
+        }
+        Assert.All(fitted.Renderer.BoundingBox.Nodes().Select(x => Pixel(fitted, x)), x => Assert.True(x.X > -2 && x.Y > -2 && x.X < fitted.Viewport.Size.X + 2 && x.Y < fitted.Viewport.Size.Y + 2, $"{x} in {fitted.Viewport.Size}"));
+        Assert.True((Pixel(frame, spot) - frame.Viewport.Size / 2).Magnitude() > (Pixel(fitted, spot) - fitted.Viewport.Size / 2).Magnitude());
     }
 
     [Fact]
