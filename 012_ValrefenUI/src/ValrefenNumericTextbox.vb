@@ -7,7 +7,8 @@ Public Enum NumericTextboxLabelMode
     ''' <summary>
     ''' The label is a check box (LabelChecked) that leaves the value editable: the calculation
     ''' viewer's maximum choices (Default, Custom, Interior, Exterior) are toggled by it. On a
-    ''' read-only box, which has nothing to toggle, it is a plain label.
+    ''' read-only box it is a check box only while LabelChecked is bound (the viewer's Interior and
+    ''' Exterior, whose values are the environment's), and otherwise a plain label.
     ''' </summary>
     None
     Normal
@@ -99,6 +100,7 @@ Public Class ValrefenNumericTextbox
         AddHandler txtValue.KeyDown, AddressOf Value_KeyDown
         AddHandler txtValue.Click, Sub() RaiseEvent ValueClick(Me, EventArgs.Empty)
         AddHandler chkLabel.CheckedChanged, AddressOf Label_CheckedChanged
+        AddHandler DataBindings.CollectionChanged, Sub() LayoutControls()
         AddHandler tmrUpdate.Tick, Sub()
                                        tmrUpdate.Stop()
                                        CommitText(False)
@@ -620,7 +622,7 @@ Public Class ValrefenNumericTextbox
         Dim height = txtValue.Height
         Dim left = 0
         Dim labelShown = _LabelVisible
-        Dim label As Control = If(_LabelMode = NumericTextboxLabelMode.OnSet OrElse (_LabelMode = NumericTextboxLabelMode.None AndAlso Not _ReadOnly), CType(chkLabel, Control), lblLabel)
+        Dim label As Control = If(_LabelMode = NumericTextboxLabelMode.OnSet OrElse (_LabelMode = NumericTextboxLabelMode.None AndAlso (Not _ReadOnly OrElse DataBindings("LabelChecked") IsNot Nothing)), CType(chkLabel, Control), lblLabel)
         lblLabel.Visible = labelShown AndAlso label Is lblLabel
         chkLabel.Visible = labelShown AndAlso label Is chkLabel
         If labelShown Then

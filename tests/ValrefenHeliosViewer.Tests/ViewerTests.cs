@@ -277,17 +277,18 @@ public class ViewerTests
         // The solution in its folder again, as Open Rendering opens it (no calculation, nothing
         // saved), with the display the viewer saved there on closing. In Display Options the user
         // picks a custom colour temperature, types 4000 and ends it with Return, types an exposure
-        // and closes the drop-down; then checks Custom among the colour mode's maximums (each in
-        // its row), types a custom maximum, ends it with Return and closes that drop-down with
-        // Escape: the display and the view take each, and Escape closes a drop-down after Return
-        // in a box of it, also in a combo box of Calculation Points; then a click on the view and the
-        // wheel zoom the view and leave the metric as it is.
+        // and closes the drop-down; then checks Interior and then Custom among the colour mode's
+        // maximums (each in its row), types a custom maximum, ends it with Return and closes that
+        // drop-down with Escape: the display and the view take each, and Escape closes a drop-down
+        // after Return in a box of it, also in a combo box of Calculation Points; then a click on the
+        // view and the wheel zoom the view and leave the metric as it is.
         Main(Path.ChangeExtension(world, ".rsf"), "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
         double[] display = null;
         bool[] open = null;
         object[] metrics = null;
         var zoomed = false;
         var maximumsInTheirItems = false;
+        object[] interior = null;
         var opened = new List<ToolStripDropDown>();
         IEnumerable<object> Reopen()
         {
@@ -309,7 +310,10 @@ public class ViewerTests
             yield return null;
             viewer.btnColorMode.ShowDropDown();
             maximumsInTheirItems = new[] { viewer.mnuDefault, viewer.mnuCustomMaximum, viewer.mnuInteriorMaximum, viewer.mnuExteriorMaximum }.All(x => x.Bounds.Contains(x.Control.Bounds));
-            // A click on the left of the custom maximum's item, where its label is.
+            // A click on the left of the interior maximum's item, where its label is, then of the custom one's.
+            Click(viewer.btnColorMode.DropDown, viewer.mnuInteriorMaximum.Control.Location + new Size(8, viewer.mnuInteriorMaximum.Control.Height / 2));
+            yield return null;
+            interior = new object[] { viewer.Display.ApplyDefaultMaximumLuminance, viewer.Display.ApplyInteriorMaximumLuminance, viewer.Display.ApplyExteriorMaximumLuminance, viewer.Display.ApplyCustomMaximumLuminance, Math.Round(ValrefenUnitConversion.ToCandelaPerSquareMeter(Wrapper("MaximumDisplayLuminance")) - viewer.Display.InteriorMaximumLuminance, 3), Box(viewer.mnuInteriorMaximum).ReadOnly };
             Click(viewer.btnColorMode.DropDown, viewer.mnuCustomMaximum.Control.Location + new Size(8, viewer.mnuCustomMaximum.Control.Height / 2));
             yield return null;
             // The pointer over the item selects it; the user clicks into its box.
@@ -349,6 +353,8 @@ public class ViewerTests
         Assert.DoesNotContain("?", labels);
         Assert.Equal(new[] { 4000, 4000, 2.5, 2.5, 420, 420 }, display);
         Assert.True(maximumsInTheirItems);
+        // Interior became the maximum mode, the engine's scale spans it and its value stays read-only.
+        Assert.Equal(new object[] { false, true, false, false, 0.0, true }, interior);
         Assert.Equal(new[] { false, false }, open);
         Assert.Equal(metrics[0], metrics[1]);
         Assert.True(zoomed);
