@@ -27,6 +27,16 @@ Public Module ControlBindingsCollectionExtensions
         End If
         b.DataSourceUpdateMode = dataSourceUpdateMode
         bindings.Add(b)
+        ' Mono's Clear and Remove leave a removed binding hooked to the control, so it would go on
+        ' writing the control's changes to its member: it writes and reads nothing once it has left.
+        Dim detach As System.ComponentModel.CollectionChangeEventHandler = Nothing
+        detach = Sub(sender, e)
+                     If bindings.Cast(Of Binding).Contains(b) Then Return
+                     b.DataSourceUpdateMode = DataSourceUpdateMode.Never
+                     b.ControlUpdateMode = ControlUpdateMode.Never
+                     RemoveHandler bindings.CollectionChanged, detach
+                 End Sub
+        AddHandler bindings.CollectionChanged, detach
         ' Mono's binding follows a data source's XChanged events only: as on .NET, the control also
         ' re-reads the member when the source announces it (an empty name announces every member),
         ' while the binding is in the collection, until the control is disposed.

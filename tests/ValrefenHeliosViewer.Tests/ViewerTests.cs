@@ -90,6 +90,8 @@ public class ViewerTests
     {
         for (Control child; (child = control.GetChildAtPoint(point, GetChildAtPointSkip.Invisible)) is not null; control = child)
             point = child.PointToClient(control.PointToScreen(point));
+        // The pointer moves over the point first: a tool strip finds the item under it that way.
+        Post(control.Handle, 0x200, 0, point.Y << 16 | point.X);
         Post(control.Handle, 0x201, 1, point.Y << 16 | point.X);
         Post(control.Handle, 0x202, 0, point.Y << 16 | point.X);
     }
@@ -277,11 +279,11 @@ public class ViewerTests
         // The solution in its folder again, as Open Rendering opens it (no calculation, nothing
         // saved), with the display the viewer saved there on closing. In Display Options the user
         // picks a custom colour temperature, types 4000 and ends it with Return, types an exposure
-        // and closes the drop-down; then checks Interior and then Custom among the colour mode's
-        // maximums (each in its row), types a custom maximum, ends it with Return and closes that
-        // drop-down with Escape: the display and the view take each, and Escape closes a drop-down
-        // after Return in a box of it, also in a combo box of Calculation Points; then a click on the
-        // view and the wheel zoom the view and leave the metric as it is.
+        // and closes the drop-down; then checks Interior in illuminance and in luminance, and Custom,
+        // among the colour mode's maximums (each in its row), types a custom maximum, ends it with
+        // Return and closes that drop-down with Escape: the display and the view take each, and
+        // Escape closes a drop-down after Return in a box of it, also in a combo box of Calculation
+        // Points; then a click on the view and the wheel zoom the view and leave the metric as it is.
         Main(Path.ChangeExtension(world, ".rsf"), "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
         double[] display = null;
         bool[] open = null;
@@ -289,6 +291,7 @@ public class ViewerTests
         var zoomed = false;
         var maximumsInTheirItems = false;
         object[] interior = null;
+        bool[] illuminance = null;
         var opened = new List<ToolStripDropDown>();
         IEnumerable<object> Reopen()
         {
@@ -310,11 +313,26 @@ public class ViewerTests
             yield return null;
             viewer.btnColorMode.ShowDropDown();
             maximumsInTheirItems = new[] { viewer.mnuDefault, viewer.mnuCustomMaximum, viewer.mnuInteriorMaximum, viewer.mnuExteriorMaximum }.All(x => x.Bounds.Contains(x.Control.Bounds));
-            // A click on the left of the interior maximum's item, where its label is, then of the custom one's.
-            Click(viewer.btnColorMode.DropDown, viewer.mnuInteriorMaximum.Control.Location + new Size(8, viewer.mnuInteriorMaximum.Control.Height / 2));
+            // Illuminance, then a click on the left of the interior maximum's item, where its label is;
+            // then Luminance, its interior maximum and the custom one.
+            void Pick(ToolStripItem item)
+            {
+                var bounds = (item as ToolStripControlHost)?.Control.Bounds ?? item.Bounds;
+                Click(viewer.btnColorMode.DropDown, bounds.Location + new Size(8, bounds.Height / 2));
+            }
+            Pick(viewer.mnuIlluminance);
+            yield return null;
+            viewer.btnColorMode.ShowDropDown();
+            Pick(viewer.mnuInteriorMaximum);
+            yield return null;
+            illuminance = new[] { viewer.Display.ApplyDefaultMaximumIlluminance, viewer.Display.ApplyInteriorMaximumIlluminance, viewer.Display.ApplyExteriorMaximumIlluminance, viewer.Display.ApplyCustomMaximumIlluminance, viewer.Display.ApplyDefaultMaximumLuminance };
+            Pick(viewer.mnuLuminance);
+            yield return null;
+            viewer.btnColorMode.ShowDropDown();
+            Pick(viewer.mnuInteriorMaximum);
             yield return null;
             interior = new object[] { viewer.Display.ApplyDefaultMaximumLuminance, viewer.Display.ApplyInteriorMaximumLuminance, viewer.Display.ApplyExteriorMaximumLuminance, viewer.Display.ApplyCustomMaximumLuminance, Math.Round(ValrefenUnitConversion.ToCandelaPerSquareMeter(Wrapper("MaximumDisplayLuminance")) - viewer.Display.InteriorMaximumLuminance, 3), Box(viewer.mnuInteriorMaximum).ReadOnly };
-            Click(viewer.btnColorMode.DropDown, viewer.mnuCustomMaximum.Control.Location + new Size(8, viewer.mnuCustomMaximum.Control.Height / 2));
+            Pick(viewer.mnuCustomMaximum);
             yield return null;
             // The pointer over the item selects it; the user clicks into its box.
             viewer.mnuCustomMaximum.Select();
@@ -353,7 +371,9 @@ public class ViewerTests
         Assert.DoesNotContain("?", labels);
         Assert.Equal(new[] { 4000, 4000, 2.5, 2.5, 420, 420 }, display);
         Assert.True(maximumsInTheirItems);
-        // Interior became the maximum mode, the engine's scale spans it and its value stays read-only.
+        // Interior became the maximum mode of illuminance alone, then of luminance, the engine's scale
+        // spans it and its value stays read-only.
+        Assert.Equal(new[] { false, true, false, false, true }, illuminance);
         Assert.Equal(new object[] { false, true, false, false, 0.0, true }, interior);
         Assert.Equal(new[] { false, false }, open);
         Assert.Equal(metrics[0], metrics[1]);
