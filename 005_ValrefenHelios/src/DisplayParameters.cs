@@ -119,6 +119,8 @@ namespace Valrefen.Helios
                 OnPropertyChanged(nameof(Pseudocolor));
                 OnPropertyChanged(nameof(Grayscale));
                 OnPropertyChanged(nameof(FalseColor));
+                OnPropertyChanged(nameof(ShowScaleEnabled));
+                OnPropertyChanged(nameof(ShowScaleToolTip));
             }
         }
 

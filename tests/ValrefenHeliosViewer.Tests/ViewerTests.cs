@@ -279,11 +279,12 @@ public class ViewerTests
         // The solution in its folder again, as Open Rendering opens it (no calculation, nothing
         // saved), with the display the viewer saved there on closing. In Display Options the user
         // picks a custom colour temperature, types 4000 and ends it with Return, types an exposure
-        // and closes the drop-down; then checks Interior in illuminance and in luminance, and Custom,
-        // among the colour mode's maximums (each in its row), types a custom maximum, ends it with
-        // Return and closes that drop-down with Escape: the display and the view take each, and
-        // Escape closes a drop-down after Return in a box of it, also in a combo box of Calculation
-        // Points; then a click on the view and the wheel zoom the view and leave the metric as it is.
+        // and closes the drop-down; then checks Interior in illuminance and in luminance, picks
+        // Pseudocolor and checks Custom among the colour mode's maximums (each in its row), types a
+        // custom maximum, ends it with Return and closes that drop-down with Escape: the display, the
+        // scales' items and the view take each, and Escape closes a drop-down after Return in a box
+        // of it, also in a combo box of Calculation Points; then a click on the view and the wheel
+        // zoom the view and leave the metric as it is.
         Main(Path.ChangeExtension(world, ".rsf"), "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
         double[] display = null;
         bool[] open = null;
@@ -292,6 +293,7 @@ public class ViewerTests
         var maximumsInTheirItems = false;
         object[] interior = null;
         bool[] illuminance = null;
+        var scales = false;
         var opened = new List<ToolStripDropDown>();
         IEnumerable<object> Reopen()
         {
@@ -332,6 +334,11 @@ public class ViewerTests
             Pick(viewer.mnuInteriorMaximum);
             yield return null;
             interior = new object[] { viewer.Display.ApplyDefaultMaximumLuminance, viewer.Display.ApplyInteriorMaximumLuminance, viewer.Display.ApplyExteriorMaximumLuminance, viewer.Display.ApplyCustomMaximumLuminance, Math.Round(ValrefenUnitConversion.ToCandelaPerSquareMeter(Wrapper("MaximumDisplayLuminance")) - viewer.Display.InteriorMaximumLuminance, 3), Box(viewer.mnuInteriorMaximum).ReadOnly };
+            // Pseudocolor enables the scales.
+            Pick(viewer.mnuPseudocolor);
+            yield return null;
+            scales = viewer.mnuShowLinearScale.Enabled;
+            viewer.btnColorMode.ShowDropDown();
             Pick(viewer.mnuCustomMaximum);
             yield return null;
             // The pointer over the item selects it; the user clicks into its box.
@@ -375,6 +382,7 @@ public class ViewerTests
         // spans it and its value stays read-only.
         Assert.Equal(new[] { false, true, false, false, true }, illuminance);
         Assert.Equal(new object[] { false, true, false, false, 0.0, true }, interior);
+        Assert.True(scales);
         Assert.Equal(new[] { false, false }, open);
         Assert.Equal(metrics[0], metrics[1]);
         Assert.True(zoomed);
