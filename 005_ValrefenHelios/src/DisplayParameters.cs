@@ -124,9 +124,11 @@ namespace Valrefen.Helios
             }
         }
 
-        public bool Pseudocolor { get => Color == HR_DisplayColor.Pseudocolor; set => Color = value ? HR_DisplayColor.Pseudocolor : HR_DisplayColor.Default; }
-        public bool Grayscale { get => Color == HR_DisplayColor.Grayscale; set => Color = value ? HR_DisplayColor.Grayscale : HR_DisplayColor.Default; }
-        public bool FalseColor { get => Color != HR_DisplayColor.Default; set => Color = value ? HR_DisplayColor.Pseudocolor : HR_DisplayColor.Default; }
+        // Pseudocolor and Grayscale are options: clearing one leaves the colour to the other. The colour
+        // button writing back what it re-read changes nothing, so Grayscale stays Grayscale.
+        public bool Pseudocolor { get => Color == HR_DisplayColor.Pseudocolor; set { if (value) Color = HR_DisplayColor.Pseudocolor; } }
+        public bool Grayscale { get => Color == HR_DisplayColor.Grayscale; set { if (value) Color = HR_DisplayColor.Grayscale; } }
+        public bool FalseColor { get => Color != HR_DisplayColor.Default; set { if (value != FalseColor) Color = value ? HR_DisplayColor.Pseudocolor : HR_DisplayColor.Default; } }
 
         private HR_DisplayColor _ColorMeshMode;
         [DataMember] public HR_DisplayColor ColorMeshMode { get => _ColorMeshMode; set => SetProperty(ref _ColorMeshMode, value); }
@@ -197,14 +199,16 @@ namespace Valrefen.Helios
         private double _CustomMaximumLuminance;
         [DataMember] public double CustomMaximumLuminance { get => _CustomMaximumLuminance; set { if (SetProperty(ref _CustomMaximumLuminance, value)) UpdateMaximum(); } }
 
-        public bool ApplyDefaultMaximumIlluminance { get => _IlluminanceMaximumMode == ApplyMaximumMode.None; set { if (value) SetMaximumMode(ref _IlluminanceMaximumMode, ApplyMaximumMode.None); } }
-        public bool ApplyInteriorMaximumIlluminance { get => _IlluminanceMaximumMode == ApplyMaximumMode.Interior; set { if (value) SetMaximumMode(ref _IlluminanceMaximumMode, ApplyMaximumMode.Interior); } }
-        public bool ApplyExteriorMaximumIlluminance { get => _IlluminanceMaximumMode == ApplyMaximumMode.Exterior; set { if (value) SetMaximumMode(ref _IlluminanceMaximumMode, ApplyMaximumMode.Exterior); } }
-        public bool ApplyCustomMaximumIlluminance { get => _IlluminanceMaximumMode == ApplyMaximumMode.Custom; set { if (value) SetMaximumMode(ref _IlluminanceMaximumMode, ApplyMaximumMode.Custom); } }
-        public bool ApplyDefaultMaximumLuminance { get => _LuminanceMaximumMode == ApplyMaximumMode.None; set { if (value) SetMaximumMode(ref _LuminanceMaximumMode, ApplyMaximumMode.None); } }
-        public bool ApplyInteriorMaximumLuminance { get => _LuminanceMaximumMode == ApplyMaximumMode.Interior; set { if (value) SetMaximumMode(ref _LuminanceMaximumMode, ApplyMaximumMode.Interior); } }
-        public bool ApplyExteriorMaximumLuminance { get => _LuminanceMaximumMode == ApplyMaximumMode.Exterior; set { if (value) SetMaximumMode(ref _LuminanceMaximumMode, ApplyMaximumMode.Exterior); } }
-        public bool ApplyCustomMaximumLuminance { get => _LuminanceMaximumMode == ApplyMaximumMode.Custom; set { if (value) SetMaximumMode(ref _LuminanceMaximumMode, ApplyMaximumMode.Custom); } }
+        // The choices are exclusive: unchecking the chosen one keeps it and announces it again, so
+        // its check box shows it checked.
+        public bool ApplyDefaultMaximumIlluminance { get => _IlluminanceMaximumMode == ApplyMaximumMode.None; set => SetMaximumMode(ref _IlluminanceMaximumMode, value ? ApplyMaximumMode.None : _IlluminanceMaximumMode); }
+        public bool ApplyInteriorMaximumIlluminance { get => _IlluminanceMaximumMode == ApplyMaximumMode.Interior; set => SetMaximumMode(ref _IlluminanceMaximumMode, value ? ApplyMaximumMode.Interior : _IlluminanceMaximumMode); }
+        public bool ApplyExteriorMaximumIlluminance { get => _IlluminanceMaximumMode == ApplyMaximumMode.Exterior; set => SetMaximumMode(ref _IlluminanceMaximumMode, value ? ApplyMaximumMode.Exterior : _IlluminanceMaximumMode); }
+        public bool ApplyCustomMaximumIlluminance { get => _IlluminanceMaximumMode == ApplyMaximumMode.Custom; set => SetMaximumMode(ref _IlluminanceMaximumMode, value ? ApplyMaximumMode.Custom : _IlluminanceMaximumMode); }
+        public bool ApplyDefaultMaximumLuminance { get => _LuminanceMaximumMode == ApplyMaximumMode.None; set => SetMaximumMode(ref _LuminanceMaximumMode, value ? ApplyMaximumMode.None : _LuminanceMaximumMode); }
+        public bool ApplyInteriorMaximumLuminance { get => _LuminanceMaximumMode == ApplyMaximumMode.Interior; set => SetMaximumMode(ref _LuminanceMaximumMode, value ? ApplyMaximumMode.Interior : _LuminanceMaximumMode); }
+        public bool ApplyExteriorMaximumLuminance { get => _LuminanceMaximumMode == ApplyMaximumMode.Exterior; set => SetMaximumMode(ref _LuminanceMaximumMode, value ? ApplyMaximumMode.Exterior : _LuminanceMaximumMode); }
+        public bool ApplyCustomMaximumLuminance { get => _LuminanceMaximumMode == ApplyMaximumMode.Custom; set => SetMaximumMode(ref _LuminanceMaximumMode, value ? ApplyMaximumMode.Custom : _LuminanceMaximumMode); }
 
         private void SetMaximumMode(ref ApplyMaximumMode field, ApplyMaximumMode mode)
         {

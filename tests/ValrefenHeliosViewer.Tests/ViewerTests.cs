@@ -279,12 +279,12 @@ public class ViewerTests
         // The solution in its folder again, as Open Rendering opens it (no calculation, nothing
         // saved), with the display the viewer saved there on closing. In Display Options the user
         // picks a custom colour temperature, types 4000 and ends it with Return, types an exposure
-        // and closes the drop-down; then checks Interior in illuminance and in luminance, picks
-        // Pseudocolor and checks Custom among the colour mode's maximums (each in its row), types a
-        // custom maximum, ends it with Return and closes that drop-down with Escape: the display, the
-        // scales' items and the view take each, and Escape closes a drop-down after Return in a box
-        // of it, also in a combo box of Calculation Points; then a click on the view and the wheel
-        // zoom the view and leave the metric as it is.
+        // and closes the drop-down; then checks Interior in illuminance and in luminance (twice),
+        // picks Grayscale and Pseudocolor, and checks Custom among the colour mode's maximums (each
+        // in its row), types a custom maximum, ends it with Return and closes that drop-down with
+        // Escape: the display, the scales' items and the view take each, and Escape closes a
+        // drop-down after Return in a box of it, also in a combo box of Calculation Points; then a
+        // click on the view and the wheel zoom the view and leave the metric as it is.
         Main(Path.ChangeExtension(world, ".rsf"), "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
         double[] display = null;
         bool[] open = null;
@@ -293,7 +293,7 @@ public class ViewerTests
         var maximumsInTheirItems = false;
         object[] interior = null;
         bool[] illuminance = null;
-        var scales = false;
+        bool[] colors = null;
         var opened = new List<ToolStripDropDown>();
         IEnumerable<object> Reopen()
         {
@@ -333,11 +333,18 @@ public class ViewerTests
             viewer.btnColorMode.ShowDropDown();
             Pick(viewer.mnuInteriorMaximum);
             yield return null;
-            interior = new object[] { viewer.Display.ApplyDefaultMaximumLuminance, viewer.Display.ApplyInteriorMaximumLuminance, viewer.Display.ApplyExteriorMaximumLuminance, viewer.Display.ApplyCustomMaximumLuminance, Math.Round(ValrefenUnitConversion.ToCandelaPerSquareMeter(Wrapper("MaximumDisplayLuminance")) - viewer.Display.InteriorMaximumLuminance, 3), Box(viewer.mnuInteriorMaximum).ReadOnly };
-            // Pseudocolor enables the scales.
+            // A second click keeps the chosen maximum checked.
+            Pick(viewer.mnuInteriorMaximum);
+            yield return null;
+            interior = new object[] { viewer.Display.ApplyDefaultMaximumLuminance, viewer.Display.ApplyInteriorMaximumLuminance, viewer.Display.ApplyExteriorMaximumLuminance, viewer.Display.ApplyCustomMaximumLuminance, Math.Round(ValrefenUnitConversion.ToCandelaPerSquareMeter(Wrapper("MaximumDisplayLuminance")) - viewer.Display.InteriorMaximumLuminance, 3), Box(viewer.mnuInteriorMaximum).ReadOnly, viewer.mnuInteriorMaximum.Textbox.LabelChecked };
+            // Grayscale enables the scales; then Pseudocolor is picked.
+            Pick(viewer.mnuGrayscale);
+            yield return null;
+            var grayscale = new[] { viewer.Display.Grayscale, viewer.mnuShowLinearScale.Enabled };
+            viewer.btnColorMode.ShowDropDown();
             Pick(viewer.mnuPseudocolor);
             yield return null;
-            scales = viewer.mnuShowLinearScale.Enabled;
+            colors = new[] { grayscale[0], grayscale[1], viewer.Display.Pseudocolor };
             viewer.btnColorMode.ShowDropDown();
             Pick(viewer.mnuCustomMaximum);
             yield return null;
@@ -381,8 +388,8 @@ public class ViewerTests
         // Interior became the maximum mode of illuminance alone, then of luminance, the engine's scale
         // spans it and its value stays read-only.
         Assert.Equal(new[] { false, true, false, false, true }, illuminance);
-        Assert.Equal(new object[] { false, true, false, false, 0.0, true }, interior);
-        Assert.True(scales);
+        Assert.Equal(new object[] { false, true, false, false, 0.0, true, true }, interior);
+        Assert.Equal(new[] { true, true, true }, colors);
         Assert.Equal(new[] { false, false }, open);
         Assert.Equal(metrics[0], metrics[1]);
         Assert.True(zoomed);
