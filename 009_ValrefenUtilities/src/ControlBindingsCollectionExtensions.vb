@@ -27,27 +27,30 @@ Public Module ControlBindingsCollectionExtensions
         End If
         b.DataSourceUpdateMode = dataSourceUpdateMode
         bindings.Add(b)
+        ' Mono's binding follows a data source's XChanged events only: as on .NET, the control also
+        ' re-reads the member when the source announces it (an empty name announces every member),
+        ' while the binding is in the collection, until the control is disposed.
+        Dim source = TryCast(dataSource, System.ComponentModel.INotifyPropertyChanged)
+        Dim reread As System.ComponentModel.PropertyChangedEventHandler =
+            Sub(sender, e)
+                If (String.IsNullOrEmpty(e.PropertyName) OrElse String.Equals(e.PropertyName, dataMember, StringComparison.OrdinalIgnoreCase)) AndAlso b.IsBinding AndAlso bindings.Cast(Of Binding).Contains(b) Then b.ReadValue()
+            End Sub
+        If source IsNot Nothing Then
+            AddHandler source.PropertyChanged, reread
+            AddHandler b.BindableComponent.Disposed, Sub() RemoveHandler source.PropertyChanged, reread
+        End If
         ' Mono's Clear and Remove leave a removed binding hooked to the control, so it would go on
-        ' writing the control's changes to its member: it writes and reads nothing once it has left.
+        ' writing the control's changes to its member: once it has left, it writes and reads nothing,
+        ' and its source no longer calls its re-read.
         Dim detach As System.ComponentModel.CollectionChangeEventHandler = Nothing
         detach = Sub(sender, e)
                      If bindings.Cast(Of Binding).Contains(b) Then Return
                      b.DataSourceUpdateMode = DataSourceUpdateMode.Never
                      b.ControlUpdateMode = ControlUpdateMode.Never
+                     If source IsNot Nothing Then RemoveHandler source.PropertyChanged, reread
                      RemoveHandler bindings.CollectionChanged, detach
                  End Sub
         AddHandler bindings.CollectionChanged, detach
-        ' Mono's binding follows a data source's XChanged events only: as on .NET, the control also
-        ' re-reads the member when the source announces it (an empty name announces every member),
-        ' while the binding is in the collection, until the control is disposed.
-        Dim source = TryCast(dataSource, System.ComponentModel.INotifyPropertyChanged)
-        If source Is Nothing Then Return
-        Dim reread As System.ComponentModel.PropertyChangedEventHandler =
-            Sub(sender, e)
-                If (String.IsNullOrEmpty(e.PropertyName) OrElse String.Equals(e.PropertyName, dataMember, StringComparison.OrdinalIgnoreCase)) AndAlso b.IsBinding AndAlso bindings.Cast(Of Binding).Contains(b) Then b.ReadValue()
-            End Sub
-        AddHandler source.PropertyChanged, reread
-        AddHandler b.BindableComponent.Disposed, Sub() RemoveHandler source.PropertyChanged, reread
     End Sub
 
     ''' <summary>
