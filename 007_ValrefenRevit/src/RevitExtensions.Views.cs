@@ -183,7 +183,7 @@ public static partial class RevitExtensions
     public static bool Set(this Parameter parameter, bool value) => parameter.Set(value ? 1 : 0);
 
     /// <summary>
-    /// Sets the value and, when it changed the parameter, runs onChanged.
+    /// Sets the value and, when it changed the parameter or the parameter had no value, runs onChanged.
     /// </summary>
     public static bool Set(this Parameter parameter, int value, Action onChanged) => SetAndNotify(parameter, parameter?.AsInteger() != value, () => parameter.Set(value), onChanged);
 
@@ -202,7 +202,7 @@ public static partial class RevitExtensions
     static bool SetAndNotify(Parameter parameter, bool changes, Func<bool> set, Action onChanged)
     {
         if (parameter == null || parameter.IsReadOnly) return false;
-        if (!changes) return true;
+        if (!changes && parameter.HasValue) return true;
         var result = set();
         if (result) onChanged?.Invoke();
         return result;

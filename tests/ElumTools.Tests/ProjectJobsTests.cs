@@ -97,6 +97,10 @@ public class ProjectJobsTests
         Assert.Equal(1750, doc.GetElement(new ElementId(1202L)).SharedParameter(SharedParameter.LuminaireLampLumens).AsDouble());
         Assert.Null(clipped);
         Assert.Equal(0.85, doc.GetElement(new ElementId(1202L)).SharedParameter(SharedParameter.LuminaireColorOutputFactor).AsDouble(), 6);
+        // The type's photometry, which the calculation's export takes, carries the typed lumens and length.
+        var source = new LuminaireFamilySymbol(doc.GetElement(new ElementId(1202L))).SourceDefinition;
+        Assert.Equal(1750, source.LampLumens, 6);
+        Assert.Equal(4.5, source.LuminousShapeSize.X, 6);
     }
 
     [Fact]
