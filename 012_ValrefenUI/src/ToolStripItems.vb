@@ -93,6 +93,7 @@ Public Class ValrefenToolStripSplitButton
         If item IsNot Nothing AndAlso item.ChildMode Then
             If SyncronizeImage Then Image = item.Image
             If SyncronizeText Then Text = item.Text
+            Owner?.PerformLayout()
         End If
         MyBase.OnDropDownItemClicked(e)
     End Sub

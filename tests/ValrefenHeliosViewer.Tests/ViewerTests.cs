@@ -280,11 +280,12 @@ public class ViewerTests
         // saved), with the display the viewer saved there on closing. In Display Options the user
         // picks a custom colour temperature, types 4000 and ends it with Return, types an exposure
         // and closes the drop-down; then checks Interior in illuminance and in luminance (twice),
-        // picks Grayscale and Pseudocolor, and checks Custom among the colour mode's maximums (each
-        // in its row), types a custom maximum, ends it with Return and closes that drop-down with
-        // Escape: the display, the scales' items and the view take each, and Escape closes a
-        // drop-down after Return in a box of it, also in a combo box of Calculation Points; then a
-        // click on the view and the wheel zoom the view and leave the metric as it is.
+        // picks Grayscale and Pseudocolor, opening the drop-down by its arrow after each, and checks
+        // Custom among the colour mode's maximums (each in its row), types a custom maximum, ends it
+        // with Return and closes that drop-down with Escape: the display, the scales' items and the
+        // view take each, and Escape closes a drop-down after Return in a box of it, also in a combo
+        // box of Calculation Points; then a click on the view and the wheel zoom the view and leave
+        // the metric as it is.
         Main(Path.ChangeExtension(world, ".rsf"), "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
         double[] display = null;
         bool[] open = null;
@@ -337,15 +338,20 @@ public class ViewerTests
             Pick(viewer.mnuInteriorMaximum);
             yield return null;
             interior = new object[] { viewer.Display.ApplyDefaultMaximumLuminance, viewer.Display.ApplyInteriorMaximumLuminance, viewer.Display.ApplyExteriorMaximumLuminance, viewer.Display.ApplyCustomMaximumLuminance, Math.Round(ValrefenUnitConversion.ToCandelaPerSquareMeter(Wrapper("MaximumDisplayLuminance")) - viewer.Display.InteriorMaximumLuminance, 3), Box(viewer.mnuInteriorMaximum).ReadOnly, viewer.mnuInteriorMaximum.Textbox.LabelChecked };
-            // Grayscale enables the scales; then Pseudocolor is picked.
+            // Grayscale enables the scales; then a click on the arrow, where the button drawn with its
+            // new text has it, opens the drop-down, Pseudocolor is picked and the arrow opens it again.
             Pick(viewer.mnuGrayscale);
             yield return null;
             var grayscale = new[] { viewer.Display.Grayscale, viewer.mnuShowLinearScale.Enabled };
-            viewer.btnColorMode.ShowDropDown();
+            var button = viewer.btnColorMode;
+            Click(button.Owner, new Point(button.Bounds.Right - button.DropDownButtonWidth / 2, button.Bounds.Top + button.Bounds.Height / 2));
+            yield return null;
+            var arrowOpens = button.DropDown.Visible;
             Pick(viewer.mnuPseudocolor);
             yield return null;
-            colors = new[] { grayscale[0], grayscale[1], viewer.Display.Pseudocolor };
-            viewer.btnColorMode.ShowDropDown();
+            Click(button.Owner, new Point(button.Bounds.Right - button.DropDownButtonWidth / 2, button.Bounds.Top + button.Bounds.Height / 2));
+            yield return null;
+            colors = new[] { grayscale[0], grayscale[1], arrowOpens, viewer.Display.Pseudocolor, button.DropDown.Visible };
             Pick(viewer.mnuCustomMaximum);
             yield return null;
             // The pointer over the item selects it; the user clicks into its box.
@@ -389,7 +395,7 @@ public class ViewerTests
         // spans it and its value stays read-only.
         Assert.Equal(new[] { false, true, false, false, true }, illuminance);
         Assert.Equal(new object[] { false, true, false, false, 0.0, true, true }, interior);
-        Assert.Equal(new[] { true, true, true }, colors);
+        Assert.Equal(new[] { true, true, true, true, true }, colors);
         Assert.Equal(new[] { false, false }, open);
         Assert.Equal(metrics[0], metrics[1]);
         Assert.True(zoomed);
