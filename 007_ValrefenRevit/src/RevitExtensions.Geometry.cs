@@ -140,7 +140,9 @@ public static partial class RevitExtensions
 
     /// <summary>
     /// The light source a light node of the exporter carries: its placement and the light
-    /// properties of its asset (photometric web, colour, temperature, light loss factor).
+    /// properties of its asset (photometric web, colour, temperature, light loss factor, wattage
+    /// and efficacy). A missing wattage or efficacy reads -1, as the family type's getters read a
+    /// missing value, so an unchanged type still matches its light source.
     /// </summary>
     public static FbxLightSource FbxLightSource(this LightNode node)
     {
@@ -149,7 +151,8 @@ public static partial class RevitExtensions
         double Number(string name, double fallback) => (properties.FirstOrDefault(p => p.Name == name) as Autodesk.Revit.DB.Visual.AssetPropertyDouble)?.Value ?? fallback;
         string Text(string name) => (properties.FirstOrDefault(p => p.Name == name) as Autodesk.Revit.DB.Visual.AssetPropertyString)?.Value;
         return new FbxLightSource(node.GetTransform().ToTransform3(), true, true, 0, Number("Initial Color Temperature", 3000), Autodesk.Revit.DB.Lighting.ColorPreset.Custom,
-            new Color4(1, 1, 1, 1), 1, 0, InitialIntensityInputMethod.WattageEfficacy, Number("Wattage", 0), Number("Light Loss Factor", 1), Autodesk.Revit.DB.Lighting.LightDimmingColor.None,
+            (properties.FirstOrDefault(p => p.Name == "Filter Color") as Autodesk.Revit.DB.Visual.AssetPropertyDoubleArray4d)?.GetValueAsDoubles() is { } c ? new Color4(c[0], c[1], c[2], c[3]) : new Color4(1, 1, 1, 1),
+            Number("Efficacy", -1), 0, InitialIntensityInputMethod.WattageEfficacy, Number("Wattage", -1), Number("Light Loss Factor", 1), Autodesk.Revit.DB.Lighting.LightDimmingColor.None,
             false, Autodesk.Revit.DB.Lighting.LightShapeStyle.Point, 0, 0, 0, 0, Autodesk.Revit.DB.Lighting.LightDistributionStyle.PhotometricWeb, Text("Photometric Web File"), Text("Photometric Web Cache"));
     }
 

@@ -101,6 +101,8 @@ public class ProjectJobsTests
         var source = new LuminaireFamilySymbol(doc.GetElement(new ElementId(1202L))).SourceDefinition;
         Assert.Equal(1750, source.LampLumens, 6);
         Assert.Equal(4.5, source.LuminousShapeSize.X, 6);
+        // So does the light source that an instance of the type hands to the calculation's export.
+        Assert.Equal(1750, new LuminaireFamilyInstance(doc.GetElement(new ElementId(3101L))).LuminaireDefinition.Sources.Single().Definition.LampLumens, 6);
     }
 
     [Fact]

@@ -191,13 +191,16 @@ namespace Autodesk.Revit.DB
             context.OnMaterial(new MaterialNode(doc, id));
         }
 
-        // The light's parameters by name; the photometric web file and its cache also under the names of a light asset.
+        // The light's parameters by name; the photometric web file and its cache, the filter colour (red, green, blue, alpha from 0 to 1), and the temperature, loss factor, wattage and efficacy in display units also under the names of a light asset.
         static Asset LightAsset(Element e)
         {
             var a = new Asset("Light");
             foreach (var p in e.Parameters.Concat((e as FamilyInstance)?.Symbol?.Parameters ?? Enumerable.Empty<Parameter>()))
                 if (p.HasValue) a.Items.Add(p.StorageType == StorageType.Double ? new AssetPropertyDouble(p.Definition.Name, p.AsDouble()) : (AssetProperty)new AssetPropertyString(p.Definition.Name, p.AsValueString()));
             var symbol = (e as FamilyInstance)?.Symbol;
+            foreach (var (name, id) in new[] { ("Initial Color Temperature", BuiltInParameter.ELEM_LIGHT_TEMPERATURE), ("Light Loss Factor", BuiltInParameter.ELEM_LIGHT_LLF), ("Wattage", BuiltInParameter.ELEM_LIGHT_INTENSITY_WATTS), ("Efficacy", BuiltInParameter.ELEM_LIGHT_INTENSITY_EFFICACY) })
+                if (symbol?.get_Parameter(id) is Parameter p && p.HasValue) a.Items.Add(new AssetPropertyDouble(name, UnitUtils.ConvertFromInternalUnits(p.AsDouble(), p.GetUnitTypeId())));
+            if (symbol?.get_Parameter(BuiltInParameter.ELEM_LIGHT_COLOR) is Parameter c && c.HasValue) a.Items.Add(new AssetPropertyDoubleArray4d("Filter Color", new[] { (c.AsInteger() & 0xFF) / 255.0, (c.AsInteger() >> 8 & 0xFF) / 255.0, (c.AsInteger() >> 16 & 0xFF) / 255.0, 1 }));
             if (symbol?.get_Parameter(BuiltInParameter.FILE_PATH_PARAM)?.AsString() is string file) a.Items.Add(new AssetPropertyString("Photometric Web File", file));
             if (symbol?.get_Parameter(BuiltInParameter.ELEM_LIGHT_PHOTOMETRIC_WEB_CACHE)?.AsString() is string cache) a.Items.Add(new AssetPropertyString("Photometric Web Cache", cache));
             return a;
