@@ -150,8 +150,9 @@ public static partial class RevitExtensions
         var properties = asset == null ? new List<Autodesk.Revit.DB.Visual.AssetProperty>() : Enumerable.Range(0, asset.Size).Select(asset.Get).ToList();
         double Number(string name, double fallback) => (properties.FirstOrDefault(p => p.Name == name) as Autodesk.Revit.DB.Visual.AssetPropertyDouble)?.Value ?? fallback;
         string Text(string name) => (properties.FirstOrDefault(p => p.Name == name) as Autodesk.Revit.DB.Visual.AssetPropertyString)?.Value;
+        Color4 Color(string name, Color4 fallback) => (properties.FirstOrDefault(p => p.Name == name) as Autodesk.Revit.DB.Visual.AssetPropertyDoubleArray4d)?.GetValueAsDoubles() is { } c ? new Color4(c[0], c[1], c[2], c[3]) : fallback;
         return new FbxLightSource(node.GetTransform().ToTransform3(), true, true, 0, Number("Initial Color Temperature", 3000), Autodesk.Revit.DB.Lighting.ColorPreset.Custom,
-            (properties.FirstOrDefault(p => p.Name == "Filter Color") as Autodesk.Revit.DB.Visual.AssetPropertyDoubleArray4d)?.GetValueAsDoubles() is { } c ? new Color4(c[0], c[1], c[2], c[3]) : new Color4(1, 1, 1, 1),
+            Color("Filter Color", new Color4(1, 1, 1, 1)),
             Number("Efficacy", -1), 0, InitialIntensityInputMethod.WattageEfficacy, Number("Wattage", -1), Number("Light Loss Factor", 1), Autodesk.Revit.DB.Lighting.LightDimmingColor.None,
             false, Autodesk.Revit.DB.Lighting.LightShapeStyle.Point, 0, 0, 0, 0, Autodesk.Revit.DB.Lighting.LightDistributionStyle.PhotometricWeb, Text("Photometric Web File"), Text("Photometric Web Cache"));
     }

@@ -344,12 +344,13 @@ public class ViewerTests
             yield return null;
             var grayscale = new[] { viewer.Display.Grayscale, viewer.mnuShowLinearScale.Enabled };
             var button = viewer.btnColorMode;
-            Click(button.Owner, new Point(button.Bounds.Right - button.DropDownButtonWidth / 2, button.Bounds.Top + button.Bounds.Height / 2));
+            void OpenByArrow() => Click(button.Owner, new Point(button.Bounds.Right - button.DropDownButtonWidth / 2, button.Bounds.Top + button.Bounds.Height / 2));
+            OpenByArrow();
             yield return null;
             var arrowOpens = button.DropDown.Visible;
             Pick(viewer.mnuPseudocolor);
             yield return null;
-            Click(button.Owner, new Point(button.Bounds.Right - button.DropDownButtonWidth / 2, button.Bounds.Top + button.Bounds.Height / 2));
+            OpenByArrow();
             yield return null;
             colors = new[] { grayscale[0], grayscale[1], arrowOpens, viewer.Display.Pseudocolor, button.DropDown.Visible };
             Pick(viewer.mnuCustomMaximum);
