@@ -269,8 +269,12 @@ public class ProjectCommandJobsTests(RevitSession revit)
         var doc = revit.Open();
         doc.ElumToolsValidateDocument();
         var versions = doc.ProjectInformationElumTools().ProjectVersion().Versions.Count;
+        // Lamp lumens typed for a luminaire type stay through the shared parameters' re-binding.
+        var type = doc.GetElement(new ElementId(1202L));
+        HandlerJobsTests.Change(doc, () => type.SharedParameter(SharedParameter.LuminaireLampLumens).Set(1750.0));
         Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ElumToolsReinitializeProjectCommand()));
         Assert.Equal(versions + 1, doc.ProjectInformationElumTools().ProjectVersion().Versions.Count);
+        Assert.Equal(1750, type.SharedParameter(SharedParameter.LuminaireLampLumens).AsDouble());
     }
 
     [Fact]

@@ -125,6 +125,7 @@ namespace Autodesk.Revit.DB
     {
         internal ElementBinding(CategorySet categories) { Categories = categories; }
         public CategorySet Categories { get; set; }
+        internal bool Covers(Element element) => element.Category != null && (this is InstanceBinding) != (element is ElementType) && Categories.Contains(element.Category);
     }
 
     public class InstanceBinding : ElementBinding { public InstanceBinding(CategorySet categories) : base(categories) { } }
@@ -149,7 +150,18 @@ namespace Autodesk.Revit.DB
             return true;
         }
         public bool ReInsert(Definition key, Binding item) => ReInsert(key, item, GroupTypeId.General);
-        public bool ReInsert(Definition key, Binding item, ForgeTypeId groupTypeId) { Remove(key); return Insert(key, item, groupTypeId); }
+        // Replaces a bound definition's binding: the elements it still covers keep their values.
+        public bool ReInsert(Definition key, Binding item, ForgeTypeId groupTypeId)
+        {
+            int i = document.Bindings.FindIndex(b => b.Definition == key);
+            if (i < 0) return Insert(key, item, groupTypeId);
+            document.CheckModifiable();
+            var (entry, binding) = (document.Bindings[i], (ElementBinding)item);
+            document.Bindings[i] = (key, binding);
+            foreach (var e in document.Elements.Where(e => !binding.Covers(e))) e.ParameterList.RemoveAll(p => p.Definition == key);
+            document.Changed(document.ProjectInformation, () => document.Bindings[i] = entry);
+            return true;
+        }
         public bool Remove(Definition key)
         {
             int i = document.Bindings.FindIndex(b => b.Definition == key);
