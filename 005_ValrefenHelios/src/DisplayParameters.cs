@@ -48,6 +48,7 @@ namespace Valrefen.Helios
             _Exitance = HR_DisplayComponent.Composite;
             _Environment = HR_DisplayEnvironment.Interior;
             _Color = HR_DisplayColor.Default;
+            _FalseColorInUse = HR_DisplayColor.Pseudocolor;
             _ColorMeshMode = HR_DisplayColor.Pseudocolor;
             _Exposure = 1;
             _Gamma = 2.2;
@@ -109,6 +110,8 @@ namespace Valrefen.Helios
         [DataMember] public HR_DisplayEnvironment Environment { get => _Environment; set => SetProperty(ref _Environment, value); }
 
         private HR_DisplayColor _Color;
+        // The false colour last in use, which switching false colour on restores.
+        private HR_DisplayColor _FalseColorInUse;
         [DataMember]
         public HR_DisplayColor Color
         {
@@ -116,6 +119,7 @@ namespace Valrefen.Helios
             set
             {
                 if (!SetProperty(ref _Color, value)) return;
+                if (value != HR_DisplayColor.Default) _FalseColorInUse = value;
                 OnPropertyChanged(nameof(Pseudocolor));
                 OnPropertyChanged(nameof(Grayscale));
                 OnPropertyChanged(nameof(FalseColor));
@@ -128,7 +132,7 @@ namespace Valrefen.Helios
         // button writing back what it re-read changes nothing, so Grayscale stays Grayscale.
         public bool Pseudocolor { get => Color == HR_DisplayColor.Pseudocolor; set { if (value) Color = HR_DisplayColor.Pseudocolor; } }
         public bool Grayscale { get => Color == HR_DisplayColor.Grayscale; set { if (value) Color = HR_DisplayColor.Grayscale; } }
-        public bool FalseColor { get => Color != HR_DisplayColor.Default; set { if (value != FalseColor) Color = value ? HR_DisplayColor.Pseudocolor : HR_DisplayColor.Default; } }
+        public bool FalseColor { get => Color != HR_DisplayColor.Default; set { if (value != FalseColor) Color = value ? _FalseColorInUse : HR_DisplayColor.Default; } }
 
         private HR_DisplayColor _ColorMeshMode;
         [DataMember] public HR_DisplayColor ColorMeshMode { get => _ColorMeshMode; set => SetProperty(ref _ColorMeshMode, value); }

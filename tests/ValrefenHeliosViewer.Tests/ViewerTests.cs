@@ -342,9 +342,17 @@ public class ViewerTests
             // new text has it, opens the drop-down, Pseudocolor is picked and the arrow opens it again.
             Pick(viewer.mnuGrayscale);
             yield return null;
-            var grayscale = new[] { viewer.Display.Grayscale, viewer.mnuShowLinearScale.Enabled };
+            var grayscale = new[] { viewer.Display.Grayscale, viewer.mnuShowLinearScale.Enabled, false, false };
             var button = viewer.btnColorMode;
-            void OpenByArrow() => Click(button.Owner, new Point(button.Bounds.Right - button.DropDownButtonWidth / 2, button.Bounds.Top + button.Bounds.Height / 2));
+            void ClickAt(int x) => Click(button.Owner, new Point(x, button.Bounds.Top + button.Bounds.Height / 2));
+            void OpenByArrow() => ClickAt(button.Bounds.Right - button.DropDownButtonWidth / 2);
+            // Two clicks on the button's left part switch the colour off, then on again as Grayscale.
+            ClickAt(button.Bounds.Left + 8);
+            yield return null;
+            grayscale[2] = !viewer.Display.FalseColor;
+            ClickAt(button.Bounds.Left + 8);
+            yield return null;
+            grayscale[3] = viewer.Display.Grayscale;
             OpenByArrow();
             yield return null;
             var arrowOpens = button.DropDown.Visible;
@@ -352,7 +360,7 @@ public class ViewerTests
             yield return null;
             OpenByArrow();
             yield return null;
-            colors = new[] { grayscale[0], grayscale[1], arrowOpens, viewer.Display.Pseudocolor, button.DropDown.Visible };
+            colors = grayscale.Concat(new[] { arrowOpens, viewer.Display.Pseudocolor, button.DropDown.Visible }).ToArray();
             Pick(viewer.mnuCustomMaximum);
             yield return null;
             // The pointer over the item selects it; the user clicks into its box.
@@ -396,7 +404,7 @@ public class ViewerTests
         // spans it and its value stays read-only.
         Assert.Equal(new[] { false, true, false, false, true }, illuminance);
         Assert.Equal(new object[] { false, true, false, false, 0.0, true, true }, interior);
-        Assert.Equal(new[] { true, true, true, true, true }, colors);
+        Assert.Equal(new[] { true, true, true, true, true, true, true }, colors);
         Assert.Equal(new[] { false, false }, open);
         Assert.Equal(metrics[0], metrics[1]);
         Assert.True(zoomed);
