@@ -87,10 +87,15 @@ public class CalcPointsJobsTests(RevitSession revit)
         Assert.Equal(300, Assert.Single(instance.CalcPointsSimpleDefinition.Geometry.Regions).Area, 3);
         Assert.Equal(3001, Assert.Single(instance.AssociatedElements).Element.Id.Value);
 
-        // The project, saved with the calc points family loaded and its instance placed, opens again with them.
+        // The project, saved with the calc points family loaded and its instance placed, opens again with them,
+        // enabled for the view's metric as before.
+        bool Enabled(Document d) => d.GetCalcPointsDefinitions().Single().get_Enabled(d.ActiveView.GetCalculationMode(), d.ActiveView.GetCalcPointsMetric());
+        var enabled = Enabled(doc);
         doc.SaveAs(Path.GetFullPath("calc-points.model.json"), new SaveAsOptions { OverwriteExistingFile = true });
         doc.Close(false);
-        Assert.Equal(["101 Office"], Names(revit.UIApp.Application.OpenDocumentFile("calc-points.model.json")));
+        var reopened = revit.UIApp.Application.OpenDocumentFile("calc-points.model.json");
+        Assert.Equal(["101 Office"], Names(reopened));
+        Assert.Equal(enabled, Enabled(reopened));
     }
 
     [Fact]

@@ -157,10 +157,15 @@ namespace Autodesk.Revit.DB
             if (o["geometry"] is JArray geometry)
                 foreach (var solid in geometry) e.Geometry.Add(GeometryCreationUtilities.CreateExtrusionGeometry(new[] { Curves(Loop(solid["boundary"], z0)) }, XYZ.BasisZ, (double)solid["height"], new SolidOptions(Id(solid["material"]) ?? material, ElementId.InvalidElementId)));
             foreach (var face in e.Geometry.OfType<Solid>().SelectMany(s => s.Faces)) face.Reference = new Reference(e, face, null);
+            // A saved value of a parameter the element already holds, such as its family's instance parameter, takes that parameter's place.
             if (o["parameters"] is JObject parameters)
                 foreach (var p in parameters.Properties())
-                    e.AddParameter(Definition(p.Name, p.Value, definitions), p.Name == "ELEM_LIGHT_PHOTOMETRIC_WEB_CACHE" && (string)p.Value == "" ? WebCache(folder, (string)parameters["FILE_PATH_PARAM"])
+                {
+                    var definition = Definition(p.Name, p.Value, definitions);
+                    e.ParameterList.RemoveAll(held => held.Definition == definition);
+                    e.AddParameter(definition, p.Name == "ELEM_LIGHT_PHOTOMETRIC_WEB_CACHE" && (string)p.Value == "" ? WebCache(folder, (string)parameters["FILE_PATH_PARAM"])
                         : Value(p.Value is JObject v && v["value"] != null ? v["value"] : p.Value));
+                }
             if (e is View3D or ViewPlan && e.get_Parameter(BuiltInParameter.VIEW_PHASE) == null && lastPhase != null)
                 e.AddParameter(Definition(nameof(BuiltInParameter.VIEW_PHASE), new JObject { ["id"] = lastPhase.Id.Value }, definitions), lastPhase.Id);
             foreach (var entity in (o["entities"] as JObject)?.Properties() ?? Enumerable.Empty<JProperty>())
