@@ -305,7 +305,12 @@ public class CalculateJobsTests(RevitSession revit)
             Assert.NotEqual(shown, doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, calculated).Primitives);
         }
 
-        // View Rendering hands the stored rendering to a viewer, which opens it with its site and results.
+        // Saved and opened again, the project keeps its calculation: View Rendering hands the stored rendering to a viewer,
+        // which opens it with its site and results.
+        doc.SaveAs(Path.GetFullPath("calculated.model.json"), new SaveAsOptions { OverwriteExistingFile = true });
+        doc.Close(false);
+        doc = revit.UIApp.Application.OpenDocumentFile("calculated.model.json");
+        revit.UIApp.ActiveUIDocument = new UIDocument(doc) { App = revit.UIApp };
         UIHost.Picks.Enqueue(["3001"]);
         Assert.Equal(Result.Succeeded, Calculate(new ViewRenderingCommand()));
         var viewed = Viewer(Assert.Single(RevitSession.ViewerStarts));

@@ -21,7 +21,7 @@ namespace Autodesk.Revit.DB
             ["RevitLinkInstance"] = (typeof(RevitLinkInstance), BuiltInCategory.OST_RvtLinks), ["Element"] = (typeof(Element), BuiltInCategory.OST_GenericModel),
             ["TextNoteType"] = (typeof(TextNoteType), BuiltInCategory.INVALID), ["ViewFamilyType"] = (typeof(ViewFamilyType), BuiltInCategory.INVALID),
             ["ViewDrafting"] = (typeof(ViewDrafting), BuiltInCategory.OST_Views),
-            ["Stairs"] = (typeof(Stairs), BuiltInCategory.OST_Stairs),
+            ["Stairs"] = (typeof(Stairs), BuiltInCategory.OST_Stairs), ["DataStorage"] = (typeof(ExtensibleStorage.DataStorage), BuiltInCategory.INVALID),
         };
 
         internal static Document Load(Application app, string path)
