@@ -571,6 +571,7 @@ namespace ElumTools
       // selection.
       var row = viewLuminaires.GetFocusedRow();
       SelectedSymbol = row as LuminaireFamilySymbol;
+      InitializeSelectedSymbol();
 
       // The count was taken before deletion. A nonzero value means placed instances went away with
       // the type, so the user is warned how many.

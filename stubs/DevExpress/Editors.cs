@@ -477,11 +477,12 @@ namespace DevExpress.XtraEditors
 
         protected internal ButtonEdit(RepositoryItemButtonEdit properties) : base(properties)
         {
-            foreach (var button in properties.Buttons.Where(b => b.Visible).Reverse())
+            foreach (var button in properties.Buttons.Where(b => b.Visible))
             {
                 var control = new Button { Dock = DockStyle.Right, Text = button.Caption == "" ? (button.Kind == ButtonPredefines.Combo ? "▼" : "…") : button.Caption, Enabled = button.Enabled, Image = button.ImageOptions?.Image };
                 control.Width = button.Width > 0 ? button.Width : 22;
                 control.Click += (s, e) => properties.RaiseButtonClick(this, button);
+                new ToolTip().SetToolTip(control, button.ToolTip);
                 Controls.Add(control);
             }
             Box.BringToFront();

@@ -530,12 +530,13 @@ namespace DevExpress.XtraGrid.Views.Base
 
         public void DeleteRow(int rowHandle)
         {
-            if (rowHandle >= 0 && rowHandle < rows.Count && !list.IsFixedSize) { list.RemoveAt(rows[rowHandle]); RefreshData(); }
+            if (rowHandle >= 0 && rowHandle < rows.Count && !list.IsFixedSize) { HideEditor(); list.RemoveAt(rows[rowHandle]); RefreshData(); }
         }
 
         public void DeleteSelectedRows()
         {
             if (list is null || list.IsFixedSize) return;
+            HideEditor();
             foreach (var index in GetSelectedRows().Where(h => h >= 0).Select(h => rows[h]).OrderByDescending(i => i)) list.RemoveAt(index);
             RefreshData();
         }
@@ -794,18 +795,21 @@ namespace DevExpress.XtraGrid.Views.Base
         public bool PostEditor()
         {
             var editor = ActiveEditor;
-            var current = GetRowCellValue(editRow, editColumn);
+            var old = editor?.OldEditValue;
             try
             {
-                if (editor is null || Equals(editor.EditValue, current) || current is not null && Equals(ConvertTo(editor.EditValue, current.GetType()), current)) return true;
+                if (editor is null || Equals(editor.EditValue, old) || old is not null && Equals(ConvertTo(editor.EditValue, old.GetType()), old)) return true;
                 var args = new BaseContainerValidateEditorEventArgs(editor.EditValue);
                 ValidatingEditor?.Invoke(this, args);
                 if (!args.Valid) return false;
                 SetRowCellValue(editRow, editColumn, args.Value);
+                editor.OldEditValue = editor.EditValue;
                 return true;
             }
             catch (Exception e) when (e is FormatException or InvalidCastException or OverflowException or ArgumentException) { return false; }
         }
+
+        void HideEditor() { ActiveEditor?.SetInitialValue(ActiveEditor.OldEditValue); CloseEditor(); }
 
         public void CloseEditor()
         {

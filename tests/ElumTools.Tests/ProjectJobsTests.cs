@@ -105,6 +105,61 @@ public class ProjectJobsTests
         Assert.Equal(1750, new LuminaireFamilyInstance(doc.GetElement(new ElementId(3101L))).LuminaireDefinition.Sources.Single().Definition.LampLumens, 6);
     }
 
+    /// <summary>The user clicks the type's name cell in the Luminaire Manager's type grid, then the cell's button at the given place from the left.</summary>
+    static void ClickType(Form manager, string type, int button = -1)
+    {
+        var grid = manager.Controls.Find("grdLuminaires", true).Single().Controls.OfType<DataGridView>().Single();
+        var name = grid.Columns["columnSymbol"].Index;
+        var row = grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells[name].FormattedValue == type).Index;
+        grid.Select();
+        Application.DoEvents(); // as between two actions of a user: the box left validates and takes its value
+        grid.CurrentCell = grid[name, row];
+        typeof(DataGridView).GetMethod("OnCellClick", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)!.Invoke(grid, [new DataGridViewCellEventArgs(name, row)]);
+        if (button >= 0) RevitSession.Descendants(grid).OfType<Button>().OrderBy(b => b.Left).ElementAt(button).PerformClick();
+    }
+
+    [Fact]
+    public void LuminaireManagerDeletesATypeAndLeavesTheTypeTakingItsRowAsItWas()
+    {
+        var doc = revit.Open();
+        RevitSession.Answering(form =>
+        {
+            if (form is not LuminaireManagerForm manager) { form.Close(); return; }
+            // The user types 3200 lm on the 2x4, then clicks the 2x2 Panel above it and its Delete button: the 2x4 takes its row.
+            ClickType(manager, "2x4 4000 lm");
+            var lumens = manager.Controls.Find("txtCustomLampLumens", true).Single().Controls.OfType<TextBox>().Single();
+            lumens.Select();
+            lumens.Text = "3200";
+            ClickType(manager, "2x2 Panel", 2);
+            ((Button)manager.Controls.Find("btnOk", true).Single()).PerformClick();
+        }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new LuminaireManagerCommand())));
+        Assert.Null(doc.GetElement(new ElementId(1203L)));
+        Assert.Equal("2x4 4000 lm", doc.GetElement(new ElementId(1202L)).Name);
+        Assert.Equal(3200, doc.GetElement(new ElementId(1202L)).SharedParameter(SharedParameter.LuminaireLampLumens).AsDouble());
+    }
+
+    [Fact]
+    public void LuminaireManagerKeepsTheNameOfARenamedType()
+    {
+        var doc = revit.Open();
+        RevitSession.Answering(form =>
+        {
+            if (form is Valrefen.UI.NameOrRenameForm rename)
+            {
+                rename.Controls.OfType<TextBox>().Single().Text = "Linear ET17";
+                ((Button)rename.AcceptButton).PerformClick();
+                return;
+            }
+            if (form is not LuminaireManagerForm manager) { form.Close(); return; }
+            // The user renames the 2x4 with its Rename button, then clicks the 2x2 Panel and OK.
+            ClickType(manager, "2x4 4000 lm", 1);
+            ClickType(manager, "2x2 Panel");
+            ((Button)manager.Controls.Find("btnOk", true).Single()).PerformClick();
+        }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new LuminaireManagerCommand())));
+        Assert.Equal("Linear ET17", doc.GetElement(new ElementId(1202L)).Name);
+        Assert.Equal("2x2 Panel", doc.GetElement(new ElementId(1203L)).Name);
+    }
+
     [Fact]
     public void MaterialMapStoresAChangedReflectanceAndBlocksTheCalculationSetThatDependsOnIt()
     {
