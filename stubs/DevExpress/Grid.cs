@@ -782,7 +782,7 @@ namespace DevExpress.XtraGrid.Views.Base
             editor.SetInitialValue(GetRowCellValue(handle, column));
             editor.Bounds = Grid.GetCellDisplayRectangle(cell.ColumnIndex, cell.RowIndex, false);
             editor.EditValueChanged += (s, e) => CellValueChanging?.Invoke(this, new CellValueChangedEventArgs(handle, column, editor.EditValue));
-            editor.KeyDown += (s, e) => { if (e.KeyCode == Keys.Escape) { editor.SetInitialValue(editor.OldEditValue); CloseEditor(); } else if (e.KeyCode == Keys.Enter) CloseEditor(); };
+            editor.KeyDown += (s, e) => { if (e.KeyCode == Keys.Escape) HideEditor(); else if (e.KeyCode == Keys.Enter) CloseEditor(); };
             editor.Leave += (s, e) => BeginInvoke(() => { if (ActiveEditor == editor && !editor.ContainsFocus && Form.ActiveForm == Grid.FindForm()) CloseEditor(); });
             ActiveEditor = editor;
             editRow = handle;
