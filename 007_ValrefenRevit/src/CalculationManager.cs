@@ -590,8 +590,8 @@ public class CalculationManager
 
         // Serialize calculation points if present
         var calcPointsElement = GetCalculationPointsElement(calculation);
-        // The files stored with the calculation are copied when there are any; otherwise the
-        // calc points of the calculation are serialized from the document.
+        // The files stored with the calculation are copied when they are still there; otherwise
+        // the calc points of the calculation are serialized from the document.
         var existingCalcPoints = calcPointsElement.GetCalculationPointsFile();
         // These property reads are done only for their side effects, and their values are
         // discarded.
@@ -599,7 +599,7 @@ public class CalculationManager
         _ = calcPointsElement.CalcPointsDefinition;
         var calcPointsPackage = GetCalcPoints(calculation);
 
-        if (existingCalcPoints is not null)
+        if (existingCalcPoints is not null && File.Exists(existingCalcPoints))
         {
             // Existing calc points from ElumRevit!
             // Copy over existing calc points files

@@ -311,6 +311,9 @@ public class CalculateJobsTests(RevitSession revit)
         doc.Close(false);
         doc = revit.UIApp.Application.OpenDocumentFile("calculated.model.json");
         revit.UIApp.ActiveUIDocument = new UIDocument(doc) { App = revit.UIApp };
+        // Opened where the calculation's temporary files are gone, the viewer still gets its calc point results.
+        var stored = doc.GetElement(new CalculationManager(doc).FindCalculationInfo(task.CalculationId)!.CalculationPointsFileInfo.Id).GetCalculationPointsFile();
+        foreach (var file in Directory.GetFiles(Path.GetDirectoryName(stored)!, "CalcPoints*.pts")) File.Delete(file);
         UIHost.Picks.Enqueue(["3001"]);
         Assert.Equal(Result.Succeeded, Calculate(new ViewRenderingCommand()));
         var viewed = Viewer(Assert.Single(RevitSession.ViewerStarts));
