@@ -409,6 +409,8 @@ namespace DevExpress.XtraEditors
 
         internal RepositoryItem Item { get; set; }
         public object OldEditValue { get; internal set; }
+        internal bool InplaceReadOnly { get; set; }
+        internal Control Inner { get; private set; }
 
         public event EventHandler EditValueChanged;
 
@@ -439,11 +441,20 @@ namespace DevExpress.XtraEditors
 
         protected T Host<T>(T inner) where T : Control
         {
+            Inner = inner;
             inner.Dock = DockStyle.Fill;
             inner.MouseUp += (s, e) => { OnMouseUp(e); Item.RaiseMouseUp(this, e); };
             inner.Click += (s, e) => OnClick(e);
             Controls.Add(inner);
             return inner;
+        }
+
+        // Enter and Escape go to the editor's KeyDown, where a grid's cell editor takes them, before the grid or the form.
+        protected override bool ProcessDialogKey(Keys keyData)
+        {
+            var e = new KeyEventArgs(keyData);
+            if (keyData is Keys.Enter or Keys.Escape) OnKeyDown(e);
+            return e.Handled || base.ProcessDialogKey(keyData);
         }
     }
 
@@ -460,7 +471,7 @@ namespace DevExpress.XtraEditors
 
         public RepositoryItemTextEdit Properties => (RepositoryItemTextEdit)Item;
         public override string Text { get => Box.Text; set => Box.Text = value; }
-        protected override void ShowValue(object value) { Box.ReadOnly = Properties.ReadOnly; Box.Text = Item.EditFormat.Format(value); }
+        protected override void ShowValue(object value) { Box.ReadOnly = Properties.ReadOnly || InplaceReadOnly; Box.Text = Item.EditFormat.Format(value); }
         public override void SelectAll() => Box.SelectAll();
     }
 
@@ -515,6 +526,8 @@ namespace DevExpress.XtraEditors
 
         public RepositoryItemSpinEdit Properties => (RepositoryItemSpinEdit)Item;
         public decimal Value { get => spin.Value; set => EditValue = value; }
+        // Reading the box's value takes the text typed into it.
+        public override object EditValue { get { _ = spin.Value; return base.EditValue; } set => base.EditValue = value; }
 
         protected override void ShowValue(object value)
         {

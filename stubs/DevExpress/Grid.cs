@@ -104,9 +104,16 @@ namespace DevExpress.XtraGrid
             public GridSurface() { DoubleBuffered = true; }
             public event DataGridViewCellMouseEventHandler BeforeCellMouseDown;
             protected override void OnCellMouseDown(DataGridViewCellMouseEventArgs e) { BeforeCellMouseDown?.Invoke(this, e); base.OnCellMouseDown(e); }
-            // A grid being disposed clears its selection: DevExpress raises no SelectionChanged then.
-            bool closing;
-            protected override void OnSelectionChanged(EventArgs e) { if (!closing) base.OnSelectionChanged(e); }
+            // A grid being disposed clears its selection: DevExpress raises no SelectionChanged then. A click selects its row,
+            // then unselects the rows below it: DevExpress raises SelectionChanged once, for the selection the click leaves.
+            bool closing, clicking, clicked;
+            protected override void OnSelectionChanged(EventArgs e) { if (clicking) clicked = true; else if (!closing) base.OnSelectionChanged(e); }
+            protected override void OnMouseDown(MouseEventArgs e)
+            {
+                clicking = true;
+                try { base.OnMouseDown(e); } finally { clicking = false; }
+                if (clicked) { clicked = false; OnSelectionChanged(EventArgs.Empty); }
+            }
             protected override void Dispose(bool disposing) { closing = true; base.Dispose(disposing); }
         }
     }
@@ -607,7 +614,7 @@ namespace DevExpress.XtraGrid.Views.Base
             {
                 if (Grid is null) { focusedHandle = value; return; }
                 int index = value == GridControl.NewItemRowHandle ? display.Count : display.IndexOf(value);
-                if (index < 0 || index >= Grid.RowCount) { SetFocus(GridControl.InvalidRowHandle); return; }
+                if (index < 0 || index >= Grid.RowCount) { Grid.CurrentCell = null; SetFocus(GridControl.InvalidRowHandle); return; }
                 var column = Grid.CurrentCell?.ColumnIndex ?? FirstColumnIndex();
                 if (column < 0) { SetFocus(value); return; }
                 var selected = MultiSelect ? Grid.SelectedRows.Cast<DataGridViewRow>().ToList() : null;
@@ -714,7 +721,8 @@ namespace DevExpress.XtraGrid.Views.Base
             };
             grid.CellPainting += (s, e) => e.Handled = PaintCell(e);
             grid.RowPostPaint += (s, e) => PaintRow(e);
-            grid.CurrentCellChanged += (s, e) => { if (!layingOut && grid.CurrentCell is { } cell) SetFocus(HandleAt(cell.RowIndex)); };
+            // The open editor is posted before another cell or row is focused.
+            grid.CurrentCellChanged += (s, e) => { CloseEditor(); if (!layingOut && grid.CurrentCell is { } cell) SetFocus(HandleAt(cell.RowIndex)); };
             grid.SelectionChanged += (s, e) => { if (!layingOut) SelectionChanged?.Invoke(this, new SelectionChangedEventArgs()); };
             ((GridControl.GridSurface)grid).BeforeCellMouseDown += (s, e) =>
             {
@@ -730,7 +738,8 @@ namespace DevExpress.XtraGrid.Views.Base
                 });
             };
             grid.CellClick += (s, e) => { if (e.RowIndex >= 0 && ColumnAt(e.ColumnIndex) is { } column && column != selectorColumn) ShowEditor(true); };
-            grid.CellMouseClick += (s, e) => { if (e.RowIndex >= 0) OnRowClick(HandleAt(e.RowIndex), ColumnAt(e.ColumnIndex), e); };
+            // The click that opened an editor ends in it: its release is the editor's MouseUp.
+            grid.CellMouseClick += (s, e) => { ActiveEditor?.Item.RaiseMouseUp(ActiveEditor, e); if (e.RowIndex >= 0) OnRowClick(HandleAt(e.RowIndex), ColumnAt(e.ColumnIndex), e); };
             grid.ColumnHeaderMouseClick += (s, e) =>
             {
                 if (e.Button != MouseButtons.Left || ColumnAt(e.ColumnIndex) is not { } column || column == selectorColumn || column.OptionsColumn.AllowSort == DefaultBoolean.False) return;
@@ -779,16 +788,18 @@ namespace DevExpress.XtraGrid.Views.Base
             }
             if (column.OptionsColumn.ReadOnly && item is not RepositoryItemButtonEdit) return;
             var editor = item.CreateEditor();
+            editor.InplaceReadOnly = column.OptionsColumn.ReadOnly;
             editor.SetInitialValue(GetRowCellValue(handle, column));
             editor.Bounds = Grid.GetCellDisplayRectangle(cell.ColumnIndex, cell.RowIndex, false);
             editor.EditValueChanged += (s, e) => CellValueChanging?.Invoke(this, new CellValueChangedEventArgs(handle, column, editor.EditValue));
-            editor.KeyDown += (s, e) => { if (e.KeyCode == Keys.Escape) HideEditor(); else if (e.KeyCode == Keys.Enter) CloseEditor(); };
-            editor.Leave += (s, e) => BeginInvoke(() => { if (ActiveEditor == editor && !editor.ContainsFocus && Form.ActiveForm == Grid.FindForm()) CloseEditor(); });
+            // Escape puts the cell's value back, Enter posts; the focus leaving for another control posts at once.
+            editor.KeyDown += (s, e) => { if (e.KeyCode == Keys.Escape) HideEditor(); else if (e.KeyCode == Keys.Enter) CloseEditor(); else return; e.Handled = true; };
+            editor.Leave += (s, e) => { PostEditor(); BeginInvoke(() => { if (ActiveEditor == editor && !editor.ContainsFocus && Form.ActiveForm == Grid.FindForm()) CloseEditor(); }); };
             ActiveEditor = editor;
             editRow = handle;
             editColumn = column;
             Grid.Controls.Add(editor);
-            editor.Focus();
+            (editor.Inner ?? editor).Focus();
             if (byMouse && editor is CheckEdit check && !column.OptionsColumn.ReadOnly) check.Checked = !check.Checked;
         }
 

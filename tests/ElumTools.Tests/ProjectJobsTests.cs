@@ -184,6 +184,58 @@ public class ProjectJobsTests
         Assert.Equal("", Assert.Single(doc.ProjectInformation.CalculationSets).ActiveCalculationId);
     }
 
+    /// <summary>Hands the control a window message as the message loop does: a key goes through its pre-processing (the dialog keys) first, then to the window procedure.</summary>
+    static void Send(Control control, int message, int wParam, int lParam = 0)
+    {
+        var m = Message.Create(control.Handle, message, (IntPtr)wParam, (IntPtr)lParam);
+        if (control.PreProcessControlMessage(ref m) != PreProcessControlState.MessageProcessed)
+            typeof(Control).GetMethod("WndProc", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance)!.Invoke(control, [m]);
+    }
+
+    /// <summary>The user clicks the middle of the grid's cell.</summary>
+    static void Click(DataGridView grid, string column, int row)
+    {
+        var cell = grid.GetCellDisplayRectangle(grid.Columns[column].Index, row, false);
+        var at = (cell.Top + cell.Height / 2) << 16 | (cell.Left + cell.Width / 2);
+        Send(grid, 0x201, 1, at); // WM_LBUTTONDOWN
+        Send(grid, 0x202, 0, at); // WM_LBUTTONUP
+    }
+
+    /// <summary>The user types the text, then presses the key, into the box that has the keyboard (the innermost focused control).</summary>
+    static void Type(Form form, string text, Keys key)
+    {
+        foreach (var c in text) Send(RevitSession.Descendants(form).Last(x => x.Focused), 0x102, c); // WM_CHAR
+        Send(RevitSession.Descendants(form).Last(x => x.Focused), 0x100, (int)key); // WM_KEYDOWN
+    }
+
+    [Fact]
+    public void MaterialMapReflectanceEditorKeepsTheOldValueOnEscapeAndTakesTheTypedOneOnEnter()
+    {
+        var doc = revit.Open();
+        string carpet = doc.GetElement(new ElementId(1102L)).Name, paint = doc.GetElement(new ElementId(1101L)).Name;
+        DialogResult? escaped = null;
+        double? kept = null;
+        RevitSession.Answering(form =>
+        {
+            if (form is not MaterialMapForm map) { form.Close(); return; }
+            var grid = map.Controls.Find("grdMaterialMap", true).Single().Controls.OfType<DataGridView>().Single();
+            int Row(string material) => grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells["MaterialNameColumn"].FormattedValue == material).Index;
+            // The user clicks the wall paint's reflectance, then the carpet's above it, types 0.55 and presses Escape; then clicks it again, types 0.55, presses Enter and OK.
+            Click(grid, "ReflectanceColumn", Row(paint));
+            Click(grid, "ReflectanceColumn", Row(carpet));
+            Type(map, "0.55", Keys.Escape);
+            escaped = map.DialogResult;
+            kept = map.MaterialMaps[0].Map.Values.Single(m => m.MaterialName == carpet).Reflectance;
+            Click(grid, "ReflectanceColumn", Row(carpet));
+            Type(map, "0.55", Keys.Enter);
+            ((Button)map.Controls.Find("btnOk", true).Single()).PerformClick();
+        }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new MaterialMapCommand(), TaskDialogResult.CommandLink1)));
+        Assert.Equal(DialogResult.None, escaped);
+        Assert.Equal(0.356, kept.Value, 3);
+        Assert.Equal(0.55, MaterialMap.Load(doc).Map[carpet].Reflectance, 6);
+        Assert.Equal(0.909, MaterialMap.Load(doc).Map[paint].Reflectance, 3);
+    }
+
     [Fact]
     public void InstabaseHandsItsCatalogueAddressToTheBrowserAndTheResetAsksForAReset()
     {
