@@ -144,7 +144,6 @@ public partial class RenderingManagerForm: ValrefenRevitForm
             DateTimeColumn = new DevExpress.XtraGrid.Columns.GridColumn();
             ActionsColumn = new DevExpress.XtraGrid.Columns.GridColumn();
             RepositoryItemButtonEdit1 = new DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit();
-            RepositoryItemButtonEdit1.ButtonPressed += new DevExpress.XtraEditors.Controls.ButtonPressedEventHandler(RepositoryItemButtonEdit1_ButtonPressed);
             ((System.ComponentModel.ISupportInitialize)grdCalculations).BeginInit();
             ((System.ComponentModel.ISupportInitialize)GridView1).BeginInit();
             ((System.ComponentModel.ISupportInitialize)RepositoryItemButtonEdit1).BeginInit();

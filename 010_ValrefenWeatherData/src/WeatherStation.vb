@@ -143,16 +143,16 @@ Namespace Valrefen.WeatherData
             End Set
         End Property
         ''' <summary>
-        '''     Gets the longitude as a string where the decimal value is appended with "E" for positive values or "W" for negative values.
+        '''     Gets the longitude as a string where the decimal value is appended with "W" for positive values or "E" for negative values.
         '''     It takes into account the sign of the longitude value.
         ''' </summary>
         Public ReadOnly Property LongitudeText() As String
             Get
-                ' Zero counts as east, and -77.25 gives "77.25 W". The number is formatted with
+                ' Stored longitudes are positive west. Zero counts as west, and -77.25 gives "77.25 E". The number is formatted with
                 ' the current culture.
                 Return If(_Longitude < 0,
-                          String.Format("{0} W", Math.Abs(_Longitude)),
-                          String.Format("{0} E", _Longitude))
+                          String.Format("{0} E", Math.Abs(_Longitude)),
+                          String.Format("{0} W", _Longitude))
             End Get
         End Property
 

@@ -97,8 +97,9 @@ public class ResultsJobsTests(RevitSession revit)
         var rendering = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") + ".rsf");
         File.WriteAllText(rendering, "radiosity solution");
         var manager = new CalculationManager(doc);
-        doc.InvokeTransaction(() => manager.SaveCalculation(new CalculationInfo { Id = "office", Name = "Office", Mode = CalculationMode.Default, CalculatedUtc = DateTime.UtcNow }, rendering), "Save calculation");
-        Assert.Single(manager.FindAllCalculationsWithRendering());
+        foreach (var id in new[] { "office", "meeting" })
+            doc.InvokeTransaction(() => manager.SaveCalculation(new CalculationInfo { Id = id, Name = id, Mode = CalculationMode.Default, CalculatedUtc = DateTime.UtcNow }, rendering), "Save calculation");
+        Assert.Equal(2, manager.FindAllCalculationsWithRendering().Count);
 
         void Delete(Form form)
         {
@@ -115,7 +116,8 @@ public class ResultsJobsTests(RevitSession revit)
         var result = Result.Failed;
         RevitSession.Answering(Delete, () => result = revit.RunBehindLicence(new RenderingManagerCommand()));
         Assert.Equal(Result.Succeeded, result);
-        Assert.Empty(manager.FindAllCalculationsWithRendering());
+        // One press of a row's Delete removes that rendering only.
+        Assert.Single(manager.FindAllCalculationsWithRendering());
         Assert.NotNull(manager.FindCalculationInfo("office"));
     }
 

@@ -5,7 +5,8 @@ Imports Valrefen.Utilities
 
 ''' <summary>
 ''' The station manager under Xvfb, as the site manager opens it: the station closest to the
-''' site is focused among the listed ones (Farville comes first by file name) and OK hands it back.
+''' site is focused among the listed ones (Farville comes first by file name, its longitude on
+''' its own side) and OK hands it back.
 ''' The site manager, as Daylight Parameters' Manage Sites opens it: clicks and keys reach its
 ''' controls as the message loop hands them on.
 ''' </summary>
@@ -31,6 +32,9 @@ Public Class StationManagerFormTests
                 form.SelectedStation = db.GetClosestStation(WeatherStation.Site)
                 form.Show()
                 Application.DoEvents()
+                ' Farville's file gives -122, west of Greenwich.
+                Dim grid = form.Controls.Find("grdStationManager", True)(0).Controls.OfType(Of DataGridView)().Single()
+                Assert.Contains("122 W", grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) CStr(r.Cells(grid.Columns("colLongitude").Index).FormattedValue)))
                 DirectCast(form.Controls.Find("btnOk", True)(0), Button).PerformClick()
                 Assert.Equal(DialogResult.OK, form.DialogResult)
                 Assert.Equal(724940, form.SelectedStation.Index)
