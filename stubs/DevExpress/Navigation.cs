@@ -2,6 +2,7 @@
 using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Drawing;
+using System.Drawing.Design;
 using System.Windows.Forms;
 using DevExpress.LookAndFeel;
 using DevExpress.Utils;
@@ -364,6 +365,12 @@ namespace DevExpress.XtraVerticalGrid
         public void BestFit() => Refresh();
         public void ExpandAllRows() => ExpandAllGridItems();
 
+        protected override void Dispose(bool disposing)
+        {
+            if (disposing) DefaultEditors.Clear();
+            base.Dispose(disposing);
+        }
+
         class Filter : CustomTypeDescriptor
         {
             readonly object target;
@@ -415,10 +422,49 @@ namespace DevExpress.XtraVerticalGrid.Rows
         public DefaultEditor(Type editingType, RepositoryItem editor) { EditingType = editingType; Editor = editor; }
         public Type EditingType { get; }
         public RepositoryItem Editor { get; }
+        internal TypeDescriptionProvider Provider;
     }
 
+    /// <summary>
+    /// While its grid lives, a row whose type has a button editor shows that editor's "…" button (a modal editor of the type),
+    /// whose press raises the editor's ButtonClick; the row then shows the value the handler left.
+    /// </summary>
     public class DefaultEditorCollection : Collection<DefaultEditor>
     {
         public void AddRange(DefaultEditor[] editors) { foreach (var e in editors) Add(e); }
+
+        protected override void InsertItem(int index, DefaultEditor item)
+        {
+            base.InsertItem(index, item);
+            if (item.Editor is RepositoryItemButtonEdit button) TypeDescriptor.AddProvider(item.Provider = new ButtonEditorProvider(item.EditingType, button), item.EditingType);
+        }
+
+        protected override void ClearItems()
+        {
+            // Mono's property descriptors keep the editor they found until the type is refreshed.
+            foreach (var e in this.Where(e => e.Provider != null)) { TypeDescriptor.RemoveProvider(e.Provider, e.EditingType); TypeDescriptor.Refresh(e.EditingType); }
+            base.ClearItems();
+        }
+
+        class ButtonEditorProvider(Type type, RepositoryItemButtonEdit button) : TypeDescriptionProvider(TypeDescriptor.GetProvider(type))
+        {
+            public override ICustomTypeDescriptor GetTypeDescriptor(Type objectType, object instance) => new Descriptor(base.GetTypeDescriptor(objectType, instance), new Editor(button));
+        }
+
+        class Descriptor(ICustomTypeDescriptor parent, UITypeEditor editor) : CustomTypeDescriptor(parent)
+        {
+            public override object GetEditor(Type editorBaseType) => editorBaseType == typeof(UITypeEditor) ? editor : base.GetEditor(editorBaseType);
+        }
+
+        class Editor(RepositoryItemButtonEdit button) : UITypeEditor
+        {
+            public override UITypeEditorEditStyle GetEditStyle(ITypeDescriptorContext context) => UITypeEditorEditStyle.Modal;
+
+            public override object EditValue(ITypeDescriptorContext context, IServiceProvider provider, object value)
+            {
+                button.RaiseButtonClick(null, button.Buttons[0]);
+                return context.PropertyDescriptor.GetValue(context.Instance);
+            }
+        }
     }
 }

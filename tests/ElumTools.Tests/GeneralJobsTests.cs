@@ -125,10 +125,30 @@ public class GeneralJobsTests(RevitSession revit)
     public void SettingsSavedOnOkAreApplied()
     {
         var legacy = ApplicationData.Settings.LegacyOpenGL;
+        var modes = ApplicationData.SettingsProvider.Load().Calculation.SpatialElements.BooleanMode;
+        revit.Open();
         try
         {
             Shown(new ApplicationSettingsCommand(), out var result, form =>
             {
+                if (form is BooleanModeSettingsForm modesForm)
+                {
+                    // The user clicks the Areas mode twice (the first click selects the row, the second opens its editor), presses Down (None to ClipAndReconstructMesh) and OK.
+                    var categories = modesForm.Controls.Find("grdCategories", true).Single().Controls.OfType<DataGridView>().Single();
+                    var areas = categories.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells["colCategoryName"].FormattedValue == "Areas").Index;
+                    ProjectJobsTests.Click(categories, "colCategoryMode", areas);
+                    ProjectJobsTests.Click(categories, "colCategoryMode", areas);
+                    ProjectJobsTests.Type(modesForm, "", Keys.Down);
+                    Find<Button>(modesForm, "btnOk").Select();
+                    Find<Button>(modesForm, "btnOk").PerformClick();
+                    return;
+                }
+                // The user selects the Boolean Mode row under Rooms/Spaces and presses its "…" button.
+                var grid = Find<PropertyGrid>(form, "prpCalculation");
+                var root = grid.SelectedGridItem;
+                while (root.Parent != null) root = root.Parent;
+                grid.SelectedGridItem = root.GridItems["SpatialElements"].GridItems["BooleanMode"];
+                RevitSession.Descendants(grid).OfType<Button>().Single(b => b.Visible).PerformClick();
                 Find<TabControl>(form, "tabSettings").SelectedTab = Find<TabPage>(form, "tabMiscellaneous");
                 var check = Find<CheckBox>(form, "chkLegacyOpenGL");
                 check.Select();
@@ -139,9 +159,11 @@ public class GeneralJobsTests(RevitSession revit)
             Assert.Equal(Result.Succeeded, result);
             Assert.Equal(!legacy, CanvasOpenGL.LegacyOpenGL);
             Assert.Equal(!legacy, ApplicationData.SettingsProvider.Load().LegacyOpenGL);
+            Assert.Contains(BuiltInCategory.OST_Areas, ApplicationData.SettingsProvider.Load().Calculation.SpatialElements.BooleanMode.ClipAndReconstructMesh);
         }
         finally
         {
+            ApplicationData.Settings.Calculation.SpatialElements.BooleanMode = modes;
             ApplicationData.Settings.LegacyOpenGL = CanvasOpenGL.LegacyOpenGL = legacy;
             ApplicationData.SettingsProvider.Save(ApplicationData.Settings);
         }

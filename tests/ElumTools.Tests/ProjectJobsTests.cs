@@ -193,7 +193,7 @@ public class ProjectJobsTests
     }
 
     /// <summary>The user clicks the middle of the grid's cell.</summary>
-    static void Click(DataGridView grid, string column, int row)
+    internal static void Click(DataGridView grid, string column, int row)
     {
         var cell = grid.GetCellDisplayRectangle(grid.Columns[column].Index, row, false);
         var at = (cell.Top + cell.Height / 2) << 16 | (cell.Left + cell.Width / 2);
@@ -202,7 +202,7 @@ public class ProjectJobsTests
     }
 
     /// <summary>The user types the text, then presses the key, into the box that has the keyboard (the innermost focused control).</summary>
-    static void Type(Form form, string text, Keys key)
+    internal static void Type(Form form, string text, Keys key)
     {
         foreach (var c in text) Send(RevitSession.Descendants(form).Last(x => x.Focused), 0x102, c); // WM_CHAR
         Send(RevitSession.Descendants(form).Last(x => x.Focused), 0x100, (int)key); // WM_KEYDOWN
