@@ -115,6 +115,9 @@ namespace DevExpress.XtraGrid
                 if (clicked) { clicked = false; OnSelectionChanged(EventArgs.Empty); }
             }
             protected override void Dispose(bool disposing) { closing = true; base.Dispose(disposing); }
+            // Check-box selection: a click, a key or a new current cell leaves the selection; only the view's own calls change it.
+            internal Func<bool> KeepsSelection = () => false;
+            protected override void SetSelectedRowCore(int rowIndex, bool selected) { if (closing || !KeepsSelection()) base.SetSelectedRowCore(rowIndex, selected); }
         }
     }
 }
@@ -383,7 +386,7 @@ namespace DevExpress.XtraGrid.Views.Base
         int? focusSource;
         CriteriaOperator filter;
         int focusedHandle = GridControl.InvalidRowHandle;
-        bool layingOut;
+        bool layingOut, selecting;
 
         public ColumnView()
         {
@@ -494,7 +497,7 @@ namespace DevExpress.XtraGrid.Views.Base
             CloseEditor();
             int newFocus = focusedSource >= 0 ? GetRowHandle(focusedSource) : -1;
             newFocus = newFocus >= 0 ? newFocus : rows.Count > 0 ? 0 : GridControl.InvalidRowHandle;
-            layingOut = true;
+            layingOut = selecting = true;
             try
             {
                 Grid.RowCount = 0;
@@ -505,7 +508,7 @@ namespace DevExpress.XtraGrid.Views.Base
                 foreach (var source in selected) { int h = GetRowHandle(source); if (h >= 0) SelectRow(h); }
                 if (!CheckBoxSelector && Grid.SelectedRows.Count == 0 && index >= 0) Grid.Rows[index].Selected = true;
             }
-            finally { layingOut = false; }
+            finally { layingOut = selecting = false; }
             SetFocus(newFocus);
             Grid.Invalidate();
         }
@@ -645,10 +648,11 @@ namespace DevExpress.XtraGrid.Views.Base
         public int SelectedRowsCount => GetSelectedRows().Length;
         public int[] GetSelectedRows() => Grid is null ? new int[0] : Grid.SelectedRows.Cast<DataGridViewRow>().Select(r => HandleAt(r.Index)).Where(h => h != GridControl.InvalidRowHandle).OrderBy(GetVisibleIndex).ToArray();
         public bool IsRowSelected(int rowHandle) => RowAt(rowHandle) is { } row && row.Selected;
-        public void SelectRow(int rowHandle) { if (RowAt(rowHandle) is { } row) row.Selected = true; }
-        public void UnselectRow(int rowHandle) { if (RowAt(rowHandle) is { } row) row.Selected = false; }
-        public void ClearSelection() => Grid?.ClearSelection();
-        public void SelectAll() => Grid?.SelectAll();
+        public void SelectRow(int rowHandle) { if (RowAt(rowHandle) is { } row) Select(() => row.Selected = true); }
+        public void UnselectRow(int rowHandle) { if (RowAt(rowHandle) is { } row) Select(() => row.Selected = false); }
+        public void ClearSelection() { if (Grid is not null) Select(Grid.ClearSelection); }
+        public void SelectAll() { if (Grid is not null) Select(Grid.SelectAll); }
+        void Select(Action action) { bool was = selecting; selecting = true; try { action(); } finally { selecting = was; } }
         public void EndSelection() { }
         public void MakeRowVisible(int rowHandle) { if (RowAt(rowHandle) is { } row) Grid.FirstDisplayedScrollingRowIndex = row.Index; }
 
@@ -724,18 +728,12 @@ namespace DevExpress.XtraGrid.Views.Base
             // The open editor is posted before another cell or row is focused.
             grid.CurrentCellChanged += (s, e) => { CloseEditor(); if (!layingOut && grid.CurrentCell is { } cell) SetFocus(HandleAt(cell.RowIndex)); };
             grid.SelectionChanged += (s, e) => { if (!layingOut) SelectionChanged?.Invoke(this, new SelectionChangedEventArgs()); };
+            ((GridControl.GridSurface)grid).KeepsSelection = () => CheckBoxSelector && !selecting;
             ((GridControl.GridSurface)grid).BeforeCellMouseDown += (s, e) =>
             {
                 if (e.RowIndex < 0 || e.Button != MouseButtons.Left || selectorColumn is null || ColumnAt(e.ColumnIndex) != selectorColumn) return;
-                var before = grid.SelectedRows.Cast<DataGridViewRow>().Select(r => r.Index).ToList();
-                BeginInvoke(() =>
-                {
-                    layingOut = true;
-                    grid.ClearSelection();
-                    foreach (var i in before) grid.Rows[i].Selected = true;
-                    layingOut = false;
-                    grid.Rows[e.RowIndex].Selected = !before.Contains(e.RowIndex);
-                });
+                var row = grid.Rows[e.RowIndex];
+                Select(() => row.Selected = !row.Selected);
             };
             grid.CellClick += (s, e) => { if (e.RowIndex >= 0 && ColumnAt(e.ColumnIndex) is { } column && column != selectorColumn) ShowEditor(true); };
             // The click that opened an editor ends in it: its release is the editor's MouseUp.
