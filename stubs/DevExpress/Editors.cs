@@ -509,7 +509,8 @@ namespace DevExpress.XtraEditors
         public PopupContainerEdit() : this(new RepositoryItemPopupContainerEdit()) { }
         protected internal PopupContainerEdit(RepositoryItemPopupContainerEdit properties) : base(properties) { }
         public new RepositoryItemPopupContainerEdit Properties => (RepositoryItemPopupContainerEdit)Item;
-        protected override void ShowValue(object value) { base.ShowValue(value); Box.Text = Item.GetDisplayText(this, value); }
+        // Custom display text is for an editor not focused, unless its text editor is disabled: what is typed stays as typed.
+        protected override void ShowValue(object value) { base.ShowValue(value); if (!ContainsFocus || Properties.TextEditStyle == TextEditStyles.DisableTextEditor) Box.Text = Item.GetDisplayText(this, value); }
     }
 
     public class SpinEdit : BaseEdit

@@ -468,7 +468,7 @@ namespace DevExpress.XtraGrid.Views.Base
             int focusedSource = focusSource ?? GetDataSourceRowIndex(FocusedRowHandle);
             focusSource = null;
             var selected = GetSelectedRows().Select(GetDataSourceRowIndex).ToList();
-            var previous = display.ToList();
+            var previous = display.Select(GetDataSourceRowIndex).ToList();
             rows.Clear(); display.Clear(); groups.Clear();
             if (list is not null)
             {
@@ -493,7 +493,7 @@ namespace DevExpress.XtraGrid.Views.Base
                     display.Add(h);
                 }
             }
-            if (display.SequenceEqual(previous) && Grid.RowCount == display.Count + (HasNewItemRow ? 1 : 0)) { Grid.Invalidate(); return; }
+            if (display.Select(GetDataSourceRowIndex).SequenceEqual(previous) && Grid.RowCount == display.Count + (HasNewItemRow ? 1 : 0)) { Grid.Invalidate(); return; }
             CloseEditor();
             int newFocus = focusedSource >= 0 ? GetRowHandle(focusedSource) : -1;
             newFocus = newFocus >= 0 ? newFocus : rows.Count > 0 ? 0 : GridControl.InvalidRowHandle;

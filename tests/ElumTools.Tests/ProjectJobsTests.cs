@@ -139,25 +139,35 @@ public class ProjectJobsTests
     }
 
     [Fact]
-    public void LuminaireManagerKeepsTheNameOfARenamedType()
+    public void LuminaireManagerKeepsTheNameOfARenamedTypeAndDuplicatesTheTypeClickedAfterTheRowsResort()
     {
         var doc = revit.Open();
+        var names = new Queue<string>(["1x4 Linear", "Panel Copy"]);
         RevitSession.Answering(form =>
         {
             if (form is Valrefen.UI.NameOrRenameForm rename)
             {
-                rename.Controls.OfType<TextBox>().Single().Text = "Linear ET17";
+                rename.Controls.OfType<TextBox>().Single().Text = names.Dequeue();
                 ((Button)rename.AcceptButton).PerformClick();
                 return;
             }
             if (form is not LuminaireManagerForm manager) { form.Close(); return; }
-            // The user renames the 2x4 with its Rename button, then clicks the 2x2 Panel and OK.
-            ClickType(manager, "2x4 4000 lm", 1);
+            // The user types 2222 lm on the 2x2 Panel and renames the 2x4 "1x4 Linear" with its Rename button, which sorts it above the panel;
+            // then clicks the panel's row, its Duplicate button, and OK.
             ClickType(manager, "2x2 Panel");
+            var lumens = manager.Controls.Find("txtCustomLampLumens", true).Single().Controls.OfType<TextBox>().Single();
+            lumens.Select();
+            lumens.Text = "2222";
+            ClickType(manager, "2x4 4000 lm", 1);
+            var grid = manager.Controls.Find("grdLuminaires", true).Single().Controls.OfType<DataGridView>().Single();
+            Click(grid, "columnSymbol", grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells["columnSymbol"].FormattedValue == "2x2 Panel").Index);
+            RevitSession.Descendants(grid).OfType<Button>().OrderBy(b => b.Left).First().PerformClick();
             ((Button)manager.Controls.Find("btnOk", true).Single()).PerformClick();
         }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new LuminaireManagerCommand())));
-        Assert.Equal("Linear ET17", doc.GetElement(new ElementId(1202L)).Name);
+        Assert.Equal("1x4 Linear", doc.GetElement(new ElementId(1202L)).Name);
         Assert.Equal("2x2 Panel", doc.GetElement(new ElementId(1203L)).Name);
+        var copy = new FilteredElementCollector(doc).OfClass(typeof(FamilySymbol)).Single(e => e.Name == "Panel Copy");
+        Assert.Equal(2222, copy.SharedParameter(SharedParameter.LuminaireLampLumens).AsDouble());
     }
 
     [Fact]
@@ -220,12 +230,15 @@ public class ProjectJobsTests
             if (form is not MaterialMapForm map) { form.Close(); return; }
             var grid = map.Controls.Find("grdMaterialMap", true).Single().Controls.OfType<DataGridView>().Single();
             int Row(string material) => grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells["MaterialNameColumn"].FormattedValue == material).Index;
-            // The user clicks the wall paint's reflectance, then the carpet's above it, types 0.55 and presses Escape; then clicks it again, types 0.55, presses Enter and OK.
+            // The user clicks the wall paint's reflectance, then the carpet's above it, types 0.55 and presses Escape; then types letters into the paint's
+            // reflectance colour and presses Enter; then clicks the carpet's reflectance again, types 0.55, presses Enter and OK.
             Click(grid, "ReflectanceColumn", Row(paint));
             Click(grid, "ReflectanceColumn", Row(carpet));
             Type(map, "0.55", Keys.Escape);
             escaped = map.DialogResult;
             kept = map.MaterialMaps[0].Map.Values.Single(m => m.MaterialName == carpet).Reflectance;
+            Click(grid, "ReflectanceColorColumn", Row(paint));
+            Type(map, "ab", Keys.Enter);
             Click(grid, "ReflectanceColumn", Row(carpet));
             Type(map, "0.55", Keys.Enter);
             ((Button)map.Controls.Find("btnOk", true).Single()).PerformClick();
