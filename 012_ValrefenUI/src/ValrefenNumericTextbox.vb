@@ -32,7 +32,7 @@ Public Enum NumericTextboxValueMode
 End Enum
 
 ''' <summary>
-''' When typed text becomes the value: on each change (Immediate and its synonyms), after a pause
+''' When typed text becomes the value: on each change (Immediate, OnInput, OnChange, Always), after a pause
 ''' of ValueUpdateDelayInterval (Delayed, AfterDelay), or on leaving the box or pressing Enter (the
 ''' rest). Leaving the box or pressing Enter always takes the text.
 ''' </summary>
@@ -389,7 +389,7 @@ Public Class ValrefenNumericTextbox
         If Updating Then Return
         Typed = True
         Select Case ValueUpdateMode
-            Case ValueUpdateMode.Immediate, ValueUpdateMode.OnInput, ValueUpdateMode.OnChange, ValueUpdateMode.OnValueChanged, ValueUpdateMode.Always
+            Case ValueUpdateMode.Immediate, ValueUpdateMode.OnInput, ValueUpdateMode.OnChange, ValueUpdateMode.Always
                 CommitText(False)
             Case ValueUpdateMode.Delayed, ValueUpdateMode.AfterDelay
                 tmrUpdate.Stop()

@@ -167,6 +167,26 @@ public class CalcPointsJobsTests(RevitSession revit)
     }
 
     [Fact]
+    public void ProjectedCalcPointsSpacingTypedKeyByKeyIsTakenOnLeavingTheBox()
+    {
+        var doc = revit.Open();
+        bool? enabled = null;
+        Edit = form =>
+        {
+            if (form.Controls.Find("txtPointsSpacing", true).SingleOrDefault() is not { } spacing) return;
+            // The user clicks into the spacing box, selects its text, types 0.6 and leaves the box with Tab.
+            var box = RevitSession.Descendants(spacing).OfType<System.Windows.Forms.TextBox>().Single();
+            box.Focus();
+            box.SelectAll();
+            ProjectJobsTests.Type(form, "0.6", System.Windows.Forms.Keys.Tab);
+            enabled = form.Enabled;
+        };
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsProjectedCommand(), [["5001"]], TaskDialogResult.CommandLink1));
+        Assert.True(enabled);
+        Assert.Equal(0.6, Spacing(doc), 6);
+    }
+
+    [Fact]
     public void AddCalcPointsTopographyAndStairsProjectOntoThePickedElementsTops()
     {
         var doc = revit.Open();
