@@ -148,12 +148,12 @@ public static partial class RevitExtensions
     }
 
     /// <summary>
-    /// The model categories of the document; with cheapMethod only those of its settings, else
+    /// The common and model categories of the document; with cheapMethod only those of its settings, else
     /// only the categories that elements of the document use.
     /// </summary>
     public static IEnumerable<Category> GetProjectCategories(this Document doc, bool cheapMethod)
     {
-        var categories = doc.Settings.Categories.Cast<Category>().Where(c => c.ElumToolsCategoryType(true) == CategoryType.Model);
+        var categories = doc.Settings.Categories.Cast<Category>().Where(c => c.ElumToolsCategoryType(true) is CategoryType.Common or CategoryType.Model);
         if (cheapMethod) return categories.ToList();
         using var collector = new FilteredElementCollector(doc);
         var used = new HashSet<long>(collector.WhereElementIsNotElementType().Where(e => e.Category != null).Select(e => e.Category.Id.Value));

@@ -160,6 +160,7 @@ public class GeneralJobsTests(RevitSession revit)
             Assert.Equal(!legacy, CanvasOpenGL.LegacyOpenGL);
             Assert.Equal(!legacy, ApplicationData.SettingsProvider.Load().LegacyOpenGL);
             Assert.Contains(BuiltInCategory.OST_Areas, ApplicationData.SettingsProvider.Load().Calculation.SpatialElements.BooleanMode.ClipAndReconstructMesh);
+            Assert.Contains(BuiltInCategory.OST_Walls, ApplicationData.SettingsProvider.Load().Calculation.SpatialElements.BooleanMode.RemoveSlivers);
         }
         finally
         {

@@ -183,14 +183,22 @@ public class ProjectJobsTests
             doc.ProjectInformation.CalculationSets = new List<RoomGroup> { new RoomGroup { Name = "Offices", ActiveCalculationId = "calc-1" } };
         }, "Add calculation");
 
+        List<string> categories = null;
         RevitSession.Answering(form =>
         {
             if (form is not MaterialMapForm map) { form.Close(); return; }
             map.MaterialMaps[0].Map.Values.Single(m => m.MaterialName == paint.Name).Reflectance = 0.3;
+            // The user looks at the categories By Category, then goes back to the materials and presses OK.
+            ((RadioButton)map.Controls.Find("optCategoryOverride", true).Single()).PerformClick();
+            var grid = map.Controls.Find("grdMaterialMap", true).Single().Controls.OfType<DataGridView>().Single();
+            categories = grid.Rows.Cast<DataGridViewRow>().Select(r => r.Cells["MaterialNameColumn"].FormattedValue + " " + r.Cells["ReflectanceColumn"].FormattedValue).ToList();
+            ((RadioButton)map.Controls.Find("optProjectMaterials", true).Single()).PerformClick();
             ((Button)map.Controls.Find("btnOk", true).Single()).PerformClick();
         }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new MaterialMapCommand(), TaskDialogResult.CommandLink1)));
 
         Assert.Equal(0.3, MaterialMap.Load(doc).Map[paint.Name].Reflectance, 6);
+        Assert.Contains("Walls 0.50", categories);
+        Assert.Contains("Floors 0.20", categories);
         Assert.Equal("", Assert.Single(doc.ProjectInformation.CalculationSets).ActiveCalculationId);
     }
 

@@ -87,7 +87,8 @@ public class ValrefenRevitTests
         var wall = Assert.Single(export.World.Entities, e => !e.IsLuminaire);
         Assert.Contains("POLYGONS", wall.FileData);
         Assert.Single(export.World.Entities, e => e.IsLuminaire);
-        Assert.Contains(export.ExportMaterials.Values, m => m.MaterialName == "Wall Paint");
+        // A new project's category map overrides Walls, so the wall takes that row, not its paint.
+        Assert.Contains(export.ExportMaterials.Values, m => m.MaterialName == "Walls" && m.CategoryOverride);
         Assert.NotEmpty(export.World.Photometry);
         Assert.True(File.Exists(export.EnvironmentFilePath));
     }
