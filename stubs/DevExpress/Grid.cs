@@ -493,7 +493,13 @@ namespace DevExpress.XtraGrid.Views.Base
                     display.Add(h);
                 }
             }
-            if (display.Select(GetDataSourceRowIndex).SequenceEqual(previous) && Grid.RowCount == display.Count + (HasNewItemRow ? 1 : 0)) { Grid.Invalidate(); return; }
+            if (display.Select(GetDataSourceRowIndex).SequenceEqual(previous) && Grid.RowCount == display.Count + (HasNewItemRow ? 1 : 0))
+            {
+                // An open editor the user has not changed shows its cell's value as it now is; what is typed stays.
+                if (ActiveEditor is { } editor && Equals(editor.EditValue, editor.OldEditValue)) editor.SetInitialValue(GetRowCellValue(editRow, editColumn));
+                Grid.Invalidate();
+                return;
+            }
             CloseEditor();
             int newFocus = focusedSource >= 0 ? GetRowHandle(focusedSource) : -1;
             newFocus = newFocus >= 0 ? newFocus : rows.Count > 0 ? 0 : GridControl.InvalidRowHandle;

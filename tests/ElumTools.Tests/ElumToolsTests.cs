@@ -61,7 +61,9 @@ public sealed class RevitSession : IDisposable
 
     /// <summary>
     /// Runs a licensed command from behind the licence check: its own data, then the base command's
-    /// own step after the check, as it goes on once the licence is active.
+    /// own step after the check, as it goes on once the licence is active, inside the transaction
+    /// group that a project command's run starts before the check (a result other than Succeeded
+    /// rolls the group back).
     /// </summary>
     public Result RunBehindLicence(ElumToolsCommand command, params TaskDialogResult[] answers)
     {
@@ -72,7 +74,15 @@ public sealed class RevitSession : IDisposable
             typeof(ElumToolsCommand).GetMethod("ExecuteAfterLicenseCheck", BindingFlags.NonPublic | BindingFlags.Instance)!);
         var doc = UIApp.ActiveUIDocument?.Document;
         string message = "";
-        try { return afterCheck(ref message, new ElementSet()); }
+        object Read(string name) => typeof(ElumToolsCommand).GetProperty(name, BindingFlags.NonPublic | BindingFlags.Instance)!.GetValue(command);
+        try
+        {
+            using var group = (ElumToolsCommandAvailability)Read("CommandAvailablity") == ElumToolsCommandAvailability.ProjectDocument && (bool)Read("ManualTransactionMode")
+                ? new TransactionGroup(doc, command.GetType().Name) : null;
+            if (group is null) return afterCheck(ref message, new ElementSet());
+            group.Start();
+            return afterCheck(ref message, new ElementSet()) == Result.Succeeded && group.Assimilate() == TransactionStatus.Committed ? Result.Succeeded : Result.Cancelled;
+        }
         finally
         {
             UIHost.Answers.Clear();

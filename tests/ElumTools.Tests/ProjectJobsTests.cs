@@ -122,6 +122,19 @@ public class ProjectJobsTests
     public void LuminaireManagerDeletesATypeAndLeavesTheTypeTakingItsRowAsItWas()
     {
         var doc = revit.Open();
+        // The user deletes the 2x2 Panel and cancels: the command's transaction group rolls the delete back, and the model,
+        // saved and opened again, holds the type and its instance.
+        RevitSession.Answering(form =>
+        {
+            if (form is not LuminaireManagerForm manager) { form.Close(); return; }
+            ClickType(manager, "2x2 Panel", 2);
+            ((Button)manager.Controls.Find("btnCancel", true).Single()).PerformClick();
+        }, () => Assert.Equal(Result.Cancelled, revit.RunBehindLicence(new LuminaireManagerCommand())));
+        doc.SaveAs(Path.GetFullPath("delete-cancelled.model.json"), new SaveAsOptions { OverwriteExistingFile = true });
+        doc.Close(false);
+        doc = revit.UIApp.Application.OpenDocumentFile("delete-cancelled.model.json");
+        revit.UIApp.ActiveUIDocument = new UIDocument(doc) { App = revit.UIApp };
+        Assert.Equal("2x2 Panel", ((FamilyInstance)doc.GetElement(new ElementId(3103L))).Symbol.Name);
         RevitSession.Answering(form =>
         {
             if (form is not LuminaireManagerForm manager) { form.Close(); return; }
@@ -142,7 +155,7 @@ public class ProjectJobsTests
     public void LuminaireManagerKeepsTheNameOfARenamedTypeAndDuplicatesTheTypeClickedAfterTheRowsResort()
     {
         var doc = revit.Open();
-        var names = new Queue<string>(["1x4 Linear", "Panel Copy"]);
+        var names = new Queue<string>(["1x4 Linear", "1x4 Slim", "Panel Copy"]);
         RevitSession.Answering(form =>
         {
             if (form is Valrefen.UI.NameOrRenameForm rename)
@@ -152,19 +165,21 @@ public class ProjectJobsTests
                 return;
             }
             if (form is not LuminaireManagerForm manager) { form.Close(); return; }
-            // The user types 2222 lm on the 2x2 Panel and renames the 2x4 "1x4 Linear" with its Rename button, which sorts it above the panel;
-            // then clicks the panel's row, its Duplicate button, and OK.
+            // The user types 2222 lm on the 2x2 Panel and renames the 2x4 "1x4 Linear" with its Rename button, which sorts it above the panel,
+            // then "1x4 Slim", which keeps its row and shows in its open name editor; then clicks the panel's row, its Duplicate button, and OK.
             ClickType(manager, "2x2 Panel");
             var lumens = manager.Controls.Find("txtCustomLampLumens", true).Single().Controls.OfType<TextBox>().Single();
             lumens.Select();
             lumens.Text = "2222";
             ClickType(manager, "2x4 4000 lm", 1);
+            ClickType(manager, "1x4 Linear", 1);
             var grid = manager.Controls.Find("grdLuminaires", true).Single().Controls.OfType<DataGridView>().Single();
+            Assert.Equal("1x4 Slim", RevitSession.Descendants(grid).OfType<TextBox>().Single().Text);
             Click(grid, "columnSymbol", grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells["columnSymbol"].FormattedValue == "2x2 Panel").Index);
             RevitSession.Descendants(grid).OfType<Button>().OrderBy(b => b.Left).First().PerformClick();
             ((Button)manager.Controls.Find("btnOk", true).Single()).PerformClick();
         }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new LuminaireManagerCommand())));
-        Assert.Equal("1x4 Linear", doc.GetElement(new ElementId(1202L)).Name);
+        Assert.Equal("1x4 Slim", doc.GetElement(new ElementId(1202L)).Name);
         Assert.Equal("2x2 Panel", doc.GetElement(new ElementId(1203L)).Name);
         var copy = new FilteredElementCollector(doc).OfClass(typeof(FamilySymbol)).Single(e => e.Name == "Panel Copy");
         Assert.Equal(2222, copy.SharedParameter(SharedParameter.LuminaireLampLumens).AsDouble());
