@@ -154,14 +154,38 @@ public class CalcPointsJobsTests(RevitSession revit)
     {
         var doc = revit.Open();
         var previewed = false;
-        Edit = form => previewed = PreviewShowsTheBoundaryAndPoints(form);
+        Valrefen.Core.Viewpoint? emptied = null;
+        var errors = new List<string>();
+        Edit = form =>
+        {
+            if (form is not ProjectedCalcPointsForm) return;
+            previewed = PreviewShowsTheBoundaryAndPoints(form);
+            // The program shows an error in a dialog of its own, each time the preview draws; here it is listed.
+            var show = Valrefen.Core.ValrefenExceptionSettings.ShowCallback;
+            Valrefen.Core.ValrefenExceptionSettings.ShowCallback = x => errors.Add(x.ExceptionString);
+            try
+            {
+                // The user ticks Maximum Projection Distance, still 0, so the preview draws no point; then types 5 into its box and leaves it.
+                ProjectJobsTests.Click(form.Controls.Find("chkMaximumProjectionDistance", true).Single());
+                var viewer = RevitSession.Descendants(form).OfType<Valrefen.UI.OpenGL.Viewer>().Single();
+                viewer.Refresh();
+                emptied = viewer.Viewpoint;
+                var distance = RevitSession.Descendants(form.Controls.Find("txtMaximumProjectionDistance", true).Single()).OfType<System.Windows.Forms.TextBox>().Single();
+                distance.Focus();
+                distance.SelectAll();
+                ProjectJobsTests.Type(form, "5", System.Windows.Forms.Keys.Tab);
+            }
+            finally { Valrefen.Core.ValrefenExceptionSettings.ShowCallback = show; }
+        };
         Assert.Equal(Result.Succeeded, Run(new AddCalcPointsProjectedCommand(), [["5001"]], TaskDialogResult.CommandLink1));
         Assert.Equal(["ProjectedCalcPointsForm"], ShownForms);
         Assert.True(previewed);
+        Assert.Empty(errors);
+        Assert.True(emptied!.IsValid);
         var instance = Assert.Single(doc.GetCalcPointsDefinitions());
         Assert.Equal("Task Area", Assert.IsType<ProjectedDefinition>(instance.CalcPointsDefinition).Name);
         var points = instance.CalcPointsSeries.Series.SelectMany(s => s.Positions).ToList();
-        // The task area, drawn 2.5 ft above the level, is projected down onto the floor's top.
+        // The task area, drawn 2.5 ft above the level, is projected down onto the floor's top, within the 5 ft typed.
         Assert.Equal(20, points.Count);
         Assert.All(points, p => Assert.Equal(0, p.Z, 6));
     }

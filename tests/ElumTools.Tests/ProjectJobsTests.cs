@@ -234,6 +234,14 @@ public class ProjectJobsTests
         Send(grid, 0x202, 0, at); // WM_LBUTTONUP
     }
 
+    /// <summary>The user clicks the middle of the control.</summary>
+    internal static void Click(Control control)
+    {
+        var at = control.Height / 2 << 16 | control.Width / 2;
+        Send(control, 0x201, 1, at); // WM_LBUTTONDOWN
+        Send(control, 0x202, 0, at); // WM_LBUTTONUP
+    }
+
     /// <summary>The user types the text, then presses the key, into the box that has the keyboard (the innermost focused control).</summary>
     internal static void Type(Form form, string text, Keys key)
     {

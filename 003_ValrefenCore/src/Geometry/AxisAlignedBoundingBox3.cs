@@ -8,7 +8,9 @@ namespace Valrefen.Core
 {
     /// <summary>
     /// An immutable box whose faces are parallel to the coordinate planes. A box built from no
-    /// points runs from +infinity to -infinity, so it contains nothing and adds nothing to a union.
+    /// points runs from +infinity to -infinity, so it contains nothing and adds nothing to a union;
+    /// it shows as a box of no size at the origin, so its extents are zero and its minimum,
+    /// maximum, centre and corners are the origin.
     /// </summary>
     [ImmutableObject(true)]
     [DataContract(Namespace = "")]
@@ -39,7 +41,7 @@ namespace Valrefen.Core
         }
 
         public AxisAlignedBoundingBox3(IAxisAlignedBoundingBox3 item)
-            : this(item.BoundingBox.Minimum, item.BoundingBox.Maximum)
+            : this(item.BoundingBox._Minimum, item.BoundingBox._Maximum)
         {
         }
 
@@ -66,8 +68,8 @@ namespace Valrefen.Core
         public AxisAlignedBoundingBox3(IEnumerable<AxisAlignedBoundingBox3> boxes)
         {
             var list = boxes.EmptyIfNullValrefen().WhereNotNullValrefen().ToList();
-            _Minimum = new AxisAlignedBoundingBox3(list.Select(b => b._Minimum)).Minimum;
-            _Maximum = new AxisAlignedBoundingBox3(list.Select(b => b._Maximum)).Maximum;
+            _Minimum = new AxisAlignedBoundingBox3(list.Select(b => b._Minimum))._Minimum;
+            _Maximum = new AxisAlignedBoundingBox3(list.Select(b => b._Maximum))._Maximum;
         }
 
         public AxisAlignedBoundingBox3(IEnumerable<IAxisAlignedBoundingBox3> items)
@@ -75,10 +77,10 @@ namespace Valrefen.Core
         {
         }
 
-        public Vector3 Minimum => _Minimum;
-        public Vector3 Maximum => _Maximum;
-        public Vector3 Extents => _Maximum - _Minimum;
-        public Vector3 Center => Vector3.MidPoint(_Minimum, _Maximum);
+        public Vector3 Minimum => _Minimum.X > _Maximum.X ? Vector3.Origin : _Minimum;
+        public Vector3 Maximum => _Minimum.X > _Maximum.X ? Vector3.Origin : _Maximum;
+        public Vector3 Extents => Maximum - Minimum;
+        public Vector3 Center => Vector3.MidPoint(Minimum, Maximum);
 
         AxisAlignedBoundingBox3 IAxisAlignedBoundingBox3.BoundingBox => this;
 
@@ -94,12 +96,12 @@ namespace Valrefen.Core
         /// </summary>
         public IEnumerable<Vector3> Nodes()
         {
-            foreach (double z in new[] { _Minimum.Z, _Maximum.Z })
+            foreach (double z in new[] { Minimum.Z, Maximum.Z })
             {
-                yield return new Vector3(_Minimum.X, _Minimum.Y, z);
-                yield return new Vector3(_Maximum.X, _Minimum.Y, z);
-                yield return new Vector3(_Maximum.X, _Maximum.Y, z);
-                yield return new Vector3(_Minimum.X, _Maximum.Y, z);
+                yield return new Vector3(Minimum.X, Minimum.Y, z);
+                yield return new Vector3(Maximum.X, Minimum.Y, z);
+                yield return new Vector3(Maximum.X, Maximum.Y, z);
+                yield return new Vector3(Minimum.X, Maximum.Y, z);
             }
         }
 
