@@ -495,8 +495,8 @@ namespace DevExpress.XtraGrid.Views.Base
             }
             if (display.Select(GetDataSourceRowIndex).SequenceEqual(previous) && Grid.RowCount == display.Count + (HasNewItemRow ? 1 : 0))
             {
-                // An open editor the user has not changed shows its cell's value as it now is; what is typed stays.
-                if (ActiveEditor is { } editor && Equals(editor.EditValue, editor.OldEditValue)) editor.SetInitialValue(GetRowCellValue(editRow, editColumn));
+                // An open editor the user has not changed shows its cell's value once it changes; what is typed stays.
+                if (ActiveEditor is { } editor && Equals(editor.EditValue, editor.OldEditValue) && GetRowCellValue(editRow, editColumn) is var value && !Equals(value, editor.OldEditValue)) editor.SetInitialValue(value);
                 Grid.Invalidate();
                 return;
             }
