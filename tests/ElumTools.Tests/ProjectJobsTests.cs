@@ -226,18 +226,13 @@ public class ProjectJobsTests
     }
 
     /// <summary>The user clicks the middle of the grid's cell.</summary>
-    internal static void Click(DataGridView grid, string column, int row)
-    {
-        var cell = grid.GetCellDisplayRectangle(grid.Columns[column].Index, row, false);
-        var at = (cell.Top + cell.Height / 2) << 16 | (cell.Left + cell.Width / 2);
-        Send(grid, 0x201, 1, at); // WM_LBUTTONDOWN
-        Send(grid, 0x202, 0, at); // WM_LBUTTONUP
-    }
+    internal static void Click(DataGridView grid, string column, int row) => Click(grid, grid.GetCellDisplayRectangle(grid.Columns[column].Index, row, false));
 
-    /// <summary>The user clicks the middle of the control.</summary>
-    internal static void Click(Control control)
+    /// <summary>The user clicks the middle of the control, or of the area of it given.</summary>
+    internal static void Click(Control control, System.Drawing.Rectangle? area = null)
     {
-        var at = control.Height / 2 << 16 | control.Width / 2;
+        var r = area ?? control.ClientRectangle;
+        var at = (r.Top + r.Height / 2) << 16 | (r.Left + r.Width / 2);
         Send(control, 0x201, 1, at); // WM_LBUTTONDOWN
         Send(control, 0x202, 0, at); // WM_LBUTTONUP
     }
