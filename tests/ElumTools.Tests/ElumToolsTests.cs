@@ -132,12 +132,13 @@ public sealed class RevitSession : IDisposable
         {
             Environment.SetEnvironmentVariable("MONO_ENV_OPTIONS", options);
             UIHost.Picks.Clear();
-            // A child not yet past its exec still shows this process's command line; one ended already shows none.
+            // A child not yet past its exec still shows this process's command line, and none while its exec runs; one ended already
+            // shows none too, but is a zombie (state Z) until it is reaped. Each child is waited for until it shows its own.
             static string Read(string path) { try { return File.ReadAllText(path); } catch (IOException) { return ""; } }
             var self = Read("/proc/self/cmdline");
             List<(string pid, string line)> children;
-            for (var tries = 0; (children = Directory.GetDirectories("/proc/self/task").SelectMany(t => Read(t + "/children").Split([' '], StringSplitOptions.RemoveEmptyEntries))
-                .Select(pid => (pid, line: Read($"/proc/{pid}/cmdline"))).ToList()).Any(c => c.line == self) && tries < 100; tries++)
+            while ((children = Directory.GetDirectories("/proc/self/task").SelectMany(t => Read(t + "/children").Split([' '], StringSplitOptions.RemoveEmptyEntries))
+                .Select(pid => (pid, line: Read($"/proc/{pid}/cmdline"))).ToList()).Any(c => c.line == self || c.line == "" && !Read($"/proc/{c.pid}/stat").Contains(") Z ")))
                 Thread.Sleep(50);
             foreach (var (pid, line) in children.Where(c => c.line.Contains(Path.GetFileName(typeof(Valrefen.HeliosViewer.Globals).Assembly.Location))))
             {
