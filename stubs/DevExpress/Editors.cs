@@ -438,6 +438,8 @@ namespace DevExpress.XtraEditors
         protected void SetValueFromInner(object value) { if (!showing) EditValue = value; }
         protected virtual void ShowValue(object value) { }
         public virtual void SelectAll() { }
+        // A key typed while the whole text is selected.
+        internal virtual void Type(char key) { }
 
         protected T Host<T>(T inner) where T : Control
         {
@@ -473,6 +475,7 @@ namespace DevExpress.XtraEditors
         public override string Text { get => Box.Text; set => Box.Text = value; }
         protected override void ShowValue(object value) { Box.ReadOnly = Properties.ReadOnly || InplaceReadOnly; Box.Text = Item.EditFormat.Format(value); }
         public override void SelectAll() => Box.SelectAll();
+        internal override void Type(char key) { if (!Box.ReadOnly) Box.SelectedText = key.ToString(); }
     }
 
     public class MemoEdit : TextEdit
@@ -540,6 +543,7 @@ namespace DevExpress.XtraEditors
         }
 
         public override void SelectAll() => spin.Select(0, spin.Text.Length);
+        internal override void Type(char key) { spin.Text = key.ToString(); spin.Select(1, 0); }
 
         // A designer sets EditValue before the range and decimals; all are set once the handle is made.
         protected override void OnHandleCreated(EventArgs e) { base.OnHandleCreated(e); SetInitialValue(EditValue); }

@@ -742,8 +742,9 @@ namespace DevExpress.XtraGrid.Views.Base
                 Select(() => row.Selected = !row.Selected);
             };
             grid.CellClick += (s, e) => { if (e.RowIndex >= 0 && ColumnAt(e.ColumnIndex) is { } column && column != selectorColumn) ShowEditor(true); };
-            // The click that opened an editor ends in it: its release is the editor's MouseUp.
+            // The click that opened an editor ends in it: its release, and a double click's second release, is the editor's MouseUp.
             grid.CellMouseClick += (s, e) => { ActiveEditor?.Item.RaiseMouseUp(ActiveEditor, e); if (e.RowIndex >= 0) OnRowClick(HandleAt(e.RowIndex), ColumnAt(e.ColumnIndex), e); };
+            grid.CellMouseDoubleClick += (s, e) => ActiveEditor?.Item.RaiseMouseUp(ActiveEditor, e);
             grid.ColumnHeaderMouseClick += (s, e) =>
             {
                 if (e.Button != MouseButtons.Left || ColumnAt(e.ColumnIndex) is not { } column || column == selectorColumn || column.OptionsColumn.AllowSort == DefaultBoolean.False) return;
@@ -755,6 +756,8 @@ namespace DevExpress.XtraGrid.Views.Base
                 EndUpdate();
             };
             grid.KeyDown += (s, e) => { if (e.KeyCode == Keys.F2 || e.KeyCode == Keys.Enter) { ShowEditor(false); e.Handled = true; } };
+            // A character typed on a cell opens its editor and goes into it; a Space that the grid took as a click on a check box has opened its editor already.
+            grid.KeyPress += (s, e) => { if (char.IsControl(e.KeyChar) || ActiveEditor is not null) return; ShowEditor(false); ActiveEditor?.Type(e.KeyChar); e.Handled = true; };
             LayoutChanged();
         }
 
@@ -804,6 +807,8 @@ namespace DevExpress.XtraGrid.Views.Base
             editColumn = column;
             Grid.Controls.Add(editor);
             (editor.Inner ?? editor).Focus();
+            // An editor opened from the keyboard has its whole text selected, so what is typed replaces it.
+            if (!byMouse) editor.SelectAll();
             if (byMouse && editor is CheckEdit check && !column.OptionsColumn.ReadOnly) check.Checked = !check.Checked;
         }
 

@@ -226,15 +226,18 @@ public class ProjectJobsTests
     }
 
     /// <summary>The user clicks the middle of the grid's cell.</summary>
-    internal static void Click(DataGridView grid, string column, int row) => Click(grid, grid.GetCellDisplayRectangle(grid.Columns[column].Index, row, false));
+    internal static void Click(DataGridView grid, string column, int row, int clicks = 1) => Click(grid, grid.GetCellDisplayRectangle(grid.Columns[column].Index, row, false), clicks);
 
-    /// <summary>The user clicks the middle of the control, or of the area of it given.</summary>
-    internal static void Click(Control control, System.Drawing.Rectangle? area = null)
+    /// <summary>The user clicks (or double clicks) the middle of the control, or of the area of it given.</summary>
+    internal static void Click(Control control, System.Drawing.Rectangle? area = null, int clicks = 1)
     {
         var r = area ?? control.ClientRectangle;
         var at = (r.Top + r.Height / 2) << 16 | (r.Left + r.Width / 2);
-        Send(control, 0x201, 1, at); // WM_LBUTTONDOWN
-        Send(control, 0x202, 0, at); // WM_LBUTTONUP
+        for (var click = 1; click <= clicks; click++)
+        {
+            Send(control, click == 1 ? 0x201 : 0x203, 1, at); // WM_LBUTTONDOWN, then WM_LBUTTONDBLCLK
+            Send(control, 0x202, 0, at); // WM_LBUTTONUP
+        }
     }
 
     /// <summary>The user types the text, then presses the key, into the box that has the keyboard (the innermost focused control).</summary>
@@ -248,7 +251,8 @@ public class ProjectJobsTests
     public void MaterialMapReflectanceEditorKeepsTheOldValueOnEscapeAndTakesTheTypedOneOnEnter()
     {
         var doc = revit.Open();
-        string carpet = doc.GetElement(new ElementId(1102L)).Name, paint = doc.GetElement(new ElementId(1101L)).Name;
+        string carpet = doc.GetElement(new ElementId(1102L)).Name, paint = doc.GetElement(new ElementId(1101L)).Name, tile = doc.GetElement(new ElementId(1103L)).Name;
+        string[] below = [];
         DialogResult? escaped = null;
         double? kept = null;
         RevitSession.Answering(form =>
@@ -267,12 +271,24 @@ public class ProjectJobsTests
             Type(map, "ab", Keys.Enter);
             Click(grid, "ReflectanceColumn", Row(carpet));
             Type(map, "0.55", Keys.Enter);
+            // Then the user reaches the reflectance of the next material with the Down key and types 0.45 there; presses Down, F2 and types 0.35;
+            // and double clicks the ceiling tile's reflectance and types 0.62.
+            below = [.. new[] { 1, 2 }.Select(i => (string)grid.Rows[Row(carpet) + i].Cells["MaterialNameColumn"].FormattedValue)];
+            Type(map, "", Keys.Down);
+            Type(map, "0.45", Keys.Enter);
+            Type(map, "", Keys.Down);
+            Type(map, "", Keys.F2);
+            Type(map, "0.35", Keys.Enter);
+            Click(grid, "ReflectanceColumn", Row(tile), 2);
+            Type(map, "0.62", Keys.Enter);
             ((Button)map.Controls.Find("btnOk", true).Single()).PerformClick();
         }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new MaterialMapCommand(), TaskDialogResult.CommandLink1)));
         Assert.Equal(DialogResult.None, escaped);
         Assert.Equal(0.356, kept.Value, 3);
-        Assert.Equal(0.55, MaterialMap.Load(doc).Map[carpet].Reflectance, 6);
-        Assert.Equal(0.909, MaterialMap.Load(doc).Map[paint].Reflectance, 3);
+        var stored = MaterialMap.Load(doc).Map;
+        Assert.Equal(0.55, stored[carpet].Reflectance, 6);
+        Assert.Equal(0.909, stored[paint].Reflectance, 3);
+        Assert.Equal([0.45, 0.35, 0.62], new[] { below[0], below[1], tile }.Select(m => Math.Round(stored[m].Reflectance, 6)));
     }
 
     [Fact]
