@@ -115,6 +115,8 @@ namespace DevExpress.XtraGrid
                 if (clicked) { clicked = false; OnSelectionChanged(EventArgs.Empty); }
             }
             protected override void Dispose(bool disposing) { closing = true; base.Dispose(disposing); }
+            // A key that a KeyDown handler (the form's ProcessGridKey, the view's editor keys) took is not the grid's to move on.
+            protected override bool ProcessDataGridViewKey(KeyEventArgs e) => e.Handled || base.ProcessDataGridViewKey(e);
             // Check-box selection: a click, a key or a new current cell leaves the selection; only the view's own calls change it.
             internal Func<bool> KeepsSelection = () => false;
             protected override void SetSelectedRowCore(int rowIndex, bool selected) { if (closing || !KeepsSelection()) base.SetSelectedRowCore(rowIndex, selected); }
@@ -755,7 +757,7 @@ namespace DevExpress.XtraGrid.Views.Base
                 column.SortOrder = order;
                 EndUpdate();
             };
-            grid.KeyDown += (s, e) => { if (e.KeyCode == Keys.F2 || e.KeyCode == Keys.Enter) { ShowEditor(false); e.Handled = true; } };
+            grid.KeyDown += (s, e) => { if (!e.Handled && (e.KeyCode == Keys.F2 || e.KeyCode == Keys.Enter)) { ShowEditor(false); e.Handled = true; } };
             // A character typed on a cell opens its editor and goes into it; a Space that the grid took as a click on a check box has opened its editor already.
             grid.KeyPress += (s, e) => { if (char.IsControl(e.KeyChar) || ActiveEditor is not null) return; ShowEditor(false); ActiveEditor?.Type(e.KeyChar); e.Handled = true; };
             LayoutChanged();

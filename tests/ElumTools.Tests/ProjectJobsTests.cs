@@ -271,12 +271,13 @@ public class ProjectJobsTests
             Type(map, "ab", Keys.Enter);
             Click(grid, "ReflectanceColumn", Row(carpet));
             Type(map, "0.55", Keys.Enter);
-            // Then the user reaches the reflectance of the next material with the Down key and types 0.45 there; presses Down, F2 and types 0.35;
+            // Then the user goes two materials down with Enter twice (the form's own step down) and types 0.45 there; presses Up, F2 and types 0.35;
             // and double clicks the ceiling tile's reflectance and types 0.62.
-            below = [.. new[] { 1, 2 }.Select(i => (string)grid.Rows[Row(carpet) + i].Cells["MaterialNameColumn"].FormattedValue)];
-            Type(map, "", Keys.Down);
+            below = [.. new[] { 2, 1 }.Select(i => (string)grid.Rows[Row(carpet) + i].Cells["MaterialNameColumn"].FormattedValue)];
+            Type(map, "", Keys.Enter);
+            Type(map, "", Keys.Enter);
             Type(map, "0.45", Keys.Enter);
-            Type(map, "", Keys.Down);
+            Type(map, "", Keys.Up);
             Type(map, "", Keys.F2);
             Type(map, "0.35", Keys.Enter);
             Click(grid, "ReflectanceColumn", Row(tile), 2);
