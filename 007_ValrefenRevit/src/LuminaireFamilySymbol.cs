@@ -564,7 +564,10 @@ namespace Valrefen.Revit
 			}
 			set
 			{
-				this.Symbol.SharedParameter(SharedParameter.LuminaireUserApproved).Set(value.ToInteger());
+				RevitTransactionWrapper.InvokeTransaction(Symbol.Document, () =>
+				{
+					this.Symbol.SharedParameter(SharedParameter.LuminaireUserApproved).Set(value.ToInteger());
+				}, "LuminaireFamilySymbol_UserApproved");
 			}
 		}
 

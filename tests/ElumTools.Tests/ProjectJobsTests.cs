@@ -122,11 +122,18 @@ public class ProjectJobsTests
     public void LuminaireManagerDeletesATypeAndLeavesTheTypeTakingItsRowAsItWas()
     {
         var doc = revit.Open();
-        // The user deletes the 2x2 Panel and cancels: the command's transaction group rolls the delete back, and the model,
-        // saved and opened again, holds the type and its instance.
+        // The user clicks a type's approval box.
+        static void Approve(Form manager, string type)
+        {
+            var grid = manager.Controls.Find("grdLuminaires", true).Single().Controls.OfType<DataGridView>().Single();
+            Click(grid, "columnLightSourceIsValid", grid.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells["columnSymbol"].FormattedValue == type).Index);
+        }
+        // The user approves the 2x4, deletes the 2x2 Panel and cancels: the command's transaction group rolls the approval and the
+        // delete back, and the model, saved and opened again, holds the type and its instance.
         RevitSession.Answering(form =>
         {
             if (form is not LuminaireManagerForm manager) { form.Close(); return; }
+            Approve(manager, "2x4 4000 lm");
             ClickType(manager, "2x2 Panel", 2);
             ((Button)manager.Controls.Find("btnCancel", true).Single()).PerformClick();
         }, () => Assert.Equal(Result.Cancelled, revit.RunBehindLicence(new LuminaireManagerCommand())));
@@ -144,8 +151,14 @@ public class ProjectJobsTests
             lumens.Select();
             lumens.Text = "3200";
             ClickType(manager, "2x2 Panel", 2);
+            // Then approves the 2x4, which the save below keeps.
+            Approve(manager, "2x4 4000 lm");
             ((Button)manager.Controls.Find("btnOk", true).Single()).PerformClick();
         }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new LuminaireManagerCommand())));
+        doc.SaveAs(Path.GetFullPath("approved.model.json"), new SaveAsOptions { OverwriteExistingFile = true });
+        doc.Close(false);
+        doc = revit.UIApp.Application.OpenDocumentFile("approved.model.json");
+        Assert.True(new LuminaireFamilySymbol(doc.GetElement(new ElementId(1202L))).UserApproved);
         Assert.Null(doc.GetElement(new ElementId(1203L)));
         Assert.Equal("2x4 4000 lm", doc.GetElement(new ElementId(1202L)).Name);
         Assert.Equal(3200, doc.GetElement(new ElementId(1202L)).SharedParameter(SharedParameter.LuminaireLampLumens).AsDouble());
