@@ -625,7 +625,8 @@ namespace DevExpress.XtraGrid.Views.Base
             {
                 if (Grid is null) { focusedHandle = value; return; }
                 int index = value == GridControl.NewItemRowHandle ? display.Count : display.IndexOf(value);
-                if (index < 0 || index >= Grid.RowCount) { Grid.CurrentCell = null; SetFocus(GridControl.InvalidRowHandle); return; }
+                // A handle that matches no row has no effect: only an empty view (RefreshData) has no focused row.
+                if (index < 0 || index >= Grid.RowCount) return;
                 var column = Grid.CurrentCell?.ColumnIndex ?? FirstColumnIndex();
                 if (column < 0) { SetFocus(value); return; }
                 var selected = MultiSelect ? Grid.SelectedRows.Cast<DataGridViewRow>().ToList() : null;

@@ -173,19 +173,27 @@ public class CalculateJobsTests(RevitSession revit)
         var views = new FilteredElementCollector(doc).OfClass(typeof(View3D)).Cast<View3D>().OrderBy(v => v.Name).Select(ViewWrapper.Create).ToList();
         views[0].AddGroup("Lights");
         views[1].AddGroup("Task");
+        int groupRows = 0;
         Assert.Equal(Result.Succeeded, Calculate(new CalculateMultipleViewsCommand(), form =>
         {
             DataGridView Grid(string name) => form.Controls.Find(name, true).Single().Controls.OfType<DataGridView>().Single();
             var (viewGrid, groupGrid) = (Grid("GridControlViews"), Grid("GridControlViewGroups"));
-            // The user ticks the first two views in the check box column (it has no name), clicks the Task group's name, its Save button, and closes the form.
+            // The user ticks the first two views in the check box column (it has no name); clicks the new-item row below the groups and presses Enter
+            // to leave its editor and Enter again on that last row; then clicks the Task group's name, its Save button, and closes the form.
             ProjectJobsTests.Click(viewGrid, "", 0);
             ProjectJobsTests.Click(viewGrid, "", 1);
+            ProjectJobsTests.Click(groupGrid, "ColumnGroupName", 2);
+            ProjectJobsTests.Type(form, "", Keys.Enter);
+            ProjectJobsTests.Type(form, "", Keys.Enter);
+            System.Windows.Forms.Application.DoEvents();
+            groupRows = groupGrid.RowCount;
             ProjectJobsTests.Click(groupGrid, "ColumnGroupName", 1);
             RevitSession.Descendants(groupGrid).OfType<Button>().OrderBy(b => b.Left).First().PerformClick();
             form.Close();
         }));
         Assert.Empty(Errors);
         Assert.Equal(views.Select((v, i) => i < 2), views.Select(v => v.Groups.Contains("Task")));
+        Assert.Equal(3, groupRows); // Lights, Task and the new-item row: Enter there adds no empty group
     }
 
     [Fact]

@@ -266,6 +266,7 @@ public class ProjectJobsTests
         var doc = revit.Open();
         string carpet = doc.GetElement(new ElementId(1102L)).Name, paint = doc.GetElement(new ElementId(1101L)).Name, tile = doc.GetElement(new ElementId(1103L)).Name;
         string[] below = [];
+        string last = null;
         DialogResult? escaped = null;
         double? kept = null;
         RevitSession.Answering(form =>
@@ -295,6 +296,12 @@ public class ProjectJobsTests
             Type(map, "0.35", Keys.Enter);
             Click(grid, "ReflectanceColumn", Row(tile), 2);
             Type(map, "0.62", Keys.Enter);
+            // Then the user clicks the last material's reflectance, presses Enter to leave it and Enter again on that last row, and types 0.44.
+            last = (string)grid.Rows[grid.RowCount - 1].Cells["MaterialNameColumn"].FormattedValue;
+            Click(grid, "ReflectanceColumn", grid.RowCount - 1);
+            Type(map, "", Keys.Enter);
+            Type(map, "", Keys.Enter);
+            Type(map, "0.44", Keys.Enter);
             ((Button)map.Controls.Find("btnOk", true).Single()).PerformClick();
         }, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new MaterialMapCommand(), TaskDialogResult.CommandLink1)));
         Assert.Equal(DialogResult.None, escaped);
@@ -303,6 +310,7 @@ public class ProjectJobsTests
         Assert.Equal(0.55, stored[carpet].Reflectance, 6);
         Assert.Equal(0.909, stored[paint].Reflectance, 3);
         Assert.Equal([0.45, 0.35, 0.62], new[] { below[0], below[1], tile }.Select(m => Math.Round(stored[m].Reflectance, 6)));
+        Assert.Equal(0.44, stored[last].Reflectance, 6);
     }
 
     [Fact]
