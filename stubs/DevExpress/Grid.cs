@@ -759,7 +759,9 @@ namespace DevExpress.XtraGrid.Views.Base
                 EndUpdate();
             };
             grid.KeyDown += (s, e) => { if (!e.Handled && (e.KeyCode == Keys.F2 || e.KeyCode == Keys.Enter)) { ShowEditor(false); e.Handled = true; } };
-            // A character typed on a cell opens its editor and goes into it; a Space that the grid took as a click on a check box has opened its editor already.
+            // Space on a check box ticks the selector column's row, or opens the check editor, whose box takes the key's release and ticks itself.
+            grid.KeyDown += (s, e) => { if (!e.Handled && e.KeyCode == Keys.Space && grid.CurrentCell is DataGridViewCheckBoxCell cell) { if (ColumnAt(cell.ColumnIndex) == selectorColumn) Select(() => grid.CurrentRow.Selected ^= true); else ShowEditor(false); e.Handled = true; } };
+            // A character typed on a cell opens its editor and goes into it; a Space on a check box has opened its editor already.
             grid.KeyPress += (s, e) => { if (char.IsControl(e.KeyChar) || ActiveEditor is not null) return; ShowEditor(false); ActiveEditor?.Type(e.KeyChar); e.Handled = true; };
             LayoutChanged();
         }

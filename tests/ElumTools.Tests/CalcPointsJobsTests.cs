@@ -251,10 +251,22 @@ public class CalcPointsJobsTests(RevitSession revit)
         var doc = revit.Open();
         var instance = AddOfficePoints(doc);
         var spacing = Spacing(doc);
-        Edit = DoubleTheSpacing;
+        long? masked = null;
+        Edit = form =>
+        {
+            DoubleTheSpacing(form);
+            // The user opens the mask categories by the form's own button, goes Down to the first category's box, ticks it by Space and presses OK.
+            if (form is CalcPointsForm) ProjectJobsTests.Click(form.Controls.Find("btnMaskCategoryForms", true).Single());
+            if (form is not CategorySelectionForm categories) return;
+            var grid = RevitSession.Descendants(categories).OfType<System.Windows.Forms.DataGridView>().Single();
+            ProjectJobsTests.Type(categories, "", System.Windows.Forms.Keys.Down);
+            masked = categories.CategoryElements.Single(c => c.CategoryName == (string)grid.CurrentRow.Cells["GridColumnCategoryName"].FormattedValue).Category.Id.Value;
+            ProjectJobsTests.Space(categories);
+        };
         Assert.Equal(Result.Succeeded, Run(new EditCalcPointsMultipleCommand(), [[instance.Instance.Id.Value.ToString()]]));
-        Assert.Equal(["CalcPointsForm"], ShownForms);
+        Assert.Equal(["CalcPointsForm", "CategorySelectionForm"], ShownForms);
         Assert.Equal(2 * spacing, Spacing(doc), 6);
+        Assert.Equal([$"Category_{masked}"], Assert.Single(doc.GetCalcPointsDefinitions()).CalcPointsSimpleDefinition.Options.MaskIds);
     }
 
     [Fact]

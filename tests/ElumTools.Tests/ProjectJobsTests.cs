@@ -260,6 +260,13 @@ public class ProjectJobsTests
         Send(RevitSession.Descendants(form).Last(x => x.Focused), 0x100, (int)key); // WM_KEYDOWN
     }
 
+    /// <summary>The user presses Space: its key-down, character and key-up each go to the control that has the keyboard at that moment.</summary>
+    internal static void Space(Form form)
+    {
+        foreach (var (message, wParam) in new[] { (0x100, (int)Keys.Space), (0x102, (int)' '), (0x101, (int)Keys.Space) }) // WM_KEYDOWN, WM_CHAR, WM_KEYUP
+            Send(RevitSession.Descendants(form).Last(x => x.Focused), message, wParam);
+    }
+
     [Fact]
     public void MaterialMapReflectanceEditorKeepsTheOldValueOnEscapeAndTakesTheTypedOneOnEnter()
     {

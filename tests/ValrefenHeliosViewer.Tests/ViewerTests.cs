@@ -84,6 +84,9 @@ public class ViewerTests
 
     private static void Press(Keys key) => Post(XplatUI.GetMethod("GetFocus", Hidden).Invoke(null, null), 0x100, (int)key, 0);
 
+    /// <summary>A key's release; the loop made its character from its press.</summary>
+    private static void Release(Keys key) => Post(XplatUI.GetMethod("GetFocus", Hidden).Invoke(null, null), 0x101, (int)key, 0);
+
     private static void Wheel(int delta) => Post(XplatUI.GetMethod("GetFocus", Hidden).Invoke(null, null), 0x20A, delta << 16, 0);
 
     private static void Click(Control control, Point point)
@@ -577,6 +580,7 @@ public class ViewerTests
         string maxParallel = null;
         var labelClear = false;
         var closing = new System.Diagnostics.Stopwatch();
+        string warning = null;
 
         IEnumerable<object> User()
         {
@@ -599,6 +603,23 @@ public class ViewerTests
                 worker.Start(new[] { batch[rows[row].Name], "ProgramMode=HiddenCalculation", "AutoExit=True", $"AutoFinalize={export}", "ProgressCommunicationEnabled=True", "SingleThreadedCalcPoints=True" });
                 while (worker.IsAlive || rows[row].CalculationProgress is not ['✓' or '⚠', ..]) yield return null;
             }
+            // The user goes Home to the rows' boxes, ticks the first by Space and unticks it by Space again, goes Down,
+            // ticks the second and presses Calculate Selected: it runs that row, already completed, so it only says so.
+            var ticked = new List<int[]>();
+            foreach (var key in new[] { Keys.Home, Keys.Space, Keys.Space, Keys.Down, Keys.Space })
+            {
+                Press(key);
+                yield return null;
+                Release(key);
+                yield return null;
+                if (key == Keys.Space) ticked.Add(manager.GridViewBatch.GetSelectedRows().Select(h => rows.IndexOf((IHeliosCalculationBatchRow)manager.GridViewBatch.GetRow(h))).ToArray());
+            }
+            Assert.Equal([[0], [], [1]], ticked);
+            Click(manager.ButtonCalculateSelected, new Point(5, 5));
+            Form box;
+            while ((box = Application.OpenForms.Cast<Form>().FirstOrDefault(f => f.Text == "Warning")) is null) yield return null;
+            warning = (string)Field(box, "msgbox_text");
+            box.Close();
             // The user closes while a worker's progress message arrives and the UI thread is busy.
             var posted = Task.Run(() => new CalculationProgressSender().SendProgressUpdateAsync(batch[rows[0].Name], 1, 2, "Calculating"));
             Assert.True(posted.Wait(TimeSpan.FromSeconds(10)));
@@ -618,6 +639,7 @@ public class ViewerTests
         Assert.StartsWith("✓", rows[1].CalculationProgress);
         // Only the worker with export reports a completion with export.
         Assert.Equal(1, exported);
+        Assert.Equal($"The following 1 calculation(s) are already completed and will be skipped:\r\n\r\n  • {rows[1].Name}\r\n\r\nNo calculations will be performed.", warning);
     }
 
     [Fact]
