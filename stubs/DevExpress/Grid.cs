@@ -101,7 +101,8 @@ namespace DevExpress.XtraGrid
 
         internal class GridSurface : DataGridView
         {
-            public GridSurface() { DoubleBuffered = true; }
+            // The surface has a BindingContext of its own: an editor added to it finds it there, and Mono makes none for the form, which would bind the grid again and reset its current cell.
+            public GridSurface() { DoubleBuffered = true; BindingContext = new BindingContext(); }
             public event DataGridViewCellMouseEventHandler BeforeCellMouseDown;
             protected override void OnCellMouseDown(DataGridViewCellMouseEventArgs e) { BeforeCellMouseDown?.Invoke(this, e); base.OnCellMouseDown(e); }
             // A grid being disposed clears its selection: DevExpress raises no SelectionChanged then. A click selects its row,

@@ -133,11 +133,14 @@ public class GeneralJobsTests(RevitSession revit)
             {
                 if (form is BooleanModeSettingsForm modesForm)
                 {
-                    // The user clicks the Areas mode twice (the first click selects the row, the second opens its editor), presses Down (None to ClipAndReconstructMesh) and OK.
+                    // The user goes down to Areas by keys, Right to its mode, F2, Down (None to ClipAndReconstructMesh) and Enter: the form's first editor opens by the keyboard.
                     var categories = modesForm.Controls.Find("grdCategories", true).Single().Controls.OfType<DataGridView>().Single();
-                    var areas = categories.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells["colCategoryName"].FormattedValue == "Areas").Index;
-                    ProjectJobsTests.Click(categories, "colCategoryMode", areas);
-                    ProjectJobsTests.Click(categories, "colCategoryMode", areas);
+                    int Row(string name) => categories.Rows.Cast<DataGridViewRow>().Single(r => (string)r.Cells["colCategoryName"].FormattedValue == name).Index;
+                    foreach (var key in Enumerable.Repeat(Keys.Down, Row("Areas")).Concat([Keys.Right, Keys.F2, Keys.Down, Keys.Enter]))
+                        ProjectJobsTests.Type(modesForm, "", key);
+                    // Then clicks the Rooms mode twice (the first click selects the row, the second opens its editor), presses Down (None to ClipAndReconstructMesh) and OK.
+                    ProjectJobsTests.Click(categories, "colCategoryMode", Row("Rooms"));
+                    ProjectJobsTests.Click(categories, "colCategoryMode", Row("Rooms"));
                     ProjectJobsTests.Type(modesForm, "", Keys.Down);
                     Find<Button>(modesForm, "btnOk").Select();
                     Find<Button>(modesForm, "btnOk").PerformClick();
@@ -160,6 +163,7 @@ public class GeneralJobsTests(RevitSession revit)
             Assert.Equal(!legacy, CanvasOpenGL.LegacyOpenGL);
             Assert.Equal(!legacy, ApplicationData.SettingsProvider.Load().LegacyOpenGL);
             Assert.Contains(BuiltInCategory.OST_Areas, ApplicationData.SettingsProvider.Load().Calculation.SpatialElements.BooleanMode.ClipAndReconstructMesh);
+            Assert.Contains(BuiltInCategory.OST_Rooms, ApplicationData.SettingsProvider.Load().Calculation.SpatialElements.BooleanMode.ClipAndReconstructMesh);
             Assert.Contains(BuiltInCategory.OST_Walls, ApplicationData.SettingsProvider.Load().Calculation.SpatialElements.BooleanMode.RemoveSlivers);
         }
         finally
