@@ -701,6 +701,9 @@ public sealed class AddEditCalcPoints
             return null;
 
 
+        if (level is null)
+            return doc.Create.NewFamilyInstance(insertion.ToXYZ(), symbol, Autodesk.Revit.DB.Structure.StructuralType.NonStructural);
+
         return doc.Create.NewFamilyInstance(insertion.ToXYZ(), symbol, level, Autodesk.Revit.DB.Structure.StructuralType.NonStructural);
     }
 
