@@ -125,10 +125,10 @@ namespace ElumTools
         {
             // A daylight function picked in one cell is applied to every selected view, not only
             // to the edited row.
-            if (e.Column.FieldName == nameof(ValrefenRevit.ViewWrapper.DaylightFunction))
+            if (e.Column.FieldName == columnDaylightFunction.FieldName)
             {
-                var newValue = (ValrefenCore.SurfaceDaylightType)e.Value;
-                SelectedViews.ForEachValrefen(x => x.DaylightFunction = newValue);
+                foreach (var rowHandle in GridViewView.GetSelectedRows())
+                    GridViewView.SetRowCellValue(rowHandle, e.Column, e.Value);
                 GridControlViews.RefreshDataSource();
                 UpdateGridViewView();
             }
