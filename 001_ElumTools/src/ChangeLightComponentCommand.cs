@@ -64,10 +64,11 @@ namespace ElumTools
                     return HR_DisplayComponent.Composite;
 
                 var componentParameterValue = view?.SharedParameter(Valrefen.Revit.SharedParameter.ViewResultsToUse)?.AsString();
-                // If no results-to-use value is stored, the default follows the calculation mode:
-                // Emergency shows direct light only and every other mode shows global
-                // illumination.
-                if (componentParameterValue.IsNullOrEmpty())
+                // If no results-to-use value is stored, or the stored value names no component
+                // (the results mode stores "Points" or "Spatial Maps"), the default follows the
+                // calculation mode: Emergency shows direct light only and every other mode shows
+                // global illumination.
+                if (componentParameterValue.IsNullOrEmpty() || !System.Enum.TryParse(componentParameterValue, true, out HR_DisplayComponent storedComponent))
                 {
                     var activeMode = view.GetCalculationMode();
                     return activeMode switch
@@ -76,9 +77,7 @@ namespace ElumTools
                         _ => HR_DisplayComponent.Composite,
                     };
                 }
-                // A stored value produces -1, which matches no named component, and
-                // SetLightComponent receives it as it is.
-                return (HR_DisplayComponent)(-1);
+                return storedComponent;
             }
         }
     }

@@ -203,6 +203,11 @@ public class ResultsJobsTests(RevitSession revit)
         Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new EmergencyModeCommand()));
         Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ResetLightComponentCommand()));
         Assert.Equal(HR_DisplayComponent.Direct, doc.ActiveView.GetLightComponent());
+        // Once the view shows spatial maps, the reset still follows the emergency mode.
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new GlobalIlluminationCommand()));
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new SpatialMapModeCommand()));
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ResetLightComponentCommand()));
+        Assert.Equal(HR_DisplayComponent.Direct, doc.ActiveView.GetLightComponent());
     }
 
     [Fact]
