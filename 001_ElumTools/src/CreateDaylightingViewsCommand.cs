@@ -12,7 +12,7 @@ using System.Windows.Forms;
 namespace ElumTools;
 
 [System.Runtime.Versioning.SupportedOSPlatform("windows")]
-[Autodesk.Revit.Attributes.Transaction(TransactionMode.ReadOnly)]
+[Autodesk.Revit.Attributes.Transaction(TransactionMode.Manual)]
 public class CreateDaylightingViewsCommand : ElumToolsProjectCommand
 {
     /// <summary>
@@ -48,12 +48,15 @@ public class CreateDaylightingViewsCommand : ElumToolsProjectCommand
             if (result == DialogResult.OK)
             {
 
-                // The result is not checked, so if the transaction fails the creator's views may
-                // be missing when they are activated below.
-                RevitTransactionWrapper.InvokeTransaction(Doc,
+                // If the transaction fails the creator's views may be missing, so the command stops
+                // before they are activated below.
+                if (!RevitTransactionWrapper.InvokeTransaction(Doc,
                     () => creator.CreateDaylightViews(form.txtInteriorViewName.Text, form.txtExteriorViewName.Text),
                     "Create Daylighting Views Command",
-                    "Could Not Create Daylighting Views");
+                    "Could Not Create Daylighting Views"))
+                {
+                    return Result.Failed;
+                }
 
                 // Both views are opened in turn, so the interior view ends up active and the
                 // exterior one stays open.
