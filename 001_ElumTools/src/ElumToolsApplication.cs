@@ -400,7 +400,7 @@ namespace ElumTools
 						// is used.
 						var newGeometry = instance.CalcPointsSimpleDefinition.Geometry.WithRegions(
 							instance.CalcPointsSimpleDefinition.Geometry.Regions.Concat(
-								NewestRegions.Select(x => BoundaryElement.Create(new ElementInfo(x), false)).Select(y => y.Boundary)).
+								NewestRegions.EmptyIfNullValrefen().Select(x => BoundaryElement.Create(new ElementInfo(x), false)).Select(y => y.Boundary)).
 									ToImmutableArray());
 
 						// This cast assumes every cached instance holds a ProjectedDefinition. Any
@@ -408,6 +408,7 @@ namespace ElumTools
 						instance.CalcPointsDefinition = ((ProjectedDefinition)instance.CalcPointsDefinition).WithSimpleDefinition(
 													instance.CalcPointsSimpleDefinition.WithGeometry(newGeometry));
 					}
+					NewestRegions = null;
 
 					// Display the form with the new regions added. The user will need to click OK again for the points to be added.
 					// Do not do ammendment mode at this point, because points are not done updating yet.
@@ -431,7 +432,8 @@ namespace ElumTools
 				{
 					// Null entries are dropped before BoundaryElement.Create, so a capture with
 					// nothing in it gives an empty boundary list.
-					var boundaries = NewestRegions.Select(x => new ElementInfo(x)).EmptyIfNullValrefen().WhereNotNullValrefen().ToList();
+					var boundaries = NewestRegions.EmptyIfNullValrefen().Select(x => new ElementInfo(x)).WhereNotNullValrefen().ToList();
+					NewestRegions = null;
 					var boundaryElements = BoundaryElement.Create(boundaries, false).ToList();
 					AddEditCalcPoints.Project(ElumToolsCalculationManager.UIApp, boundaryElements, null,
 												false, ElumToolsSettingsType.ProjectedPoints, true);

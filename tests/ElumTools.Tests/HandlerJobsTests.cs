@@ -93,6 +93,24 @@ public class HandlerJobsTests(RevitSession revit)
         Assert.Equal(5001L, Assert.Single(ElumToolsApplication.NewestRegions).Id.Value);
     }
 
+    /// <summary>A region is drawn and its points form shown; then the user starts again and cancels the drawing: no form comes back.</summary>
+    [Fact]
+    public void ACancelledRegionDrawingProjectsNoEarlierRegion()
+    {
+        var doc = OpenInitialized(revit);
+        var shown = new List<string>();
+        void Idle() => RevitSession.Answering(form => { shown.Add(form.GetType().Name); form.Close(); }, () => revit.UIControlled.RaiseIdling(revit.UIApp));
+        ElumToolsApplication.CommandWaitingForRegion = 2;
+        Idle();
+        Change(doc, () => ElementTransformUtils.MoveElement(doc, new ElementId(5001L), new XYZ(1, 0, 0)));
+        Idle();
+        Assert.Equal(["ProjectedCalcPointsForm"], shown);
+        ElumToolsApplication.CommandWaitingForRegion = 2;
+        Idle();
+        Idle();
+        Assert.Equal(["ProjectedCalcPointsForm"], shown);
+    }
+
     [Fact]
     public void DocumentCreatedShowsTheInitializeButton()
     {
