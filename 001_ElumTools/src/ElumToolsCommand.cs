@@ -105,7 +105,8 @@ public abstract class ElumToolsCommand : IExternalCommand, IExternalCommandAvail
             {
                 if (transactionGroup.Start() != TransactionStatus.Started)
                     return Result.Cancelled;
-                if (ExecuteInternal(ref message, elements) == Result.Succeeded)
+                var result = ExecuteInternal(ref message, elements);
+                if (result == Result.Succeeded)
                 {
                     // Assimilate merges the inner transactions into one; any non-succeeded result
                     // leaves the group unassimilated, and disposing it rolls the inner changes
@@ -121,7 +122,7 @@ public abstract class ElumToolsCommand : IExternalCommand, IExternalCommandAvail
                 }
                 else
                 {
-                    return Result.Cancelled;
+                    return result;
                 }
             }
         }

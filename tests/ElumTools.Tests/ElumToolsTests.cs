@@ -242,7 +242,7 @@ public class ElumToolsTests(RevitSession revit)
         Wall Wall() => new FilteredElementCollector(doc).OfClass(typeof(Wall)).Cast<Wall>().First();
         var name = Wall().Name;
 
-        Assert.Equal(Result.Cancelled, revit.Run(new RenameWallCommand(Result.Failed)));
+        Assert.Equal(Result.Failed, revit.Run(new RenameWallCommand(Result.Failed)));
         Assert.Equal(name, Wall().Name);
         Assert.Equal(Result.Succeeded, revit.Run(new RenameWallCommand(Result.Succeeded)));
         Assert.Equal("Renamed", Wall().Name);
