@@ -619,7 +619,8 @@ namespace ElumTools
 			if (!RevitTransactionWrapper.InvokeTransaction(Doc,
 				() =>
 				{
-					UpgradeCalcPointsFamilies();
+					if (!UpgradeCalcPointsFamilies())
+						throw new Exception("Could not upgrade document calculation points family.");
 				},
 				"UpgradeCalcPointsFamilies"))
 			{
