@@ -89,12 +89,12 @@ namespace ElumTools
 			}
 
 			// The save target may not exist yet. Setting Attributes on a FileInfo for a missing
-			// file throws FileNotFoundException, so a new file name chosen in the dialog can end
-			// the command here.
+			// file throws FileNotFoundException, so the flag is only touched for an existing file.
 			FileInfo f = new FileInfo(saveFile);
 			// Clears only the read-only flag so the SaveAs overwrite below is not refused. All
 			// other attributes are kept.
-			f.Attributes = f.Attributes.SetEnumFlag(FileAttributes.ReadOnly, false);
+			if (f.Exists)
+				f.Attributes = f.Attributes.SetEnumFlag(FileAttributes.ReadOnly, false);
 
 			var success = AddParametersToParentCalcPointsFamily(
 				openFile,
@@ -192,9 +192,9 @@ namespace ElumTools
 				parentFamilyDoc))
 				return false;
 
-			// This return value is ignored, so a failed association still goes on to stamp the
-			// version and save.
-			AssociateNestedResultsParameters(parentFamilyDoc);
+			// A failed association stops here, before the version is stamped and the family saved.
+			if (!AssociateNestedResultsParameters(parentFamilyDoc))
+				return false;
 
 			// Update the version parameter.
 			RevitTransactionWrapper.InvokeTransaction(
@@ -324,7 +324,7 @@ namespace ElumTools
 			// of that association is not checked.
 			var p1 = parentDocument.FamilyManager.get_Parameter(CalcPointsFamilyParameterManager.GetCalcPointsSharedParameter("Name").ResourceDescription().ToAscii());
 			var p2 = nestedInstance.SharedParameter(CalcPointsFamilyParameterManager.GetCalcPointsSharedParameter("NameNested"), false);
-			AssoicateParameters(parentDocument, nestedDocument, p1, p2);
+			AssoicateParameters(parentDocument, nestedInstance.Document, p1, p2);
 
 			return true;
 		}
@@ -421,7 +421,7 @@ namespace ElumTools
 				collector.OfCategory(BuiltInCategory.OST_GenericModel);
 				// Only generic-model family instances that are recognised as calc points results
 				// instances are processed. All other instances are ignored.
-				foreach (FamilyInstance ele in collector)
+				foreach (FamilyInstance ele in collector.ToElements())
 				{
 					if (CalcPointsResultsInstance.IsInstance(ele))
 					{
