@@ -517,7 +517,7 @@ namespace ElumTools
           {
             // Rename only sets SymbolName on the wrapper. Names already used by the listed types
             // are passed so the dialog can refuse a duplicate.
-            using ( var form = new NameOrRenameForm( SelectedSymbol.SymbolName, SelectedSymbol.SymbolName, Symbols.Select( x => x.SymbolName ).Distinct() ) )
+            using ( var form = new NameOrRenameForm( getSelectedSymbolOrDefault().SymbolName, getSelectedSymbolOrDefault().SymbolName, Symbols.Select( x => x.SymbolName ).Distinct() ) )
             {
               if ( form.ShowDialog() == DialogResult.OK )
               {
@@ -662,8 +662,8 @@ namespace ElumTools
 
     private void btnUnsupportedLightSourceHelp_ButtonClick( object sender, DevExpress.XtraEditors.Controls.ButtonPressedEventArgs e )
     {
-      // This reads the type from SelectedRecord, so it depends on a record being selected.
-      ShowUnsuppotredLightSourceMessage( SelectedRecord.Instance.Symbol.Photometry.Data.PhotometricType );
+      // This reads the type from the selected symbol, falling back to the focused row.
+      ShowUnsuppotredLightSourceMessage( getSelectedSymbolOrDefault().Photometry.Data.PhotometricType );
     }
 
     private void ShowUnsuppotredLightSourceMessage( global::Valrefen.Core.Photometry.PhotometricType type )
@@ -814,6 +814,7 @@ namespace ElumTools
     /// </summary>
     private void OnNewPhotometricFile( string filepath )
     {
+      SelectedSymbol ??= getSelectedSymbolOrDefault();
       var photometricFile = SelectedSymbol.LoadPhotometricFile( filepath );
       if ( photometricFile.HasParseErrors )
       {
