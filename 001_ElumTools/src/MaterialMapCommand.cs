@@ -45,15 +45,13 @@ namespace ElumTools
 					List<MaterialMapInfo> changedCategoryMapInfo = new List<MaterialMapInfo>();
 
 					// The stored map is reloaded here to compare against the edits; a material
-					// missing from it makes the indexer throw.
+					// missing from it counts as changed.
 					MaterialMap projectMaterialMapFromRevit = RevitTransactionWrapper.InvokeTransaction(Doc, () => MaterialMap.Load(Doc), "Load Material Map.", "Failed to load Material Map.");
 
 
 					foreach (MaterialMapInfo newMaterialMapInfo in projectMaterialMap.Map.Values)
 					{
-						MaterialMapInfo oldMaterialMapInfo = projectMaterialMapFromRevit.Map[newMaterialMapInfo.MaterialName];
-
-						if (MaterialMapInfo.MaterialsAreUnequal(newMaterialMapInfo, oldMaterialMapInfo))
+						if (!projectMaterialMapFromRevit.Map.TryGetValue(newMaterialMapInfo.MaterialName, out MaterialMapInfo oldMaterialMapInfo) || MaterialMapInfo.MaterialsAreUnequal(newMaterialMapInfo, oldMaterialMapInfo))
 							changedMaterialMapInfo.Add(newMaterialMapInfo);
 					}
 
@@ -74,9 +72,7 @@ namespace ElumTools
 
 							foreach (MaterialMapInfo newMaterialMapInfo in linkMaterialMap.Map.Values)
 							{
-								MaterialMapInfo oldMaterialMapInfo = linkMaterialMapFromRevit.Map[newMaterialMapInfo.MaterialName];
-
-								if (MaterialMapInfo.MaterialsAreUnequal(newMaterialMapInfo, oldMaterialMapInfo))
+								if (!linkMaterialMapFromRevit.Map.TryGetValue(newMaterialMapInfo.MaterialName, out MaterialMapInfo oldMaterialMapInfo) || MaterialMapInfo.MaterialsAreUnequal(newMaterialMapInfo, oldMaterialMapInfo))
 									changedMaterialMapInfo.Add(newMaterialMapInfo);
 							}
 
@@ -157,7 +153,7 @@ namespace ElumTools
 				var map = materialMap.Map;
 				// Marks entries whose material lies on a selected element; a transmissive one also
 				// sets the custom-category flag.
-				var infosContainingSelectedMaterials = map.Values.Where(x => selectedMaterialIds.Contains(x.Material.UniqueId));
+				var infosContainingSelectedMaterials = map.Values.Where(x => x.Material != null && selectedMaterialIds.Contains(x.Material.UniqueId));
 
 				foreach (var info in infosContainingSelectedMaterials)
 				{
