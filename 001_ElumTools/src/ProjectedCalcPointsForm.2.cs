@@ -207,7 +207,7 @@ namespace ElumTools
                     prpStatistics.SelectedObject = null;
                 }
 
-                foreach (BaseRow row in prpStatistics.VisibleRows)
+                foreach (BaseRow row in AllRows(prpStatistics.Rows))
                 {
                     // Row visibility follows boolean properties on StatisticsSettings with names
                     // matching the row field names, ignoring case; rows with no matching property
@@ -225,6 +225,16 @@ namespace ElumTools
             if (DpiFactor != 1)
             {
                 prpStatistics.BestFit();
+            }
+        }
+
+        private static IEnumerable<BaseRow> AllRows(VGridRows rows)
+        {
+            foreach (BaseRow row in rows)
+            {
+                yield return row;
+                foreach (BaseRow child in AllRows(row.ChildRows))
+                    yield return child;
             }
         }
 
@@ -322,7 +332,7 @@ namespace ElumTools
                 }
                 else
                 {
-                    Names[i] = Instances[i - 1].CalcPointsDefinition.Name;
+                    Names[i] = Instances[i - 1].CalcPointsDefinition?.Name;
                 }
             }
 

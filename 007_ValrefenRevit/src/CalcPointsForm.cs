@@ -890,7 +890,7 @@ namespace Valrefen.Revit
                 {
                     this.prpStatistics.SelectedObject = null;
                 }
-                foreach (DevExpress.XtraVerticalGrid.Rows.BaseRow row in this.prpStatistics.VisibleRows)
+                foreach (DevExpress.XtraVerticalGrid.Rows.BaseRow row in this.prpStatistics.Rows)
                 {
                     // Each grid row is matched case-insensitively to a public property of the
                     // statistics settings with the same name. A matching row takes that property's

@@ -356,9 +356,11 @@ namespace DevExpress.XtraVerticalGrid
             set { selected = value; hidden.Clear(); Show(); }
         }
 
-        public IEnumerable<Rows.BaseRow> VisibleRows => selected is null ? Enumerable.Empty<Rows.BaseRow>() :
+        public Rows.VGridRows Rows => new(selected is null ? new List<Rows.BaseRow>() :
             TypeDescriptor.GetProperties(selected).Cast<PropertyDescriptor>().Where(p => p.IsBrowsable)
-                .Select(p => new Rows.BaseRow(p.Name, visible => { if (visible) hidden.Remove(p.Name); else hidden.Add(p.Name); Show(); })).ToList();
+                .Select(p => new Rows.BaseRow(p.Name, !hidden.Contains(p.Name), visible => { if (visible) hidden.Remove(p.Name); else hidden.Add(p.Name); Show(); })).ToList());
+
+        public IEnumerable<Rows.BaseRow> VisibleRows => Rows.Where(r => r.Visible).ToList();
 
         void Show() => base.SelectedObject = selected is null ? null : hidden.Count == 0 ? selected : new Filter(selected, hidden);
 
@@ -411,10 +413,16 @@ namespace DevExpress.XtraVerticalGrid.Rows
     public class BaseRow
     {
         readonly Action<bool> setVisible;
-        bool visible = true;
-        internal BaseRow(string fieldName, Action<bool> setVisible) { Properties = new(fieldName); this.setVisible = setVisible; }
+        bool visible;
+        internal BaseRow(string fieldName, bool visible, Action<bool> setVisible) { Properties = new(fieldName); this.visible = visible; this.setVisible = setVisible; }
         public RowProperties Properties { get; }
+        public VGridRows ChildRows { get; } = new(new List<BaseRow>());
         public bool Visible { get => visible; set { visible = value; setVisible(value); } }
+    }
+
+    public class VGridRows : System.Collections.ObjectModel.Collection<BaseRow>
+    {
+        internal VGridRows(IList<BaseRow> rows) : base(rows) { }
     }
 
     public class DefaultEditor
