@@ -71,11 +71,10 @@ public partial class ProjectedCalcPointsForm : ValrefenForm
                 var excludeCategorys = ExcludeCategories?.Select((Category x) => x.Id.Value).Select((long x) => $"Category_{x}").ToList();
                 var masks = MaskElements?.Select((ElementInfo x) => x.UniqueLinkId).ToList();
                 var maskCategories = MaskCategories?.Select((Category x) => x.Id.Value).Select((long x) => $"Category_{x}").ToList();
-                // Each list is null when its property is null, so this line assumes all six
-                // selections are set once definitions are loaded. Category ids become
-                // "Category_<id>" so category entries share one id set with element ids; category
-                // 42 becomes "Category_42".
-                ProjectedOptions options = d.Options.WithTargetIds(targets.Concat(targetCategories).ToHashSet()).WithExcludeIds(excludes.Concat(excludeCategorys).ToHashSet()).WithMaskIds(masks.Concat(maskCategories).ToHashSet());
+                // Each list is null when its property is null, and counts as empty. Category ids
+                // become "Category_<id>" so category entries share one id set with element ids;
+                // category 42 becomes "Category_42".
+                ProjectedOptions options = d.Options.WithTargetIds(targets.EmptyIfNullValrefen().Concat(targetCategories.EmptyIfNullValrefen()).ToHashSet()).WithExcludeIds(excludes.EmptyIfNullValrefen().Concat(excludeCategorys.EmptyIfNullValrefen()).ToHashSet()).WithMaskIds(masks.EmptyIfNullValrefen().Concat(maskCategories.EmptyIfNullValrefen()).ToHashSet());
                 d = d.WithOptions(options);
                 return d;
             }, forceUpdate: false, forceInvalidate: false);
@@ -197,6 +196,7 @@ public partial class ProjectedCalcPointsForm : ValrefenForm
 
     private void UpdateForm()
     {
+        bool ownsUpdating = false;
         try
         {
             IReadOnlyList<CalcPointsDefinitionInstance> instances = SelectedInstances;
@@ -249,10 +249,11 @@ public partial class ProjectedCalcPointsForm : ValrefenForm
             }
 
             // This guard stops re-entry when setting control values raises change events that call
-            // back into UpdateForm. An exception skips the reset to false below, which would leave
-            // later calls blocked.
+            // back into UpdateForm. An exception resets it to false in the handler below, so
+            // later calls are not blocked.
             if (Updating) return;
             Updating = true;
+            ownsUpdating = true;
 
             if (!UpdateViewerOnly)
             {
@@ -298,6 +299,7 @@ public partial class ProjectedCalcPointsForm : ValrefenForm
         }
         catch (Exception exception)
         {
+            if (ownsUpdating) Updating = false;
             exception.Log("OnDefinitionChanged");
         }
     }
