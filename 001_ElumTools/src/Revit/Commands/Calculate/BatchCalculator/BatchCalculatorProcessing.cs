@@ -134,8 +134,8 @@ namespace ElumTools.Revit.Commands.Calculate.BatchCalculator
         public bool IsSuccessfulButEmpty(BoundarySelectionResult result)
         {
             if (result == null) return false;
-            // Throws if RoomGroups is null while DialogResult is Succeeded, unlike HasValidGroups.
-            return result.DialogResult == Result.Succeeded && !result.RoomGroups.Any();
+            // A null RoomGroups counts as empty, as in HasValidGroups.
+            return result.DialogResult == Result.Succeeded && (result.RoomGroups == null || !result.RoomGroups.Any());
         }
 
         public bool IsCancelled(BoundarySelectionResult result)
