@@ -386,6 +386,7 @@ namespace ElumTools.Revit.Exporters.ViewSelectionForm
             StartTransaction();
             var inSessionSet = new ViewSet();
             inSessionSet.Insert(_document.ActiveView);
+            printManager.ViewSheetSetting.CurrentViewSheetSet = printManager.ViewSheetSetting.InSession;
             printManager.ViewSheetSetting.InSession.Views = inSessionSet;
             printManager.ViewSheetSetting.SaveAs("<In-Session>");
             CommitTransaction();
