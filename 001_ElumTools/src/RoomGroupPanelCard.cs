@@ -705,9 +705,9 @@ namespace ElumTools
                 }
             }
 
-            // Flip the local selection flag and persist to the group settings.
-            _isSelected = !_isSelected;
+            // Flip the group's Calculate flag; the card's selection shows it.
             _currentGroup.Calculate = !_currentGroup.Calculate;
+            _isSelected = _currentGroup.Calculate;
             ApplySelectionVisualState(_isSelected);
 
             // Notify the parent form of the selection change
