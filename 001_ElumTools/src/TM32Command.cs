@@ -13,7 +13,7 @@ using RevitMessages = Valrefen.Revit.RevitMessages;
 namespace ElumTools;
 
 [System.Runtime.Versioning.SupportedOSPlatform("windows")]
-[Autodesk.Revit.Attributes.Transaction(TransactionMode.ReadOnly)]
+[Autodesk.Revit.Attributes.Transaction(TransactionMode.Manual)]
 public class TM32Command : ElumToolsTestCommand
 {
     public override Result Execute()
