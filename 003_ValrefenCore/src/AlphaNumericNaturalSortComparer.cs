@@ -2,6 +2,7 @@ namespace Valrefen.Core;
 
 using System;
 using System.Collections.Generic;
+using System.Numerics;
 using System.Text;
 
 public class AlphaNumericNaturalSortComparer : IComparer<string>
@@ -73,11 +74,11 @@ public class AlphaNumericNaturalSortComparer : IComparer<string>
 
 			if (char.IsDigit(section1[0]) && char.IsDigit(section2[0]))
 			{
-				// Parses digit runs as Int32. A run longer than Int32 can hold throws
-				// OverflowException. Equal values such as "01" and "1" fall through and the
+				// Parses digit runs as BigInteger, so runs of any length compare by value.
+				// Equal values such as "01" and "1" fall through and the
 				// comparison continues.
-				var value1 = Convert.ToInt32(section1.ToString());
-				var value2 = Convert.ToInt32(section2.ToString());
+				var value1 = BigInteger.Parse(section1.ToString());
+				var value2 = BigInteger.Parse(section2.ToString());
 
 				if (value1 < value2)
 				{
