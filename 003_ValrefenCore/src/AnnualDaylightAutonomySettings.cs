@@ -194,8 +194,8 @@ namespace Valrefen.Core
                 {
                     double unitValue;
                     // A number that comes before any known field is never converted.
-                    if (!currentSku.IsNullOrEmpty() && double.TryParse(criteria, out unitValue))
-                        criteriaOperatorParts[i] = ValrefenUnitConversion.ConvertUnits(unitValue, fromUnits[currentSku], toUnits[currentSku]).ToString(CultureInfo.CurrentCulture);
+                    if (!currentSku.IsNullOrEmpty() && double.TryParse(criteria, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out unitValue))
+                        criteriaOperatorParts[i] = ValrefenUnitConversion.ConvertUnits(unitValue, fromUnits[currentSku], toUnits[currentSku]).ToString(CultureInfo.InvariantCulture);
                 }
             }
 
