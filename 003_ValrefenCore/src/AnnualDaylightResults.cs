@@ -41,17 +41,17 @@ namespace Valrefen.Core
         [DataMember(Name = "DaylightSavingTime")]
         private DaylightSavingTimeSettings _DaylightSavingTime;
 
-        private readonly AnnualDaylightResultsSettings DefaultResultsSettings = AnnualDaylightResultsSettings.IES_LM_83_2012;
+        private AnnualDaylightResultsSettings DefaultResultsSettings = AnnualDaylightResultsSettings.IES_LM_83_2012;
 
         /// <summary>
         /// Per-definition indices into Data's sample arrays for hours the occupancy schedule marks
         /// as occupied. These are filled on first use and never cleared.
         /// </summary>
-        private readonly Dictionary<string, List<int>> _OccupiedSampleIndices = new Dictionary<string, List<int>>();
-        private readonly Dictionary<DaylightMetric, ResultGroup> _TemporalResults = new Dictionary<DaylightMetric, ResultGroup>();
-        private readonly Dictionary<DaylightMetric, Statistics> _StatisticResults = new Dictionary<DaylightMetric, Statistics>();
-        private readonly Dictionary<TemporalMapKey, AnnualDaylightTemporalMap> _TemporalMaps = new Dictionary<TemporalMapKey, AnnualDaylightTemporalMap>();
-        private readonly Dictionary<SpatialMapKey, SurfaceGeometry3> _SpatialMaps = new Dictionary<SpatialMapKey, SurfaceGeometry3>();
+        private Dictionary<string, List<int>> _OccupiedSampleIndices = new Dictionary<string, List<int>>();
+        private Dictionary<DaylightMetric, ResultGroup> _TemporalResults = new Dictionary<DaylightMetric, ResultGroup>();
+        private Dictionary<DaylightMetric, Statistics> _StatisticResults = new Dictionary<DaylightMetric, Statistics>();
+        private Dictionary<TemporalMapKey, AnnualDaylightTemporalMap> _TemporalMaps = new Dictionary<TemporalMapKey, AnnualDaylightTemporalMap>();
+        private Dictionary<SpatialMapKey, SurfaceGeometry3> _SpatialMaps = new Dictionary<SpatialMapKey, SurfaceGeometry3>();
         /// <summary>
         /// Built lazily from CalcPointsSettings and Library. It is not serialized, so it is rebuilt
         /// after deserialization.
@@ -60,6 +60,17 @@ namespace Valrefen.Core
         private DefinitionGroup _CalcPointsDefinitions;
         private SeriesGroup _CalcPointsSeries;
         private int? _hashCodeCache;
+
+        [OnDeserializing]
+        private void OnDeserializing(StreamingContext context)
+        {
+            DefaultResultsSettings = AnnualDaylightResultsSettings.IES_LM_83_2012;
+            _OccupiedSampleIndices = new Dictionary<string, List<int>>();
+            _TemporalResults = new Dictionary<DaylightMetric, ResultGroup>();
+            _StatisticResults = new Dictionary<DaylightMetric, Statistics>();
+            _TemporalMaps = new Dictionary<TemporalMapKey, AnnualDaylightTemporalMap>();
+            _SpatialMaps = new Dictionary<SpatialMapKey, SurfaceGeometry3>();
+        }
 
         #endregion Private Fields
 
@@ -160,20 +171,23 @@ namespace Valrefen.Core
         /// </summary>
         private List<int> OccupiedSampleIndices(string definitionId)
         {
-            if (!_OccupiedSampleIndices.ContainsKey(definitionId))
+            lock (_OccupiedSampleIndices)
             {
-                var settings = ResultsSettings[definitionId];
-                var indices = Data.Samples
-                    .Where(s => settings.OccupancySchedule.Occupancy(s) > 0)
-                    .Select(s => s.ToSolarTime(DaylightSavingTime))
-                    .Select(s => Data.SampleIndexLookup.GetValueOrDefaultValrefen(s, -1))
-                    .Where(i => i >= 0)
-                    .ToList();
+                if (!_OccupiedSampleIndices.ContainsKey(definitionId))
+                {
+                    var settings = ResultsSettings[definitionId];
+                    var indices = Data.Samples
+                        .Where(s => settings.OccupancySchedule.Occupancy(s) > 0)
+                        .Select(s => s.ToSolarTime(DaylightSavingTime))
+                        .Select(s => Data.SampleIndexLookup.GetValueOrDefaultValrefen(s, -1))
+                        .Where(i => i >= 0)
+                        .ToList();
 
-                _OccupiedSampleIndices[definitionId] = indices;
+                    _OccupiedSampleIndices[definitionId] = indices;
+                }
+
+                return _OccupiedSampleIndices[definitionId];
             }
-
-            return _OccupiedSampleIndices[definitionId];
         }
 
         public ResultGroup TemporalResults(DaylightMetric metric)
