@@ -212,7 +212,7 @@ public class AnnualDaylightResultsData : IEquatable<AnnualDaylightResultsData>
         ];
 
         // seriesIndex is the running column index across all series, not the index within one
-        // series. It is also the index read from each sample's Values.
+        // series. Each sample's Values is read at the position index i within the series.
         var seriesIndex = 0;
         foreach (var series in Series.Series)
         {
@@ -228,7 +228,7 @@ public class AnnualDaylightResultsData : IEquatable<AnnualDaylightResultsData>
                      s++
                     )
                 {
-                    var illum = data[s].Values[seriesIndex];
+                    var illum = data[s].Values[i];
                     result[s, seriesIndex] = illum;
                 }
 
@@ -281,7 +281,8 @@ public class AnnualDaylightResultsData : IEquatable<AnnualDaylightResultsData>
         foreach (var s in Series.Series)
         {
             if (
-                GetResults(s, metric).Count()
+                GetResults(s, metric).IsDefault
+                || GetResults(s, metric).Count()
                 != this.Samples.Count()
             )
             {
