@@ -269,8 +269,7 @@ public class AnnualDaylightResultsSettings : IEquatable<AnnualDaylightResultsSet
 
     /// <summary>
     /// The copy is shallow, so the metric settings and schedule instances are shared with the
-    /// source. _hashCodeCache is copied too, so the copy can return the source's cached hash even
-    /// after the action changes a field.
+    /// source. _hashCodeCache is cleared on the copy, so its hash is computed from its own fields.
     /// </summary>
     private AnnualDaylightResultsSettings ShallowCopyWith(
         Action<AnnualDaylightResultsSettings> action
@@ -278,6 +277,7 @@ public class AnnualDaylightResultsSettings : IEquatable<AnnualDaylightResultsSet
     {
         AnnualDaylightResultsSettings copy =
             (AnnualDaylightResultsSettings)this.MemberwiseClone();
+        copy._hashCodeCache = null;
         action.Invoke(copy);
         return copy;
     }

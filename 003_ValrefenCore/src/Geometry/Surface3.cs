@@ -88,8 +88,9 @@ namespace Valrefen.Core
         private Surface3 ShallowCopyWith(Action<Surface3> action)
         {
             // Only the id or material changes through this path, so the cached geometry carries
-            // over to the copy.
+            // over to the copy; the cached hash covers both and is cleared.
             var copy = (Surface3)MemberwiseClone();
+            copy._hashCodeCache = null;
             action(copy);
             return copy;
         }
