@@ -178,5 +178,11 @@ public class InfraTests
 
         Assert.NotEmpty(results);
         Assert.Contains(results, r => r.ScoreIsValid && r.Statistics.Minimum >= 0.5);
+
+        var brighter = estimator.WithLayout(estimator.Layout.WithMinimumIlluminance(1));
+        Assert.Equal(AreaEstimator.Status.Complete, brighter.Calculate().GetAwaiter().GetResult());
+        var valid = brighter.CalculateOptimizerResults().Where(r => r.ScoreIsValid).ToList();
+        Assert.NotEmpty(valid);
+        Assert.All(valid, r => Assert.True(r.Statistics.Minimum >= 1, r.Statistics.Minimum.ToString()));
     }
 }

@@ -59,11 +59,11 @@ namespace Valrefen.Core.AreaEstimator {
         private ImmutableArray<Result> _OptimizerResults = ImmutableArray<Result>.Empty;
         private ImmutableArray<ContourFinder<Result>> _OptimizerResultsNodes = ImmutableArray<ContourFinder<Result>>.Empty;
         private ImmutableDictionary<Vector3, Result> _ResultsLookup = ImmutableDictionary<Vector3, Result>.Empty;
-        private readonly object UpdatingResultsThreadLock = new object();
+        private object UpdatingResultsThreadLock = new object();
 
         // Stopwaches for progress reporting
-        private readonly Stopwatch Watch = new Stopwatch();
-        private readonly object ReportingProgressThreadLock = new object();
+        private Stopwatch Watch = new Stopwatch();
+        private object ReportingProgressThreadLock = new object();
         private TimeSpan Reported = TimeSpan.FromMilliseconds(0);
 
         public AreaEstimator(SourceDefinition source, Layout layout, Display display, AreaEstimatorOptions options) {
@@ -74,13 +74,36 @@ namespace Valrefen.Core.AreaEstimator {
         }
 
         /// <summary>
-        /// MemberwiseClone also copies the cached and calculation fields, including references to
-        /// the same stopwatch and lock objects.
+        /// MemberwiseClone also copies the cached and calculation fields, which are then reset on
+        /// the copy.
         /// </summary>
         private AreaEstimator ShallowCopyWith(Action<AreaEstimator> action) {
             AreaEstimator clone = (AreaEstimator)MemberwiseClone();
+            clone.ResetCalculationState();
             action(clone);
             return clone;
+        }
+
+        [OnDeserialized]
+        private void OnDeserialized(StreamingContext context) {
+            ResetCalculationState();
+        }
+
+        private void ResetCalculationState() {
+            Templates = ImmutableDictionary<double, LuminaireTemplate>.Empty;
+            _Luminaire = null;
+            _SolutionSpaceBox = null;
+            _ValidatedResolution = null;
+            _Results = ImmutableArray<Result>.Empty;
+            _OptimizerResults = ImmutableArray<Result>.Empty;
+            _OptimizerResultsNodes = ImmutableArray<ContourFinder<Result>>.Empty;
+            _ResultsLookup = ImmutableDictionary<Vector3, Result>.Empty;
+            Optimizers = default(ImmutableArray<ContourFinder<Result>>);
+            Tree = null;
+            UpdatingResultsThreadLock = new object();
+            Watch = new Stopwatch();
+            ReportingProgressThreadLock = new object();
+            Reported = TimeSpan.FromMilliseconds(0);
         }
 
         public SourceDefinition Source {
