@@ -228,19 +228,20 @@ public class AreaEstimatorResult
             var defaultCss = ContourStyles.CreateContourStyles(new[] {tweakedResult}, Result.Estimator.Layout.IlluminanceDisplayUnits, true);
             var defaultCs = defaultCss.Styles[Metric.DirectIlluminance];
 
-            // If every default contour lies below the minimum, the default style is used as it is,
-            // with no contour at the minimum added.
-            if (defaultCs.ContourSettings.All(
-                    s => s.Value < Result.Estimator.Layout.MinimumIlluminance))
-            {
-                return defaultCs;
-            }
-
             // The minimum is held in footcandles, so it is converted to display units to compare
             // with the contour values, and the list is converted back before the colour scheme is
             // built.
             var minimum = ValrefenUnitConversion.ConvertUnits(Result.Estimator.Layout.MinimumIlluminance, Units.Footcandles,
                 Result.Estimator.Layout.IlluminanceDisplayUnits);
+
+            // If every default contour lies below the minimum, the default style is used as it is,
+            // with no contour at the minimum added.
+            if (defaultCs.ContourSettings.All(
+                    s => s.Value < minimum))
+            {
+                return defaultCs;
+            }
+
             var newContourSettings = 
                 ContourSettings.CreateContourSettings(
                     ValueColorMap.ContoursFixedColorScheme(
