@@ -83,6 +83,7 @@ public class WebToolInput : IEquatable<WebToolInput>
         // MemberwiseClone shares the arrays, dictionary and nested objects with the source
         // instance. Only the fresh copy is changed by the action.
         var copy = (WebToolInput)MemberwiseClone();
+        copy._hashCodeCache = null;
         action(copy);
         return copy;
     }
