@@ -117,13 +117,15 @@ namespace Valrefen.Core.AreaEstimator
         }
 
         /// <summary>
-        /// With methods copy only the stored fields. Bounds, BoundingBox and any cached grid are
-        /// carried over unchanged and are not recomputed for the new values.
+        /// With methods copy the stored fields. Bounds and BoundingBox are recomputed for the new
+        /// values, and any cached grid is dropped so it is rebuilt on next access.
         /// </summary>
         private LuminaireTemplate ShallowCopyWith(Action<LuminaireTemplate> action)
         {
             var copy = (LuminaireTemplate)MemberwiseClone();
             action(copy);
+            copy._Template = default;
+            copy.Initialize();
             return copy;
         }
 
