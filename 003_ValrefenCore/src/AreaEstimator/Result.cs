@@ -28,6 +28,10 @@ public class Result {
 
   private Result ShallowCopyWith(Action<Result> action) {
     var copy = (Result)MemberwiseClone();
+    copy._Statistics = null;
+    copy._Score = null;
+    copy._FailureScore = null;
+    copy._Scores = null;
     action(copy);
     return copy;
   }
@@ -87,8 +91,8 @@ public class Result {
 
   public double Score {
     get {
-      // Score and the other cached members are filled on first read and kept; With* copies are
-      // shallow, so a copy can carry caches computed for the old values.
+      // Score and the other cached members are filled on first read and kept; With* copies start
+      // with empty caches and compute them for their own values.
       if (_Score is not { } value) {
         _Score = value = CalculateScore();
       }
@@ -127,7 +131,7 @@ public class Result {
       if (_FailureScore is not { } value) {
         // The most negative arbitrary score, naming the criterion that fails worst. If every
         // arbitrary score is NaN, MinBy returns the default pair.
-        _FailureScore = value = Scores[false].Where(s => !double.IsNaN(s.Value)).MinBy(s => s.Value);
+        _FailureScore = value = Scores[false].Where(s => !double.IsNaN(s.Value)).DefaultIfEmpty().MinBy(s => s.Value);
       }
       return value;
     }
