@@ -16,7 +16,7 @@ namespace Valrefen.Core.CalcPoints
 		/// The parameterless form assumes a point spacing of 1, giving a text size of 0.3.
 		/// </summary>
 		public CalcPointsDisplayStyle()
-			: this(1) { }
+			: this(1.0) { }
 		/// <summary>
 		/// Text size is derived from point spacing: spacing 2 gives 2 * 0.3 = 0.6.
 		/// </summary>
