@@ -66,6 +66,7 @@ namespace Valrefen.Core.CalcPoints
 		private Definition ShallowCopyWith(Action<Definition> action)
 		{
 			var copy = (Definition)MemberwiseClone();
+			copy._hashCodeCache = null;
 			action(copy);
 			return copy;
 		}
