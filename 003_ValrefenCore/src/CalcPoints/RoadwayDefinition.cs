@@ -76,12 +76,14 @@ namespace Valrefen.Core.CalcPoints
                             }
                             break;
                         case ObserverRoadwayLocationType.PerLane:
+                            observers = new List<Observer>();
                             observers.Add(CreateObserver($"Lane_{i}", lane.Geometry.CenterLine.Segments.First(), lane.Geometry.Width, options.Observer));
                             break;
                         case ObserverRoadwayLocationType.PerRow:
                             // Copied because the lambda is evaluated after i is incremented; the
                             // row index j follows the order of the across-roadway lines.
                             var laneIndex = i;
+                            observers = new List<Observer>();
                             observers.AddValrefen(lines.Select((line, j) => CreateObserver($"Lane_{laneIndex}_{j}", line.Segments.First(), parameters: options.Observer)));
                             break;
                         case ObserverRoadwayLocationType.None:
@@ -89,8 +91,8 @@ namespace Valrefen.Core.CalcPoints
                             break;
                     }
 
-                    // The observers list keeps growing across lanes, so in per-lane and per-row
-                    // modes a later lane's series also carries the observers of earlier lanes.
+                    // In per-lane and per-row modes each lane starts a new observers list, so a
+                    // lane's series carries only its own observers.
                     var series = SeriesCreator.Create("Id", Id, lines, opt, metric, observers);
 
                     seriess.Add(series);
@@ -225,13 +227,13 @@ namespace Valrefen.Core.CalcPoints
             var offset = center ? remainderDistance * 0.5 : 0;
             offset += totalStartBuffer;
             offset += startOffset;
-            // Offset limits are multiples of spacing; with both factors 0 any positive offset
-            // loses half a spacing, e.g. 0.5 becomes 0.5 - 1.5 = -1.0 for spacing 3.
-            if (offset < minimumStartSpacingOffsetFactor * spacing)
+            // Offset limits are multiples of spacing; with both factors 0 no limits apply.
+            var applyOffsetLimits = minimumStartSpacingOffsetFactor != 0 || maximumStartSpacingOffsetFactor != 0;
+            if (applyOffsetLimits && offset < minimumStartSpacingOffsetFactor * spacing)
             {
                 offset += spacing * 0.5;
             }
-            if (offset > maximumStartSpacingOffsetFactor * spacing)
+            if (applyOffsetLimits && offset > maximumStartSpacingOffsetFactor * spacing)
             {
                 offset -= spacing * 0.5;
             }
@@ -248,9 +250,8 @@ namespace Valrefen.Core.CalcPoints
 
             // Results
             var results = new List<double>();
-            // Note the start buffer is added here and was already in the offset, so it counts
-            // twice when non-zero.
-            for (double d = startDistance + totalStartBuffer + offset; d <= endDistance - totalEndBuffer; d += spacing)
+            // The start buffer is already included in the offset.
+            for (double d = startDistance + offset; d <= endDistance - totalEndBuffer; d += spacing)
             {
                 results.Add(d);
             }
