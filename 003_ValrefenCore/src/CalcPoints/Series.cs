@@ -175,6 +175,7 @@ namespace Valrefen.Core.CalcPoints
             // strings. The action then reassigns one field on the copy only, leaving this instance
             // unchanged.
             var result = (Series)MemberwiseClone();
+            result._hashCodeCache = null;
             action(result);
             return result;
         }
