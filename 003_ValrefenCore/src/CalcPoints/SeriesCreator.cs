@@ -50,6 +50,12 @@ namespace Valrefen.Core.CalcPoints
 
             var box = modified.BoundingBox;
             var spacing = options.PointSpacing;
+            // A spacing of zero or less on either axis would loop forever, so no points are
+            // produced.
+            if (spacing.X <= 0 || spacing.Y <= 0)
+            {
+                return new List<Vector3>();
+            }
             // A given origin is in world space and is taken into the local frame. Without one, the
             // grid is anchored at the box center.
             var origin = options.Origin?.Transform(transform.Inverse);
@@ -81,8 +87,7 @@ namespace Valrefen.Core.CalcPoints
             var startY = origin.Y;
             var endY = origin.Y;
             // Step outward from the origin in whole spacings until the box is covered on each
-            // side, so the grid stays aligned to the origin rather than to the box corner. A
-            // spacing of zero or less would keep these loops from ending.
+            // side, so the grid stays aligned to the origin rather than to the box corner.
             while (startX > box.Minimum.X)
             {
                 startX -= spacing.X;
@@ -438,7 +443,7 @@ namespace Valrefen.Core.CalcPoints
                     orientationNormals.Add(Vector3.UnitZ.Transform(transform, true, false));
                     break;
                 case MeterAimingMode.Directional:
-                    orientationNormals.Add(CalculateCalcPointOrientationFromNormalDirection(meterAiming.Parameter));
+                    orientationNormals.Add(CalculateCalcPointOrientationFromNormalDirection(meterAiming.Parameter.Unit()));
                     break;
                 case MeterAimingMode.AtPoint:
                     orientationNormals.Add(meterAiming.Parameter);
