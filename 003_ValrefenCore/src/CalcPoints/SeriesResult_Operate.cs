@@ -10,13 +10,12 @@ namespace Valrefen.Core.CalcPoints
         #region Methods
 
         /// <summary>
-        /// Each element of operand0 yields the same result, combining all of operand1; the element
-        /// itself is not used.
+        /// Each element of operand0 yields a result combining that element with all of operand1.
         /// </summary>
         public static IEnumerable<SeriesResult> Operate(Func<double, double, double> operation,
             IReadOnlyList<SeriesResult> operand0, IReadOnlyList<SeriesResult> operand1)
         {
-            return operand0.Select((o) => SeriesResult.Operate(operation, operand1));
+            return operand0.Select((o) => SeriesResult.Operate(operation, new[] { o }.Concat(operand1).ToList()));
         }
 
         /// <summary>
