@@ -310,8 +310,9 @@ namespace Valrefen.Core.CalcPoints
                     break;
                 case "Line":
                     return new CalcPointsDisplayStyle(options.LineOptions.PointSpacing, Vector3.UnitZ, Vector3.UnitX);
-                // This matches only the id "Point"; the series created above is named "Points".
+                // This matches the id "Point" and the series created above, named "Points".
                 case "Point":
+                case "Points":
                     return new CalcPointsDisplayStyle(ApproximatePointsPointSpacing(geometry, options),
                         Vector3.UnitZ, Vector3.UnitX);
                 default:
