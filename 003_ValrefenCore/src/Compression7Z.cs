@@ -402,6 +402,7 @@ public static partial class Compression7Z
 				$"Caller:  {CallerName.Property}  {CallerName.Method}  {CallerName.File}"
 			});
 			e.Log(message);
+			throw;
 		}
 
 		// Reached on failure. It returns the refreshed target, which may or may not exist.

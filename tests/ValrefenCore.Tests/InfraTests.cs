@@ -49,6 +49,19 @@ public class InfraTests
         Assert.Equal(text, Compression7Z.Decompress(sevenZip));
 
         Assert.Equal(text, CompressionZip.Decompress(CompressionZip.Compress(text)));
+
+        // A failed extraction over an earlier file reports the failure rather than that file.
+        var folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()));
+        var path = Path.Combine(folder.FullName, "solution.txt");
+        File.WriteAllText(path, "earlier");
+        try
+        {
+            Assert.ThrowsAny<Exception>(() => Compression7Z.Decompress(new byte[] { 1, 2, 3 }, new FileInfo(path)));
+        }
+        finally
+        {
+            folder.Delete(true);
+        }
     }
 
     [Fact]
