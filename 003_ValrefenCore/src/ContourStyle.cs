@@ -102,8 +102,9 @@ public class ContourStyle : IEquatable<ContourStyle>
     private ContourStyle ShallowCopyWith(Action<ContourStyle> action)
     {
         // MemberwiseClone copies field values only, so the copy shares the same immutable contour
-        // array and also carries over any cached hash code from this instance.
+        // array; the cached hash code is cleared because the copy's fields may differ.
         ContourStyle copy = (ContourStyle)MemberwiseClone();
+        copy._hashCodeCache = null;
         action(copy);
         return copy;
     }
