@@ -28,6 +28,7 @@ public class InitializeData : IEquatable<InitializeData>
     private InitializeData ShallowCopyWith(Action<InitializeData> action)
     {
         var other = (InitializeData)MemberwiseClone();
+        other._hashCodeCache = null;
         action.Invoke(other);
         return other;
     }
