@@ -622,12 +622,12 @@ namespace Valrefen.Core.IESTM33
 		[DataMember(IsRequired = true)]
 		public int? NumberPlanes { get; set; }
 		/// <summary>
-		/// PlaneData here is a single element, not a list, so only one plane can be held even
-		/// though NumberPlanes can be larger.
+		/// PlaneData is written as a repeated "PlaneData" element, one per plane. NumberPlanes
+		/// should match the count.
 		/// </summary>
 		[DataMember(IsRequired = true)]
 		[XmlElement(ElementName = "PlaneData")]
-		public PlaneData PlaneData { get; set; }
+		public List<PlaneData> PlaneData { get; set; }
 	}
 
 	[DataContract]
