@@ -256,9 +256,9 @@ namespace Valrefen.Core
         }
         public static bool IsPointOnLine(Vector3 point, LineSegment3 line, LineSegment3.LineMode mode)
         {
-            // The bounding-box test comes first as a cheap reject. Because it uses exact
-            // containment, Ray and Line modes only count points within the segment's box.
-            return line.BoundingBox.ContainsInclusiveExact(point) && LineSegment3.PointLineDistanceSegment(point, line, mode).LengthSquared.AlmostEquals(0d);
+            // The bounding-box test comes first as a cheap reject. It uses exact containment and
+            // applies only in Segment mode, since Ray and Line modes extend beyond the segment's box.
+            return (mode != LineSegment3.LineMode.Segment || line.BoundingBox.ContainsInclusiveExact(point)) && LineSegment3.PointLineDistanceSegment(point, line, mode).LengthSquared.AlmostEquals(0d);
         }
 
         public override string ToString()
