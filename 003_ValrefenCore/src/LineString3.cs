@@ -128,10 +128,15 @@ public class LineString3 : IEquatable<LineString3>, IAxisAlignedBoundingBox3
     public bool Closed => _Closed;
 
     /// <summary>
-    /// Segments are not reset, but Closed decides whether a closing segment exists, so a copy whose
-    /// segments were already computed keeps the old segment list and length.
+    /// Closed decides whether a closing segment exists, so the copy's cached segment list and length
+    /// are reset.
     /// </summary>
-    public LineString3 WithClosed(bool value) => ShallowCopyWith(copy => { copy._Closed = value; });
+    public LineString3 WithClosed(bool value) => ShallowCopyWith(copy =>
+    {
+        copy._Closed = value;
+        copy._Segments = ImmutableArray<LineSegment3>.Empty;
+        copy._Length = null;
+    });
 
     public string MaterialId => _MaterialId;
 
@@ -388,9 +393,8 @@ public class LineString3 : IEquatable<LineString3>, IAxisAlignedBoundingBox3
                     handled[i + 1] = true;
                     handledCount++;
 
-                    // Closed lines are passed through and never joined, but their end nodes are
-                    // still in the lookup, so an open line can pick up a closed line's indices
-                    // only as already handled.
+                    // Closed lines are passed through and never joined; their end nodes are still
+                    // in the lookup, so the joins below skip closed lines.
                     if (line.Closed)
                     {
                         yield return line;
@@ -407,7 +411,7 @@ public class LineString3 : IEquatable<LineString3>, IAxisAlignedBoundingBox3
                             // The tail is extended first; only when nothing more attaches to the
                             // tail is the front grown. The shared node is skipped each time so it
                             // is not duplicated.
-                            var key = nodes[thisEndNode].FirstOrDefault(q => !handled[Math.Abs(q)]);
+                            var key = nodes[thisEndNode].FirstOrDefault(q => !handled[Math.Abs(q)] && !lines[Math.Abs(q) - 1].Closed);
                             if (key > 0)
                             {
                                 handled[key] = true;
@@ -427,7 +431,7 @@ public class LineString3 : IEquatable<LineString3>, IAxisAlignedBoundingBox3
                             }
                             else
                             {
-                                key = nodes[thisFrontNode].FirstOrDefault(q => !handled[Math.Abs(q)]);
+                                key = nodes[thisFrontNode].FirstOrDefault(q => !handled[Math.Abs(q)] && !lines[Math.Abs(q) - 1].Closed);
                                 if (key > 0)
                                 {
                                     handled[key] = true;

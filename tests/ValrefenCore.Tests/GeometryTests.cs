@@ -168,6 +168,18 @@ public class GeometryTests
     }
 
     [Fact]
+    public void MendingLinesKeepsALoopThatTouchesAnOpenLine()
+    {
+        var open = new LineString3(new Vector3(-2, 0, 0), new Vector3(0, 0, 0));
+        var loop = new LineString3(new[] { new Vector3(0, 0, 0), new Vector3(1, 0, 0), new Vector3(1, 1, 0) }, true);
+
+        var mended = LineString3.MendLineStrings(new[] { open, loop }).ToList();
+
+        Assert.Equal(2, mended.Count);
+        Assert.Contains(loop, mended);
+    }
+
+    [Fact]
     public void PolygonDropsNodesRepeatedAtSinglePrecision()
     {
         var polygon = new Polygon3(new Vector3(0, 0, 0), new Vector3(1, 0, 0), new Vector3(1 + 1e-9, 1e-9, 0), new Vector3(1, 1, 0), new Vector3(0, 1, 0));
