@@ -50,6 +50,7 @@ namespace Valrefen.Core
         private LuminaireInstance ShallowCopyWith(System.Action<LuminaireInstance> action)
         {
             var copy = (LuminaireInstance)this.MemberwiseClone();
+            copy._TransformedSources = default(ImmutableArray<SourceInstance>);
             action(copy);
             return copy;
         }

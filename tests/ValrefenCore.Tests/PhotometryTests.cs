@@ -147,6 +147,9 @@ public class PhotometryTests
         var expected = 1000 * Math.Pow(Math.Cos(Math.PI / 4), 2) / 8;
         Assert.Equal(expected, DirectLightingCalculation.CalculateIlluminanceBasic(luminaires, new Vector3(2, 0, 0), Vector3.UnitZ), 1.0);
         Assert.Equal(0, DirectLightingCalculation.CalculateIlluminanceBasic(luminaires, Vector3.Origin, -Vector3.UnitZ));
+        // A copy raised to 4 m lights from there, not from the sources placed for the original.
+        var raised = luminaire.WithTransform(Transform3.CreateTranslation(new Vector3(0, 0, 4)));
+        Assert.Equal(1000 / 16.0, DirectLightingCalculation.CalculateIlluminanceBasic(new[] { raised }, Vector3.Origin, Vector3.UnitZ), 6);
     }
 
     [Fact]
