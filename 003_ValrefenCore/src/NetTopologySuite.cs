@@ -48,9 +48,11 @@ internal static class NetTopologySuite
 
     internal static double RectangularAspectRatio(Polygon3 polygon)
     {
-        // MinimumRectangle can return null for a degenerate polygon, and then Edge throws. A
-        // zero-length edge makes the ratio divide by zero.
+        // MinimumRectangle can return null for a degenerate polygon, which is taken as an
+        // unbounded ratio. A zero-length edge makes the ratio divide by zero.
         var mr = MinimumRectangle(polygon);
+        if (mr == null)
+            return double.PositiveInfinity;
         var l0 = mr.Edge(0);
         var l1 = mr.Edge(1);
         if (l0.Length > l1.Length)
