@@ -309,7 +309,7 @@ namespace Valrefen.Core
                 return value;
             }
 
-            precision = Precision(value, mode, precision);
+            precision = Math.Min(Precision(value, mode, precision), 15);
             // Math.Round only accepts 0 to 15 digits and throws ArgumentOutOfRangeException
             // outside that, so the precision derived here must stay at 15 or below. Midpoints
             // round away from zero, so 2.5 at 0 places gives 3 rather than the banker's 2.
