@@ -1022,6 +1022,7 @@ public class PlanarCalcPointGrid : ICalcPointsEntity, ICalcPointsUV
 
         DirectionU = DirectionU.Unit();
         DirectionV = DirectionV.Unit();
+        _Normal = null;
 
         // Combined or None modes store nothing, but the method still returns true.
         switch (Mode)
