@@ -181,14 +181,14 @@ namespace Valrefen.Core.Photometry
             //Make the ring
             var circle = new SixLabors.Shapes.EllipsePolygon(
                 center.ToPointF(),
-                new SixLabors.Primitives.SizeF((float)radius, (float)radius));
+                new SixLabors.Primitives.SizeF((float)(2.0 * radius), (float)(2.0 * radius)));
 
             //Get the polyline
             var options = new DrawingOptions();
             options.GraphicsOptions = g;
 
             var polyline = SixLabors.Shapes.Outliner.GenerateOutline(circle, pen.StrokeWidth, pen.StrokePattern);
-            var collection = new PathCollection((IEnumerable<IPath>)polyline);
+            var collection = new PathCollection(circle);
 
             //Draw the ring
             image.Mutate(q => q.Draw(pen, collection));
@@ -243,10 +243,9 @@ namespace Valrefen.Core.Photometry
                 var photometricCoordinate = GetPhotometricCoordinate(inputAngle, angle, mode, type);
                 var intensity = this.Photometry.Intensity(photometricCoordinate);
 
-                // Radius is scaled to the fixture's maximum intensity, so the peak touches the
-                // outer ring whatever PlotExtents says; MaximumIntensity of zero gives a
-                // non-finite radius.
-                var radius = polarPlotRadius * (intensity / this.Photometry.MaximumIntensity);
+                // Radius is scaled to PlotExtents, so the curve matches the ring labels; a
+                // PlotExtents of zero gives a non-finite radius.
+                var radius = polarPlotRadius * (intensity / PlotSettings.PlotExtents);
                 var modifiedAngle = GetModifiedAngle(angle, mode, type);
 
                 // Y is negated because image Y grows downward, so positive angles turn

@@ -173,9 +173,9 @@ public class PolarPlotBuilder
         {
             var photometricCoordinate = GetPhotometricCoordinate((double)inputAngle, angle, mode, type);
             double intensity = Photometry.Intensity(photometricCoordinate);
-            // Intensity is scaled so the brightest value in the data reaches the outer ring; a
-            // zero maximum would give NaN or infinity.
-            double radialDistance = radius * (intensity / Photometry.MaximumIntensity);
+            // Intensity is scaled to PlotExtents, so the curve matches the ring labels; a
+            // PlotExtents of zero would give NaN or infinity.
+            double radialDistance = radius * (intensity / PlotSettings.PlotExtents);
             double modifiedAngle = GetModifiedAngle((double)angle, mode, type);
             // The Y term is negated because image Y grows downward, so positive angles turn
             // counter-clockwise on screen.
