@@ -189,7 +189,7 @@ internal class PolyBooleanRegion {
                 polygon.RemoveAt(c);
                 return false;
             }
-            if (i < 0) break;
+            if (i < 0) continue;
         }
         return true;
     }
