@@ -112,9 +112,18 @@ namespace Valrefen.Core
         private Polygon3 ShallowCopyWith(Action<Polygon3> action)
         {
             // MemberwiseClone also copies the cached normal, area, plane, edges, bounding box and
-            // hash. The With* methods do not clear those caches, so a copy with changed nodes can
-            // still report values cached for the old nodes.
+            // hash. The geometry caches are cleared here, so the copy recomputes them from its own
+            // nodes.
             var copy = (Polygon3)MemberwiseClone();
+            copy._UnitNormal = null;
+            copy._Plane = null;
+            copy._BoundingBox = null;
+            copy._Normals = default(ImmutableArray<Vector3>);
+            copy._Edges = default(ImmutableArray<LineSegment3>);
+            copy._Transform2D = null;
+            copy._Polygon2D = null;
+            copy._Polygon = null;
+            copy._LineString = null;
             action(copy);
             return copy;
         }
