@@ -495,9 +495,9 @@ namespace Valrefen.Core {
 			if (!comparer.Equals(this._Initial, other._Initial)) {
 				return false;
 			}
-			// Final is compared even though it is derived, so two equal inputs compare unequal if
-			// only one has computed its result.
-			if (!comparer.Equals(this._Final, other._Final)) {
+			// Final is compared even though it is derived; it is computed on both sides so that
+			// equal inputs compare equal.
+			if (!comparer.Equals(this.Final, other.Final)) {
 				return false;
 			}
 
@@ -514,7 +514,7 @@ namespace Valrefen.Core {
 				return _hashCodeCache.Value;
 			}
 
-			_hashCodeCache = HashCodeCreator.Create(this._Size?.GetHashCode() ?? 0, this._ItemSize?.GetHashCode() ?? 0, this._ApplyGrid.GetHashCode(), this._CenterGrid.GetHashCode(), this._GridSize?.GetHashCode() ?? 0, this._GridOffset?.GetHashCode() ?? 0, this._GridOrigin?.GetHashCode() ?? 0, this._ContinuousX.GetHashCode(), this._ContinuousY.GetHashCode(), this._DesiredItemCount.GetHashCode(), this._Criterion.GetHashCode(), this._Initial?.GetHashCode() ?? 0, this._Final?.GetHashCode() ?? 0);
+			_hashCodeCache = HashCodeCreator.Create(this._Size?.GetHashCode() ?? 0, this._ItemSize?.GetHashCode() ?? 0, this._ApplyGrid.GetHashCode(), this._CenterGrid.GetHashCode(), this._GridSize?.GetHashCode() ?? 0, this._GridOffset?.GetHashCode() ?? 0, this._GridOrigin?.GetHashCode() ?? 0, this._ContinuousX.GetHashCode(), this._ContinuousY.GetHashCode(), this._DesiredItemCount.GetHashCode(), this._Criterion.GetHashCode(), this._Initial?.GetHashCode() ?? 0, this.Final?.GetHashCode() ?? 0);
 
 			return _hashCodeCache.Value;
 		}
