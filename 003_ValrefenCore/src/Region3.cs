@@ -279,7 +279,7 @@ namespace Valrefen.Core
         {
             // Only the id changes, so the cached area, bounds, projections and NTS geometries
             // carry over to the copy without being recomputed.
-            return ShallowCopyWith(copy => copy._Id = value);
+            return ShallowCopyWith(copy => { copy._Id = value; copy._hashCodeCache = null; });
         }
 
 		ISurfaceGeometry ISurfaceGeometry.WithId(string id)
@@ -306,10 +306,9 @@ namespace Valrefen.Core
         {
             get
             {
-                // The computed normal is written back into the serialized field. After the first
-                // read, this instance carries the derived normal into serialization and into
-                // Equals.
-                return _UnitNormal ?? (_UnitNormal = CalculateUnitNormal());
+                // The computed normal is not written back into the serialized field, so
+                // serialization and Equals see the normal exactly as it was given.
+                return _UnitNormal ?? CalculateUnitNormal();
             }
         }
 
@@ -1365,7 +1364,7 @@ namespace Valrefen.Core
                 return false;
 
             // The fields are compared directly rather than through the properties, so a normal
-            // that is still null differs from one already derived and cached.
+            // that was not given differs from one that was given explicitly.
             var comparer = new MemberwiseSingleObjectComparer();
 
             if (comparer.Equals(_Id, other._Id) == false)
