@@ -133,6 +133,7 @@ namespace Valrefen.Core
             copy._Results = null;
             copy._Result = null;
             copy._Grid = null;
+            copy._hashCodeCache = null;
 
             return copy;
         }
