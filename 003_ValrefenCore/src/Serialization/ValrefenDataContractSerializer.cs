@@ -328,7 +328,7 @@ namespace Valrefen.Core.Serialization
                 
                 if (formatOutput)
                 {
-                    contents = JObject.Parse(contents).ToString();
+                    contents = JToken.Parse(contents).ToString();
                 }
 
                 return contents;
@@ -389,7 +389,7 @@ namespace Valrefen.Core.Serialization
         {
             try
             {
-                var xmlDocument = JsonConvert.DeserializeXmlNode(SerializeJsonJsonDotNet(dataVersion, dataObject, formatOutput)!, $"ValrefenDataContractSerializationObject_Of_{typeof(T)}");
+                var xmlDocument = JsonConvert.DeserializeXmlNode(SerializeJsonJsonDotNet(dataVersion, dataObject, formatOutput)!, XmlConvert.EncodeLocalName($"ValrefenDataContractSerializationObject_Of_{typeof(T)}"));
                 using StringWriter stringWriter = new();
                 var settings = new XmlWriterSettings()
                 {
