@@ -468,9 +468,8 @@ public class SignedDistanceFieldCreator
         for (int x = 0; x < img.Width; ++x)
             for (int y = 0; y < img.Height; ++y)
             {
-                // Reads the source at output coordinates, so with DownScale above 1 only its
-                // top-left part is sampled.
-                if (IsInside(image[x, y]))
+                // Samples the centre source pixel of each DownScale block.
+                if (IsInside(image[x * DownScale + DownScale / 2, y * DownScale + DownScale / 2]))
                 {
                     gridInside[x, y] = new Point(0, 0);
                     // 10000 acts as "no seed yet"; its square, 2e8, still fits in int.

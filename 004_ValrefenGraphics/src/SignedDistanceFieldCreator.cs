@@ -623,8 +623,8 @@ namespace Valrefen.Graphics
             this.InputImage = new BitmapPixelEditor(image);
             this.InputImage.Lock();
 
-            // The grids are sized to the output but read input pixels at the same coordinates, so
-            // with DownScale above 1 only the top-left part of the input is used.
+            // The grids are sized to the output and read the centre input pixel of each DownScale
+            // block.
             Bitmap output = new Bitmap(this.InputImage.Width / this.DownScale, this.InputImage.Height / this.DownScale, PixelFormat.Format32bppArgb);
             this.OutputImage = new BitmapPixelEditor(output);
             this.OutputImage.Lock();
@@ -639,7 +639,7 @@ namespace Valrefen.Graphics
             {
                 for (int py = 0; py <= this.OutputImage.Height - 1; py++)
                 {
-                    Color c = this.InputImage.GetPixel(px, py);
+                    Color c = this.InputImage.GetPixel(px * this.DownScale + this.DownScale / 2, py * this.DownScale + this.DownScale / 2);
                     if (this.IsInside(c))
                     {
                         gInside[px, py] = new Point(0, 0);
