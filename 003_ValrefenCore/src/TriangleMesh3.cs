@@ -147,13 +147,15 @@ namespace Valrefen.Core
         private string _MaterialId;
 
         /// <summary>
-        /// MemberwiseClone shares the immutable arrays and also copies the cached polygon and
-        /// surface fields. A With... method that changes geometry therefore keeps the previous
-        /// mesh's cached Polygons and UnvalidatedPolygons.
+        /// MemberwiseClone shares the immutable arrays. The cached polygon and surface fields are
+        /// cleared on the copy, so they are rebuilt from its own data on first access.
         /// </summary>
         private TriangleMesh3 ShallowCopyWith(Action<TriangleMesh3> action)
         {
             var copy = (TriangleMesh3)MemberwiseClone();
+            copy._Polygons = null;
+            copy._UnvalidatedPolygons = null;
+            copy._UnvalidatedSurfaces = null;
             action(copy);
             return copy;
         }
