@@ -55,11 +55,10 @@ namespace Valrefen.Core
 				public TriangleMesh3 Triangulate(Polygon3 polygon, IEnumerable<Vector3> steinerPoints, IEnumerable<double> steinerValues, IEnumerable<Vector2> steinerTextureCoordinates, IEnumerable<Color4> steinerColors)
 				{
 					// For a single polygon, the builder channels depend on whether Steiner
-					// attributes were supplied, unlike the surface overloads, which look at the
-					// polygons' own attributes.
-					bool has_values = steinerValues != null;
-					bool has_texture_coordinates = steinerTextureCoordinates != null;
-					bool has_colors = steinerColors != null;
+					// attributes were supplied or the polygon carries its own attributes.
+					bool has_values = steinerValues != null || polygon.Values != null;
+					bool has_texture_coordinates = steinerTextureCoordinates != null || polygon.TextureCoordinates != null;
+					bool has_colors = steinerColors != null || polygon.Colors != null;
 
 					var builder = new TriangleMesh3.Builder(true, has_values, has_texture_coordinates, has_colors);
 
@@ -76,7 +75,7 @@ namespace Valrefen.Core
 
 					var builder = new TriangleMesh3.Builder(true, has_values, has_texture_coordinates, has_colors);
 
-					if (!Triangulate(CreatePoly2TriPointSetFromPoints(points), builder))
+					if (!Triangulate(CreatePoly2TriPointSetFromPoints(points, values, textureCoordinates, colors), builder))
 						return null;
 
 					return builder.Finish();
@@ -189,11 +188,13 @@ namespace Valrefen.Core
 						polygon.AddSteinerPoint(new TriangulationVertex(point, value.GetValueOrDefault(), texture_coordinates, colour));
 					}
 				}
-				/// <summary>
-				/// Point sets are triangulated with zero value and no texture coordinate or colour,
-				/// whatever the caller passed.
-				/// </summary>
-				private static PointSet CreatePoly2TriPointSetFromPoints(IEnumerable<Vector3> points) => new PointSet(points.Select<Vector3, TriangulationPoint>(q => new TriangulationVertex(q, 0, null, null)).ToList());
+				private static PointSet CreatePoly2TriPointSetFromPoints(IEnumerable<Vector3> points, IEnumerable<double> values, IEnumerable<Vector2> textureCoordinates, IEnumerable<Color4> colors)
+				{
+					var valueList = values?.ToList();
+					var textureCoordinateList = textureCoordinates?.ToList();
+					var colorList = colors?.ToList();
+					return new PointSet(points.Select<Vector3, TriangulationPoint>((q, i) => new TriangulationVertex(q, valueList?.ElementAtOrDefault(i) ?? 0, textureCoordinateList?.ElementAtOrDefault(i), colorList?.ElementAtOrDefault(i))).ToList());
+				}
 				private Polygon3 CreatePolygon3FromPoly2TriTriangle(DelaunayTriangle triangle)
 				{
 					Vector3 V0 = new Vector3(triangle.Points[0].X, triangle.Points[0].Y, 0);
@@ -299,8 +300,8 @@ namespace Valrefen.Core
 
 				// If the whole region fails as one geometry, each surface is triangulated on its
 				// own and the pieces are merged, so one bad surface does not lose the rest. Those
-				// per-surface results are already transformed back to 3D and are then transformed
-				// again below, so the region and surface transforms must agree for this to hold.
+				// per-surface results are already transformed back to 3D, so the merged mesh is
+				// returned without the region transform.
 				if (result == null)
 				{
 					// The original 3D Steiner points are passed here because the per-surface
@@ -308,7 +309,7 @@ namespace Valrefen.Core
 					var meshes = region.Surfaces.Select(surface => Triangulate(surface, steinerPoints, steinerValues, steinerTextureCoordinates, steinerColors, settings)).WhereNotNullValrefen();
 
 					if (meshes.Any())
-						result = new TriangleMesh3(meshes);
+						return new TriangleMesh3(meshes);
 					else
 						return null;
 				}
