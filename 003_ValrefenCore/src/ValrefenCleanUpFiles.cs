@@ -135,7 +135,8 @@ namespace Valrefen.Core
                     CleanDirectory(sub, true);
                 }
             }
-            if (directory.GetFiles().Length == 0 && directory.GetDirectories().Length == 0)
+            if (directory.GetFiles().Length == 0 && directory.GetDirectories().Length == 0
+                && !string.Equals(directory.FullName, new DirectoryInfo(RootFolderPath).FullName, StringComparison.OrdinalIgnoreCase))
             {
                 directory.Delete();
                 FoldersDeletedCount++;

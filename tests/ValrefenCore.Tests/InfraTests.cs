@@ -40,6 +40,19 @@ public class InfraTests
     }
 
     [Fact]
+    public void FileCleanupDeletesEmptySubfoldersButKeepsTheRootFolder()
+    {
+        var root = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()));
+        var sub = root.CreateSubdirectory("Old");
+
+        new ValrefenCleanUpFiles(root.FullName, true, ValrefenCleanUpFiles.CleanUpFilesMode.OnDemand, TimeSpan.FromDays(30)).PerformCleanup();
+
+        Assert.False(Directory.Exists(sub.FullName));
+        Assert.True(Directory.Exists(root.FullName));
+        root.Delete();
+    }
+
+    [Fact]
     public void CompressionRoundTripsText()
     {
         var text = string.Concat(Enumerable.Repeat("Illuminance 500 lx; ", 200));
