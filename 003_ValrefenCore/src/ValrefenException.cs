@@ -72,10 +72,11 @@ namespace Valrefen.Core
             AssemblyFileVersion = Convert.ToString(moduleAssembly.GetCustomAttribute<AssemblyFileVersionAttribute>()?.Version);
             AssemblyInformationalVersion = Convert.ToString(moduleAssembly.GetCustomAttribute<AssemblyInformationalVersionAttribute>()?.InformationalVersion);
 
-            // Path.GetFullPath throws NotSupportedException on some paths. In that case the
-            // assembly's full name is recorded instead.
+            // Path.GetFullPath throws NotSupportedException or ArgumentException on some paths. In
+            // that case the assembly's full name is recorded instead.
             try { AssemblyLocation = System.IO.Path.GetFullPath(moduleAssembly.Location); }
             catch (NotSupportedException) { AssemblyLocation = moduleAssembly.FullName; }
+            catch (ArgumentException) { AssemblyLocation = moduleAssembly.FullName; }
         }
         private string _SerializedContent = null;
 
