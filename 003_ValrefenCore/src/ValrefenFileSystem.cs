@@ -164,7 +164,7 @@ namespace Valrefen.Core
             // Xp:    "C:\Documents and Settings\<User_Name>\Local Settings\Application Data\Valrefen\Product\Version\Settings"
             get
             {
-                return new DirectoryInfo(Path.Combine(UserLocalApplicationDataFolder.FullName, ProductVersion.ToString(), ApplicationsSettingsFolderName)).Acquire();
+                return new DirectoryInfo(Path.Combine(UserLocalApplicationDataFolder.FullName, ProductVersion?.ToString() ?? string.Empty, ApplicationsSettingsFolderName)).Acquire();
             }
         }
 
