@@ -81,6 +81,15 @@ namespace Valrefen.Core
                 return true;
             }
 
+            // shift B by whole folds so that its minimum lies in [minimumA, minimumA + foldAngle)
+            var shift = Math.Floor((minimumB - minimumA) / foldAngle) * foldAngle;
+            minimumB -= shift;
+            maximumB -= shift;
+            if (minimumB < maximumA || maximumB - foldAngle > minimumA)
+            {
+                return true;
+            }
+
             return false;
         }
 
