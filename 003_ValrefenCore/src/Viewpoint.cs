@@ -108,6 +108,7 @@ namespace Valrefen.Core
         private Viewpoint ShallowCopyWith(Action<Viewpoint> action)
         {
             Viewpoint copy = (Viewpoint)MemberwiseClone();
+            copy._hashCodeCache = null;
             action.Invoke(copy);
             copy.Validate();
             return copy;
