@@ -88,9 +88,8 @@ namespace Valrefen.Core
         {
             get
             {
-                // Gets Origin and Size, not two corners, so the result matches the centre only as
-                // far as MidPoint itself allows for that.
-                return Vector2.MidPoint(Origin, Size);
+                // Takes the midpoint of the two opposite corners of the inner rectangle.
+                return Vector2.MidPoint(Origin, new Vector2(Origin.X + Size.X, Origin.Y + Size.Y));
             }
         }
         public double AspectRatio
