@@ -245,12 +245,13 @@ namespace Valrefen.Core
         }
 
         /// <summary>
-        /// The schedule is added first if it is missing. Its index is then looked up on this
-        /// instance, not on the copy, so a newly added schedule gets -1.
+        /// The schedule is added first if it is missing. Its index is then looked up on the copy
+        /// that holds it.
         /// </summary>
         public YearlySchedule WithDayScheduleIndicies(int index, DailySchedule schedule)
         {
-            return WithDaySchedule(schedule).WithDayScheduleIndicies(index, DaySchedules.IndexOf(schedule));
+            var withSchedule = WithDaySchedule(schedule);
+            return withSchedule.WithDayScheduleIndicies(index, withSchedule.DaySchedules.IndexOf(schedule));
         }
 
         /// <summary>
