@@ -115,8 +115,8 @@ public class ZonalCavityMethod : IEquatable<ZonalCavityMethod>
     /// </summary>
     private ZonalCavityMethod ShallowCopyWith(Action<ZonalCavityMethod> action)
     {
-        // MemberwiseClone also copies _hashCodeCache, which is not reset below. A copy with
-        // changed inputs can therefore keep the old hash.
+        // MemberwiseClone also copies _hashCodeCache, which is reset below. A copy with
+        // changed inputs therefore computes its own hash.
         var copy = (ZonalCavityMethod)MemberwiseClone();
         action(copy);
         copy._FinalLayout = default;
@@ -130,6 +130,7 @@ public class ZonalCavityMethod : IEquatable<ZonalCavityMethod>
         copy._EffectiveCavityReflectanceCeiling = default;
         copy._EffectiveCavityReflectanceFloor = default;
         copy._CoefficientOfUtilization = default;
+        copy._hashCodeCache = default;
         return copy;
     }
 
