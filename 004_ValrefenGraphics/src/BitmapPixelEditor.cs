@@ -53,10 +53,9 @@ namespace Valrefen.Graphics
             }
 
             Data = Image.LockBits(new System.Drawing.Rectangle(0, 0, this.Width, this.Height), System.Drawing.Imaging.ImageLockMode.ReadWrite, Image.PixelFormat);
-            // Buffer size assumes rows are exactly Width * BytesPerPixel bytes, with no stride
-            // padding; GDI+ pads each row to four bytes, so widths not giving a multiple of four
-            // per row differ.
-            Pixels = new byte[Width * Height * BytesPerPixel];
+            // Buffer mirrors the locked layout, rows of Data.Stride bytes including the padding
+            // GDI+ adds to bring each row to a multiple of four bytes.
+            Pixels = new byte[Data.Stride * Height];
             // Pinned so Pointer stays valid for CreateImageFromLockedPixels while locked.
             Handle = System.Runtime.InteropServices.GCHandle.Alloc(Pixels, System.Runtime.InteropServices.GCHandleType.Pinned);
             Pointer = Handle.AddrOfPinnedObject();
@@ -82,7 +81,7 @@ namespace Valrefen.Graphics
 
         public System.Drawing.Bitmap CreateImageFromLockedPixels()
         {
-            int stride = this.Width * BytesPerPixel;
+            int stride = Data.Stride;
             // The new bitmap shares the pinned buffer rather than copying it, so it is only usable
             // while locked.
             return new System.Drawing.Bitmap(Width, Height, stride, this.Image.PixelFormat, Pointer);
@@ -97,7 +96,7 @@ namespace Valrefen.Graphics
 
             // Despite its name this holds bytes per pixel.
             int bitsPerPixel = BitsPerPixel / 8;
-            int index = (y * Image.Width + x) * bitsPerPixel;
+            int index = y * Data.Stride + x * bitsPerPixel;
             switch (this.BitsPerPixel)
             {
                 // Memory order is B, G, R(, A), hence the reversed indices.
@@ -117,7 +116,7 @@ namespace Valrefen.Graphics
                 throw new System.InvalidOperationException("The image must be locked before this operation can be performed.");
             }
 
-            int index = (y * Image.Width + x) * BytesPerPixel;
+            int index = y * Data.Stride + x * BytesPerPixel;
             switch (BitsPerPixel)
             {
                 case 24:
@@ -144,7 +143,7 @@ namespace Valrefen.Graphics
         /// </summary>
         public void SetPixel(int x, int y, byte red, byte green, byte blue, byte alpha)
         {
-            int index = (y * Image.Width + x) * BytesPerPixel;
+            int index = y * Data.Stride + x * BytesPerPixel;
             this.Pixels[index] = blue;
             this.Pixels[index + 1] = green;
             this.Pixels[index + 2] = red;
@@ -153,7 +152,7 @@ namespace Valrefen.Graphics
 
         public void SetPixel(int x, int y, byte red, byte green, byte blue)
         {
-            int index = (y * Image.Width + x) * this.BytesPerPixel;
+            int index = y * Data.Stride + x * this.BytesPerPixel;
             this.Pixels[index] = blue;
             this.Pixels[index + 1] = green;
             this.Pixels[index + 2] = red;
@@ -161,7 +160,7 @@ namespace Valrefen.Graphics
 
         public void SetPixel(int x, int y, byte value)
         {
-            int index = (y * Image.Width + x) * this.BytesPerPixel;
+            int index = y * Data.Stride + x * this.BytesPerPixel;
             this.Pixels[index] = value;
         }
     }
