@@ -43,8 +43,8 @@ public static class PixelFormatDescriptorWrapper
         /// <summary>
         /// Set to the struct's byte size before use; the native calls use it to check the layout.
         /// </summary>
-        public int nSize;
-        public int nVersion;
+        public short nSize;
+        public short nVersion;
         public Flags dwFlags;
         public byte iPixelType;
         public byte cColorBits;

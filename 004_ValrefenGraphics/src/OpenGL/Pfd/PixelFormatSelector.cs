@@ -46,7 +46,7 @@ namespace Valrefen.Graphics.OpenGL.Pfd
 			PixelFormatDescriptorWrapper.PixelFormatDescriptor pfd = new PixelFormatDescriptorWrapper.PixelFormatDescriptor();
 			PixelFormatDescriptorWrapper.PixelFormatDescriptor wpfd = new PixelFormatDescriptorWrapper.PixelFormatDescriptor();
 
-			pfd.nSize = n;
+			pfd.nSize = (short)n;
 			pfd.nVersion = 1;
 			pfd.dwFlags = PixelFormatDescriptorWrapper.Flags.PFD_SUPPORT_OPENGL
 						| PixelFormatDescriptorWrapper.Flags.PFD_DRAW_TO_WINDOW
