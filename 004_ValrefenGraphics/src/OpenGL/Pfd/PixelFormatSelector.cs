@@ -56,9 +56,6 @@ namespace Valrefen.Graphics.OpenGL.Pfd
 			pfd.cDepthBits = 24;
 
 			choosenId = PixelFormatDescriptorWrapper.ChoosePixelFormat(hdc, ref pfd);
-			// The request's own weight is the starting score to beat, not the weight of the format
-			// Windows returned.
-			double choosenPfd_weight = WeightPixelFormat(pfd);
 
 			// DescribePixelFormat returns the highest format index on the device context, which is
 			// used as the loop bound; formats are numbered from 1.
@@ -69,6 +66,8 @@ namespace Valrefen.Graphics.OpenGL.Pfd
 			{
 				throw new System.InvalidOperationException("No valid OpenGL pixel formats found.");
 			}
+			// The weight of the format Windows returned is the starting score to beat.
+			double choosenPfd_weight = WeightPixelFormat(wpfd);
 
 			//// http://msdn.microsoft.com/en-us/library/windows/desktop/dd318310.aspx
 			for (int i = 1; i <= bestmatch; i++)
