@@ -51,6 +51,24 @@ public class RenderingTests
     }
 
     [Fact]
+    public void BoundingBoxTakesInSurfacesAddedAfterADraw()
+    {
+        var renderer = new Renderer("Scene");
+        renderer.AddSurfaces(new Surface3(Polygon3.CreateRectangle(2, 2, new Vector3(-2, 0, 0))), "Red", new SurfaceStyle(new Color4(1, 0, 0, 1)));
+        ViewRenderer view = CreateView(renderer);
+        view.DisplaySettings.BoundingBoxVisible = true;
+        using var offScreen = new OffScreenRenderer();
+        offScreen.GenerateImage(view, new Size(200, 100)).Dispose();
+
+        renderer.AddSurfaces(new Surface3(Polygon3.CreateRectangle(2, 2, new Vector3(2, 0, 0))), "Blue", new SurfaceStyle(new Color4(0, 0, 1, 1)));
+        using Bitmap image = offScreen.GenerateImage(view, new Size(200, 100));
+
+        // The orange outline now runs along the right side of the blue square, at x = 3.
+        bool orange = Enumerable.Range(132, 8).Any(x => image.GetPixel(x, 50) is { R: > 200, G: > 80 and < 180, B: < 80 });
+        Assert.True(orange, string.Join(" ", Enumerable.Range(132, 8).Select(x => image.GetPixel(x, 50))));
+    }
+
+    [Fact]
     public void ColourMapLegendRunsFromTheLowColourToTheHighColourUnderItsLabels()
     {
         var map = new ValueColorMap([0, 50, 100], [new Color4(1, 0, 0, 1), new Color4(0, 1, 0, 1), new Color4(0, 0, 1, 1)]);

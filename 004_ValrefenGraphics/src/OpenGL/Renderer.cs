@@ -160,9 +160,10 @@ namespace Valrefen.Graphics.OpenGL
         }
         private void InvalidateGeometry()
         {
-            // This only sets a flag. Buffers are refilled and display lists rebuilt on the next
-            // Initialize.
+            // This sets a flag and drops the cached bounding box. Buffers are refilled and display
+            // lists rebuilt on the next Initialize.
             GeometryInitialized = false;
+            ClearBoundingBox();
         }
         private void InvalidateRenderer()
         {
@@ -734,12 +735,35 @@ namespace Valrefen.Graphics.OpenGL
         {
             if (!GeometryInitialized)
             {
+                ResetGeometry();
                 InitializeSurfaces();
                 InitializeLines();
                 InitializeText();
                 GeometryInitialized = true;
             }
             return GeometryInitialized;
+        }
+        private void ResetGeometry()
+        {
+            // Text atlases belong to this renderer; surface textures belong to their styles.
+            DeleteTextures(TextDrawInfo);
+            foreach (var info in DrawInfoList.EmptyIfNullValrefen())
+            {
+                info.Groups.Clear();
+            }
+            DeleteDisplayList(SurfaceFillsDisplayList);
+            DeleteDisplayList(SurfaceTexturesDisplayList);
+            DeleteDisplayList(SurfaceEdgesDisplayList);
+            DeleteDisplayList(LinesContinuousDisplayList);
+            DeleteDisplayList(LinesPatternedDisplayList);
+            DeleteDisplayList(TextDisplayList);
+            SurfaceFillsDisplayList = 0;
+            SurfaceTexturesDisplayList = 0;
+            SurfaceEdgesDisplayList = 0;
+            LinesContinuousDisplayList = 0;
+            LinesPatternedDisplayList = 0;
+            TextDisplayList = 0;
+            TextCellBoundingBoxes.Clear();
         }
         private void InitializeSurfaces()
         {
@@ -1656,7 +1680,7 @@ namespace Valrefen.Graphics.OpenGL
                 // length divided by 16. A length of 48 gives factor 3; Math.Round rounds halves to
                 // even, so 24 gives 2 and 8 gives 0.
                 GL.LineStipple((int)Math.Round(((double)group.LineStyle.Style.LinePatternLength) / 16), group.LineStyle.Style.LegacyStipplePattern);
-                GL.Begin(PrimitiveType.LineStrip);
+                GL.Begin(PrimitiveType.Lines);
                 for (int i = group.StartIndex; i <= group.StartIndex + group.ElementCount - 1; i++)
                 {
                     var index = indices[i];
