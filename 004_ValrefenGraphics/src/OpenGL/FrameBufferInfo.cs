@@ -147,10 +147,14 @@ namespace Valrefen.Graphics.OpenGL
             {
                 r.ChangeMultiSamplingLevel(level);
             }
+            // A texture switched to or from multisampling has a new id, so it is attached again.
+            GL.BindFramebuffer(FramebufferTarget.Framebuffer, _Id);
             foreach (TextureBufferInfo t in Textures)
             {
                 t.ChangeMultiSamplingLevel(level);
+                GL.FramebufferTexture(FramebufferTarget.Framebuffer, t.Attachment, t.Id, 0);
             }
+            GL.BindFramebuffer(FramebufferTarget.Framebuffer, 0);
         }
     }
 }

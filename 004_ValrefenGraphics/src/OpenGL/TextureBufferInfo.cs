@@ -96,11 +96,14 @@ namespace Valrefen.Graphics.OpenGL
         }
 
         /// <summary>
-        /// Switching between 0 and a positive level changes the texture target this id is used
-        /// with.
+        /// Switching between 0 and a positive level replaces the texture, so Id changes.
         /// </summary>
         public void ChangeMultiSamplingLevel(int level)
         { 
+            if (_Id != 0 && (level > 0) != (_MultiSamplingLevel > 0)) {
+                GL.DeleteTexture(_Id);
+                _Id = GL.GenTexture();
+            }
             _MultiSamplingLevel = level;
             Update();
         }
