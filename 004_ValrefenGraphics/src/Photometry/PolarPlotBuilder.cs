@@ -58,7 +58,7 @@ public class PolarPlotBuilder
         // Premultiplied ARGB is the format GDI+ draws into fastest; the bitmap is square,
         // ImageSize on each side.
         var image = new Bitmap(ImageSettings.ImageSize, ImageSettings.ImageSize, System.Drawing.Imaging.PixelFormat.Format32bppPArgb);
-        var graphics = Graphics.FromImage(image);
+        using var graphics = Graphics.FromImage(image);
 
         graphics.CompositingMode = CompositingMode.SourceOver;
         graphics.CompositingQuality = CompositingQuality.HighQuality;
