@@ -413,11 +413,10 @@ EXPORT void HR_GetRadProgress(int *sun, int *sunBsdf, int *sky, int *electric, i
     *exterior = S.radDaylight ? S.radSteps : 0; *transition = 0; *interior = S.radSteps;
 }
 
-EXPORT void HR_GetRadParameters(int *ambient, double *level, double *bleed, int *overshoot, int *secondary, double *threshold, int transitionBleedDisabled)
+EXPORT void HR_GetRadParameters(int *ambient, double *level, double *bleed, int *overshoot, int *secondary, double *threshold, int *transitionBleedDisabled)
 {
-    (void)transitionBleedDisabled; /* passed by value in the managed declaration */
     *ambient = S.ambientEnabled; *level = S.ambientLevel; *bleed = S.ambientBleed; *overshoot = S.overshoot;
-    *secondary = S.secondaryEnabled; *threshold = S.secondaryThreshold;
+    *secondary = S.secondaryEnabled; *threshold = S.secondaryThreshold; *transitionBleedDisabled = S.transitionBleedDisabled;
 }
 
 EXPORT void HR_SetRadParameters(int ambient, double level, double bleed, int overshoot, int secondary, double threshold, int transitionBleedDisabled)

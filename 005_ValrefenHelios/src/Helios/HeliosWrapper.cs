@@ -4,6 +4,7 @@ using System.ComponentModel;
 using System.IO;
 using System.Linq;
 using System.Runtime.InteropServices;
+using System.Text;
 using Valrefen.Core;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
@@ -21,7 +22,7 @@ namespace Valrefen.Helios.Helios
         [DllImport("Helios.dll")]
         static extern int HR_GetDLL_Version(string version);
         [DllImport("Helios.dll")]
-        static extern HR_ErrorCode HR_GetErrorInfo(string message);
+        static extern HR_ErrorCode HR_GetErrorInfo(StringBuilder message);
 
         [DllImport("Helios.dll")]
         static extern HR_Boolean HR_OpenRenderer(string environmentFilePath);
@@ -95,7 +96,7 @@ namespace Valrefen.Helios.Helios
 
 
         [DllImport("Helios.dll")]
-        static extern void HR_GetRadParameters(ref HR_Boolean AmbientExitanceEnabled, ref double AmbientExitanceLevel, ref double AmbientExitanceColorBleed, ref HR_Boolean PositiveOvershootEnabled, ref HR_Boolean SecondarySourcesEnabled, ref double SecondarySourceThreshold, HR_Boolean TransitionSurfaceColorBleedDisabled);
+        static extern void HR_GetRadParameters(ref HR_Boolean AmbientExitanceEnabled, ref double AmbientExitanceLevel, ref double AmbientExitanceColorBleed, ref HR_Boolean PositiveOvershootEnabled, ref HR_Boolean SecondarySourcesEnabled, ref double SecondarySourceThreshold, ref HR_Boolean TransitionSurfaceColorBleedDisabled);
         [DllImport("Helios.dll")]
         static extern void HR_SetRadParameters(HR_Boolean AmbientExitanceEnabled, double AmbientExitanceLevel, double AmbientExitanceColorBleed, HR_Boolean PositiveOvershootEnabled, HR_Boolean SecondarySourcesEnabled, double SecondarySourceThreshold, HR_Boolean TransitionSurfaceColorBleedDisabled);
         [DllImport("Helios.dll")]
@@ -659,11 +660,12 @@ namespace Valrefen.Helios.Helios
 
         internal static HR_ErrorCode GetErrorInfo(List<string> messages)
         {
-            // The engine writes its message into this space-padded buffer. Trim removes the unused
-            // padding, the NUL character is then stripped, and the text is split into one entry
+            // The engine writes its message into this buffer. Trim removes surrounding
+            // whitespace, the NUL character is then stripped, and the text is split into one entry
             // per line.
-            string buffer = new string(' ', 2048);
-            var result = HR_GetErrorInfo(buffer);
+            var builder = new StringBuilder(2048);
+            var result = HR_GetErrorInfo(builder);
+            string buffer = builder.ToString();
 
             // The caller's list is cleared first, so after the call it holds only the engine's
             // current messages.
@@ -824,7 +826,7 @@ namespace Valrefen.Helios.Helios
             HR_Boolean _SecondarySourcesEnabled = HR_Boolean.False;
             HR_Boolean _TransitionSurfaceColorBleedEnabled = HR_Boolean.False;
 
-            HR_GetRadParameters(ref _AmbientExitanceEnabled, ref AmbientExitanceLevel, ref AmbientExitanceColorBleed, ref _PositiveOvershootEnabled, ref _SecondarySourcesEnabled, ref SecondarySourceThreshold, _TransitionSurfaceColorBleedEnabled);
+            HR_GetRadParameters(ref _AmbientExitanceEnabled, ref AmbientExitanceLevel, ref AmbientExitanceColorBleed, ref _PositiveOvershootEnabled, ref _SecondarySourcesEnabled, ref SecondarySourceThreshold, ref _TransitionSurfaceColorBleedEnabled);
             AmbientExitanceEnabled = (_AmbientExitanceEnabled == HR_Boolean.True);
             PositiveOvershootEnabled = (_PositiveOvershootEnabled == HR_Boolean.True);
             SecondarySourcesEnabled = (_SecondarySourcesEnabled == HR_Boolean.True);
@@ -1506,7 +1508,7 @@ namespace Valrefen.Helios.Helios
                     ViewProjection.Perspective,
                     near,
                     far,
-                    fieldOfViewY,
+                    fieldOfViewY.ToDegrees(),
                     1D
                 );
             }
