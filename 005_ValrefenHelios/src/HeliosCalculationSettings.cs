@@ -67,7 +67,15 @@ namespace Valrefen.Helios
             }
             set
             {
+                if (_Radiosity != null)
+                {
+                    _Radiosity.PropertyChanged -= OnPropertyChanged;
+                }
                 _Radiosity = value;
+                if (_Radiosity != null)
+                {
+                    _Radiosity.PropertyChanged += OnPropertyChanged;
+                }
                 // The new object is passed as sender, so its own RecalculationRequired and
                 // ReloadEnvironmentRequired flags carry over to this object.
                 OnPropertyChanged(_Radiosity, new PropertyChangedEventArgs(MiscellaneousExtensions.GetMemberInfoValrefen<HeliosCalculationSettings, RadiosityParameters>(x => x.Radiosity).Name));
@@ -84,7 +92,15 @@ namespace Valrefen.Helios
             }
             set
             {
+                if (_Daylighting != null)
+                {
+                    _Daylighting.PropertyChanged -= OnPropertyChanged;
+                }
                 _Daylighting = value;
+                if (_Daylighting != null)
+                {
+                    _Daylighting.PropertyChanged += OnPropertyChanged;
+                }
                 // The property name "Daylighting" is not excluded below, so replacing the object
                 // always requests recalculation and reload.
                 OnPropertyChanged(_Daylighting, new PropertyChangedEventArgs(MiscellaneousExtensions.GetMemberInfoValrefen<HeliosCalculationSettings, DaylightParameters>(x => x.Daylighting).Name));
@@ -133,7 +149,9 @@ namespace Valrefen.Helios
 
         private void InitializeEventHandlers()
         {
+            Radiosity.PropertyChanged -= OnPropertyChanged;
             Radiosity.PropertyChanged += OnPropertyChanged;
+            Daylighting.PropertyChanged -= OnPropertyChanged;
             Daylighting.PropertyChanged += OnPropertyChanged;
         }
 
