@@ -366,8 +366,7 @@ namespace Valrefen.Helios
                                     {
                                         // Luminance is multiplied by the square of the world scale
                                         // per axis. For example, a world scale of 2 multiplies
-                                        // each component by 4. ParseFile does not divide this back
-                                        // out.
+                                        // each component by 4. ParseFile divides this back out.
                                         Vector3 scaledLuminance = luminance.ToVector3() * Scaling.Pow(2.0d);
                                         // The trailing integer is the direct-illumination flag.
                                         // ParseFile reads it from the fourth token on the line.
@@ -375,6 +374,11 @@ namespace Valrefen.Helios
                                     }
                                 }
                             }
+                        }
+                        else
+                        {
+                            $"HeliosWorld.WriteWorldFile: Failed to write entity file '{entity.FileName}', returning false".Log();
+                            return false;
                         }
                     }
                 }
@@ -671,7 +675,7 @@ namespace Valrefen.Helios
                                 else if (txt.StartsWith("["))
                                 {
                                     entity.IsLuminaire = true;
-                                    entity.SourceColorFactors.Add(new Color4(new Vector3(txt), 1d));
+                                    entity.SourceColorFactors.Add(new Color4(new Vector3(txt) / heliosWorld.Scaling.Pow(2.0d), 1d));
                                     string[] array = txt.Split(new char[0], StringSplitOptions.RemoveEmptyEntries);
                                     if (array.Length > 3)
                                     {

@@ -70,6 +70,21 @@ namespace ValrefenHelios.Tests
         }
 
         [Fact]
+        public void ScaledWorldKeepsItsLuminanceWhenReadAndWrittenAgain()
+        {
+            var world = new HeliosWorld { Name = "Room", Scaling = new Vector3(2, 2, 2) };
+            var luminaire = new HeliosEntity { GroupId = "Troffer", IsLuminaire = true, FileData = "ENTITY Troffer" };
+            luminaire.SourceColorFactors.Add(new Color4(1, 0.5, 0.25));
+            world.Entities.Add(luminaire);
+            var path = Path.Combine(Folder, "Room.wld");
+            Assert.True(world.WriteWorldFiles(path));
+
+            // As the layout assistant does: the world is read and written again.
+            Assert.True(HeliosWorld.ParseFile(path).WriteWorldFileOnly(path));
+            Assert.Equal(new Color4(1, 0.5, 0.25), Assert.Single(Assert.Single(HeliosWorld.ParseFile(path).Entities).SourceColorFactors));
+        }
+
+        [Fact]
         public void EnvironmentIsCalculatedToTheStoppingCriterion()
         {
             var helios = CalculateWorld();
