@@ -77,6 +77,7 @@ namespace Valrefen.Helios
         private LuminaireLayoutAssistantCriteria ShallowCopyWith(Action<LuminaireLayoutAssistantCriteria> action)
         {
             var copy = (LuminaireLayoutAssistantCriteria)MemberwiseClone();
+            copy._hashCodeCache = null;
             action(copy);
             return copy;
         }
