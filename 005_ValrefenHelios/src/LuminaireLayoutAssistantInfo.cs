@@ -67,6 +67,7 @@ namespace Valrefen.Helios
             try
             {
                 var copy = (LuminaireLayoutAssistantInfo)MemberwiseClone();
+                copy._hashCodeCache = null;
                 try
                 {
                     // The action only ever sees the copy, so a throwing action leaves this
