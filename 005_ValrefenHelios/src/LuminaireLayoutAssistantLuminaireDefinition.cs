@@ -35,6 +35,7 @@ namespace Valrefen.Helios
         private LuminaireLayoutAssistantLuminaireDefinition ShallowCopyWith(Action<LuminaireLayoutAssistantLuminaireDefinition> action)
         {
             var copy = (LuminaireLayoutAssistantLuminaireDefinition)MemberwiseClone();
+            copy._hashCodeCache = null;
             action(copy);
             return copy;
         }
