@@ -73,14 +73,15 @@ namespace Valrefen.Helios
         private LuminaireLayoutAssistantResult ShallowCopyWith(Action<LuminaireLayoutAssistantResult> action)
         {
             var copy = (LuminaireLayoutAssistantResult)MemberwiseClone();
+            copy._hashCodeCache = null;
             action(copy);
             return copy;
         }
 
         /// <summary>
-        /// Has no DataMember, so the serializer neither writes nor restores it, and a deserialized
-        /// result reads 0 here.
+        /// Serialized with the other values; data stored without it reads 0 here.
         /// </summary>
+        [DataMember(Name = nameof(EstimationConfidence))]
         private double _EstimationConfidence;
         public double EstimationConfidence => _EstimationConfidence;
         public LuminaireLayoutAssistantResult WithEstimationConfidence(double value) => ShallowCopyWith(copy => copy._EstimationConfidence = value);
@@ -117,10 +118,18 @@ namespace Valrefen.Helios
         public bool IsCalculated => !WorldFilePath.IsNullOrEmpty();
 
         /// <summary>
-        /// Also not serialized. A deserialized result holds null here, because the serializer does
-        /// not run the constructor's fallback.
+        /// Also serialized. The serializer does not run the constructor's fallback, so a missing
+        /// value is replaced with empty statistics after deserialization.
         /// </summary>
+        [DataMember(Name = nameof(Statistics))]
         private Statistics _Statistics;
+
+        [OnDeserialized]
+        private void OnDeserialized(StreamingContext context)
+        {
+            _Statistics = _Statistics ?? new Statistics();
+        }
+
         public Statistics Statistics => _Statistics;
         public LuminaireLayoutAssistantResult WithStatistics(Statistics value) => ShallowCopyWith(copy => copy._Statistics = value);
 

@@ -6,6 +6,7 @@ using System.Linq;
 using System.Threading;
 using Valrefen.Core;
 using Valrefen.Core.CalcPoints;
+using Valrefen.Core.Serialization;
 using Valrefen.Helios;
 using Valrefen.WeatherData;
 using Xunit;
@@ -82,6 +83,36 @@ namespace ValrefenHelios.Tests
             // As the layout assistant does: the world is read and written again.
             Assert.True(HeliosWorld.ParseFile(path).WriteWorldFileOnly(path));
             Assert.Equal(new Color4(1, 0.5, 0.25), Assert.Single(Assert.Single(HeliosWorld.ParseFile(path).Entities).SourceColorFactors));
+        }
+
+        [Fact]
+        public void SavedCalculationSettingsKeepTheRadiosityDefaults()
+        {
+            var env = WriteWorld();
+            var helios = new HeliosStandalone { EnableOpenGL = false };
+            Assert.True(helios.OpenOrLoadEnvironment(env, false));
+            helios.SaveCalculationSettings();
+            helios.CloseEnvironment();
+
+            var reopened = new HeliosStandalone { EnableOpenGL = false };
+            Assert.True(reopened.OpenOrLoadEnvironment(env, false));
+            Assert.Equal(helios.Radiosity.AmbientExitanceLevel, reopened.Radiosity.AmbientExitanceLevel);
+            Assert.Equal(helios.Radiosity.AmbientExitanceBleed, reopened.Radiosity.AmbientExitanceBleed);
+            Assert.Equal(helios.Radiosity.PositiveOvershoot, reopened.Radiosity.PositiveOvershoot);
+            reopened.CloseEnvironment();
+        }
+
+        [Fact]
+        public void SavedLayoutAssistantKeepsItsResult()
+        {
+            var result = new LuminaireLayoutAssistantResult(0.8, 500, 6, 10, new RegionLayoutResult(), Path.Combine(Folder, "Room.layout0.wld"), new Statistics(6, null));
+            var path = Path.Combine(Folder, "Room.layoutassistant");
+            var serializer = new ValrefenDataContractSerializer<LuminaireLayoutAssistant> { SerializationMode = Mode.JsonDotNetJson };
+            Assert.True(serializer.SaveFile(new Version(1, 0, 0, 0), LuminaireLayoutAssistant.Test(WriteWorld()).WithSelectedResult(result), path));
+
+            var loaded = serializer.LoadFile(path).DataObject.SelectedResult;
+            Assert.Equal(0.8, loaded.EstimationConfidence);
+            Assert.Equal(6, loaded.Statistics.Count);
         }
 
         [Fact]
