@@ -66,11 +66,17 @@ namespace Valrefen.Helios
         public LightAbsorbed LightAbsorbed
         {
             get => _lightAbsorbed;
-            set => SetProperty(ref _lightAbsorbed, value);
+            set
+            {
+                var old = _lightAbsorbed;
+                if (!SetProperty(ref _lightAbsorbed, value)) return;
+                if (old != null) old.PropertyChanged -= OnPropertyChanged;
+                if (value != null) value.PropertyChanged += OnPropertyChanged;
+            }
         }
         /// <summary>
-        /// The copy shares every other nested object with this instance, and those objects stay
-        /// subscribed to this instance's handler, not the copy's.
+        /// The copy shares every other nested object with this instance, and those objects notify
+        /// both this instance's handler and the copy's.
         /// </summary>
         public RadiosityParameters WithLightAbsorbed(LightAbsorbed value)
         {
@@ -84,7 +90,13 @@ namespace Valrefen.Helios
         public AdaptiveSubdivision AdaptiveSubdivisionInterior
         {
             get => _adaptiveSubdivisionInterior;
-            set => SetProperty(ref _adaptiveSubdivisionInterior, value);
+            set
+            {
+                var old = _adaptiveSubdivisionInterior;
+                if (!SetProperty(ref _adaptiveSubdivisionInterior, value)) return;
+                if (old != null) old.PropertyChanged -= OnPropertyChanged;
+                if (value != null) value.PropertyChanged += OnPropertyChanged;
+            }
         }
         private AdaptiveSubdivision _adaptiveSubdivisionExterior;
         [Display(ResourceType = typeof(My.Resources.Resources), Name = "Exterior_Adaptive_Subdivision")]
@@ -93,7 +105,13 @@ namespace Valrefen.Helios
         public AdaptiveSubdivision AdaptiveSubdivisionExterior
         {
             get => _adaptiveSubdivisionExterior;
-            set => SetProperty(ref _adaptiveSubdivisionExterior, value);
+            set
+            {
+                var old = _adaptiveSubdivisionExterior;
+                if (!SetProperty(ref _adaptiveSubdivisionExterior, value)) return;
+                if (old != null) old.PropertyChanged -= OnPropertyChanged;
+                if (value != null) value.PropertyChanged += OnPropertyChanged;
+            }
         }
 
         private SecondarySources _secondarySources;
@@ -103,7 +121,13 @@ namespace Valrefen.Helios
         public SecondarySources SecondarySources
         {
             get => _secondarySources;
-            set => SetProperty(ref _secondarySources, value);
+            set
+            {
+                var old = _secondarySources;
+                if (!SetProperty(ref _secondarySources, value)) return;
+                if (old != null) old.PropertyChanged -= OnPropertyChanged;
+                if (value != null) value.PropertyChanged += OnPropertyChanged;
+            }
         }
 
         private Meshing _meshing;
@@ -113,7 +137,13 @@ namespace Valrefen.Helios
         public Meshing Meshing
         {
             get => _meshing;
-            set => SetProperty(ref _meshing, value);
+            set
+            {
+                var old = _meshing;
+                if (!SetProperty(ref _meshing, value)) return;
+                if (old != null) old.PropertyChanged -= OnPropertyChanged;
+                if (value != null) value.PropertyChanged += OnPropertyChanged;
+            }
         }
 
         private bool _ignoreDaylightFactorConventions;
@@ -224,6 +254,9 @@ namespace Valrefen.Helios
             SecondarySources = new SecondarySources();
             Meshing = new Meshing();
             MaximumExitanceDistance = 0.001;
+            AmbientExitanceLevel = 0.25d;
+            AmbientExitanceBleed = 0.5;
+            PositiveOvershoot = true;
 
             InitializeEventHandlers();
         }
@@ -232,7 +265,7 @@ namespace Valrefen.Helios
 
         /// <summary>
         /// Subscribes only to the nested objects held at this moment. An object assigned later
-        /// through a setter is not subscribed until this runs again.
+        /// through a setter is subscribed by that setter.
         /// </summary>
         private void InitializeEventHandlers()
         {
@@ -250,6 +283,7 @@ namespace Valrefen.Helios
         private RadiosityParameters ShallowCopyWith(Action<RadiosityParameters> action)
         {
             var copy = (RadiosityParameters)this.MemberwiseClone();
+            copy.InitializeEventHandlers();
             action(copy);
             return copy;
         }
@@ -299,8 +333,7 @@ namespace Valrefen.Helios
         /// <summary>
         /// DataContractSerializer creates the object without running the constructor or field
         /// initializers, so Initialize supplies defaults before members are read. Fields that are
-        /// neither set in Initialize nor marked DataMember, such as AmbientExitanceLevel, keep
-        /// their type's default.
+        /// neither set in Initialize nor marked DataMember keep their type's default.
         /// </summary>
         [OnDeserializing]
         private void OnDeserializingMethod(StreamingContext context)
@@ -310,8 +343,8 @@ namespace Valrefen.Helios
 
         /// <summary>
         /// DataMember values replace the nested objects created in OnDeserializing, so handlers are
-        /// hooked again for the final instances. A nested object missing from the data gets hooked
-        /// twice, and handling it twice only sets flags to true again.
+        /// hooked again for the final instances. A nested object may get hooked more than once,
+        /// and handling it again only sets flags to true again.
         /// </summary>
         [OnDeserialized]
         private void OnDeserializedMethod(StreamingContext context)
