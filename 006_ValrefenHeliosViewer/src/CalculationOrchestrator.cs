@@ -40,6 +40,7 @@ namespace Valrefen.HeliosViewer
         /// </summary>
         private int _startingCalculations = 0; // Track calculations being started but not yet in _runningCalculations
         private ConcurrentDictionary<string, int> _processTracking = new(); // Track calculationId -> processId
+        private ConcurrentDictionary<IHeliosCalculationBatchRow, bool> _failedLaunchRows = new(); // Rows whose launch has already failed once
 
         #endregion
 
@@ -105,6 +106,7 @@ namespace Valrefen.HeliosViewer
             _recentCompletions.Clear();
             _processTracking.Clear();
             _rowToInstanceId.Clear();
+            _failedLaunchRows.Clear();
             _startingCalculations = 0;
 
             // Initialize queue status for all rows
@@ -209,10 +211,11 @@ namespace Valrefen.HeliosViewer
                 {
                     // Failed to start - release slot and re-queue
                     Interlocked.Decrement(ref _startingCalculations);
-                    // A failed launch puts the row at the back of the queue, so other pending rows
-                    // are tried before it again. The retry runs on the same thread after a 100 ms
-                    // pause.
-                    _pendingQueue.Enqueue(nextRow);
+                    // A first failed launch puts the row at the back of the queue, so other pending rows
+                    // are tried before it again; a second failure drops the row. The retry runs on the
+                    // same thread after a 100 ms pause.
+                    if (_failedLaunchRows.TryAdd(nextRow, true))
+                        _pendingQueue.Enqueue(nextRow);
                     Thread.Sleep(100); // Brief delay before retry
                     StartNextCalculation(); // Try again with next
                 }
