@@ -70,7 +70,8 @@ namespace Valrefen.HeliosViewer
             {
                 listener = new HttpListener();
                 // Fixed port on localhost only; Start throws if another process holds the prefix,
-                // and the catch below then leaves isListening false.
+                // and the catch below then closes the listener, leaves isListening false and
+                // passes the failure on to the caller.
                 listener.Prefixes.Add("http://localhost:9877/");
                 listener.Start();
 
@@ -97,6 +98,9 @@ namespace Valrefen.HeliosViewer
             }
             catch (Exception)
             {
+                listener?.Close();
+                listener = null;
+                throw;
             }
         }
 

@@ -83,7 +83,7 @@ public class ModelChangeHttpListener
         {
             this.listener = new HttpListener();
             // The port is fixed, so only one listener per machine can bind this prefix; a second
-            // instance fails in Start and is silently left not listening.
+            // instance fails in Start, closes its listener and is silently left not listening.
             this.listener.Prefixes.Add("http://localhost:9876/");
             this.listener.Start();
 
@@ -98,6 +98,8 @@ public class ModelChangeHttpListener
         }
         catch (Exception ex)
         {
+            this.listener?.Close();
+            this.listener = null;
         }
     }
 
