@@ -523,22 +523,22 @@ namespace Valrefen.HeliosViewer
 
         private void chkEnableDaylighting_CheckedChanged(object sender, EventArgs e)
         {
-            bool isEnabled = EnableEditParameters && Daylighting.DaylightEnabled;
+            bool isEnabled = EnableEditParameters && chkEnableDaylighting.Checked;
             chkEnableAnnualDaylight.Enabled = isEnabled;
-            chkEnableDaylighting.Enabled = isEnabled;
+            chkEnableDaylighting.Enabled = EnableEditParameters;
             chkEnableElectricLight.Enabled = isEnabled;
             grpSiteInformation.Enabled = isEnabled;
             grpDateTime.Enabled = isEnabled;
             grpSkyCondition.Enabled = isEnabled;
-            btnOK.Enabled = isEnabled;
+            btnOK.Enabled = EnableEditParameters;
             {
                 var withBlock = btnOK;
-                withBlock.Visible = isEnabled;
+                withBlock.Visible = EnableEditParameters;
             }
 
             {
                 var withBlock1 = btnCancel;
-                if (isEnabled)
+                if (EnableEditParameters)
                 {
                     withBlock1.Text = "Cancel";
                 }

@@ -452,6 +452,49 @@ public class ViewerTests
     }
 
     [Fact]
+    public void CalculationViewer_WithAnEmptyDisplayFile_StillOpensTheEnvironment()
+    {
+        var world = Office(1);
+        File.WriteAllText(Path.Combine(Path.GetDirectoryName(world), "DisplayInfo.settings"), "");
+        Main(world, "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
+
+        IEnumerable<object> User()
+        {
+            while (Open<HeliosViewerForm>()?.HeliosViewer1 is not { Initialized: true } || !((HeliosStandalone)Get("Helios")).EnvironmentInitialized) yield return null;
+        }
+        RunProgram(User());
+    }
+
+    [Fact]
+    public void CalculationViewer_DaylightingIsEnabledInItsFormAndSaved()
+    {
+        Main(Office(1), "ProgramMode=CalculationViewer", "AutoCalc=False", "AutoSave=False");
+        var helios = (HeliosStandalone)Get("Helios");
+        var skyEnabled = false;
+
+        // Calculate > Daylighting, a click on Enable Daylighting, which enables the sky's options, then OK.
+        IEnumerable<object> User()
+        {
+            while (Open<HeliosViewerForm>()?.HeliosViewer1 is not { Initialized: true } || !helios.EnvironmentInitialized) yield return null;
+            var viewer = Open<HeliosViewerForm>().HeliosViewer1;
+            viewer.mnuCalculate.ShowDropDown();
+            viewer.BeginInvoke((Action)viewer.btnDaylighting.PerformClick);
+            DaylightParametersForm form;
+            while ((form = Open<DaylightParametersForm>()) is null || !form.Visible) yield return null;
+            Click(form.chkEnableDaylighting, new Point(5, 5));
+            yield return null;
+            skyEnabled = form.grpSkyCondition.Enabled;
+            form.btnOK.PerformClick();
+            while (Field(viewer, "ChildForm") is not null) yield return null;
+            viewer.mnuCalculate.HideDropDown();
+        }
+        RunProgram(User());
+
+        Assert.True(skyEnabled);
+        Assert.True(helios.CalculationSettings.Daylighting.DaylightEnabled);
+    }
+
+    [Fact]
     public void LayoutAssistant_ReadsTheSavedAssistantAndEstimatesTheLayoutsOfItsTarget()
     {
         var world = Office(1);
