@@ -246,13 +246,14 @@ public sealed class Globals
             }
 
             // Copy Output
+            var outputCopied = true;
             if (!ResultsOutputFolder.IsNullOrEmpty())
             {
-                _ = CopyOutputFiles();
+                outputCopied = CopyOutputFiles();
             }
 
-            // Cleanup Enviornment if AutoCleanup enabled
-            if (AutoCleanUp)
+            // Cleanup Enviornment if AutoCleanup enabled and output was copied
+            if (AutoCleanUp && outputCopied)
             {
                 _ = DeleteEnviornmentFiles();
                 _ = DeleteEnviornmentFolder();
@@ -849,6 +850,7 @@ public sealed class Globals
         }
         catch (Exception ex)
         {
+            ex.Log("Could not copy output files.");
             return false;
         }
     }
