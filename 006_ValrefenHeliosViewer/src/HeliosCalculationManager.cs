@@ -340,7 +340,8 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 			SetupGridControl();
 		}
 		// This must follow InitializeMVP. The model listener asks _presenter for the project name,
-		// and the progress service is built around _presenter.
+		// and the progress service is built around _presenter; without a presenter (in the
+		// designer) neither is made.
 		InitializeModelChangeListener();
 		InitializeCalculationProgressListener();
 		InitializeModelStatusLabel();
@@ -354,7 +355,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 	/// </summary>
 	private void InitializeModelChangeListener()
 	{
-		if (_ModelChangeListener == null)
+		if (_ModelChangeListener == null && _presenter != null)
 		{
 			_ModelChangeListener = new ModelChangeHttpListener();
 			_ModelChangeListener.StartListening(_presenter.GetProjectName());
@@ -371,7 +372,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 		{
 			_CalculationProgressListener = new CalculationProgressHttpListener();
 		}
-		if (_calculationProgressEventService == null)
+		if (_calculationProgressEventService == null && _presenter != null)
 		{
 			_calculationProgressEventService = new CalculationProgressEventService(_presenter);
 		}
