@@ -402,7 +402,7 @@ namespace Valrefen.HeliosViewer
 			}
 			var layout = new ValrefenSettingsProviderInfo(Globals.CompanyNameId, Globals.ProductNameId, Globals.ProductVersion, "Settings", "CalculationSettingsForm.settings", true);
 			var results = Helios?.CalcPointsResults?.Results.Where(r => HeliosStandalone.DisplayMetric(Display, r.Metric)).Select(r => r.ConvertToDisplayUnits(this.Display.IlluminanceUnits));
-			var resultsWithNames = AddDefinitionNameToResults(results, Helios.CalcPointsDefinitions);
+			var resultsWithNames = results == null ? null : AddDefinitionNameToResults(results, Helios.CalcPointsDefinitions);
 			var statistics = resultsWithNames?.Select(x => new Statistics(new[] { x })).ToList();
 			var stats = statistics?.Select(x => new StatisticsWrapper(x)).ToList();
 			using (var dialog = new StatisticsForm<StatisticsWrapper>("Statistical Summary", stats, new CalcPointsStatisticsSettings(), true, layout, HeliosViewerSettings.CalculationSettingsHelpTopicProvider))
