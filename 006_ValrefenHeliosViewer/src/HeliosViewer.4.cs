@@ -727,7 +727,7 @@ public partial class HeliosViewer : UserControl
 			return;
 		}
 		ToolTipTitleItem toolTipTitleItem = new ToolTipTitleItem();
-		using Font font = new Font(toolTipTitleItem.Font.FontFamily, 16f);
+		Font font = new Font(toolTipTitleItem.Font.FontFamily, 16f);
 		SuperToolTip superToolTip = new SuperToolTip();
 		toolTipTitleItem.Image = new Bitmap(SystemIcons.Warning.ToBitmap(), 24, 24);
 		toolTipTitleItem.Text = "Recalculation Required!";
