@@ -351,9 +351,9 @@ namespace Valrefen.HeliosViewer
             var filePath = Path.Combine(Path.GetDirectoryName(EnvironmentFilePath), "DisplayInfo.settings");
             if (File.Exists(filePath))
             {
-                // Deserialization errors are not caught here. They propagate to the Shown
-                // handler's catch, which then skips initialization entirely.
-                return new ValrefenDataContractSerializer<DisplayInfo>().LoadFile(filePath, null).DataObject;
+                // The serializer logs a file it cannot read and returns null; that counts as a
+                // missing settings file, so the Shown handler still initializes the viewer.
+                return new ValrefenDataContractSerializer<DisplayInfo>().LoadFile(filePath, null)?.DataObject;
             }
             else
             {
