@@ -210,6 +210,7 @@ namespace Valrefen.HeliosViewer
                 int left = (int)Math.Round((picImage.Width - img.Width) / 2.0);
                 int top = (int)Math.Round((picImage.Height - img.Height) / 2.0);
                 e.Graphics.DrawImage(img, new System.Drawing.Point(left, top));
+                img.Dispose();
             }
         }
 
