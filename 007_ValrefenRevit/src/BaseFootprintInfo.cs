@@ -203,8 +203,8 @@ namespace Valrefen.Revit
             return _HashCode;
         }
 
-        public static bool operator ==(BaseFootprintInfo a, BaseFootprintInfo b) => a.Equals(b);
+        public static bool operator ==(BaseFootprintInfo a, BaseFootprintInfo b) => a is null ? b is null : a.Equals((object?)b);
 
-        public static bool operator !=(BaseFootprintInfo a, BaseFootprintInfo b) => !a.Equals(b);
+        public static bool operator !=(BaseFootprintInfo a, BaseFootprintInfo b) => !(a == b);
     }
 }
