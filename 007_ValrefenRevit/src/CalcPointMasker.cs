@@ -63,7 +63,7 @@ namespace Valrefen.Revit
                 {
                     // Fallback origin sits 1 unit above the highest top of the chosen mask
                     // elements' bounding boxes.
-                    adjustedHeight = maskElements.EmptyIfNullValrefen().Select(e => e.get_BoundingBox(null)).Select(x => x.Max.Z).Max() + 1;
+                    adjustedHeight = (maskElements.EmptyIfNullValrefen().Select(e => e.get_BoundingBox(null)).Select(x => x?.Max.Z).Max() + 1) ?? 0;
                 }
 
                 // Category fallback height is at least 50, or higher when the chosen elements

@@ -84,7 +84,7 @@ namespace Valrefen.Revit
 				options2.DetailLevel = (ViewDetailLevel)ApplicationData.Settings.Calculation.AdvancedGeometry.GeometryDetailLevel;
 				options2.ComputeReferences = true;
 				Options geomOptions = options2;
-				IEnumerable<Element> source2 = instance.Instance.Document.GetElements(options.MaskIds.EmptyIfNullValrefen()).WhereNotNullValrefen();
+				IEnumerable<Element> source2 = instance.Instance.Document.GetElements(options.MaskIds.EmptyIfNullValrefen()).WhereNotNullValrefen().Where(e => e.get_BoundingBox((View)null) != null);
 				if (!(source2?.IsNullOrEmptyValrefen() ?? true))
 				{
 					double num = source2.MaxBy((Element e) => e.get_BoundingBox((View)null).Max.Z).get_BoundingBox((View)null).Max.Z;
