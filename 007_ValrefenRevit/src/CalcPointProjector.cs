@@ -135,18 +135,19 @@ namespace Valrefen.Revit
             else
                 referenceIntersector = new ReferenceIntersector(view);
             List<RevitIntersectionInfo> source1 = new List<RevitIntersectionInfo>();
+            int pointIndex = 0;
             foreach (Vector3 position in series.Positions)
             {
                 // Returning null stops all remaining series, because the caller returns null too.
                 if (showProgress && !UpdateProgress(ProgressCounter))
                     return (IEnumerable<Series>)null;
 
-                // Per-point directions are indexed by the running progress counter, which is reset
-                // only when progress counters are initialised.
-                Vector3 direction1 = direction ?? series.Directions(ProgressCounter).Reverse();
+                // Per-point directions are indexed by the point's position in this series.
+                Vector3 direction1 = direction ?? series.Directions(pointIndex).Reverse();
                 RevitProjectionDefinition definiton = new RevitProjectionDefinition(position, direction1, projectedOptions, view, referenceIntersector, regionOptions.MeterAiming.Mode == MeterAimingMode.AtPoint || regionOptions.MeterAiming.Mode == MeterAimingMode.AtPoint);
                 source1.AddValrefen<RevitIntersectionInfo>(ProjectOntoSurfaces(definiton, regionOptions.PointSpacing.MaximumValue()));
                 ++ProgressCounter;
+                ++pointIndex;
             }
 
             // Hits are removed when they fall inside filled-region masks, tested in plan (2D)
@@ -175,8 +176,7 @@ namespace Valrefen.Revit
             {
                 // Moves points back against the projection direction by the Z offset. Example: an
                 // offset of 0.1 along a downward ray lifts each point by 0.1.
-                Transform3 transform3_2 = Transform3.CreateTranslation(direction.Reverse() * regionOptions.PointsOffset.Z);
-                IEnumerable<Vector3> vector3s = source4.Select<RevitIntersectionInfo, Vector3>((Func<RevitIntersectionInfo, Vector3>)(x => x.Position)).Select<Vector3, Vector3>((Func<Vector3, Vector3>)(x => x.Transform(transform3_2)));
+                IEnumerable<Vector3> vector3s = source4.Select<RevitIntersectionInfo, Vector3>((Func<RevitIntersectionInfo, Vector3>)(x => x.Position.Transform(Transform3.CreateTranslation((direction ?? x.ProjectionDirection).Reverse() * regionOptions.PointsOffset.Z))));
                 if (!vector3s.IsNullOrEmptyValrefen<Vector3>())
                 {
                     if (regionOptions.MeterAiming.Mode == MeterAimingMode.AtPoint)
