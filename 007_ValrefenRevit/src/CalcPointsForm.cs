@@ -272,9 +272,14 @@ namespace Valrefen.Revit
 
             UpdateViewer();
 
+            var selectedIndex = this.SelectedIndex;
+            var updating = this.Updating;
+            this.Updating = true;
             Names = new BindingList<string>(Instances.Select(i => i.CalcPointsDefinition.Name).ToList());
             if (Instances.Count > 1) Names.Insert(0, $"All ({Instances.Count})");
             cbxName.DataSource = Names;
+            this.Updating = updating;
+            if (selectedIndex >= 0) cbxName.SelectedIndex = selectedIndex;
             
             
             // LoadedCount above zero means the form has loaded before, so SelectMode holds the

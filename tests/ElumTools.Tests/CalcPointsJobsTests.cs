@@ -270,6 +270,26 @@ public class CalcPointsJobsTests(RevitSession revit)
     }
 
     [Fact]
+    public void EditCalcPointsMultipleGivesPickedRegionsToTheInstanceChosenByName()
+    {
+        var doc = revit.Open();
+        Assert.Equal(Result.Succeeded, Run(new AddCalcPointsBoundariesCommand(), [["3001", "3002"]], TaskDialogResult.CommandLink1));
+        // The user chooses the office's points by name, selects regions (both rooms) and presses OK on the form shown again.
+        Edit = form =>
+        {
+            if (form is not CalcPointsForm) return;
+            var names = (System.Windows.Forms.ComboBox)form.Controls.Find("cbxName", true).Single();
+            names.SelectedIndex = names.Items.Cast<string>().ToList().IndexOf("101 Office");
+            form.VisibleChanged += (_, _) => { if (form.Visible) form.BeginInvoke(new Action(() => ProjectJobsTests.Click(form.Controls.Find("btnOK", true).Single()))); };
+            ProjectJobsTests.Click(form.Controls.Find("btnSelectRegions", true).Single());
+        };
+        var ids = doc.GetCalcPointsDefinitions().Select(i => i.Instance.Id.Value.ToString()).ToArray();
+        Assert.Equal(Result.Succeeded, Run(new EditCalcPointsMultipleCommand(), [ids, ["3001", "3002"]]));
+        Assert.Equal(["CalcPointsForm"], ShownForms);
+        Assert.Equal([1, 2], doc.GetCalcPointsDefinitions().Select(i => i.CalcPointsSimpleDefinition.Geometry.Regions.Count()).OrderBy(n => n));
+    }
+
+    [Fact]
     public void PointsAndSpatialMapModesSwitchTheActiveView()
     {
         var doc = revit.Open();
