@@ -76,7 +76,7 @@ public class CalcPointsPersistentDisplayManager
     /// <returns></returns>
     public static ViewResultsInfo FindViewResultsInfo(Document document, string viewId)
     {
-        return FindViewResultsInfoElement(document, viewId).ResultsVisibilitySettings;
+        return FindViewResultsInfoElement(document, viewId)?.ResultsVisibilitySettings;
     }
 
     /// <summary>
@@ -111,7 +111,7 @@ public class CalcPointsPersistentDisplayManager
             return foundElement;
         }
 
-        // Returns null when no entry exists, so FindViewResultsInfo throws in that case.
+        // Returns null when no entry exists, so FindViewResultsInfo returns null in that case.
         return results.FirstOrDefault();
     }
 
