@@ -32,8 +32,8 @@ namespace Valrefen.Revit
         public static double ValidateCountAndSpacing(IEnumerable<SimpleDefinition> instances, Units lengthDisplayUnits)
         {
             // When the count check passes, go on to the scarcity check; otherwise the user
-            // declined the large count and the floored recommended spacing is returned in internal
-            // units, not display units.
+            // declined the large count and the floored recommended spacing is returned. Both
+            // paths return internal units (feet), which the callers write to the definitions.
             if (ValidateCalcPointsCount(instances, lengthDisplayUnits, true))
                 return ValidateSpacing(instances, lengthDisplayUnits);
             else
@@ -70,8 +70,8 @@ namespace Valrefen.Revit
             if (instances.Where(x => x.MaximumCalcPointsSpacing > x.MaximumRecommendedCalcPointSpacing).IsNullOrEmptyValrefen())
                 return default;
 
-            // All three values are converted to display units because they are both shown in the
-            // dialog and returned to the caller.
+            // All three values are converted to display units because they are shown in the
+            // dialog; the chosen one is returned in internal units (feet).
             var maximumSpecifiedSpacing = MaximumSpecifiedSpacing(instances).ConvertUnits(Units.Feet, lengthDisplayUnits);
             var maximumRecommendedSpacing = MaximumRecommendedSpacing(instances).ConvertUnits(Units.Feet, lengthDisplayUnits);
             var reducedRecommendedSpacing = ReducedRecommendedSpacing(instances).ConvertUnits(Units.Feet, lengthDisplayUnits);
@@ -82,7 +82,7 @@ namespace Valrefen.Revit
                 suggestedSpacing: reducedRecommendedSpacing,
                 lengthDisplayUnits: lengthDisplayUnits);
 
-            return result;
+            return result.ConvertUnits(lengthDisplayUnits, Units.Feet);
         }
 
         private static double MaximumSpecifiedSpacing(IEnumerable<SimpleDefinition> instances)
@@ -96,9 +96,9 @@ namespace Valrefen.Revit
             if (regionSpacings != null && lineSpacings is not 0 and var specifiedSpacing && specifiedSpacing.IsFiniteNumber() && regionSpacings.X == specifiedSpacing && regionSpacings.Y == specifiedSpacing)
                 return specifiedSpacing;
 
-            // If the instances disagree on region spacing, SingleOrDefaultIfMultiple yields null
-            // here and reading X throws; it only works when all region spacings match.
-            return (new double[] { regionSpacings.X, regionSpacings.Y, lineSpacings }).Where(s => s.IsFiniteNumber()).Max();
+            // If the instances disagree on region spacing, SingleOrDefaultIfMultiple yields null,
+            // so the region spacings are read from each instance.
+            return (new double[] { lineSpacings }).Concat(instances.SelectMany(i => new double[] { i.Options.RegionOptions.PointSpacing.X, i.Options.RegionOptions.PointSpacing.Y })).Where(s => s.IsFiniteNumber()).Max();
         }
 
         private static double MinimumSpecifiedSpacing(IEnumerable<SimpleDefinition> instances)
@@ -111,7 +111,7 @@ namespace Valrefen.Revit
             if (regionSpacings != null && lineSpacings is not 0 and var specifiedSpacing && specifiedSpacing.IsFiniteNumber() && regionSpacings.X == specifiedSpacing && regionSpacings.Y == specifiedSpacing)
                 return specifiedSpacing;
 
-            return (new double[] { regionSpacings.X, regionSpacings.Y, lineSpacings }).Where(s => s.IsFiniteNumber()).Min();
+            return (new double[] { lineSpacings }).Concat(instances.SelectMany(i => new double[] { i.Options.RegionOptions.PointSpacing.X, i.Options.RegionOptions.PointSpacing.Y })).Where(s => s.IsFiniteNumber()).Min();
         }
 
         public static double MaximumRecommendedSpacing(IEnumerable<SimpleDefinition> instances)
