@@ -397,7 +397,8 @@ namespace Valrefen.Revit
 
 		private Solid CreateExteriorSolid()
 		{
-			MaximumRadius = Microsoft.VisualBasic.Interaction.InputBox("MaximumRadius = ", "", "").ToDouble();
+			if (DebugMode && double.TryParse(Microsoft.VisualBasic.Interaction.InputBox("MaximumRadius = ", "", ""), out var maximumRadius))
+				MaximumRadius = maximumRadius;
 
 
 			LineString3 arc1 = LineString3.CreateCircularArc(
@@ -491,6 +492,7 @@ namespace Valrefen.Revit
 			_ExteriorGeometry = _ExteriorGeometry.Transform(transform);
 			_InteriorGeometry = _InteriorGeometry.Transform(transform);
 			_UnknownGeometry = _UnknownGeometry.Transform(transform);
+			_AllGeometry = null;
 			// Set only after every cached field is filled. The lazy getters call ExtractGeometry
 			// until their field is non-null.
 			_IsValid = true;

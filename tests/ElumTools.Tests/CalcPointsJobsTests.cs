@@ -318,12 +318,15 @@ public class CalcPointsJobsTests(RevitSession revit)
     [Fact]
     public void PortalViewerShowsThePortalOfAPickedWindow()
     {
-        revit.Open();
+        var doc = revit.Open();
         Assert.Equal(Result.Succeeded, Run(new PortalViewerCommand(), [["94006"]]));
         var grid = Assert.Single(Shown).Controls.OfType<System.Windows.Forms.DataGridView>().Single();
         var portal = Assert.IsType<DaylightPortal>(Assert.Single(grid.Rows.Cast<System.Windows.Forms.DataGridViewRow>()).DataBoundItem);
         Assert.Equal(2001, portal.Host.Id.Value);
         Assert.True(portal.IsValid);
+        // Its glazing, all parts together, lies where the window stands in the model.
+        var (window, glazing) = (doc.GetElement(new ElementId(94006L)).get_BoundingBox(null), new Valrefen.Core.AxisAlignedBoundingBox3(portal.AllGeometry));
+        Assert.True(window.Min.X - 1e-6 <= glazing.Minimum.X && glazing.Maximum.X <= window.Max.X + 1e-6 && window.Min.Z - 1e-6 <= glazing.Minimum.Z && glazing.Maximum.Z <= window.Max.Z + 1e-6);
     }
 
     [Fact]
