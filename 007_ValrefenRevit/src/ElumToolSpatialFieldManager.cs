@@ -2,6 +2,7 @@ using Autodesk.Revit.DB;
 using Autodesk.Revit.DB.Analysis;
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using System.Runtime.Versioning;
 
@@ -21,7 +22,7 @@ namespace Valrefen.Revit
         /// </summary>
         private Dictionary<XYZ, double> _pointValueDictionary = new Dictionary<XYZ, double>();
         /// <summary>
-        /// Holds both marker and label ids; cleared only after at least one delete succeeds.
+        /// Holds sketch plane, marker and label ids; cleared only after at least one delete succeeds.
         /// </summary>
         private List<ElementId> _createdElementIds = new List<ElementId>();
 
@@ -235,6 +236,7 @@ namespace Valrefen.Revit
 
                 // Create a SketchPlane for this drawing plane and add it to the document
                 SketchPlane outputSketchPlane = SketchPlane.Create(document, drawingPlane);
+                _createdElementIds.Add(outputSketchPlane.Id);
 
                 // Get appropriate family symbols for visualization
                 FamilySymbol pointFamilySymbol = VisualizationFamilyHandler.GetPointFamilySymbol(document, this.analysisStyle.MarkerType);
@@ -277,8 +279,8 @@ namespace Valrefen.Revit
                         textValueParam.Set(value_str);
                     }
 
-                    // The label id is recorded before its marker id, so the list interleaves label
-                    // and marker ids per point.
+                    // The label id is recorded before its marker id, so the list holds each
+                    // point's sketch plane, label and marker ids in turn.
                     _createdElementIds.Add(textInstance.Id);
 
                 }
@@ -346,7 +348,7 @@ namespace Valrefen.Revit
             }
 
             // Convert to string with high precision
-            string str = value.ToString("G10").TrimEnd('0');
+            string str = value.ToString("G10", CultureInfo.InvariantCulture).TrimEnd('0');
 
             // Find decimal point
             int decimalIndex = str.IndexOf('.');
