@@ -280,9 +280,9 @@ public class ElumToolsCalculationManager
         }
 
         // remove rotation
-        if (wereLuminairesFound && isLuminaireMasked && rotation != 0)
+        if (!(wereLuminairesFound && !isLuminaireMasked) && rotation != 0)
         {
-            Line axis = Line.CreateBound(lastIndividualPosition.ToXYZ(), lastIndividualPosition.ToXYZ() + XYZ.BasisZ);
+            Line axis = Line.CreateBound(lumTransform.Translation.ToXYZ(), lumTransform.Translation.ToXYZ() + XYZ.BasisZ);
             RevitTransactionWrapper.InvokeTransaction(document, () =>
             {
                 ElementTransformUtils.RotateElement(document, luminaire.Instance.Id, axis, -rotation);
