@@ -90,17 +90,22 @@ public class ElumToolsElementId : IEquatable<ElumToolsElementId>
     public string Name { get; set; }
 
     /// <summary>
-    /// The id is kept as an int for serialization alongside LongElementId. Equals, GetHashCode and
-    /// ToString use only this int.
+    /// The id is kept as an int for serialization alongside LongElementId. ToString uses only this
+    /// int; the ElementId getter, Equals and GetHashCode prefer the long id when it is set.
     /// </summary>
     [DataMember(Name = "ElementId")]
     private int _ElementId;
+
+    private long ResolvedId()
+    {
+        return this._LongElementId != 0 ? this._LongElementId : this._ElementId;
+    }
     /// <summary>
     /// The element's expected ID, which is type casted as an int in this class.
     /// </summary>
     public ElementId ElementId
     {
-        get { return new ElementId(Convert.ToInt64(this._ElementId)); }
+        get { return new ElementId(ResolvedId()); }
         // The cast is unchecked by default, so an id beyond the int range wraps to a different
         // number rather than throwing, and the empty catch swallows any other failure.
         set
@@ -153,7 +158,7 @@ public class ElumToolsElementId : IEquatable<ElumToolsElementId>
     }
 
     /// <summary>
-    /// Equality needs the same int id and the same link id, with null counting as empty. UniqueId
+    /// Equality needs the same id and the same link id, with null counting as empty. UniqueId
     /// is compared only when the other side has one, so A.Equals(B) can differ from B.Equals(A).
     /// </summary>
     public bool Equals(ElumToolsElementId other)
@@ -163,7 +168,7 @@ public class ElumToolsElementId : IEquatable<ElumToolsElementId>
             return false;
         }
 
-        if (this._ElementId != other._ElementId)
+        if (this.ResolvedId() != other.ResolvedId())
         {
             return false;
         }
@@ -201,16 +206,16 @@ public class ElumToolsElementId : IEquatable<ElumToolsElementId>
     }
 
     /// <summary>
-    /// This uses only the int id and the link id, both of which Equals always compares, so equal
+    /// This uses only the id and the link id, both of which Equals always compares, so equal
     /// objects hash alike.
     /// </summary>
     public override int GetHashCode()
     {
         if (this.IsLinked)
         {
-            return this._ElementId ^ this.LinkElementUniqueId.GetHashCode();
+            return ResolvedId().GetHashCode() ^ this.LinkElementUniqueId.GetHashCode();
         }
-        return this._ElementId;
+        return ResolvedId().GetHashCode();
     }
 
     public override string ToString()
