@@ -74,6 +74,7 @@ namespace Valrefen.Revit
 					// Reset so the name is the configured one, not one extended by a previous
 					// call.
 					pdfOptions.FileName = _options.FileName;
+					pdfOptions.Combine = true;
 					var viewIds = new List<ElementId>(views.Select(v => v.Id));
 					document.Export(outputFolder, viewIds, pdfOptions);
 				}
