@@ -48,8 +48,8 @@ public class ExportBoundaryElements
         return this.Export(validForExport, mode);
     }
     /// <summary>
-    /// In Isolate mode only the first element is exported and its environment returned; the
-    /// remaining elements are never reached.
+    /// In Isolate mode each element is exported on its own and the last successful environment
+    /// is returned.
     /// </summary>
     public HeliosExport Export(IEnumerable<BoundaryElement> elements, CalculateMultipleElementsMode mode)
     {
@@ -58,12 +58,13 @@ public class ExportBoundaryElements
         switch (mode)
         {
             case CalculateMultipleElementsMode.Isolate:
+                HeliosExport result = null;
                 foreach (var item in elements)
                 {
                     var env = this.ExtractEnvironment([item]);
-                    return env;
+                    if (env != null) result = env;
                 }
-                break;
+                return result;
 
             case CalculateMultipleElementsMode.Combine:
                 return this.ExtractEnvironment(elements);
