@@ -45,7 +45,7 @@ public sealed class ExtensibleStorage
   {
     get
     {
-      // The schema is built lazily and cached in the static field for the lifetime of the process,
+      // The schema is built lazily and cached in the static field until the schemas are erased,
       // so every document shares one Schema instance per GUID. This getter pattern repeats for
       // every schema below.
       if (_CalcPointsDefinitionSchema == null)
@@ -2010,15 +2010,35 @@ public sealed class ExtensibleStorage
 
       doc.EraseSchemaAndAllEntities(CalcPointsEntitySchema_Obsolete);
       doc.EraseSchemaAndAllEntities(ResultsVisibilitySchema);
-      doc.EraseSchemaAndAllEntities(CalculationDependenciesSchema);
-      doc.EraseSchemaAndAllEntities(CalculationInfoSchema);
-      doc.EraseSchemaAndAllEntities(RadiositySolutionFileSchema);
+      doc.EraseSchemaAndAllEntities(CalcPointsStatisticsOptionsSchema);
+      doc.EraseSchemaAndAllEntities(CalculationOriginatingElementInfoSchema);
+      doc.EraseSchemaAndAllEntities(CalculationSetsSchema);
       doc.EraseSchemaAndAllEntities(CalculationPointsFileSchema);
 
     }
     catch (Exception e)
     {
       e.Log("ExtensibleStorage.DeleteSchemasAndSchemaEntitiesInternal: Exception erasing schemas");
+    }
+    finally
+    {
+      // Drop cached schema objects so the next access looks up or rebuilds them.
+      _CalcPointsDefinitionSchema = null;
+      _CalcPointsSeriesGroupSchema = null;
+      _CalcPointsResultsGroupSchema = null;
+      _CalcPointsStatisticsOptionsSchema = null;
+      _CalcPointsEntitySchema_Obsolete = null;
+      _MaterialMapSchema = null;
+      _CategoryMaterialMapSchema = null;
+      _ProjectVersionSchema = null;
+      _ProjectSettingsSchema = null;
+      _CalculationDependenciesSchema = null;
+      _CalculationInfoSchema = null;
+      _RadiositySolutionFileSchema = null;
+      _CalculationPointsFileSchema = null;
+      _CalculationOriginatingElementInfoSchema = null;
+      _ResultsVisibilitySchema = null;
+      _calculationSetsSchema = null;
     }
   }
   #endregion

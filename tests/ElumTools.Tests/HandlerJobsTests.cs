@@ -303,6 +303,7 @@ public class ProjectCommandJobsTests(RevitSession revit)
         var parameters = type.Parameters.Size;
         Assert.Equal(RevitExtensions.ElumToolsDocumentValidation.Success, doc.ElumToolsValidateDocument());
         Assert.NotNull(type.SharedParameter(SharedParameter.LuminaireLampLumens, true));
+        HandlerJobsTests.Change(doc, () => doc.ProjectInformation.CalculationSets = [new RoomGroup { Name = "Offices" }]);
         // The main shared-parameter file goes missing during the removal, as when an undisposed manager's finalizer deletes it.
         void DeleteMainFile(object sender, Autodesk.Revit.DB.Events.DocumentChangedEventArgs e) => File.Delete(ApplicationData.SharedParametersFileInfo.FullName);
         doc.Application.DocumentChanged += DeleteMainFile;
@@ -318,5 +319,6 @@ public class ProjectCommandJobsTests(RevitSession revit)
         Assert.False(doc.ElumToolsInitialized());
         Assert.Equal(parameters, type.Parameters.Size);
         Assert.Null(instance.SharedParameter(SharedParameter.LuminaireInstanceSwitchOn, true));
+        Assert.Empty(doc.ProjectInformation.CalculationSets);
     }
 }
