@@ -205,7 +205,8 @@ namespace Valrefen.Revit
 			if (hostInfo != null)
 			{
 				hostInfo.Instance = instance;
-				hostInfo.HostLinkInstance = linkInstance;
+				if (linkDoc != instance.Document)
+					hostInfo.HostLinkInstance = linkInstance;
 			}
 
 			return hostInfo;
@@ -236,6 +237,8 @@ namespace Valrefen.Revit
 		public IEnumerable<Region3> GetTriangulatedGeometry(Solid modifiedHostSolid = null)
 		{
 			double lod = ApplicationData.Settings.Calculation.AdvancedGeometry.TriangulationLevelOfDetail;
+			if (HostFace is null)
+				return Enumerable.Empty<Region3>();
 
 			// Because the Triangulate method throws an exception on invalid LOD
 			// we need to check for that and call accordingly
