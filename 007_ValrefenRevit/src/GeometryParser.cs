@@ -60,6 +60,7 @@ namespace Valrefen.Revit
         public bool ParseElement(BIM.Element element, ref BIM.Transform transform, bool elementIsInitialized)
         {
 			Element = element;
+			Cancel = false;
 
 			// Callers that have already raised ParsingElement pass true, so handlers are not
 			// notified twice for one element.
@@ -144,6 +145,7 @@ namespace Valrefen.Revit
 
 		#region Helpers
 		private static bool DisableTriangulation { get; set; } = false;
+		private static bool ShowCylindricalFaceViewer { get; set; } = false;
 		#endregion
 
 		#region Region3 - SharedCoordinates = false,  SurfaceOpenings = true
@@ -740,14 +742,17 @@ namespace Valrefen.Revit
                 surfaces.Add(surface);
 			}
 
-			// Opens a modal viewer on every call and blocks until it is closed.
-			using (var form = new Valrefen.UI.OpenGL.ViewerForm())
+			// When enabled, opens a modal viewer and blocks until it is closed.
+			if (ShowCylindricalFaceViewer)
 			{
-				var renderer = new Valrefen.Graphics.OpenGL.Renderer("CreateSurfacesFromCylindricalFace");
-				renderer.AddLines(CreateTriangulatedSurfacesFromFace(face, materialId), "triangles", new Core.LineStyle(new Core.Color4(0, 0, 1, 0.85)));
-				renderer.AddLines(surfaces, "surfaces", new Core.LineStyle(new Core.Color4(1, 0, 0, 1)));
-				form.Viewer1.ViewRenderer.Renderer = renderer;
-				form.ShowDialog();
+				using (var form = new Valrefen.UI.OpenGL.ViewerForm())
+				{
+					var renderer = new Valrefen.Graphics.OpenGL.Renderer("CreateSurfacesFromCylindricalFace");
+					renderer.AddLines(CreateTriangulatedSurfacesFromFace(face, materialId), "triangles", new Core.LineStyle(new Core.Color4(0, 0, 1, 0.85)));
+					renderer.AddLines(surfaces, "surfaces", new Core.LineStyle(new Core.Color4(1, 0, 0, 1)));
+					form.Viewer1.ViewRenderer.Renderer = renderer;
+					form.ShowDialog();
+				}
 			}
 			
             return surfaces;
