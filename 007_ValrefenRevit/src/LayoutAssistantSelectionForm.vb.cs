@@ -167,9 +167,9 @@ namespace Valrefen.Revit
                 foreach (BoundaryElement maskRegion in maskRegions)
                 {
                     // The boundary area is in square feet. ConvertUnits here applies a length
-                    // conversion to it, and the result is labelled with the squared length
-                    // abbreviation.
-                    string text = string.Format("{0} ({1} {2}²)", maskRegion.Name, Valrefen.Core.NumericExtensions.ToNumericString(maskRegion.Boundary.Area.ConvertUnits(Valrefen.Core.Units.Feet, ProjectUnits.Length(Doc))), Valrefen.Core.UnitsExtensions.Abbreviation(ProjectUnits.Length(Doc)));
+                    // conversion to it twice, once per dimension, and the result is labelled with
+                    // the squared length abbreviation.
+                    string text = string.Format("{0} ({1} {2}²)", maskRegion.Name, Valrefen.Core.NumericExtensions.ToNumericString(maskRegion.Boundary.Area.ConvertUnits(Valrefen.Core.Units.Feet, ProjectUnits.Length(Doc)).ConvertUnits(Valrefen.Core.Units.Feet, ProjectUnits.Length(Doc))), Valrefen.Core.UnitsExtensions.Abbreviation(ProjectUnits.Length(Doc)));
                     pnlExclusionMasks.Controls.Add(new Label { Text = text, AutoSize = true });
                 }
             }
