@@ -47,13 +47,13 @@ namespace Valrefen.Revit
 		}
 		public void UpdatePhotometry()
 		{
-			// The guard flag is set to true after the transaction returns and is never cleared
-			// here, so every later UpdateSourceDefinition call on this wrapper does nothing.
+			// The guard flag is cleared after the transaction returns, so later
+			// UpdateSourceDefinition calls on this wrapper run normally.
 			RevitTransactionWrapper.InvokeTransaction(Symbol.Document, () =>
 			{
 				UpdatePhotometryInternal();
 			}, "LuminaireFamilySymbol_UpdatePhotometry");
-			UpdatingPhotometry = true;
+			UpdatingPhotometry = false;
 		}
 
 		private bool UpdatingPhotometry = false;

@@ -94,6 +94,20 @@ public class ValrefenRevitTests
     }
 
     [Fact]
+    public void LuminaireType_TakesLampLumensTypedAfterItsPhotometricFileIsLoaded()
+    {
+        StartAddIn();
+        var doc = OpenSample();
+        var parameters = new SharedParameterManager(doc);
+        doc.InvokeTransaction(() => parameters.SetupSharedParametersFile(), "Update Project Parameters");
+        // As the Luminaire Manager does: the type loads a file, then the user types lamp lumens.
+        var type = new LuminaireFamilySymbol(Get(doc, 1202));
+        Assert.False(type.LoadPhotometricFile(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "troffer.ies")).HasParseErrors);
+        doc.InvokeTransaction(() => type.LampLumens = 1234, "Lamp lumens");
+        Assert.Equal(1234, type.SourceDefinition.LampLumens, 6);
+    }
+
+    [Fact]
     public void CalcPointsInvalidationUpdater_BlocksTheCalculationSetWhoseCalculationDependsOnTheChangedRoom()
     {
         StartAddIn();
