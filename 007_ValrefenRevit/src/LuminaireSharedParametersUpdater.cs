@@ -55,12 +55,14 @@ public class LuminaireSharedParametersUpdater : ElumToolsUpdater
             }
         }
 
+        var additionFilter = new ElementCategoryFilter(BuiltInCategory.OST_LightingFixtures);
+        // The addition trigger does not depend on an instance template, so it is registered even
+        // when the document has no luminaire instance yet.
+        UpdaterRegistry.AddTrigger(UpdaterId, additionFilter, Element.GetChangeTypeElementAddition());
+
         if (instance != null)
         {
             var filter = new ElementCategoryFilter(BuiltInCategory.OST_LightingFixtures);
-            // The addition trigger is tied to the instance template too, so a document with no
-            // luminaire instance gets no addition trigger here.
-            UpdaterRegistry.AddTrigger(UpdaterId, filter, Element.GetChangeTypeElementAddition());
             AddTrigger(filter, instance.Instance, SharedParameter.LuminaireInstanceSwitchOn);
             AddTrigger(filter, instance.Instance, SharedParameter.LuminaireInstanceDimming);
             AddTrigger(filter, instance.Instance, SharedParameter.LuminaireInstanceEmergency);
