@@ -47,6 +47,11 @@ namespace Valrefen.Revit
         /// </summary>
         public Dictionary<ElementId, LuminaireFamilyInstance> Filter { get; set; }
         /// <summary>
+        /// UniqueIds of every filtered instance, including those whose ElementId is shared with
+        /// an instance from another document.
+        /// </summary>
+        HashSet<string> FilterUniqueIds;
+        /// <summary>
         /// An element passes when no filter is set, or when its id is in the filter and the
         /// filtered instance belongs to the document currently being traversed. The document check
         /// matters because an ElementId is only unique within one document, so a host id can match
@@ -60,6 +65,10 @@ namespace Valrefen.Revit
             // DocumentsStack is never empty during traversal: the host document is pushed in
             // Initialize and each link push has a matching pop.
             if (Filter.TryGetValue(id, out instance) && instance.Instance.Document.Equals(DocumentsStack.Peek()))
+            {
+                return true;
+            }
+            if (instance != null && FilterUniqueIds != null && FilterUniqueIds.Contains(DocumentsStack.Peek().GetElement(id)?.UniqueId))
             {
                 return true;
             }
@@ -77,7 +86,8 @@ namespace Valrefen.Revit
             if (filter != null)
             {
                 // Only unique element are kept
-                Filter = filter.DistinctBy(x => x.Instance.UniqueId).ToDictionary(k => k.Instance.Id);
+                Filter = filter.DistinctBy(x => x.Instance.UniqueId).GroupBy(k => k.Instance.Id).ToDictionary(g => g.Key, g => g.First());
+                FilterUniqueIds = new HashSet<string>(filter.Select(x => x.Instance.UniqueId));
             }
 
             Initialize();
@@ -191,6 +201,11 @@ namespace Valrefen.Revit
         /// </summary>
         public RenderNodeAction OnElementBegin(ElementId elementId)
         {
+            // Link instances must be entered so OnLinkBegin can decide whether to traverse them.
+            if (DocumentsStack.Peek().GetElement(elementId) is RevitLinkInstance)
+            {
+                return RenderNodeAction.Proceed;
+            }
             if (ElementPassesFilter(elementId))
             {
                 var element = DocumentsStack.Peek().GetElement(elementId);
