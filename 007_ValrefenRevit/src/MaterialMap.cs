@@ -233,7 +233,7 @@ public class MaterialMap : GenericMap
     {
         var dialogResult = TaskDialogResult.None;
         var applyToAll = false;
-        // On an editable project, conflicts take the project values silently, so only linked
+        // On a linked project, conflicts take the project values silently, so only editable
         // documents with resolveAutomatically false show the dialog.
         var editable = !Document.IsLinked;
         foreach (var material in documentMaterials)
@@ -248,7 +248,7 @@ public class MaterialMap : GenericMap
                     continue;
                 }
 
-                if (resolveAutomatically || editable)
+                if (resolveAutomatically || !editable)
                 {
                     MaterialMapInfo.UpdateProperties(map, material);
                     continue;
