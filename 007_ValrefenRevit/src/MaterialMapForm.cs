@@ -160,10 +160,12 @@ namespace Valrefen.Revit {
 			if(this.optProjectMaterials.Checked) { // materials
 				// Each mode keeps its own filter. Leaving material mode would store the active
 				// filter as the category filter, then restore the material filter cached from the
-				// last category visit. On the first call both caches are null, so the filter is
-				// cleared.
-				this.CategoryFilterCache = View1.ActiveFilterCriteria;
-				View1.ActiveFilterCriteria = this.ProjectMaterialFilterCache;
+				// last category visit. The swap runs only when the mode changes, as recorded in
+				// CategoryOverride.
+				if(this.FormSettings.CategoryOverride) {
+					this.CategoryFilterCache = View1.ActiveFilterCriteria;
+					View1.ActiveFilterCriteria = this.ProjectMaterialFilterCache;
+				}
 				this.FormSettings.CategoryOverride = false;
 				if(this.chkShowSelected.Checked) {
 					this.grdMaterialMap.DataSource = this.SelectedMaterials;
@@ -172,8 +174,10 @@ namespace Valrefen.Revit {
 				}
 			} else { // category mode
 				// This mirrors the swap above for category mode.
-				this.ProjectMaterialFilterCache = View1.ActiveFilterCriteria;
-				View1.ActiveFilterCriteria = this.CategoryFilterCache;
+				if(this.FormSettings.CategoryOverride == false) {
+					this.ProjectMaterialFilterCache = View1.ActiveFilterCriteria;
+					View1.ActiveFilterCriteria = this.CategoryFilterCache;
+				}
 				this.FormSettings.CategoryOverride = true;
 				if(this.chkShowSelected.Checked) {
 					this.grdMaterialMap.DataSource = this.SelectedCategories;
@@ -488,15 +492,14 @@ namespace Valrefen.Revit {
 				}
 				if(column.Equals(this.ReflectanceColumn)) {
 					// Reflectance and transmittance are stored inside ReflectanceColor. The
-					// focused row's colour is updated first, and that colour is then assigned to
-					// every selected row. As a result, their other colour channels are replaced as
-					// well.
+					// focused row's colour is updated first, and the new value is then applied to
+					// each selected row's own colour.
 					info.ReflectanceColor = info.ReflectanceColor.WithReflectance(Convert.ToDouble(editor.EditValue));
-					this.ApplyMultipleEditValue(X => X.ReflectanceColor = info.ReflectanceColor);
+					this.ApplyMultipleEditValue(X => X.ReflectanceColor = X.ReflectanceColor.WithReflectance(Convert.ToDouble(editor.EditValue)));
 				}
 				if(column.Equals(this.TransmittanceColumn)) {
 					info.ReflectanceColor = info.ReflectanceColor.WithTransmittance(Convert.ToDouble(editor.EditValue));
-					this.ApplyMultipleEditValue(X => X.ReflectanceColor = info.ReflectanceColor);
+					this.ApplyMultipleEditValue(X => X.ReflectanceColor = X.ReflectanceColor.WithTransmittance(Convert.ToDouble(editor.EditValue)));
 				}
 				if(column.Equals(this.MeshLevelColumn)) {
 					this.ApplyMultipleEditValue(X => X.MeshLevel = (Valrefen.Helios.MeshLevelModifier)editor.EditValue);
@@ -522,7 +525,7 @@ namespace Valrefen.Revit {
 			} catch(Exception ex) {
 				// Any conversion or cast failure is logged, and the edit is not applied to the
 				// other rows.
-				ex.Log("Could not apply multiple edit:" + System.Environment.NewLine + column.Name + System.Environment.NewLine + editor.EditValue.ToString() + System.Environment.NewLine + editor.EditValue.GetType().ToString());
+				ex.Log("Could not apply multiple edit:" + System.Environment.NewLine + column.Name + System.Environment.NewLine + editor.EditValue?.ToString() + System.Environment.NewLine + editor.EditValue?.GetType().ToString());
 				return;
 			}
 		}
@@ -915,6 +918,7 @@ namespace Valrefen.Revit {
 			// On a failed load the old category map is kept, but the grid is still rebound.
 			if(categoryMaterialMap != null) {
 				this.CategoryMap = categoryMaterialMap;
+				this._SelectedCategories = null;
 			}
 			this.UpdateDataSource();
 		}
