@@ -185,7 +185,7 @@ namespace Valrefen.Revit
 
             // Overlays are cleared before they are re-added, otherwise each refresh would stack
             // another copy of the sample and message text.
-            PhotometricWebViewer.ViewRenderer.ClearOverlays();
+            PhotometricWebViewer.ViewRenderer?.ClearOverlays();
 
             if (ViewModel.OtherDefinitionExists)
             {
@@ -203,7 +203,7 @@ namespace Valrefen.Revit
                 TextCell sampleCell = new TextCell("Sample".LocalizeOrDefault(), sampleStyleName);
                 overlay.Renderer.AddText(sampleCell);
                 
-                PhotometricWebViewer.ViewRenderer.AddOverlay(overlay);
+                PhotometricWebViewer.ViewRenderer?.AddOverlay(overlay);
             }
 
             if (!string.IsNullOrEmpty(ViewerMessage))
@@ -227,7 +227,7 @@ namespace Valrefen.Revit
                     TextCell giTextCell = new TextCell(lines[index], textStyleName, Transform3.CreateTranslation(new Vector3(0, -1 * index, 0)), AlignVertical.Bottom);
                     overlay.Renderer.AddText(giTextCell);
                 }
-                PhotometricWebViewer.ViewRenderer.AddOverlay(overlay);
+                PhotometricWebViewer.ViewRenderer?.AddOverlay(overlay);
             }
 
             PhotometricWebViewer.RepaintCanvas();
@@ -245,11 +245,12 @@ namespace Valrefen.Revit
             
             var maximumIntensity = modifiedPhotometric.MaximumIntensity;
             var maximumIntensityCoordinate = modifiedPhotometric.MaximumIntensityCoordinate;
-            // The polar plot is drawn only through the peak-candela plane and angle: blue for the
+            // The polar plot is drawn through the plane and angle selected in the combo boxes,
+            // or the peak-candela ones when nothing is selected: blue for the
             // horizontal plane, red for the vertical cone. It is a fixed 400-pixel square.
             var polarPlotSettings = new PolarPlotSettings(maximumIntensity, 
-                [maximumIntensityCoordinate.HorizontalAngle], 
-                [maximumIntensityCoordinate.VerticalAngle], 
+                [cbxHorizontalAngle.SelectedItem is null ? maximumIntensityCoordinate.HorizontalAngle : Conversions.ToString(cbxHorizontalAngle.SelectedItem).ToDouble()], 
+                [cbxVerticalAngle.SelectedItem is null ? maximumIntensityCoordinate.VerticalAngle : Conversions.ToString(cbxVerticalAngle.SelectedItem).ToDouble()], 
                 new[]{new Color4(0, 0, 1, 1)},
                 new[]{new Color4(1, 0, 0, 1)});
             var polarPlotImageSettings = new PolarPlotImageSettings(imageSize);
