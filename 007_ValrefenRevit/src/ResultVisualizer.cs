@@ -104,9 +104,9 @@ namespace Valrefen.Revit
                     return false;
                 }
 
-                // Points come from every instance, including ones without results, so points and
+                // Points come only from instances with results, so points and
                 // values must still line up in count and order.
-                var points = calcPoints.SelectMany(x => x.CalcPointsSeries.Series.SelectMany(y => y.Positions)).Select(x => x.ToXYZ()).ToList();
+                var points = calcPoints.Where(x => x.CalcPointsResults != null && x.CalcPointsResults.FindResults(calcMode.ToString(), calcMetric).Any()).SelectMany(x => x.CalcPointsSeries.Series.SelectMany(y => y.Positions)).Select(x => x.ToXYZ()).ToList();
 
                 var manager = new ElumToolSpatialFieldManager(visualizationStyle);
 
