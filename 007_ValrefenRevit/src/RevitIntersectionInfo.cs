@@ -166,7 +166,7 @@ namespace Valrefen.Revit
 						var t = linkInstance.GetTransform().Inverse;
 						XYZ mappedPoint = t.OfPoint(Reference.GlobalPoint);
 						// The direction runs from the projection point to the hit, normalised.
-						XYZ mappedDirection = (Reference.GlobalPoint.ToVector3() - ProjectionPoint).Unit().ToXYZ();
+						XYZ mappedDirection = t.OfVector((Reference.GlobalPoint.ToVector3() - ProjectionPoint).Unit().ToXYZ());
 						_GeometryObject = Element.Element?.Document.FindGeometry(mappedPoint, mappedDirection, false).Item2;
 					}
 				}
