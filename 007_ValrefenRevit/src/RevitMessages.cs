@@ -810,16 +810,16 @@ namespace Valrefen.Revit
             // The first button maps to CommandLink1 and the second to CommandLink2, following the
             // positional rule in Show.
             var report = Show(ApplicationData.ProductNameId, primaryText, message, buttons, "", "", false);
-            if (report.Item1 == TaskDialogResult.CommandLink1)
+            if (report.Item1 == TaskDialogResult.CommandLink2)
             {
-                // CommandLink1 logs in the detailed exception mode. Every other result logs with
-                // the message only. The exception is logged on every path.
+                // CommandLink2 logs and shows the detailed report. Every other result logs (and
+                // reports, where the user allows it) without showing it.
                 ex.Log(Valrefen.Core.ExceptionMode.LogAndShow, message);
                 return report;
             }
             else
             {
-                ex.Log(message);
+                ex.Log(Valrefen.Core.ExceptionMode.LogAndReport, message);
                 return report;
             }
         }

@@ -177,7 +177,12 @@ public class GeneralJobsTests(RevitSession revit)
     [Fact]
     public void ThrowErrorShowsBothErrorDialogs()
     {
-        var forms = Shown(new ThrowErrorCommand(), out var result);
+        // Closing each error dialog only logs; asking for its details shows the report.
+        Assert.Empty(Shown(new ThrowErrorCommand(), out var result));
+        Assert.Equal(Result.Cancelled, result);
+        UIHost.Answers.Enqueue(TaskDialogResult.CommandLink2);
+        UIHost.Answers.Enqueue(TaskDialogResult.CommandLink2);
+        var forms = Shown(new ThrowErrorCommand(), out result);
         Assert.Equal(Result.Cancelled, result);
         Assert.Collection(forms, f => Assert.Contains("Test file access exception", f), f => Assert.Contains("This is a test exception.", f));
     }
