@@ -361,10 +361,8 @@ namespace Valrefen.Revit
                             try
                             {
                                 var idx = boundaryElementIds[i];
-                                // This compares the id position against the element count, so ids
-                                // beyond that position are logged and skipped even when a match
-                                // exists.
-                                if (i < _spatialElements.Count)
+                                // Ids are only skipped when no spatial elements are loaded at all.
+                                if (_spatialElements.Count > 0)
                                 {
                                     // Matches by ElementId equality, not by position in the list.
                                     var spatialElement = _spatialElements.FirstOrDefault(x => x?.BoundryElement?.Element?.Element?.Id != null && x.BoundryElement.Element.Element.Id == idx);
@@ -388,7 +386,7 @@ namespace Valrefen.Revit
                                 }
                                 else
                                 {
-                                    ($"RoomGroupsHandler.LoadFromStorage: Index {i} exceeds spatial elements count {_spatialElements.Count} for group '{group.Name}'").Log();
+                                    ($"RoomGroupsHandler.LoadFromStorage: No spatial elements loaded for index {i} of group '{group.Name}'").Log();
                                 }
                             }
                             catch (Exception ex)
