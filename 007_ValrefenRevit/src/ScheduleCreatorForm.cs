@@ -77,8 +77,8 @@ public class ScheduleCreatorForm : ValrefenForm
 	private void Initialize()
 	{
 		// Modes and metrics are listed with LocalizeResources off, so their text does not depend
-		// on the UI language. The metrics getter turns localization off again so its comparison
-		// strings are built the same way as these items.
+		// on the UI language. The modes and metrics getters turn localization off again so their
+		// comparison strings are built the same way as these items.
 		EnumResourceConverterModule.LocalizeResources = false;
 		chkList_CalculationModes.Items.Add(EnumResourceConverterModule.ToResourceString(CalculationMode.Default));
 		chkList_CalculationModes.Items.Add(EnumResourceConverterModule.ToResourceString(CalculationMode.Emergency));
@@ -125,6 +125,7 @@ public class ScheduleCreatorForm : ValrefenForm
 	public CalculationMode GetCalculationModes()
 	{
 		CalculationMode result = CalculationMode.None;
+		EnumResourceConverterModule.LocalizeResources = false;
 		foreach (object item in chkList_CalculationModes.CheckedItems)
 		{
 			if (item.ToString() == EnumResourceConverterModule.ToResourceString(CalculationMode.Default))
@@ -144,6 +145,7 @@ public class ScheduleCreatorForm : ValrefenForm
 				result = result.SetEnumFlag(CalculationMode.Horticulture);
 			}
 		}
+		EnumResourceConverterModule.LocalizeResources = true;
 		return result;
 	}
 
@@ -181,7 +183,7 @@ public class ScheduleCreatorForm : ValrefenForm
 				continue;
 			}
 		}
-		// Restores the shared setting for later callers and for the other getters, which compare
+		// Restores the shared setting for later callers and for the getters that compare
 		// against localized strings.
 		EnumResourceConverterModule.LocalizeResources = true;
 		return result;
