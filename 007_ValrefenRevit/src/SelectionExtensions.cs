@@ -1375,8 +1375,18 @@ public static class SelectionExtensions
         doc.Application.Application.DocumentChanged += DocumentChanged;
         // This call blocks until the user finishes or cancels placement; every DocumentChanged
         // raised meanwhile appends its added ids to CreatedElementIds.
-        doc.PromptForFamilyInstancePlacement(symbol);
-        doc.Application.Application.DocumentChanged -= DocumentChanged;
+        try
+        {
+            doc.PromptForFamilyInstancePlacement(symbol);
+        }
+        catch (OperationCanceledException)
+        {
+            // Ending placement with ESC is the normal way to finish; the recorded ids are kept.
+        }
+        finally
+        {
+            doc.Application.Application.DocumentChanged -= DocumentChanged;
+        }
 
         // Return
         return CreatedElementIds;
