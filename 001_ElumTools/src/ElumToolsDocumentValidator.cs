@@ -270,7 +270,7 @@ namespace ElumTools
 			try
 			{
 				ProgressForm.SetProgress(10, "Initializing shared parameters...".LocalizeOrDefault());
-				SharedParameterManager manager = new SharedParameterManager(Doc);
+				using SharedParameterManager manager = new SharedParameterManager(Doc);
 				// Without an initialized shared parameter file, this throws and the whole upgrade
 				// fails before any other step.
 				if (manager.SharedParameterFileIsInitialized)

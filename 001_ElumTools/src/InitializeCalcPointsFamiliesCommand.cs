@@ -260,7 +260,7 @@ namespace ElumTools
 		{
 			try
 			{
-				var spManager = new SharedParameterManager(calcPointsDoc);
+				using var spManager = new SharedParameterManager(calcPointsDoc);
 				var extraParamManager = new SharedParametersEnhancer(calcPointsDoc, spManager);
 				var extraParamHandler = new FamilyExtraSharedParameterUploader(extraParamManager);
 				var success = RevitTransactionWrapper.InvokeTransaction(

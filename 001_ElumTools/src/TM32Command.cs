@@ -45,7 +45,7 @@ public class TM32Command : ElumToolsTestCommand
     {
         try
         {
-            SharedParameterManager sharedParameterManager = new SharedParameterManager(doc);
+            using SharedParameterManager sharedParameterManager = new SharedParameterManager(doc);
 
             SharedParametersEnhancer enhancer = new SharedParametersEnhancer(doc, sharedParameterManager);
 
@@ -60,7 +60,7 @@ public class TM32Command : ElumToolsTestCommand
 
     public bool AddParametersToFamilies()
     {
-        SharedParameterManager sharedParameterManager = new SharedParameterManager(Doc);
+        using SharedParameterManager sharedParameterManager = new SharedParameterManager(Doc);
 
         SharedParametersEnhancer enhancer = new SharedParametersEnhancer(Doc, sharedParameterManager);
         FamilyExtraSharedParameterUploader familyManager = new FamilyExtraSharedParameterUploader(enhancer);

@@ -243,8 +243,14 @@ namespace Valrefen.Revit
         public void RemoveAllProjectParameters(SharedParametersEnhancer manager)
         {
             RemoveParametersMode = true;
-            manager.UpdateProjectParameters();
-            RemoveParametersMode = false;
+            try
+            {
+                manager.UpdateProjectParameters();
+            }
+            finally
+            {
+                RemoveParametersMode = false;
+            }
         }
 
         public DefinitionFile GetActiveSharedParametersFile()
@@ -371,7 +377,7 @@ namespace Valrefen.Revit
         /// </summary>
         protected virtual void Dispose(bool disposing)
         {
-            if (!disposedValue)
+            if (!disposedValue && disposing)
             {
                 Reset(deleteFile: true);
             }

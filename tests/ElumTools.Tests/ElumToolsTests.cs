@@ -42,10 +42,6 @@ public sealed class RevitSession : IDisposable
     public Document Open()
     {
         foreach (var open in UIApp.Application.Documents.ToList()) open.Close(false);
-        // An undisposed SharedParameterManager's finalizer deletes the shared-parameter file and
-        // resets the application's file name; let it run here, not during the next validation.
-        GC.Collect();
-        GC.WaitForPendingFinalizers();
         var doc = UIApp.Application.OpenDocumentFile("sample.model.json");
         UIApp.ActiveUIDocument = new UIDocument(doc) { App = UIApp };
         return doc;

@@ -304,7 +304,7 @@ public class ProjectCommandJobsTests(RevitSession revit)
         Assert.Equal(RevitExtensions.ElumToolsDocumentValidation.Success, doc.ElumToolsValidateDocument());
         Assert.NotNull(type.SharedParameter(SharedParameter.LuminaireLampLumens, true));
         HandlerJobsTests.Change(doc, () => doc.ProjectInformation.CalculationSets = [new RoomGroup { Name = "Offices" }]);
-        // The main shared-parameter file goes missing during the removal, as when an undisposed manager's finalizer deletes it.
+        // The main shared-parameter file goes missing during the removal, as when another manager is disposed and deletes it.
         void DeleteMainFile(object sender, Autodesk.Revit.DB.Events.DocumentChangedEventArgs e) => File.Delete(ApplicationData.SharedParametersFileInfo.FullName);
         doc.Application.DocumentChanged += DeleteMainFile;
         var result = Result.Failed;
