@@ -562,7 +562,7 @@ namespace ElumTools
 
         void OnRPC(RPCNode node)
         {
-            Export.ParseInitializedExportElement(CurrentElement, (Transform)null);
+            Export.ParseInitializedExportElement(CurrentElement, null);
         }
         void IExportContext.OnRPC(RPCNode node) => OnRPC(node);
 

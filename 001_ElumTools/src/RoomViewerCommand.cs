@@ -135,7 +135,7 @@ public class RoomViewerCommand : ElumToolsTestCommand
 
         // Only furniture instances whose geometry intersects the room solid are parsed; each
         // parsed solid arrives in Parser_ParseSolid.
-        using (FilteredElementCollector instances = new FilteredElementCollector(((Element)spatialElement).Document))
+        using (FilteredElementCollector instances = new FilteredElementCollector(spatialElement.Document))
         {
             instances.OfClass(typeof(FamilyInstance));
             instances.WherePasses(new ElementIntersectsSolidFilter(SpatialElementSolid));

@@ -11,7 +11,7 @@ namespace Valrefen.Core
     {
         #region  CONSTRUCTORS
 
-        public DeferredActionHandler(TimeSpan minimumDeferTime, TimeSpan maximumDeferTime) : this(minimumDeferTime, maximumDeferTime, (ISynchronizeInvoke)null, null)
+        public DeferredActionHandler(TimeSpan minimumDeferTime, TimeSpan maximumDeferTime) : this(minimumDeferTime, maximumDeferTime, null, null)
         {
         }
 
@@ -19,7 +19,7 @@ namespace Valrefen.Core
         {
         }
 
-        public DeferredActionHandler(TimeSpan minimumDeferTime, TimeSpan maximumDeferTime, Action action) : this(minimumDeferTime, maximumDeferTime, (ISynchronizeInvoke)null, action)
+        public DeferredActionHandler(TimeSpan minimumDeferTime, TimeSpan maximumDeferTime, Action action) : this(minimumDeferTime, maximumDeferTime, null, action)
         {
         }
 

@@ -34,7 +34,7 @@ namespace Valrefen.Core
 		public HashCodeCreator(params int[] hashCodes)
 			: this()
 		{
-			Update((IEnumerable<int>)hashCodes);
+			Update(hashCodes);
 		}
 
 		#endregion

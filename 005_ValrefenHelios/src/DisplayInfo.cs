@@ -65,6 +65,6 @@ public class DisplayInfo
         serializer.SerializationMode = Mode.Automatic;
         // The cast gives null a type so the call binds to the overload taking an
         // ValrefenEncryption. The assembly version is passed along with this object.
-        serializer.SaveFile(AssemblyData.AssemblyVersion, this, filePath, (ValrefenEncryption)null);
+        serializer.SaveFile(AssemblyData.AssemblyVersion, this, filePath, null);
     }
 }

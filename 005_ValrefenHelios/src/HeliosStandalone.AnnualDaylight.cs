@@ -113,9 +113,9 @@ public partial class HeliosStandalone
                             fiberOpticIlluminances.Add(fiberOptic);
                             interiorIlluminances.Add(interior);
                         }
-                        SeriesResult exteriorResult = new SeriesResult(exteriorIlluminances, ((object)daylightSample).ToString(), series.Id, series.DefinitionId, CalculationId, CalcPointsLayerId, Metric.Illuminance, utcNow);
-                        SeriesResult fiberOpticResult = new SeriesResult(fiberOpticIlluminances, ((object)daylightSample).ToString(), series.Id, series.DefinitionId, CalculationId, CalcPointsLayerId, Metric.DirectIlluminance, utcNow);
-                        SeriesResult interiorResult = new SeriesResult(interiorIlluminances, ((object)daylightSample).ToString(), series.Id, series.DefinitionId, CalculationId, CalcPointsLayerId, Metric.InterreflectedIlluminance, utcNow);
+                        SeriesResult exteriorResult = new SeriesResult(exteriorIlluminances, daylightSample.ToString(), series.Id, series.DefinitionId, CalculationId, CalcPointsLayerId, Metric.Illuminance, utcNow);
+                        SeriesResult fiberOpticResult = new SeriesResult(fiberOpticIlluminances, daylightSample.ToString(), series.Id, series.DefinitionId, CalculationId, CalcPointsLayerId, Metric.DirectIlluminance, utcNow);
+                        SeriesResult interiorResult = new SeriesResult(interiorIlluminances, daylightSample.ToString(), series.Id, series.DefinitionId, CalculationId, CalcPointsLayerId, Metric.InterreflectedIlluminance, utcNow);
                         exteriorResults.Add(exteriorResult);
                         fiberOpticResults.Add(fiberOpticResult);
                         interiorResults.Add(interiorResult);

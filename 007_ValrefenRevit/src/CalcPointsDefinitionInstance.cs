@@ -180,7 +180,7 @@ public class CalcPointsDefinitionInstance
         try
         {
             // Non-calc-points elements give null, not an exception.
-            return IsInstance(element) ? new CalcPointsDefinitionInstance((FamilyInstance)element) : (CalcPointsDefinitionInstance)null;
+            return IsInstance(element) ? new CalcPointsDefinitionInstance((FamilyInstance)element) : null;
         }
         catch (Exception e)
         {
@@ -227,7 +227,7 @@ public class CalcPointsDefinitionInstance
 
                     var elementInfos = instances
                         .Where(x => x?.Instance is not null)
-                        .Select(x => new ElementInfo((Autodesk.Revit.DB.Element)x.Instance))
+                        .Select(x => new ElementInfo(x.Instance))
                         .ToList();
 
                     // Null entries are skipped; if none remain, an empty set is returned rather
@@ -405,7 +405,7 @@ public class CalcPointsDefinitionInstance
             // geometry update recomputes the mask. This goes through the CalcPointsDefinition
             // setter and so also runs a parameter-update transaction.
             if (_CalcPointsResults is not null && value is null && CalcPointsDefinition is SimpleDefinition)
-                CalcPointsDefinition = CalcPointsSimpleDefinition.WithGeometry(CalcPointsSimpleDefinition.Geometry.WithMaskRegion((Region3)null));
+                CalcPointsDefinition = CalcPointsSimpleDefinition.WithGeometry(CalcPointsSimpleDefinition.Geometry.WithMaskRegion(null));
             _CalcPointsResults = value;
             ExtensibleStorage.set_CalcPointsResultsGroup(Instance, _CalcPointsResults);
         }
@@ -532,7 +532,7 @@ public class CalcPointsDefinitionInstance
 
         var options = ((SimpleDefinition)CalcPointsDefinition).Options;
         // The working 3D view is looked up or created again for every series.
-        var maskedSeries = calcPointsSeries.Series.Select(s => CalcPointMasker.MaskSeries(s, direction, (View3D)Instance.Document.FindOrCreateWorkingView3d(ElumToolsWorkingView.WorkingView), options)).ToList();
+        var maskedSeries = calcPointsSeries.Series.Select(s => CalcPointMasker.MaskSeries(s, direction, Instance.Document.FindOrCreateWorkingView3d(ElumToolsWorkingView.WorkingView), options)).ToList();
         return new SeriesGroup(maskedSeries);
     }
 

@@ -243,11 +243,11 @@ namespace Valrefen.Revit
             GridControl1 = new DevExpress.XtraGrid.GridControl();
             GridView1 = new GridView();
             GridView1.RowStyle += View1_RowStyle;
-            ((ColumnView)GridView1).SelectionChanged += View1_SelectionChanged;
-            ((BaseView)GridView1).MouseDown += View1_MouseDown;
+            GridView1.SelectionChanged += View1_SelectionChanged;
+            GridView1.MouseDown += View1_MouseDown;
             GridColumnIsTarget = new GridColumn();
             RepositoryItemCheckEdit1 = new RepositoryItemCheckEdit();
-            ((RepositoryItem)RepositoryItemCheckEdit1).EditValueChanged += PostEditor_EditValueChanged;
+            RepositoryItemCheckEdit1.EditValueChanged += PostEditor_EditValueChanged;
             GridColumnCategoryName = new GridColumn();
             CategoryTypeColumn = new GridColumn();
             btnCancel = new Button();
@@ -263,7 +263,7 @@ namespace Valrefen.Revit
             GridControl1.Location = new System.Drawing.Point(0, 0);
             GridControl1.MainView = GridView1;
             GridControl1.Name = "GridControl1";
-            ((DevExpress.XtraEditors.Container.EditorContainer)GridControl1).RepositoryItems.AddRange(new RepositoryItem[] {
+            GridControl1.RepositoryItems.AddRange(new RepositoryItem[] {
             RepositoryItemCheckEdit1});
             GridControl1.Size = new System.Drawing.Size(572, 714);
             GridControl1.TabIndex = 0;
@@ -347,8 +347,8 @@ namespace Valrefen.Revit
             GridColumnIsTarget,
             GridColumnCategoryName,
             CategoryTypeColumn});
-            ((BaseView)GridView1).GridControl = GridControl1;
-            ((BaseView)GridView1).Name = "GridView1";
+            GridView1.GridControl = GridControl1;
+            GridView1.Name = "GridView1";
             GridView1.OptionsSelection.EnableAppearanceFocusedRow = false;
             GridView1.OptionsSelection.MultiSelect = true;
             GridView1.OptionsView.ShowAutoFilterRow = true;
@@ -367,8 +367,8 @@ namespace Valrefen.Revit
             // 
             // RepositoryItemCheckEdit1
             // 
-            ((RepositoryItem)RepositoryItemCheckEdit1).AutoHeight = false;
-            ((RepositoryItem)RepositoryItemCheckEdit1).Name = "RepositoryItemCheckEdit1";
+            RepositoryItemCheckEdit1.AutoHeight = false;
+            RepositoryItemCheckEdit1.Name = "RepositoryItemCheckEdit1";
             // 
             // GridColumnCategoryName
             // 

@@ -182,9 +182,9 @@ namespace Valrefen.Revit
         {
             var intersectingElements = creator.GetElementsIntersectingSolid(
                 Links, Phase,
-                (ICollection<ElementId>)null,
-                (ICollection<ElementId>)null,
-                (Dictionary<string, HashSet<ElementId>>)null
+                null,
+                null,
+                null
                 ).Select(e => e.Element);
 
             // Elements of these categories are gathered separately from the solid intersection and
@@ -202,7 +202,7 @@ namespace Valrefen.Revit
             Solid calculationSolid = creator.CalculationSolid;
             // Categories from both buffer lists are collected by bounding box against the
             // calculation solid rather than by exact solid intersection.
-            var intersectingElements = Document.GetElementsIntersectingBoundingBox(calculationSolid, phase, categories, (ICollection<ElementId>)null, (ICollection<ElementId>)null);
+            var intersectingElements = Document.GetElementsIntersectingBoundingBox(calculationSolid, phase, categories, null, null);
             foreach (var e in intersectingElements)
             {
                 elements.Add(e);
@@ -220,10 +220,10 @@ namespace Valrefen.Revit
                     Core.Transform3 linkInverseTransform3 = li.GetTransform().Inverse.ToTransform3();
                     Solid inverseTransformedCalcSolid = creator.GetTransformedCalculationSolid(linkInverseTransform3);
                     var linkedIntersectingElements = linkedDocumentInfo.LinkDocument.GetElementsIntersectingBoundingBox(
-                        inverseTransformedCalcSolid, (Phase)null,
+                        inverseTransformedCalcSolid, null,
                         categories,
-                        (ICollection<ElementId>)null,
-                        (ICollection<ElementId>)null);
+                        null,
+                        null);
                     foreach (var e in linkedIntersectingElements)
                     {
                         elements.Add(e);

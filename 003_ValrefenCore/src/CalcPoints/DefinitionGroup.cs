@@ -48,7 +48,7 @@ namespace Valrefen.Core.CalcPoints
 		public Definition FindDefinition(string definitionId)
 		{
 			// An unknown id yields null instead of throwing.
-			return ((IReadOnlyDictionary<string, Definition>)DefinitionLookup).GetValueOrDefaultValrefen(definitionId);
+			return DefinitionLookup.GetValueOrDefaultValrefen(definitionId);
 		}
 
 		public IEnumerable<Definition> FindDefinitions(IEnumerable<SeriesResult> results)

@@ -41,12 +41,12 @@ namespace Valrefen.Core.CalcPoints
         }
 
         public SimpleGeometry(Region3 region)
-            : this((IEnumerable<Region3>)new[] { region })
+            : this(new[] { region })
         {
         }
 
         public SimpleGeometry(LineString3 line)
-            : this((IEnumerable<LineString3>)new[] { line })
+            : this(new[] { line })
         {
         }
 
@@ -172,11 +172,11 @@ namespace Valrefen.Core.CalcPoints
         {
             get
             {
-                return _BoundingBox ?? (_BoundingBox = new AxisAlignedBoundingBox3((IEnumerable<AxisAlignedBoundingBox3>)new[]
+                return _BoundingBox ?? (_BoundingBox = new AxisAlignedBoundingBox3(new[]
                 {
-                    new AxisAlignedBoundingBox3((IEnumerable<IAxisAlignedBoundingBox3>)Regions),
-                    new AxisAlignedBoundingBox3((IEnumerable<IAxisAlignedBoundingBox3>)Lines),
-                    new AxisAlignedBoundingBox3((IEnumerable<Vector3>)PointPositions)
+                    new AxisAlignedBoundingBox3(Regions),
+                    new AxisAlignedBoundingBox3(Lines),
+                    new AxisAlignedBoundingBox3(PointPositions)
                 }));
             }
         }

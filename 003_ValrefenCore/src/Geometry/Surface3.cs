@@ -224,7 +224,7 @@ namespace Valrefen.Core
 
         public IEnumerable<TriangleMesh3> Triangulate()
         {
-            yield return Triangulator.Triangulate(this, (TriangulationSettings)null);
+            yield return Triangulator.Triangulate(this, null);
         }
 
         public IEnumerable<LineString3> ToLineStrings() => _Polygons.Select(p => p.ToLineString(_MaterialId));
