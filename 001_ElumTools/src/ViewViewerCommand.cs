@@ -40,21 +40,21 @@ public class ViewViewerCommand : ElumToolsTestCommand
         }
 
         // This context collects the elements the export pass sees in the active 3D view.
-        var elementContextor = new ElementsVisibleInViewExportContext(
+        var exportContext = new ElementsVisibleInViewExportContext(
             ActiveCommandView);
 
-        using (var exporter = new CustomExporter(Doc, elementContextor))
+        using (var exporter = new CustomExporter(Doc, exportContext))
         {
             exporter.Export(ActiveCommandView);
         }
 
 
         // GetElements is read twice, once for the count and once for building surfaces.
-        MessageBox.Show("Elements Count:  " + elementContextor.GetElements().Count().ToString());
+        MessageBox.Show("Elements Count:  " + exportContext.GetElements().Count().ToString());
 
         var surfaceGeos = new List<ISurfaceGeometry>();
 
-        foreach (var element in elementContextor.GetElements())
+        foreach (var element in exportContext.GetElements())
         {
 
             // Each element's full geometry is used, not the portion clipped by the view.
