@@ -166,7 +166,7 @@ namespace Valrefen.HeliosViewer
             {
                 // The per-row cell update only happens when the view is a WinForms Control.
                 // Otherwise a found row gets no view update at all.
-                if (_view is System.Windows.Forms.Control _formSudoPresentationView){
+                if (_view is System.Windows.Forms.Control){
                     if(_syncContext != null) {
             // The index is computed before posting, so it reflects the row order at the time of
             // the call, not at the time the callback runs.
@@ -212,7 +212,7 @@ namespace Valrefen.HeliosViewer
                 if (row != null)
                 {
                     var rowIndex = FindRowIndex(row);
-                    if (rowIndex >= 0 && _view is System.Windows.Forms.Control _formSudoPresentationViewUi)
+                    if (rowIndex >= 0 && _view is System.Windows.Forms.Control)
                     {
                         if(_syncContext != null) {
             _syncContext.Post(_ => {

@@ -389,8 +389,7 @@ Partial Module Module1
 
         '''''''Type V same code as Type VS
 
-        Dim addmepleasetempfloat As Single = 0
-        gsbInitPTxPt(0, 0, addmepleasetempfloat)
+        gsbInitPTxPt(0, 0, 0)
 
         Dim photoMeasurements As String = "0,360,5"
         Dim photoLevels As String = "0,90,10"
