@@ -1294,7 +1294,7 @@ namespace ElumTools
 
 			// default(Metric) applies when there is no view. Any value without a matching case
 			// shows as Illuminance.
-			Metric metric = view != null ? (Metric)view.GetCalcPointsMetric() : default;
+			Metric metric = view != null ? view.GetCalcPointsMetric() : default;
 			switch (metric)
 			{
 				case Metric.Illuminance:

@@ -555,7 +555,7 @@ namespace ElumTools
 				foreach (var item in outOfSyncCalcPoints)
 				{
 					SimpleDefinition def = (SimpleDefinition)item.CalcPointsDefinition;
-					item.CalcPointsDefinition = (Valrefen.Core.CalcPoints.Definition)def.WithOptions(def.Options.WithSyncName(false));
+					item.CalcPointsDefinition = def.WithOptions(def.Options.WithSyncName(false));
 				}
 			}
 		}
@@ -823,7 +823,7 @@ namespace ElumTools
 				var simpleGeom = new SimpleGeometry((new Region3[] { geom }).WhereNotNullValrefen());
 
 				var regionOptions = new RegionOptions(new Valrefen.Core.Vector2(grid.SpacingU, grid.SpacingV),
-					new MeterAimingOptions((Valrefen.Core.CalcPoints.MeterAimingMode)grid.MeterAiming.ToString().ParseEnumOrDefault<Valrefen.Core.CalcPoints.MeterAimingMode>(MeterAimingMode.Normal),
+					new MeterAimingOptions(grid.MeterAiming.ToString().ParseEnumOrDefault<Valrefen.Core.CalcPoints.MeterAimingMode>(MeterAimingMode.Normal),
 					new OrientTiltZenith(grid.MeterDirection.Orient, -grid.MeterDirection.Tilt).Direction),
 					new Valrefen.Core.Vector3(grid.OffsetU, grid.OffsetV, grid.GridOffset), grid.BoundaryOffset, grid.Rotation,
 					true, grid.Center, grid.IncludePointsInHoles, grid.IncludePointsOnBoundaries);
@@ -867,7 +867,7 @@ namespace ElumTools
 					if (newSeries == null)
 					{
 						newSeries = new Series("Region_0", definition.Id,
-							latestPointSet.Metric, latestPointSet.Points.Cast<Valrefen.Core.Obsolete.CalcPoints.IlluminanceCalcPoint>().Select(p => ((Valrefen.Core.Obsolete.CalcPoints.MultiValueCalcPoint)p).Position),
+							latestPointSet.Metric, latestPointSet.Points.Cast<Valrefen.Core.Obsolete.CalcPoints.IlluminanceCalcPoint>().Select(p => p.Position),
 							latestPointSet.MeterAiming, latestPointSet.MeterDirection);
 					}
 

@@ -496,7 +496,7 @@ namespace ElumTools
                 var typeName = form.NewName;
                 // Revit runs the duplication inside a transaction. The result is appended to
                 // _Symbols directly; _Symbols is non-null here because the grid is bound to it.
-                var @newSymbol = RevitTransactionWrapper.InvokeTransaction( getSelectedSymbolOrDefault().Symbol.Document, () => ( ElementType )getSelectedSymbolOrDefault().Symbol.Duplicate( typeName ), "Duplicate luminaire family type", "Could not duplicate luminaire family type" );
+                var @newSymbol = RevitTransactionWrapper.InvokeTransaction( getSelectedSymbolOrDefault().Symbol.Document, () => getSelectedSymbolOrDefault().Symbol.Duplicate( typeName ), "Duplicate luminaire family type", "Could not duplicate luminaire family type" );
                 _Symbols.Add( new LuminaireFamilySymbol( newSymbol ) );
                 // The copy has no instances yet. Recording its name keeps the "[Instances.Count]
                 // <> 0" filter in UpdateFilters from hiding it.

@@ -116,7 +116,7 @@ namespace ElumTools
 
             // Saving null clears the stored user defaults, so later loads fall back to factory
             // values; the open definitions are then reset to factory layers, metrics and options.
-            provider.Save((SimpleDefinition)null, Mode.Automatic);
+            provider.Save(null, Mode.Automatic);
 
             UpdateAllDefinitions(d =>
             {

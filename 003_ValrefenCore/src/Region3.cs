@@ -836,7 +836,7 @@ namespace Valrefen.Core
         {
             // This is an iterator, so triangulation only runs when the result is enumerated, and
             // it yields exactly one mesh for the whole region.
-            yield return Triangulator.Triangulate(this, (TriangulationSettings)null);
+            yield return Triangulator.Triangulate(this, null);
         }
 
         /// <summary>
@@ -845,7 +845,7 @@ namespace Valrefen.Core
         /// <returns></returns>
         public IEnumerable<TriangleMesh3> Triangulate(IEnumerable<Vector3> steinerPoints)
         {
-            yield return Triangulator.Triangulate(this, steinerPoints, (TriangulationSettings)null);
+            yield return Triangulator.Triangulate(this, steinerPoints, null);
         }
 
         /// <summary>

@@ -338,14 +338,14 @@ public class SignedDistanceFieldCreator
                         Profiler.Toggle("SDF ~~ LineString Box Contains");
                         // Tests the whole region's box, not the ring's, so this is the same result
                         // on every ring.
-                        var inRingSpreadBox = scaledRegion.BoundingBox.ContainsInclusiveExact(point, (double)Spread);
+                        var inRingSpreadBox = scaledRegion.BoundingBox.ContainsInclusiveExact(point, Spread);
                         Profiler.Toggle("SDF ~~ LineString Box Contains");
                         if (inRingSpreadBox)
                         {
                             foreach (var segment in ring.Segments)
                             {
                                 Profiler.Toggle("SDF ~~ Line Segment Box Contains");
-                                var inSegmentSpreadBox = segment.BoundingBox.ContainsInclusiveExact(point, (double)Spread);
+                                var inSegmentSpreadBox = segment.BoundingBox.ContainsInclusiveExact(point, Spread);
                                 Profiler.Toggle("SDF ~~ Line Segment Box Contains");
                                 if (inSegmentSpreadBox)
                                 {
@@ -363,7 +363,7 @@ public class SignedDistanceFieldCreator
                     sign = -1; // Outside
                 }
                 // Distance is capped at Spread so the colour saturates at 0 or 1.
-                distance = sign * Math.Min((double)Spread, distance);
+                distance = sign * Math.Min(Spread, distance);
                 var color = CalculateColorFromGeomtricalDistance(distance);
                 pixels[x, y] = color;
                 img[x, y] = color;

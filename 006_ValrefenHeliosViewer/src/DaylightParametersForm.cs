@@ -687,7 +687,7 @@ namespace Valrefen.HeliosViewer
             chkEnableDaylighting.Appearance = Appearance.Button;
             chkEnableDaylighting.AutoSize = true;
             chkEnableDaylighting.CheckAlign = ContentAlignment.MiddleCenter;
-            chkEnableDaylighting.Image = (Image)My.Resources.Resources.DaylightingEnabled_Large;
+            chkEnableDaylighting.Image = My.Resources.Resources.DaylightingEnabled_Large;
             chkEnableDaylighting.ImageAlign = ContentAlignment.MiddleLeft;
             chkEnableDaylighting.Location = new Point(3, 3);
             chkEnableDaylighting.Name = "chkEnableDaylighting";
@@ -702,7 +702,7 @@ namespace Valrefen.HeliosViewer
             // 
             chkEnableElectricLight.Appearance = Appearance.Button;
             chkEnableElectricLight.AutoSize = true;
-            chkEnableElectricLight.Image = (Image)My.Resources.Resources.DaylightingElectricEnabled_Large;
+            chkEnableElectricLight.Image = My.Resources.Resources.DaylightingElectricEnabled_Large;
             chkEnableElectricLight.ImageAlign = ContentAlignment.MiddleLeft;
             chkEnableElectricLight.Location = new Point(146, 3);
             chkEnableElectricLight.Name = "chkEnableElectricLight";

@@ -255,11 +255,11 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 	{
 		get
 		{
-			return ((Control)this).Text;
+			return this.Text;
 		}
 		set
 		{
-			((Control)this).Text = value;
+			this.Text = value;
 		}
 	}
 
@@ -383,7 +383,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 		if (LabelModelStatus != null)
 		{
 			LabelModelStatus.Text = string.Empty;
-			((Control)LabelModelStatus).Visible = false;
+			LabelModelStatus.Visible = false;
 		}
 	}
 
@@ -467,9 +467,9 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 	{
 		try
 		{
-			if (((Control)this).InvokeRequired)
+			if (this.InvokeRequired)
 			{
-				((Control)this).Invoke(action);
+				this.Invoke(action);
 			}
 			else
 			{
@@ -500,11 +500,11 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 			if (GridViewBatch != null)
 			{
 				// Handles run from 0 to DataRowCount - 1. With no rows the loop body never runs.
-				for (int i = 0; i <= ((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).DataRowCount - 1; i++)
+				for (int i = 0; i <= GridViewBatch.DataRowCount - 1; i++)
 				{
-					if (((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).GetRow(i) is IHeliosCalculationBatchRow)
+					if (GridViewBatch.GetRow(i) is IHeliosCalculationBatchRow)
 					{
-						((DevExpress.XtraGrid.Views.Base.ColumnView)GridViewBatch).SetRowCellValue(i, (DevExpress.XtraGrid.Columns.GridColumn)ColCalculationProgress, (object)"");
+						GridViewBatch.SetRowCellValue(i, ColCalculationProgress, "");
 						GridViewBatch.InvalidateRow(i);
 						GridViewBatch.RefreshRowCell(i, ColCalculationProgress);
 					}
@@ -536,9 +536,9 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 
 	private void ConfigureForm(HeliosViewerSettings heliosViewerSettings)
 	{
-		((ValrefenForm)this).FormHelpTopicProvider = heliosViewerSettings.ParentFormHelpTopicProvider;
-		((ValrefenForm)this).FormSettingsProviderInfo = new Valrefen.Core.ValrefenSettingsProviderInfo(Globals.CompanyNameId, Globals.ProductNameId, Globals.ProductVersion, "Settings", "CalculationViewerForm.settings", true);
-		((ValrefenForm)this).LoadSettings();
+		this.FormHelpTopicProvider = heliosViewerSettings.ParentFormHelpTopicProvider;
+		this.FormSettingsProviderInfo = new Valrefen.Core.ValrefenSettingsProviderInfo(Globals.CompanyNameId, Globals.ProductNameId, Globals.ProductVersion, "Settings", "CalculationViewerForm.settings", true);
+		this.LoadSettings();
 		_ = BatchCalculationConfiguration.DefaultProjectName;
 		string projectName = _presenter.GetProjectName();
 		((IBatchCalculationView)this).FormTitle = "Calculation Manager - " + projectName;
@@ -568,7 +568,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 		gridViewBatch.OptionsCustomization.AllowColumnResizing = true;
 		gridViewBatch.OptionsCustomization.AllowFilter = true;
 		gridViewBatch.OptionsView.ShowAutoFilterRow = true;
-		((DevExpress.XtraGrid.Views.Base.ColumnViewOptionsView)gridViewBatch.OptionsView).ShowFilterPanelMode = DevExpress.XtraGrid.Views.Base.ShowFilterPanelMode.Never;
+		gridViewBatch.OptionsView.ShowFilterPanelMode = DevExpress.XtraGrid.Views.Base.ShowFilterPanelMode.Never;
 		gridViewBatch.OptionsSelection.EnableAppearanceFocusedRow = false;
 		gridViewBatch.OptionsSelection.EnableAppearanceHideSelection = false;
 		gridViewBatch.OptionsSelection.MultiSelect = true;
@@ -607,7 +607,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 	{
 		if (GridViewBatch != null)
 		{
-			((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).RefreshData();
+			GridViewBatch.RefreshData();
 			ApplyRowColorIndicators();
 		}
 	}
@@ -624,9 +624,9 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 		}
 		try
 		{
-			for (int i = 0; i <= ((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).DataRowCount - 1; i++)
+			for (int i = 0; i <= GridViewBatch.DataRowCount - 1; i++)
 			{
-				if (((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).GetRow(i) is IHeliosCalculationBatchRow heliosCalculationBatchRow && heliosCalculationBatchRow == targetRow)
+				if (GridViewBatch.GetRow(i) is IHeliosCalculationBatchRow heliosCalculationBatchRow && heliosCalculationBatchRow == targetRow)
 				{
 					return i;
 				}
@@ -651,7 +651,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 		}
 		try
 		{
-			((DevExpress.XtraGrid.Views.Base.ColumnView)GridViewBatch).SetRowCellValue(num, (DevExpress.XtraGrid.Columns.GridColumn)ColCalculationProgress, (object)progress);
+			GridViewBatch.SetRowCellValue(num, ColCalculationProgress, progress);
 			GridViewBatch.InvalidateRow(num);
 			GridViewBatch.RefreshRowCell(num, ColCalculationProgress);
 		}
@@ -673,7 +673,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 		}
 		try
 		{
-			((DevExpress.XtraGrid.Views.Base.ColumnView)GridViewBatch).SetRowCellValue(num, (DevExpress.XtraGrid.Columns.GridColumn)ColCalculationState, (object)state);
+			GridViewBatch.SetRowCellValue(num, ColCalculationState, state);
 			GridViewBatch.InvalidateRow(num);
 			GridViewBatch.RefreshRowCell(num, ColCalculationState);
 		}
@@ -701,10 +701,10 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 			int num = FindVisualRowHandle(targetRow);
 			if (num >= 0)
 			{
-				GridColumn gridColumn = ((DevExpress.XtraGrid.Views.Base.ColumnView)GridViewBatch).Columns[columnName];
+				GridColumn gridColumn = GridViewBatch.Columns[columnName];
 				if (gridColumn != null)
 				{
-					((DevExpress.XtraGrid.Views.Base.ColumnView)GridViewBatch).SetRowCellValue(num, (DevExpress.XtraGrid.Columns.GridColumn)gridColumn, value);
+					GridViewBatch.SetRowCellValue(num, gridColumn, value);
 					GridViewBatch.InvalidateRow(num);
 					GridViewBatch.RefreshRowCell(num, gridColumn);
 				}
@@ -769,7 +769,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 
 	public void SetProgressVisible(bool visible)
 	{
-		((Control)ProgressBarCalculation).Visible = false;
+		ProgressBarCalculation.Visible = false;
 	}
 
 	/// <summary>
@@ -784,7 +784,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 		}
 		try
 		{
-			int num = ((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).DataRowCount - 1;
+			int num = GridViewBatch.DataRowCount - 1;
 			for (int i = 0; i <= num; i++)
 			{
 				GridViewBatch.InvalidateRow(i);
@@ -792,17 +792,17 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 		}
 		catch (Exception)
 		{
-			((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).BeginUpdate();
+			GridViewBatch.BeginUpdate();
 			try
 			{
-				((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).RefreshData();
-				((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).Invalidate();
-				((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).LayoutChanged();
-				((Control)GridControlBatch).Refresh();
+				GridViewBatch.RefreshData();
+				GridViewBatch.Invalidate();
+				GridViewBatch.LayoutChanged();
+				GridControlBatch.Refresh();
 			}
 			finally
 			{
-				((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).EndUpdate();
+				GridViewBatch.EndUpdate();
 			}
 		}
 	}
@@ -811,7 +811,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 	{
 		if (GridViewBatch != null)
 		{
-			((DevExpress.XtraGrid.Views.Base.ColumnView)GridViewBatch).ActiveFilter.Clear();
+			GridViewBatch.ActiveFilter.Clear();
 		}
 	}
 
@@ -823,7 +823,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 	{
 		if (GridViewBatch != null && GridControlBatch.DataSource != null)
 		{
-			((DevExpress.XtraGrid.Views.Base.ColumnView)GridViewBatch).SelectAll();
+			GridViewBatch.SelectAll();
 		}
 	}
 
@@ -831,7 +831,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 	{
 		if (GridViewBatch != null)
 		{
-			((DevExpress.XtraGrid.Views.Base.ColumnView)GridViewBatch).ClearSelection();
+			GridViewBatch.ClearSelection();
 		}
 	}
 
@@ -870,7 +870,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 		{
 			return;
 		}
-		IHeliosCalculationBatchRow heliosCalculationBatchRow = ((DevExpress.XtraGrid.Views.Base.BaseView)gridViewBatch).GetRow(((DevExpress.XtraGrid.Views.Base.RowEventArgs)e).RowHandle) as IHeliosCalculationBatchRow;
+		IHeliosCalculationBatchRow heliosCalculationBatchRow = gridViewBatch.GetRow(e.RowHandle) as IHeliosCalculationBatchRow;
 		if (heliosCalculationBatchRow != null && heliosCalculationBatchRow.Status != null)
 		{
 			// This reads Task.Calculation once Status is known to be non-null; Task itself is not
@@ -878,34 +878,34 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 			switch (heliosCalculationBatchRow.Task.Calculation.ControlState)
 			{
 			case CalculationControlState.Complete:
-				((RowStyleEventArgs)e).HighPriority = true;
-				((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.CompleteBackground;
-				((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.CompleteForeground;
+				e.HighPriority = true;
+				e.Appearance.BackColor = BatchCalculationConfiguration.StateColors.CompleteBackground;
+				e.Appearance.ForeColor = BatchCalculationConfiguration.StateColors.CompleteForeground;
 				return;
 			case CalculationControlState.CompleteWithoutExport:
-				((RowStyleEventArgs)e).HighPriority = true;
-				((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.CompleteWithoutExportBackground;
-				((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.CompleteWithoutExportForeground;
+				e.HighPriority = true;
+				e.Appearance.BackColor = BatchCalculationConfiguration.StateColors.CompleteWithoutExportBackground;
+				e.Appearance.ForeColor = BatchCalculationConfiguration.StateColors.CompleteWithoutExportForeground;
 				return;
 			case CalculationControlState.Canceled:
-				((RowStyleEventArgs)e).HighPriority = true;
-				((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.FailedBackground;
-				((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.FailedForeground;
+				e.HighPriority = true;
+				e.Appearance.BackColor = BatchCalculationConfiguration.StateColors.FailedBackground;
+				e.Appearance.ForeColor = BatchCalculationConfiguration.StateColors.FailedForeground;
 				return;
 			// A cancelling row uses the in-progress colours.
 			case CalculationControlState.InProgress:
-				((RowStyleEventArgs)e).HighPriority = true;
-				((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.InProgressBackground;
-				((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.InProgressForeground;
+				e.HighPriority = true;
+				e.Appearance.BackColor = BatchCalculationConfiguration.StateColors.InProgressBackground;
+				e.Appearance.ForeColor = BatchCalculationConfiguration.StateColors.InProgressForeground;
 				return;
 			case CalculationControlState.None:
-				((RowStyleEventArgs)e).HighPriority = true;
-				((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.ReadyBackground;
-				((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.ReadyForeground;
+				e.HighPriority = true;
+				e.Appearance.BackColor = BatchCalculationConfiguration.StateColors.ReadyBackground;
+				e.Appearance.ForeColor = BatchCalculationConfiguration.StateColors.ReadyForeground;
 				return;
 			}
 		}
-		object rowCellValue = ((DevExpress.XtraGrid.Views.Base.ColumnView)gridViewBatch).GetRowCellValue(((DevExpress.XtraGrid.Views.Base.RowEventArgs)e).RowHandle, (DevExpress.XtraGrid.Columns.GridColumn)ColCalculationProgress);
+		object rowCellValue = gridViewBatch.GetRowCellValue(e.RowHandle, ColCalculationProgress);
 		if (rowCellValue == null)
 		{
 			return;
@@ -917,27 +917,27 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 		// that test comes first.
 		if (text == "completed" || text == "completed without export")
 		{
-			((RowStyleEventArgs)e).HighPriority = true;
-			((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.CompleteBackground;
-			((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.CompleteForeground;
+			e.HighPriority = true;
+			e.Appearance.BackColor = BatchCalculationConfiguration.StateColors.CompleteBackground;
+			e.Appearance.ForeColor = BatchCalculationConfiguration.StateColors.CompleteForeground;
 		}
 		else if (text.Contains("error") || text.Contains("failed"))
 		{
-			((RowStyleEventArgs)e).HighPriority = true;
-			((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.FailedBackground;
-			((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.FailedForeground;
+			e.HighPriority = true;
+			e.Appearance.BackColor = BatchCalculationConfiguration.StateColors.FailedBackground;
+			e.Appearance.ForeColor = BatchCalculationConfiguration.StateColors.FailedForeground;
 		}
 		else if (text.Contains("starting") || text.Contains("initializing") || text.Contains("loading") || text.Contains("direct") || text.Contains("radiosity") || text.Contains("daylight") || text.Contains("calculating") || text.Contains("updating") || text.Contains("saving") || text.Contains("%"))
 		{
-			((RowStyleEventArgs)e).HighPriority = true;
-			((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.InProgressBackground;
-			((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.InProgressForeground;
+			e.HighPriority = true;
+			e.Appearance.BackColor = BatchCalculationConfiguration.StateColors.InProgressBackground;
+			e.Appearance.ForeColor = BatchCalculationConfiguration.StateColors.InProgressForeground;
 		}
 		else if (text == "ready for calculation")
 		{
-			((RowStyleEventArgs)e).HighPriority = true;
-			((RowStyleEventArgs)e).Appearance.BackColor = BatchCalculationConfiguration.StateColors.ReadyBackground;
-			((RowStyleEventArgs)e).Appearance.ForeColor = BatchCalculationConfiguration.StateColors.ReadyForeground;
+			e.HighPriority = true;
+			e.Appearance.BackColor = BatchCalculationConfiguration.StateColors.ReadyBackground;
+			e.Appearance.ForeColor = BatchCalculationConfiguration.StateColors.ReadyForeground;
 		}
 	}
 
@@ -958,7 +958,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 	private void HandleGridClick(bool isDoubleClick)
 	{
 		GridView gridViewBatch = GridViewBatch;
-		if (gridViewBatch != null && ((DevExpress.XtraGrid.Views.Base.ColumnView)gridViewBatch).FocusedRowHandle >= 0 && ((DevExpress.XtraGrid.Views.Base.ColumnView)gridViewBatch).FocusedColumn != null && (isDoubleClick || ((DevExpress.XtraGrid.Views.Base.ColumnView)gridViewBatch).FocusedColumn.Name == "ColOpenCalculation") && (((DevExpress.XtraGrid.Views.Base.BaseView)gridViewBatch).GetRow(((DevExpress.XtraGrid.Views.Base.ColumnView)gridViewBatch).FocusedRowHandle) is IHeliosCalculationBatchRow heliosCalculationBatchRow))
+		if (gridViewBatch != null && gridViewBatch.FocusedRowHandle >= 0 && gridViewBatch.FocusedColumn != null && (isDoubleClick || gridViewBatch.FocusedColumn.Name == "ColOpenCalculation") && (gridViewBatch.GetRow(gridViewBatch.FocusedRowHandle) is IHeliosCalculationBatchRow heliosCalculationBatchRow))
 		{
 			if (IsCalculationCancellable(heliosCalculationBatchRow))
 			{
@@ -969,7 +969,7 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 			{
 				// The column name in these arguments comes from the focused column, so after a
 				// double click elsewhere it is not ColOpenCalculation.
-				CellContentClickEventArgs e = new CellContentClickEventArgs(((DevExpress.XtraGrid.Views.Base.ColumnView)gridViewBatch).FocusedColumn.VisibleIndex, ((DevExpress.XtraGrid.Views.Base.ColumnView)gridViewBatch).FocusedRowHandle, ((DevExpress.XtraGrid.Views.Base.ColumnView)gridViewBatch).FocusedColumn.Name, "");
+				CellContentClickEventArgs e = new CellContentClickEventArgs(gridViewBatch.FocusedColumn.VisibleIndex, gridViewBatch.FocusedRowHandle, gridViewBatch.FocusedColumn.Name, "");
 				this.CellContentClicked?.Invoke(this, e);
 			}
 			else
@@ -1054,8 +1054,8 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 	/// </summary>
 	private void RepositoryItemButtonEdit_ButtonClick(object sender, ButtonPressedEventArgs e)
 	{
-		int focusedRowHandle = ((DevExpress.XtraGrid.Views.Base.ColumnView)GridViewBatch).FocusedRowHandle;
-		if (focusedRowHandle >= 0 && (((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).GetRow(focusedRowHandle) is IHeliosCalculationBatchRow heliosCalculationBatchRow))
+		int focusedRowHandle = GridViewBatch.FocusedRowHandle;
+		if (focusedRowHandle >= 0 && (GridViewBatch.GetRow(focusedRowHandle) is IHeliosCalculationBatchRow heliosCalculationBatchRow))
 		{
 			if (IsCalculationCancellable(heliosCalculationBatchRow))
 			{
@@ -1077,9 +1077,9 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 	/// </summary>
 	private void GridViewBatch_CustomRowCellEdit(object sender, CustomRowCellEditEventArgs e)
 	{
-		if (e.Column == ColOpenCalculation && ((DevExpress.XtraGrid.Views.Base.CustomRowCellEventArgs)e).RowHandle >= 0)
+		if (e.Column == ColOpenCalculation && e.RowHandle >= 0)
 		{
-			IHeliosCalculationBatchRow heliosCalculationBatchRow = ((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).GetRow(((DevExpress.XtraGrid.Views.Base.CustomRowCellEventArgs)e).RowHandle) as IHeliosCalculationBatchRow;
+			IHeliosCalculationBatchRow heliosCalculationBatchRow = GridViewBatch.GetRow(e.RowHandle) as IHeliosCalculationBatchRow;
 			if (heliosCalculationBatchRow != null && IsCalculationCancellable(heliosCalculationBatchRow))
 			{
 				DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit repositoryItemButtonEdit = new DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit();
@@ -1128,14 +1128,14 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 	{
 		if (e.Column == ColOpenCalculation && e.RowHandle >= 0)
 		{
-			IHeliosCalculationBatchRow row = ((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).GetRow(e.RowHandle) as IHeliosCalculationBatchRow;
+			IHeliosCalculationBatchRow row = GridViewBatch.GetRow(e.RowHandle) as IHeliosCalculationBatchRow;
 			bool flag = row != null && IsCalculationOpenable(row);
 			bool flag2 = row != null && IsCalculationCancellable(row);
-			((DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs)e).Graphics.FillRectangle(new SolidBrush(Color.White), ((DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs)e).Bounds);
+			e.Graphics.FillRectangle(new SolidBrush(Color.White), e.Bounds);
 			// The box is inset 3 pixels on each side. For example, a 150×20 cell gets a 144×14 box
 			// at offset (3,3), and the text area is narrowed by another 2 pixels on each side.
 			int num = 3;
-			Rectangle rectangle = new Rectangle(((DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs)e).Bounds.X + num, ((DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs)e).Bounds.Y + num, ((DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs)e).Bounds.Width - num * 2, ((DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs)e).Bounds.Height - num * 2);
+			Rectangle rectangle = new Rectangle(e.Bounds.X + num, e.Bounds.Y + num, e.Bounds.Width - num * 2, e.Bounds.Height - num * 2);
 			Color color;
 			Color color2;
 			Brush brush;
@@ -1161,19 +1161,19 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 				brush = new SolidBrush(Color.LightGray);
 				text = "Open Rendering";
 			}
-			((DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs)e).Graphics.DrawRectangle(new Pen(color, 1f), rectangle);
-			((DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs)e).Graphics.FillRectangle(new SolidBrush(color2), rectangle);
+			e.Graphics.DrawRectangle(new Pen(color, 1f), rectangle);
+			e.Graphics.FillRectangle(new SolidBrush(color2), rectangle);
 			Rectangle layoutRectangle = new Rectangle(rectangle.X + 2, rectangle.Y, rectangle.Width - 4, rectangle.Height);
 			StringFormat stringFormat = new StringFormat
 			{
 				Alignment = StringAlignment.Center,
 				LineAlignment = StringAlignment.Center
 			};
-			((DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs)e).Graphics.DrawString(text, ((DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs)e).Appearance.Font, brush, layoutRectangle, stringFormat);
+			e.Graphics.DrawString(text, e.Appearance.Font, brush, layoutRectangle, stringFormat);
 			// Only the text brush and the string format are disposed here.
 			brush.Dispose();
 			stringFormat.Dispose();
-			((DevExpress.XtraGrid.Views.Base.CustomDrawEventArgs)e).Handled = true;
+			e.Handled = true;
 		}
 	}
 
@@ -1184,12 +1184,12 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 	/// </summary>
 	private void GridViewBatch_ShowingEditor(object sender, CancelEventArgs e)
 	{
-		if (((DevExpress.XtraGrid.Views.Base.ColumnView)GridViewBatch).FocusedColumn == ColOpenCalculation)
+		if (GridViewBatch.FocusedColumn == ColOpenCalculation)
 		{
-			int focusedRowHandle = ((DevExpress.XtraGrid.Views.Base.ColumnView)GridViewBatch).FocusedRowHandle;
+			int focusedRowHandle = GridViewBatch.FocusedRowHandle;
 			if (focusedRowHandle >= 0)
 			{
-				IHeliosCalculationBatchRow heliosCalculationBatchRow = ((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).GetRow(focusedRowHandle) as IHeliosCalculationBatchRow;
+				IHeliosCalculationBatchRow heliosCalculationBatchRow = GridViewBatch.GetRow(focusedRowHandle) as IHeliosCalculationBatchRow;
 				if (heliosCalculationBatchRow != null)
 				{
 					if (IsCalculationCancellable(heliosCalculationBatchRow))
@@ -1242,9 +1242,9 @@ public class HeliosCalculationManager : ValrefenForm, IBatchCalculationView
 		}
 		if (GridViewBatch != null)
 		{
-			for (int i = 0; i <= ((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).DataRowCount - 1; i++)
+			for (int i = 0; i <= GridViewBatch.DataRowCount - 1; i++)
 			{
-				if (((DevExpress.XtraGrid.Views.Base.BaseView)GridViewBatch).GetRow(i) is IHeliosCalculationBatchRow heliosCalculationBatchRow && heliosCalculationBatchRow.Task != null)
+				if (GridViewBatch.GetRow(i) is IHeliosCalculationBatchRow heliosCalculationBatchRow && heliosCalculationBatchRow.Task != null)
 				{
 					// This runs for every row that has a task, whatever state that task is in,
 					// including completed ones.

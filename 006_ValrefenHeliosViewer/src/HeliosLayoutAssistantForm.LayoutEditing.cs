@@ -91,7 +91,7 @@ namespace Valrefen.HeliosViewer
         /// </summary>
         private void AccordionControl1_Click(object sender, DevExpress.XtraBars.Navigation.ExpandStateChangedEventArgs e)
         {
-            if ((DevExpress.XtraBars.Navigation.AccordionControlElement)e.Element == grpSpecify)
+            if (e.Element == grpSpecify)
             {
                 grpSpecify.Expanded = true;
             }

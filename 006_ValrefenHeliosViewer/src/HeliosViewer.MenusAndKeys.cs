@@ -389,7 +389,7 @@ namespace Valrefen.HeliosViewer
 		{
 			var filepath = GetOpenFileName(Helios.EnvironmentFolderPath, null);
 			var serializer = new ValrefenDataContractSerializer<DisplayParameters>();
-			var temp_Display = (DisplayParameters)serializer.LoadFile(filepath).DataObject;
+			var temp_Display = serializer.LoadFile(filepath).DataObject;
 			_Display = temp_Display;
 			InitializeDisplay();
 		}

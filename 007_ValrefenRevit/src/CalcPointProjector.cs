@@ -84,10 +84,10 @@ namespace Valrefen.Revit
 				options2.DetailLevel = (ViewDetailLevel)ApplicationData.Settings.Calculation.AdvancedGeometry.GeometryDetailLevel;
 				options2.ComputeReferences = true;
 				Options geomOptions = options2;
-				IEnumerable<Element> source2 = instance.Instance.Document.GetElements(options.MaskIds.EmptyIfNullValrefen()).WhereNotNullValrefen().Where(e => e.get_BoundingBox((View)null) != null);
+				IEnumerable<Element> source2 = instance.Instance.Document.GetElements(options.MaskIds.EmptyIfNullValrefen()).WhereNotNullValrefen().Where(e => e.get_BoundingBox(null) != null);
 				if (!(source2?.IsNullOrEmptyValrefen() ?? true))
 				{
-					double num = source2.MaxBy((Element e) => e.get_BoundingBox((View)null).Max.Z).get_BoundingBox((View)null).Max.Z;
+					double num = source2.MaxBy((Element e) => e.get_BoundingBox(null).Max.Z).get_BoundingBox(null).Max.Z;
 					double num2 = series.Positions.MinBy((Vector3 x) => x.Z).Z;
 					if (num2 < num)
 					{
@@ -107,7 +107,7 @@ namespace Valrefen.Revit
 				IEnumerable<string> first = new string[1] { series.GeometryId };
 				options = projectedOptions.WithTargetIds(first.ToHashSet());
 			}
-			return ProjectOntoSurfaces(series, vector, (View3D)instance.Instance.Document.FindOrCreateWorkingView3d(ElumToolsWorkingView.WorkingView), options, instance.CalcPointsSimpleDefinition.Options.RegionOptions, showProgress);
+			return ProjectOntoSurfaces(series, vector, instance.Instance.Document.FindOrCreateWorkingView3d(ElumToolsWorkingView.WorkingView), options, instance.CalcPointsSimpleDefinition.Options.RegionOptions, showProgress);
 		}
 
         private static IEnumerable<Series> ProjectOntoSurfaces(
@@ -124,8 +124,8 @@ namespace Valrefen.Revit
             HashSet<string> hashSetMaskCategoryIds = projectedOptions.GetMaskCategoryIds().EmptyIfNullValrefen().ToHashSet<string>();
             MeshTesters = new Dictionary<string, LineSurfaceIntersector>();
             // Id strings that do not resolve to an element are dropped here.
-            IEnumerable<ElementId> source = view.Document.GetElements((IEnumerable<string>)hashSetTargetElementIds).WhereNotNullValrefen().Select(x => x.Id);
-            IEnumerable<ElementId> elementIds = view.Document.GetElements((IEnumerable<string>)hashSetMaskElementIds).WhereNotNullValrefen().Select(x => x.Id);
+            IEnumerable<ElementId> source = view.Document.GetElements(hashSetTargetElementIds).WhereNotNullValrefen().Select(x => x.Id);
+            IEnumerable<ElementId> elementIds = view.Document.GetElements(hashSetMaskElementIds).WhereNotNullValrefen().Select(x => x.Id);
             ReferenceIntersector referenceIntersector;
             // The intersector is limited to target and mask elements only when element targets
             // exist and no category target or mask is set. Any category rule needs the
@@ -140,7 +140,7 @@ namespace Valrefen.Revit
             {
                 // Returning null stops all remaining series, because the caller returns null too.
                 if (showProgress && !UpdateProgress(ProgressCounter))
-                    return (IEnumerable<Series>)null;
+                    return null;
 
                 // Per-point directions are indexed by the point's position in this series.
                 Vector3 direction1 = direction ?? series.Directions(pointIndex).Reverse();
@@ -152,42 +152,42 @@ namespace Valrefen.Revit
 
             // Hits are removed when they fall inside filled-region masks, tested in plan (2D)
             // only, so height plays no part.
-            IEnumerable<Region3> mask = view.Document.GetElements(projectedOptions.MaskIds.EmptyIfNullValrefen<string>()).Where<Element>((Func<Element, bool>)(x => x is FilledRegion)).Cast<FilledRegion>().Select<FilledRegion, Region3>((Func<FilledRegion, Region3>)(y => y.GetBoundary()));
+            IEnumerable<Region3> mask = view.Document.GetElements(projectedOptions.MaskIds.EmptyIfNullValrefen<string>()).Where<Element>(x => x is FilledRegion).Cast<FilledRegion>().Select<FilledRegion, Region3>(y => y.GetBoundary());
             if (!mask.IsNullOrEmptyValrefen<Region3>())
             {
                 Region3 mask1 = Region3.Merge(mask, false);
-                source1 = source1.Where<RevitIntersectionInfo>((Func<RevitIntersectionInfo, bool>)(x => !mask1.Contains2D(x.Position, true, true))).ToList<RevitIntersectionInfo>();
+                source1 = source1.Where<RevitIntersectionInfo>(x => !mask1.Contains2D(x.Position, true, true)).ToList<RevitIntersectionInfo>();
             }
             IEnumerable<IGrouping<int, RevitIntersectionInfo>> source2;
             // Meter aiming from the bin needs a surface normal for every kept hit. Other modes
             // only need a position.
             if (regionOptions.MeterAiming.Mode == MeterAimingMode.AtPoint || regionOptions.MeterAiming.Mode == MeterAimingMode.AtPoint)
-                source2 = source1.Where<RevitIntersectionInfo>((Func<RevitIntersectionInfo, bool>)(x => x.Position != (object)null && x.Normal != (object)null)).GroupBy<RevitIntersectionInfo, int>((Func<RevitIntersectionInfo, int>)(x => x.BinNumber));
+                source2 = source1.Where<RevitIntersectionInfo>(x => x.Position != (object)null && x.Normal != (object)null).GroupBy<RevitIntersectionInfo, int>(x => x.BinNumber);
             else
-                source2 = source1.Where<RevitIntersectionInfo>((Func<RevitIntersectionInfo, bool>)(x => x.Position != (object)null)).GroupBy<RevitIntersectionInfo, int>((Func<RevitIntersectionInfo, int>)(x => x.BinNumber));
+                source2 = source1.Where<RevitIntersectionInfo>(x => x.Position != (object)null).GroupBy<RevitIntersectionInfo, int>(x => x.BinNumber);
             List<IEnumerable<RevitIntersectionInfo>> revitIntersectionInfoList = new List<IEnumerable<RevitIntersectionInfo>>();
             // Bin 0 holds every point's first kept hit, bin 1 the second, and so on. Each bin is
             // then split by face.
             foreach (IGrouping<int, RevitIntersectionInfo> intersections in source2)
-                revitIntersectionInfoList.AddRange(GroupByFace((IEnumerable<RevitIntersectionInfo>)intersections));
+                revitIntersectionInfoList.AddRange(GroupByFace(intersections));
             List<Series> source3 = new List<Series>();
             int num1 = 0;
             foreach (IEnumerable<RevitIntersectionInfo> source4 in revitIntersectionInfoList)
             {
                 // Moves points back against the projection direction by the Z offset. Example: an
                 // offset of 0.1 along a downward ray lifts each point by 0.1.
-                IEnumerable<Vector3> vector3s = source4.Select<RevitIntersectionInfo, Vector3>((Func<RevitIntersectionInfo, Vector3>)(x => x.Position.Transform(Transform3.CreateTranslation((direction ?? x.ProjectionDirection).Reverse() * regionOptions.PointsOffset.Z))));
+                IEnumerable<Vector3> vector3s = source4.Select<RevitIntersectionInfo, Vector3>(x => x.Position.Transform(Transform3.CreateTranslation((direction ?? x.ProjectionDirection).Reverse() * regionOptions.PointsOffset.Z)));
                 if (!vector3s.IsNullOrEmptyValrefen<Vector3>())
                 {
                     if (regionOptions.MeterAiming.Mode == MeterAimingMode.AtPoint)
                     {
-                        IEnumerable<Vector3> list = source4.Select<RevitIntersectionInfo, Vector3>((Func<RevitIntersectionInfo, Vector3>)(x => x.Normal));
+                        IEnumerable<Vector3> list = source4.Select<RevitIntersectionInfo, Vector3>(x => x.Normal);
                         source3.Add(series.WithAiming(MeterAiming.AtPoint).WithPositions(vector3s.ToImmutableArray<Vector3>()).WithDirections(list.ToImmutableArray<Vector3>()).WithId(string.Format("{0}_{1}", series.Id, num1)));
                     }
                     else if (regionOptions.MeterAiming.Mode == MeterAimingMode.AtPoint)
                     {
                         // The inverted mode aims along the reversed surface normal.
-                        IEnumerable<Vector3> list = source4.Select<RevitIntersectionInfo, Vector3>((Func<RevitIntersectionInfo, Vector3>)(x => x.Normal.Reverse()));
+                        IEnumerable<Vector3> list = source4.Select<RevitIntersectionInfo, Vector3>(x => x.Normal.Reverse());
                         source3.Add(series.WithAiming(MeterAiming.AtPoint).WithPositions(vector3s.ToImmutableArray<Vector3>()).WithDirections(list.ToImmutableArray<Vector3>()).WithId(string.Format("{0}_{1}", series.Id, num1)));
                     }
                     else
@@ -197,8 +197,8 @@ namespace Valrefen.Revit
                 // group index.
                 ++num1;
             }
-            HitElementIds = source2.SelectMany<IGrouping<int, RevitIntersectionInfo>, string>((Func<IGrouping<int, RevitIntersectionInfo>, IEnumerable<string>>)(x => x.Select<RevitIntersectionInfo, string>((Func<RevitIntersectionInfo, string>)(y => y.ElementUniqueId)))).Distinct<string>().ToList<string>();
-            return (IEnumerable<Series>)source3;
+            HitElementIds = source2.SelectMany<IGrouping<int, RevitIntersectionInfo>, string>(x => x.Select<RevitIntersectionInfo, string>(y => y.ElementUniqueId)).Distinct<string>().ToList<string>();
+            return source3;
         }
 
         /// <summary>
@@ -279,7 +279,7 @@ namespace Valrefen.Revit
                         bool flag = false;
                         foreach (Autodesk.Revit.DB.Face key in dictionary.Keys)
                         {
-                            if (key.Equals((object)current.Face))
+                            if (key.Equals(current.Face))
                             {
                                 dictionary[key].Add(current);
                                 flag = true;
@@ -287,10 +287,10 @@ namespace Valrefen.Revit
                             }
                         }
                         if (!flag)
-                            dictionary[current.Face] = ((IEnumerable<RevitIntersectionInfo>)new RevitIntersectionInfo[1]
+                            dictionary[current.Face] = new RevitIntersectionInfo[1]
                             {
                 current
-                            }).ToList<RevitIntersectionInfo>();
+                            }.ToList<RevitIntersectionInfo>();
                     }
                 }
             }
@@ -305,21 +305,21 @@ namespace Valrefen.Revit
             projectionDefiniton.Intersector.FindReferencesInRevitLinks = true;
             // Sorted nearest first; the bin numbers and the stop at the first mask hit depend on
             // this order.
-            List<ReferenceWithContext> list = projectionDefiniton.Intersector.Find(projectionDefiniton.StartPoint.ToXYZ(), projectionDefiniton.Direction.ToXYZ()).OrderBy<ReferenceWithContext, double>((Func<ReferenceWithContext, double>)(x => x.Proximity)).ToList<ReferenceWithContext>();
+            List<ReferenceWithContext> list = projectionDefiniton.Intersector.Find(projectionDefiniton.StartPoint.ToXYZ(), projectionDefiniton.Direction.ToXYZ()).OrderBy<ReferenceWithContext, double>(x => x.Proximity).ToList<ReferenceWithContext>();
             List<RevitIntersectionInfo> source1 = new List<RevitIntersectionInfo>();
             if (projectionDefiniton.Options.MultipleIntersectionsEnabled)
             {
-                IEnumerable<RevitIntersectionInfo> revitIntersectionInfos = list.Select<ReferenceWithContext, RevitIntersectionInfo>((Func<ReferenceWithContext, RevitIntersectionInfo>)(x => GetValidIntersection(x, projectionDefiniton.View.Document, projectionDefiniton.StartPoint, projectionDefiniton.Direction, projectionDefiniton.Options, projectionDefiniton.NormalRequired))).WhereNotNullValrefen<RevitIntersectionInfo>();
+                IEnumerable<RevitIntersectionInfo> revitIntersectionInfos = list.Select<ReferenceWithContext, RevitIntersectionInfo>(x => GetValidIntersection(x, projectionDefiniton.View.Document, projectionDefiniton.StartPoint, projectionDefiniton.Direction, projectionDefiniton.Options, projectionDefiniton.NormalRequired)).WhereNotNullValrefen<RevitIntersectionInfo>();
                 // Hits from the first mask hit onward are discarded, so the mask blocks everything
                 // behind it and is not kept itself.
-                IEnumerable<int> source2 = revitIntersectionInfos.IndicesWhere<RevitIntersectionInfo>((Func<RevitIntersectionInfo, bool>)(x => projectionDefiniton.Options.MaskIds.EmptyIfNullValrefen<string>().Contains<string>(x.ElementUniqueId) || projectionDefiniton.Options.MaskIds.EmptyIfNullValrefen<string>().Contains<string>(x.ElementCategoryId)));
+                IEnumerable<int> source2 = revitIntersectionInfos.IndicesWhere<RevitIntersectionInfo>(x => projectionDefiniton.Options.MaskIds.EmptyIfNullValrefen<string>().Contains<string>(x.ElementUniqueId) || projectionDefiniton.Options.MaskIds.EmptyIfNullValrefen<string>().Contains<string>(x.ElementCategoryId));
                 if (!source2.IsNullOrEmptyValrefen<int>())
                     revitIntersectionInfos = revitIntersectionInfos.Take<RevitIntersectionInfo>(source2.First<int>());
                 // A hit is kept only if it is at least two point spacings further along the ray
                 // than the last kept hit. Example: spacing 0.5 keeps hits 1.0 or more apart, which
                 // drops near-duplicate hits on thin elements.
                 double num = 2.0 * calcPointSpacing;
-                RevitIntersectionInfo revitIntersectionInfo1 = (RevitIntersectionInfo)null;
+                RevitIntersectionInfo revitIntersectionInfo1 = null;
                 foreach (RevitIntersectionInfo revitIntersectionInfo2 in revitIntersectionInfos)
                 {
                     if (revitIntersectionInfo1 == null)
@@ -336,7 +336,7 @@ namespace Valrefen.Revit
             }
             else if (!list.IsNullOrEmptyValrefen<ReferenceWithContext>())
             {
-                RevitIntersectionInfo validIntersection = (RevitIntersectionInfo)null;
+                RevitIntersectionInfo validIntersection = null;
                 foreach (ReferenceWithContext referenceWithContext in list)
                 {
                     validIntersection = GetValidIntersection(referenceWithContext, projectionDefiniton.View.Document, projectionDefiniton.StartPoint, projectionDefiniton.Direction, projectionDefiniton.Options, projectionDefiniton.NormalRequired);
@@ -359,14 +359,14 @@ namespace Valrefen.Revit
                 revitIntersectionInfoList.Add(intInfo);
                 binNumber++;
             }
-            return (IEnumerable<RevitIntersectionInfo>)revitIntersectionInfoList;
+            return revitIntersectionInfoList;
         }
 
         private static RevitIntersectionInfo GetValidIntersection(ReferenceWithContext reference, Document document, Vector3 point, Vector3 direction, ProjectedOptions options, bool normalRequired)
         {
             // Hits beyond the distance limit are rejected before any element checks.
             if (options.ApplyMaximumProjectionDistance && reference.Proximity > options.MaximumProjectionDistance)
-                return (RevitIntersectionInfo)null;
+                return null;
             RevitIntersectionInfo intersection = new RevitIntersectionInfo(document, reference, point, direction);
             if (IsValidIntersectionElement(intersection, options, normalRequired))
             {
@@ -375,19 +375,19 @@ namespace Valrefen.Revit
                             // One surface tester is built per mesh element and reused for later
                             // hits on the same element.
                             if (!MeshTesters.ContainsKey(intersection.ElementUniqueId))
-                       MeshTesters[intersection.ElementUniqueId] = (LineSurfaceIntersector)new Valrefen.Core.LineSurfaceIntersector((IList<ISurfaceGeometry>)new SurfaceGeometry3[1]
+                       MeshTesters[intersection.ElementUniqueId] = new Valrefen.Core.LineSurfaceIntersector(new SurfaceGeometry3[1]
                        {
-                      new SurfaceGeometry3(GeometryParser.CreateSurfacesFromMesh(intersection.Mesh, (string)null).Surfaces)
+                      new SurfaceGeometry3(GeometryParser.CreateSurfacesFromMesh(intersection.Mesh, null).Surfaces)
                        }, new LineSurfaceIntersectorOptions());
                 }
                 // With multiple hits, only surfaces facing back toward the ray's source are kept,
                 // so the far sides of elements are skipped.
                 if (options.MultipleIntersectionsEnabled)
-                    return HasValidSurfaceNormal(intersection) ? intersection : (RevitIntersectionInfo)null;
+                    return HasValidSurfaceNormal(intersection) ? intersection : null;
                 else
                     return intersection;
             }
-            return (RevitIntersectionInfo)null;
+            return null;
         }
 
         private static bool IsValidIntersectionElement(

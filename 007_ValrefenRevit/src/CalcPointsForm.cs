@@ -33,12 +33,12 @@ namespace Valrefen.Revit
             // ResizeAccordionContentContainer sizes each one to its content.
             if (this.DpiFactor != 1)
             {
-                ((ScrollableControl)this.ContentGeneralGeneral).AutoScroll = false;
-                ((ScrollableControl)this.ContentGeneralMetrics).AutoScroll = false;
-                ((ScrollableControl)this.ContentGeneralModes).AutoScroll = false;
-                ((ScrollableControl)this.ContentRegionGeometry).AutoScroll = false;
-                ((ScrollableControl)this.ContentLineGeometry).AutoScroll = false;
-                ((ScrollableControl)this.ContentStatistics).AutoScroll = false;
+                this.ContentGeneralGeneral.AutoScroll = false;
+                this.ContentGeneralMetrics.AutoScroll = false;
+                this.ContentGeneralModes.AutoScroll = false;
+                this.ContentRegionGeometry.AutoScroll = false;
+                this.ContentLineGeometry.AutoScroll = false;
+                this.ContentStatistics.AutoScroll = false;
 
 
                 this.txtName.AutoSize = false;

@@ -70,7 +70,7 @@ namespace Valrefen.Revit
 
                 foreach (Autodesk.Revit.DB.Color color in analysisStyle.Colors)
                 {
-                    colorList.Add(new ResultColor((int)color.Red, (int)color.Green, (int)color.Blue));
+                    colorList.Add(new ResultColor(color.Red, color.Green, color.Blue));
                 }
 
                 // A single color cannot be interpolated, so it is doubled to give a two-stop scale

@@ -229,7 +229,7 @@ namespace Valrefen.Revit
             if (CurrentLuminaireInstance != null)
             {
                 // Replace Symbol instance when possible
-                var instance = new LuminaireFamilyInstance((Element)CurrentLuminaireInstance.Instance, CurrentLuminaireSources);
+                var instance = new LuminaireFamilyInstance(CurrentLuminaireInstance.Instance, CurrentLuminaireSources);
                 LuminaireFamilySymbol s = null;
                 // The first instance of a type stores its symbol in the cache; later instances of
                 // the same type reuse that cached object, and their own symbol is discarded.

@@ -1860,23 +1860,23 @@ namespace Valrefen.Graphics.OpenGL
                                 switch (i)
                                 {
                                     case 0:
-                                        textureNodes.Add(new Vector3(0, 0, (double)glyphTextureInfo.TexturePage).ToVector3f());
+                                        textureNodes.Add(new Vector3(0, 0, glyphTextureInfo.TexturePage).ToVector3f());
                                         break;
                                     case 1:
-                                        textureNodes.Add(new Vector3(0, 1, (double)glyphTextureInfo.TexturePage).ToVector3f());
+                                        textureNodes.Add(new Vector3(0, 1, glyphTextureInfo.TexturePage).ToVector3f());
                                         break;
                                     case 2:
-                                        textureNodes.Add(new Vector3(1, 1, (double)glyphTextureInfo.TexturePage).ToVector3f());
+                                        textureNodes.Add(new Vector3(1, 1, glyphTextureInfo.TexturePage).ToVector3f());
                                         break;
                                     case 3:
-                                        textureNodes.Add(new Vector3(1, 0, (double)glyphTextureInfo.TexturePage).ToVector3f());
+                                        textureNodes.Add(new Vector3(1, 0, glyphTextureInfo.TexturePage).ToVector3f());
                                         break;
                                 }
                             }
                             else
                             {
                                 // The third texture coordinate holds the atlas page number.
-                                textureNodes.Add(new Vector3(glyphTextureInfo.TextureCoordinates[i], (double)glyphTextureInfo.TexturePage).ToVector3f());
+                                textureNodes.Add(new Vector3(glyphTextureInfo.TextureCoordinates[i], glyphTextureInfo.TexturePage).ToVector3f());
                             }
                         }
                         indices.Add((uint)(startIndex));
@@ -1947,7 +1947,7 @@ namespace Valrefen.Graphics.OpenGL
                 {
                     int index = (int)indices[i];
                     GL.TexCoord2(textureNodes[index].Xy);
-                    GL.Vertex3(nodes[(int)index]);
+                    GL.Vertex3(nodes[index]);
                 }
                 GL.End();
             }

@@ -80,7 +80,7 @@ namespace Valrefen.Graphics.OpenGL.Pfd
 					//// We have a new winner
 					pfd = wpfd;
 					choosenPfd_weight = newWheigt;
-					choosenId = (nint)i;
+					choosenId = i;
 				}
 			}
 
