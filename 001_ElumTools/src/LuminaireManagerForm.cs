@@ -998,22 +998,22 @@ namespace ElumTools
     {
       try
       {
-        var laidex = Instabase.GetValrefenDexFromPhotometricFileUrl( uri );
-        if ( laidex == null )
+        var dexData = Instabase.GetValrefenDexFromPhotometricFileUrl( uri );
+        if ( dexData == null )
         {
           throw new InvalidDataException( "Could not download or parse data from photometric file URL:  " + Environment.NewLine + uri.ToString() );
         }
 
-        if ( laidex.HasErrors )
+        if ( dexData.HasErrors )
         {
-          throw new InvalidDataException( laidex.ErrorMessage + Environment.NewLine + uri.ToString() );
+          throw new InvalidDataException( dexData.ErrorMessage + Environment.NewLine + uri.ToString() );
         }
 
-        if ( laidex.HasPhotometricFiles )
+        if ( dexData.HasPhotometricFiles )
         {
           var saveFolder = ApplicationData.FileSystem.PhotometricDataDownloadedFromInstabaseFolder;
-          laidex.SaveAll( saveFolder );
-          var file = new FileInfo( laidex.PhotometricFiles.First().AbsoluteFilePath( saveFolder.FullName ) );
+          dexData.SaveAll( saveFolder );
+          var file = new FileInfo( dexData.PhotometricFiles.First().AbsoluteFilePath( saveFolder.FullName ) );
           if ( file.Exists )
           {
             OnNewPhotometricFile( file.FullName );
