@@ -44,7 +44,7 @@ namespace Valrefen.Graphics.OpenGL.Pfd
 
 			int n = System.Runtime.InteropServices.Marshal.SizeOf<PixelFormatDescriptorWrapper.PixelFormatDescriptor>();
 			PixelFormatDescriptorWrapper.PixelFormatDescriptor pfd = new PixelFormatDescriptorWrapper.PixelFormatDescriptor();
-			PixelFormatDescriptorWrapper.PixelFormatDescriptor wpfd = new PixelFormatDescriptorWrapper.PixelFormatDescriptor();
+			PixelFormatDescriptorWrapper.PixelFormatDescriptor describedPfd = new PixelFormatDescriptorWrapper.PixelFormatDescriptor();
 
 			pfd.nSize = (short)n;
 			pfd.nVersion = 1;
@@ -59,7 +59,7 @@ namespace Valrefen.Graphics.OpenGL.Pfd
 
 			// DescribePixelFormat returns the highest format index on the device context, which is
 			// used as the loop bound; formats are numbered from 1.
-			int bestmatch = PixelFormatDescriptorWrapper.DescribePixelFormat(hdc, choosenId, n, ref wpfd);
+			int bestmatch = PixelFormatDescriptorWrapper.DescribePixelFormat(hdc, choosenId, n, ref describedPfd);
 
 			// Zero from either call means no usable format, so selection stops with an exception.
 			if (choosenId == IntPtr.Zero || bestmatch == 0)
@@ -67,19 +67,19 @@ namespace Valrefen.Graphics.OpenGL.Pfd
 				throw new System.InvalidOperationException("No valid OpenGL pixel formats found.");
 			}
 			// The weight of the format Windows returned is the starting score to beat.
-			double choosenPfd_weight = WeightPixelFormat(wpfd);
+			double choosenPfd_weight = WeightPixelFormat(describedPfd);
 
 			//// http://msdn.microsoft.com/en-us/library/windows/desktop/dd318310.aspx
 			for (int i = 1; i <= bestmatch; i++)
 			{
 				//// A return value of zero indicates an error; to get extended error information, call GetLastError.
-				int newValue = PixelFormatDescriptorWrapper.DescribePixelFormat(hdc, (IntPtr)i, n, ref wpfd);
-				double newWheigt = WeightPixelFormat(wpfd);
-				if (newWheigt > choosenPfd_weight)
+				int newValue = PixelFormatDescriptorWrapper.DescribePixelFormat(hdc, (IntPtr)i, n, ref describedPfd);
+				double newWeight = WeightPixelFormat(describedPfd);
+				if (newWeight > choosenPfd_weight)
 				{
 					//// We have a new winner
-					pfd = wpfd;
-					choosenPfd_weight = newWheigt;
+					pfd = describedPfd;
+					choosenPfd_weight = newWeight;
 					choosenId = i;
 				}
 			}
