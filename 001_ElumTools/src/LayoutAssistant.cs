@@ -89,9 +89,9 @@ namespace ElumTools
 			var helios = export.EnvironmentFilePath;
 			var luminaire = export.World.Entities[0].FileName;
 			var luminaireUniqueId = LayoutLuminaire.Instance.UniqueId;
-			var lumensPerLuminaire = LayoutLuminaire.LuminaireDefinition.Sources.Sum(s => s.Definition.InputWatts);
+			var inputWattsPerLuminaire = LayoutLuminaire.LuminaireDefinition.Sources.Sum(s => s.Definition.InputWatts);
 			var luminaireColors = LayoutLuminaire.LuminaireDefinition.Sources.Select(s => s.Definition.CalculateSourceColor(Settings.Luminaires.EnableColorFilters, Settings.Luminaires.EnableColorTemperature)).ToList();
-			var layoutLuminaireDefinition = new LuminaireLayoutAssistantLuminaireDefinition(lumensPerLuminaire, luminaireColors, true);
+			var layoutLuminaireDefinition = new LuminaireLayoutAssistantLuminaireDefinition(inputWattsPerLuminaire, luminaireColors, true);
 
 			var calcPointIds = new HashSet<string>(CalcPointInstances.Select(d => d.CalcPointsDefinition.Id));
 			var dataDictionary = new Dictionary<string, string>();
