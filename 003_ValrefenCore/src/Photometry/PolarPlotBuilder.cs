@@ -183,11 +183,9 @@ namespace Valrefen.Core.Photometry
                 center.ToPointF(),
                 new SixLabors.Primitives.SizeF((float)(2.0 * radius), (float)(2.0 * radius)));
 
-            //Get the polyline
             var options = new DrawingOptions();
             options.GraphicsOptions = g;
 
-            var polyline = SixLabors.Shapes.Outliner.GenerateOutline(circle, pen.StrokeWidth, pen.StrokePattern);
             var collection = new PathCollection(circle);
 
             //Draw the ring
