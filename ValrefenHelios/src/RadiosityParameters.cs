@@ -39,6 +39,18 @@ namespace Valrefen.Helios
             return true;
         }
 
+        /// <summary>
+        /// Sets a nested settings object as SetProperty does, and moves this instance's handler
+        /// from the old object to the new one.
+        /// </summary>
+        private void SetNestedProperty<T>(ref T field, T value, [CallerMemberName] string? propertyName = null) where T : class, INotifyPropertyChanged
+        {
+            var old = field;
+            if (!SetProperty(ref field, value, propertyName)) return;
+            if (old != null) old.PropertyChanged -= OnPropertyChanged;
+            if (value != null) value.PropertyChanged += OnPropertyChanged;
+        }
+
         #endregion
 
         #region Settings
@@ -66,13 +78,7 @@ namespace Valrefen.Helios
         public LightAbsorbed LightAbsorbed
         {
             get => _lightAbsorbed;
-            set
-            {
-                var old = _lightAbsorbed;
-                if (!SetProperty(ref _lightAbsorbed, value)) return;
-                if (old != null) old.PropertyChanged -= OnPropertyChanged;
-                if (value != null) value.PropertyChanged += OnPropertyChanged;
-            }
+            set => SetNestedProperty(ref _lightAbsorbed, value);
         }
         /// <summary>
         /// The copy shares every other nested object with this instance, and those objects notify
@@ -90,13 +96,7 @@ namespace Valrefen.Helios
         public AdaptiveSubdivision AdaptiveSubdivisionInterior
         {
             get => _adaptiveSubdivisionInterior;
-            set
-            {
-                var old = _adaptiveSubdivisionInterior;
-                if (!SetProperty(ref _adaptiveSubdivisionInterior, value)) return;
-                if (old != null) old.PropertyChanged -= OnPropertyChanged;
-                if (value != null) value.PropertyChanged += OnPropertyChanged;
-            }
+            set => SetNestedProperty(ref _adaptiveSubdivisionInterior, value);
         }
         private AdaptiveSubdivision _adaptiveSubdivisionExterior;
         [Display(ResourceType = typeof(My.Resources.Resources), Name = "Exterior_Adaptive_Subdivision")]
@@ -105,13 +105,7 @@ namespace Valrefen.Helios
         public AdaptiveSubdivision AdaptiveSubdivisionExterior
         {
             get => _adaptiveSubdivisionExterior;
-            set
-            {
-                var old = _adaptiveSubdivisionExterior;
-                if (!SetProperty(ref _adaptiveSubdivisionExterior, value)) return;
-                if (old != null) old.PropertyChanged -= OnPropertyChanged;
-                if (value != null) value.PropertyChanged += OnPropertyChanged;
-            }
+            set => SetNestedProperty(ref _adaptiveSubdivisionExterior, value);
         }
 
         private SecondarySources _secondarySources;
@@ -121,13 +115,7 @@ namespace Valrefen.Helios
         public SecondarySources SecondarySources
         {
             get => _secondarySources;
-            set
-            {
-                var old = _secondarySources;
-                if (!SetProperty(ref _secondarySources, value)) return;
-                if (old != null) old.PropertyChanged -= OnPropertyChanged;
-                if (value != null) value.PropertyChanged += OnPropertyChanged;
-            }
+            set => SetNestedProperty(ref _secondarySources, value);
         }
 
         private Meshing _meshing;
@@ -137,13 +125,7 @@ namespace Valrefen.Helios
         public Meshing Meshing
         {
             get => _meshing;
-            set
-            {
-                var old = _meshing;
-                if (!SetProperty(ref _meshing, value)) return;
-                if (old != null) old.PropertyChanged -= OnPropertyChanged;
-                if (value != null) value.PropertyChanged += OnPropertyChanged;
-            }
+            set => SetNestedProperty(ref _meshing, value);
         }
 
         private bool _ignoreDaylightFactorConventions;
