@@ -207,7 +207,7 @@ namespace ElumTools
                     prpStatistics.SelectedObject = null;
                 }
 
-                foreach (BaseRow row in AllRows(prpStatistics.Rows))
+                foreach (BaseRow row in prpStatistics.Rows)
                 {
                     // Row visibility follows boolean properties on StatisticsSettings with names
                     // matching the row field names, ignoring case; rows with no matching property
@@ -225,16 +225,6 @@ namespace ElumTools
             if (DpiFactor != 1)
             {
                 prpStatistics.BestFit();
-            }
-        }
-
-        private static IEnumerable<BaseRow> AllRows(VGridRows rows)
-        {
-            foreach (BaseRow row in rows)
-            {
-                yield return row;
-                foreach (BaseRow child in AllRows(row.ChildRows))
-                    yield return child;
             }
         }
 

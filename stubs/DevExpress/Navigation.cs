@@ -416,7 +416,6 @@ namespace DevExpress.XtraVerticalGrid.Rows
         bool visible;
         internal BaseRow(string fieldName, bool visible, Action<bool> setVisible) { Properties = new(fieldName); this.visible = visible; this.setVisible = setVisible; }
         public RowProperties Properties { get; }
-        public VGridRows ChildRows { get; } = new(new List<BaseRow>());
         public bool Visible { get => visible; set { visible = value; setVisible(value); } }
     }
 
