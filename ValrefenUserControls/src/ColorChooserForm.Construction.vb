@@ -47,14 +47,15 @@ Partial Public Class ColorChooserForm
         End Get
         Set(value As Valrefen.Utilities.ValrefenColor)
             ' A new ValrefenColor is built from value rather than keeping the caller's reference.
-            ' The wheel is given RGB only when InitializeForm runs, so values set before that seed
-            ' the wheel.
+            ' The wheel is given RGB when InitializeForm runs, so values set before that seed the
+            ' wheel, and once the wheel exists it is rebuilt from the new value below.
             Me.RGB = New Valrefen.Utilities.ValrefenColor(value)
             ' A colour is added to the recent list only if Contains does not already find it, so
             ' duplicates are skipped. MaxSizeOfRecentList is not checked here.
             If Me.recentList IsNot Nothing AndAlso Me.recentList.Contains(Me.RGB) = False Then
                 Me.recentList.Add(New Valrefen.Utilities.ValrefenColor(Me.RGB))
             End If
+            If Me.myColorWheel IsNot Nothing Then InitializeForm()
         End Set
     End Property
 

@@ -111,6 +111,18 @@ Public Class ColorChooserFormTests
         Assert.Equal(60, CInt(Assert.Single(saved).HueByte))
     End Sub
 
+    <Fact>
+    Public Sub Cancel_GivesBackTheColourTheChooserOpenedWith()
+        Using form = NewForm(ColorChooserMode.Standard, New ValrefenColor(0.5, 0.5, 0.5))
+            form.Show()
+            Pump()
+            Dim wheel = form.Controls.Find("pnlColorWheel", True)(0).Bounds
+            Click(form, New Point(wheel.Left + wheel.Width \ 2, wheel.Top + 10))
+            DirectCast(form.Controls.Find("btnCancel", True)(0), Button).PerformClick()
+            Assert.Equal(New ValrefenColor(0.5, 0.5, 0.5).Color, form.Color.Color)
+        End Using
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(folder, True)
         Directory.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), company), True)
