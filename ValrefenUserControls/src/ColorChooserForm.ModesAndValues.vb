@@ -371,8 +371,11 @@ Partial Public Class ColorChooserForm
 
         If outerHslArea.IsVisible(pt) Then
             dragingMouse = True
+            outerHslArea.Dispose()
+            gp.Dispose()
             Return Cursors.Hand
         End If
+        outerHslArea.Dispose()
 
         'Check color Rect
 
@@ -381,10 +384,13 @@ Partial Public Class ColorChooserForm
         ' above, so only the wheel rectangle decides here.
         gp.AddRectangle(New Rectangle(colorRec.Left, colorRec.Top, colorRec.Width, colorRec.Height))
         colorRecArea = New Region(gp)
+        gp.Dispose()
         If colorRecArea.IsVisible(pt) Then
             dragingMouse = True
+            colorRecArea.Dispose()
             Return Cursors.Hand
         End If
+        colorRecArea.Dispose()
 
         dragingMouse = False
         Return Cursors.Default
@@ -472,6 +478,7 @@ Partial Public Class ColorChooserForm
             UpdateHSL(RGB)
             UpdateReflectance(RGB)
             UpdateTransmittance(RGB)
+            UpdateSRE(RGB)
 
             If ShowColorPalette Then
                 UpdateColorPalette(RGB)
