@@ -259,6 +259,9 @@ Partial Public Class ColorWheel
 
         ' draw bottom rectangle
         g.DrawLine(p3, subjectRectangle.Left, subjectRectangle.Bottom + 1, subjectRectangle.Right, subjectRectangle.Bottom + 1)
+        p1.Dispose()
+        p2.Dispose()
+        p3.Dispose()
     End Sub
 
     Private currentState As ColorChooserMouseState
@@ -409,13 +412,17 @@ Partial Public Class ColorWheel
             ' Labels are rendered once into bitmaps so UpdateDisplay only has to copy them.
             HueLabelImage = New Bitmap(HueLabelRectangle.Width, HueLabelRectangle.Height, Imaging.PixelFormat.Format32bppArgb)
             G2 = Graphics.FromImage(HueLabelImage)
-            G2.FillRectangle(New SolidBrush(lblHue.BackColor), 0, 0, HueLabelRectangle.Width, HueLabelRectangle.Height)
+            Using labelBrush As New SolidBrush(lblHue.BackColor)
+                G2.FillRectangle(labelBrush, 0, 0, HueLabelRectangle.Width, HueLabelRectangle.Height)
+            End Using
 
             ' center and center Hue label
             sHue = G2.MeasureString(lbl, lblHue.Font, New SizeF(HueLabelRectangle.Width, HueLabelRectangle.Height), saf, i, f)
             ' Draw horizontally centered
             pHue = New Point(CInt(HueLabelRectangle.Width / 2 - CInt(sHue.Width / 2)), 0)
-            G2.DrawString(lbl, lblHue.Font, New SolidBrush(lblHue.ForeColor), pHue)
+            Using labelBrush As New SolidBrush(lblHue.ForeColor)
+                G2.DrawString(lbl, lblHue.Font, labelBrush, pHue)
+            End Using
 
 
             ' center saturation label
@@ -426,13 +433,17 @@ Partial Public Class ColorWheel
             Dim pSat As Point = New Point()
             SatLabelImage = New Bitmap(SatLabelRectangle.Width, SatLabelRectangle.Height, Imaging.PixelFormat.Format32bppArgb)
             gL = Graphics.FromImage(SatLabelImage)
-            gL.FillRectangle(New SolidBrush(lblSaturation.BackColor), 0, 0, SatLabelRectangle.Width, SatLabelRectangle.Height)
+            Using labelBrush As New SolidBrush(lblSaturation.BackColor)
+                gL.FillRectangle(labelBrush, 0, 0, SatLabelRectangle.Width, SatLabelRectangle.Height)
+            End Using
 
             ' center and center Saturation label
             sSat = gL.MeasureString(satLabel, lblSaturation.Font, New SizeF(SatLabelRectangle.Width, SatLabelRectangle.Height), saf, i, f)
             ' Draw horizontally centered
             pSat = New Point(CInt((SatLabelRectangle.Width / 2) - CInt(sSat.Width / 2)), 0)
-            gL.DrawString(satLabel, lblSaturation.Font, New SolidBrush(lblSaturation.ForeColor), pSat)
+            Using labelBrush As New SolidBrush(lblSaturation.ForeColor)
+                gL.DrawString(satLabel, lblSaturation.Font, labelBrush, pSat)
+            End Using
 
             ' center luminance label
 
@@ -442,7 +453,9 @@ Partial Public Class ColorWheel
             Dim pLum As Point = New Point()
             LumLabelImage = New Bitmap(LumLabelRectangle.Width, LumLabelRectangle.Height, Imaging.PixelFormat.Format32bppArgb)
             gH = Graphics.FromImage(LumLabelImage)
-            gH.FillRectangle(New SolidBrush(lblLuminance.BackColor), 0, 0, LumLabelRectangle.Width, LumLabelRectangle.Height)
+            Using labelBrush As New SolidBrush(lblLuminance.BackColor)
+                gH.FillRectangle(labelBrush, 0, 0, LumLabelRectangle.Width, LumLabelRectangle.Height)
+            End Using
             ' First rotate, then translate, with Append, so the text reads bottom to top and
             ' lands inside the bitmap. Swapping the order moves the text out of view.
             gH.RotateTransform(-90)
@@ -452,7 +465,10 @@ Partial Public Class ColorWheel
             sLum = gH.MeasureString(lumLabel, lblLuminance.Font, New SizeF(LumLabelRectangle.Height, LumLabelRectangle.Width), saf, i, f)
             ' Draw horizontally centered
             pLum = New Point(CInt(LumLabelRectangle.Height / 2 - CInt(sLum.Width / 2)), 5)
-            gH.DrawString(lumLabel, lblLuminance.Font, New SolidBrush(lblLuminance.ForeColor), pLum)
+            Using labelBrush As New SolidBrush(lblLuminance.ForeColor)
+                gH.DrawString(lumLabel, lblLuminance.Font, labelBrush, pLum)
+            End Using
+            saf.Dispose()
         Finally
             If Not g Is Nothing Then g.Dispose()
             If Not G2 Is Nothing Then G2.Dispose()
@@ -481,8 +497,6 @@ Partial Public Class ColorWheel
         Me.RGB = RGB
         Me.SetColorChooserMode(mode)
 
-        CalcCoordsAndUpdate(RGB, saturationPoint, luminancePoint, grayScalePoint)
-
         ' Grayscale mode turns on when hue and saturation are both 0, and off when either is
         ' non-zero.
         If Not grayScaleMarkerOn Then
@@ -490,6 +504,8 @@ Partial Public Class ColorWheel
         Else
             If RGB.HueByte > 0 OrElse RGB.SaturationByte > 0 Then grayScaleMarkerOn = False
         End If
+
+        CalcCoordsAndUpdate(RGB, saturationPoint, luminancePoint, grayScalePoint)
         Me.RGB = RGB
         selectedColor = RGB
         ' fullColor keeps only the hue. It paints the saturation/luminance box so the box does
@@ -648,7 +664,7 @@ Partial Public Class ColorWheel
             Case ColorChooserMouseState.DragInColor
                 ' do nothing
             Case ColorChooserMouseState.DoubleClickInColor
-                RGB = previousColor
+                RGB = New ValrefenColor(previousColor)
                 RGB.Description = txtDescription.Text
                 updateColorPtr = True
             Case ColorChooserMouseState.CalculateTransmittance
@@ -657,6 +673,7 @@ Partial Public Class ColorWheel
 
         saturationPoint = CalcSaturationPoint(RGB.SaturationByte)
         luminancePoint = CalcLuminancePoint(RGB.LuminanceByte)
+        grayScalePoint = CalcGrayScalePoint(RGB.LuminanceByte)
 
         HideToolTips()
 
@@ -701,6 +718,7 @@ Partial Public Class ColorWheel
             g.FillRectangle(myBrush, graySelectorRectangle.Left, graySelectorRectangle.Top, graySelectorRectangle.Width, graySelectorRectangle.Height + 1)
             p = New Pen(Color.White, 1)
             g.DrawLine(p, graySelectorRectangle.Left, graySelectorRectangle.Top, graySelectorRectangle.Right, graySelectorRectangle.Top)
+            p.Dispose()
         End Using
 
         AddDimensionToRectangle(graySelectorRectangle)
@@ -835,6 +853,8 @@ Partial Public Class ColorWheel
                     myBrush1 = New Drawing2D.LinearGradientBrush(myPoint1, pt2, Color.White, tempColor)
                     p = New Pen(myBrush1)
                     g.DrawLine(p, satLumRectTop.Left + sat, satLumRectTop.Top, satLumRectTop.Left + sat, satLumRectTop.Bottom)
+                    p.Dispose()
+                    myBrush1.Dispose()
 
                     pt2 = New Point(satLumRectBot.Left + sat, satLumRectBot.Top)
                     myPoint1 = New Point(satLumRectBot.Left + sat, satLumRectBot.Bottom)
@@ -843,6 +863,8 @@ Partial Public Class ColorWheel
                     ' Inset by one pixel at each end so the bottom half's first row does not
                     ' overwrite the top half's last row.
                     g.DrawLine(p, satLumRectBot.Left + sat, satLumRectBot.Top + 1, satLumRectBot.Left + sat, satLumRectBot.Bottom - 1)
+                    p.Dispose()
+                    myBrush2.Dispose()
 
                     sat += CByte(1)
                 Loop While sat <= 239
