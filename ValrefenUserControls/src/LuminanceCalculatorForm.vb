@@ -79,7 +79,7 @@ Public Class LuminanceCalculatorForm
 
     Private Sub btnOk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOk.Click
 
-        If String.IsNullOrEmpty(Me.txtLuminanceCdPerSqM.Text) OrElse CDbl(Me.txtLuminanceCdPerSqM.Text) < 0 Then
+        If String.IsNullOrEmpty(Me.txtLuminanceCdPerSqM.Text) OrElse Not IsNumeric(Me.txtLuminanceCdPerSqM.Text) OrElse CDbl(Me.txtLuminanceCdPerSqM.Text) < 0 Then
 
             MessageBox.Show("Luminance must be >= 0.", "Luminance Calculator", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             ' Setting DialogResult closes the dialog, and FormClosing then restores the previous
@@ -145,8 +145,10 @@ Public Class LuminanceCalculatorForm
             Try
                 ' Divides by the strip width in feet. Example: 164 lm/ft over a 1.640 ft strip is
                 ' 100 lm/ft², about 342.450 cd/m².
-                Me.LuminanceValue = Me.txtLumensPerLinearFt.Text / (Math.PI) * 10.7584 / lumensLinearWidthFtValue
-                Me.txtLuminanceCdPerSqM.Text = LumCalcRoundSysRes(Me.LuminanceValue)
+                If lumensLinearWidthFtValue > 0 Then
+                    Me.LuminanceValue = Me.txtLumensPerLinearFt.Text / (Math.PI) * 10.7584 / lumensLinearWidthFtValue
+                    Me.txtLuminanceCdPerSqM.Text = LumCalcRoundSysRes(Me.LuminanceValue)
+                End If
             Catch ex As Exception
                 MsgBox("Invalid value: Entry must be numeric. Please try again.")
                 txtLumensPerLinearFt.Focus()
@@ -164,8 +166,10 @@ Public Class LuminanceCalculatorForm
             lumensLnMActive = True
 
             Try
-                Me.LuminanceValue = Me.txtLumensPerLinearM.Text / (Math.PI) / lumensLinearWidthMValue
-                Me.txtLuminanceCdPerSqM.Text = LumCalcRoundSysRes(Me.LuminanceValue)
+                If lumensLinearWidthMValue > 0 Then
+                    Me.LuminanceValue = Me.txtLumensPerLinearM.Text / (Math.PI) / lumensLinearWidthMValue
+                    Me.txtLuminanceCdPerSqM.Text = LumCalcRoundSysRes(Me.LuminanceValue)
+                End If
             Catch ex As Exception
                 MsgBox("Invalid value: Entry must be numeric. Please try again.")
                 txtLumensPerLinearM.Focus()

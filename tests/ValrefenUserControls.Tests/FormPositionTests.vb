@@ -59,6 +59,27 @@ Public Class FormPositionTests
         Assert.Empty(errors)
     End Sub
 
+    <Fact>
+    Public Sub LuminanceCalculator_OkOnTextThatIsNoNumber_WarnsAndCancels()
+        Dim warnings As New List(Of String)
+        Using watch As New Timer With {.Interval = 100}
+            AddHandler watch.Tick, Sub()
+                                       For Each shown In Application.OpenForms.OfType(Of Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+                                           warnings.Add(shown.Text)
+                                           shown.Close()
+                                       Next
+                                   End Sub
+            watch.Start()
+            Using form = NewForm("LuminanceCalculatorForm")
+                form.Show()
+                form.Controls.Find("txtLuminanceCdPerSqM", True)(0).Text = "abc"
+                DirectCast(form.Controls.Find("btnOk", True)(0), Button).PerformClick()
+                Assert.Equal(DialogResult.Cancel, form.DialogResult)
+            End Using
+        End Using
+        Assert.Equal({"Invalid value", "Luminance Calculator"}, warnings)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         Directory.Delete(Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), company), True)
     End Sub
