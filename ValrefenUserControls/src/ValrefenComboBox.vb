@@ -38,8 +38,6 @@ Public Class ValrefenComboBox
             Next
             MyBase.Focus()
         End If
-
-        MyBase.OnSelectedIndexChanged(e)
     End Sub
 
 
