@@ -16,10 +16,13 @@ Public Class ProfilerAttribute : Inherits PostSharp.Aspects.MethodInterceptionAs
                 ValrefenProfiler.Profiler.Increment(km, cs)
             End If
 
-            args.Proceed()
-            If Not ValrefenProfiler.Profiler Is Nothing Then
-                ValrefenProfiler.Profiler.Stop(km)
-            End If
+            Try
+                args.Proceed()
+            Finally
+                If Not ValrefenProfiler.Profiler Is Nothing Then
+                    ValrefenProfiler.Profiler.Stop(km)
+                End If
+            End Try
         Else
             ' With profiling disabled the call passes straight through, untimed and uncounted.
             args.Proceed()
