@@ -16,7 +16,7 @@ Namespace Aspects
     ''' PostSharp binds this to the target's OnPropertyChanged, and the setter advice raises all
     ''' notifications through it.
     ''' </summary>
-    <PostSharp.Aspects.Advices.ImportMember("OnPropertyChanged", IsRequired:=False)> _
+    <PostSharp.Aspects.Advices.ImportMember("OnPropertyChanged", IsRequired:=False, Order:=PostSharp.Aspects.Advices.ImportMemberOrder.AfterIntroductions)> _
     Public OnPropertyChangedMethod As Action(Of String)
 
     'Fired for every property of the object
