@@ -161,21 +161,23 @@ Namespace CalcPoints
             ' DirectionU and DirectionV start as points one unit from Origin along the local axes.
             ' They go back through the inverse transform and are then made relative to Origin
             ' again, so the translation part cancels and only the axis directions remain.
-            _DirectionU = Me.Origin + Vector3.UnitX
-            _DirectionV = Me.Origin + Vector3.UnitY
+            If _ModifiedGeometry IsNot Nothing Then
+                _DirectionU = Me.Origin + Vector3.UnitX
+                _DirectionV = Me.Origin + Vector3.UnitY
+            End If
             ' Points were created in the grid frame and are returned here to world coordinates.
             Call calcPointSet.Transform(Me.Transform.Inverse)
             Call Me.Geometry.Transform(Me.Transform.Inverse)
             If _ModifiedGeometry IsNot Nothing Then
                 Call _ModifiedGeometry.Transform(Me.Transform.Inverse)
+                Call Me.Origin.Transform(Me.Transform.Inverse)
+                Call Me._DirectionU.Transform(Me.Transform.Inverse)
+                Call Me._DirectionV.Transform(Me.Transform.Inverse)
+                _DirectionU -= Me.Origin
+                _DirectionV -= Me.Origin
+                Call _DirectionU.Normalize()
+                Call _DirectionV.Normalize()
             End If
-            Call Me.Origin.Transform(Me.Transform.Inverse)
-            Call Me._DirectionU.Transform(Me.Transform.Inverse)
-            Call Me._DirectionV.Transform(Me.Transform.Inverse)
-            _DirectionU -= Me.Origin
-            _DirectionV -= Me.Origin
-            Call _DirectionU.Normalize()
-            Call _DirectionV.Normalize()
 
             ' Only the slot of the current Mode is replaced, and the other mode's points stay as
             ' they were.

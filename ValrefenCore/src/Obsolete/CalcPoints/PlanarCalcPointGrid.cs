@@ -1004,8 +1004,11 @@ public class PlanarCalcPointGrid : ICalcPointsEntity, ICalcPointsUV
         // Unit X and Y are stored as points offset from Origin so they can be carried through the
         // inverse transform. Subtracting the moved Origin and normalising afterwards yields the
         // grid axes in world space.
-        DirectionU = Origin + Vector3.UnitX;
-        DirectionV = Origin + Vector3.UnitY;
+        if (_ModifiedGeometry is not null)
+        {
+            DirectionU = Origin + Vector3.UnitX;
+            DirectionV = Origin + Vector3.UnitY;
+        }
         calcPoints.Transform(Transform.Inverse);
 
         // This restores the stored geometry to world space. It relies on Transform still being
@@ -1013,15 +1016,18 @@ public class PlanarCalcPointGrid : ICalcPointsEntity, ICalcPointsUV
         // not clear it.
         _Geometry = Geometry.Transform(Transform.Inverse);
         _ModifiedGeometry = _ModifiedGeometry?.Transform(Transform.Inverse);
-        Origin = Origin.Transform(Transform.Inverse);
-        DirectionU = DirectionU.Transform(Transform.Inverse);
-        DirectionV = DirectionV.Transform(Transform.Inverse);
+        if (_ModifiedGeometry is not null)
+        {
+            Origin = Origin.Transform(Transform.Inverse);
+            DirectionU = DirectionU.Transform(Transform.Inverse);
+            DirectionV = DirectionV.Transform(Transform.Inverse);
 
-        DirectionU -= Origin;
-        DirectionV -= Origin;
+            DirectionU -= Origin;
+            DirectionV -= Origin;
 
-        DirectionU = DirectionU.Unit();
-        DirectionV = DirectionV.Unit();
+            DirectionU = DirectionU.Unit();
+            DirectionV = DirectionV.Unit();
+        }
         _Normal = null;
 
         // Combined or None modes store nothing, but the method still returns true.
