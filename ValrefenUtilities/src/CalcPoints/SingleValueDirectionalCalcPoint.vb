@@ -1,6 +1,7 @@
 Imports System.Runtime.Serialization
 
 Namespace CalcPoints
+<DataContract(Namespace:="")> _
 Public Class SingleValueDirectionalCalcPoint
     Inherits SingleValueCalcPoint
     Implements IDirectional
