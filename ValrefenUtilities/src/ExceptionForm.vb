@@ -45,7 +45,7 @@ Public Class ExceptionForm
             "Exception:" & vbCrLf &
             exception
 
-        btnReport.Visible = ValrefenExceptionInfo.Initialized AndAlso Not ValrefenExceptionInfo.ReportExceptions
+        btnReport.Visible = False
     End Sub
 
     Private Sub CloseButton_Click(sender As System.Object, e As System.EventArgs) Handles CloseButton.Click
