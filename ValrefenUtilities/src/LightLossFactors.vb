@@ -54,6 +54,7 @@ Public Class LightLossFactors
         End Get
         Set(value As LoopedListWithEvents(Of LightLossFactor))
             _Factors = value
+            If AdvancedMode Then TotalLightLossFactor = Calculate()
             NotifyPropertyChanged(Reflection.MethodBase.GetCurrentMethod.Name.RemoveLeft("set_"))
         End Set
     End Property
