@@ -19,8 +19,8 @@ Public Class LoopedListWithEvents(Of T)
     Private ConsumeItemEventHandlers As Boolean
 
     ''' <summary>
-    ''' DataContractSerializer does not run this constructor, so a deserialized list keeps
-    ''' ConsumeItemEventHandlers False.
+    ''' DataContractSerializer does not run this constructor, so ConsumeItemEventHandlers is
+    ''' set again once deserialization completes.
     ''' </summary>
     Public Sub New()
         MyBase.New()
@@ -30,6 +30,16 @@ Public Class LoopedListWithEvents(Of T)
         ' implement the interface are not hooked.
         If GetType(INotifyPropertyChanged).IsAssignableFrom(GetType(T)) Then
             ConsumeItemEventHandlers = True
+        End If
+    End Sub
+
+    <OnDeserialized()>
+    Private Sub HookItemsAfterDeserialization(context As StreamingContext)
+        If GetType(INotifyPropertyChanged).IsAssignableFrom(GetType(T)) Then
+            ConsumeItemEventHandlers = True
+            For Each i As T In list
+                If i IsNot Nothing Then AddHandler DirectCast(i, INotifyPropertyChanged).PropertyChanged, AddressOf OnItemNotifyPropertyChanged
+            Next
         End If
     End Sub
 
@@ -105,7 +115,7 @@ Public Class LoopedListWithEvents(Of T)
         ' Uses ae.Item, so an Adding listener can substitute the item that gets stored and
         ' hooked.
         list.Add(ae.Item)
-        If ConsumeItemEventHandlers Then
+        If ConsumeItemEventHandlers AndAlso ae.Item IsNot Nothing Then
             AddHandler DirectCast(ae.Item, INotifyPropertyChanged).PropertyChanged, AddressOf OnItemNotifyPropertyChanged
         End If
         OnAdded(ae)
@@ -120,7 +130,7 @@ Public Class LoopedListWithEvents(Of T)
         OnInserting(ae)
         If ae.Cancel Then Exit Sub
         list.Insert(ae.Index, ae.Item)
-        If ConsumeItemEventHandlers Then AddHandler DirectCast(ae.Item, INotifyPropertyChanged).PropertyChanged, AddressOf OnItemNotifyPropertyChanged
+        If ConsumeItemEventHandlers AndAlso ae.Item IsNot Nothing Then AddHandler DirectCast(ae.Item, INotifyPropertyChanged).PropertyChanged, AddressOf OnItemNotifyPropertyChanged
         OnInserted(ae)
     End Sub
 
@@ -131,7 +141,7 @@ Public Class LoopedListWithEvents(Of T)
         If ae.Cancel Then
             Return False
         End If
-        If ConsumeItemEventHandlers Then RemoveHandler DirectCast(item, INotifyPropertyChanged).PropertyChanged, AddressOf OnItemNotifyPropertyChanged
+        If ConsumeItemEventHandlers AndAlso item IsNot Nothing Then RemoveHandler DirectCast(item, INotifyPropertyChanged).PropertyChanged, AddressOf OnItemNotifyPropertyChanged
         ' Removed fires even when the item was not in the list. Exists tells listeners whether
         ' anything was removed.
         ae.Exists = list.Remove(item)
@@ -146,7 +156,7 @@ Public Class LoopedListWithEvents(Of T)
         OnRemoving(ae)
         If ae.Cancel Then Exit Sub
         ' Detached while the item can still be reached at index.
-        If ConsumeItemEventHandlers Then RemoveHandler DirectCast(list(index), INotifyPropertyChanged).PropertyChanged, AddressOf OnItemNotifyPropertyChanged
+        If ConsumeItemEventHandlers AndAlso list(index) IsNot Nothing Then RemoveHandler DirectCast(list(index), INotifyPropertyChanged).PropertyChanged, AddressOf OnItemNotifyPropertyChanged
         list.RemoveAt(index)
         OnRemoved(ae)
     End Sub
@@ -161,7 +171,9 @@ Public Class LoopedListWithEvents(Of T)
             Dim ae As New ListEventArgs(Of T)(index, list(index))
             OnItemChanging(ae)
             If ae.Cancel Then Exit Property
+            If ConsumeItemEventHandlers AndAlso list(index) IsNot Nothing Then RemoveHandler DirectCast(list(index), INotifyPropertyChanged).PropertyChanged, AddressOf OnItemNotifyPropertyChanged
             list(index) = value
+            If ConsumeItemEventHandlers AndAlso value IsNot Nothing Then AddHandler DirectCast(value, INotifyPropertyChanged).PropertyChanged, AddressOf OnItemNotifyPropertyChanged
             ' Listeners see the old item in ItemChanging and the new one in ItemChanged, both
             ' with the same index.
             ae.Item = value
@@ -186,6 +198,11 @@ Public Class LoopedListWithEvents(Of T)
 
     Public Overridable Sub Clear() Implements ICollection(Of T).Clear
         OnClearing()
+        If ConsumeItemEventHandlers Then
+            For Each i As T In list
+                If i IsNot Nothing Then RemoveHandler DirectCast(i, INotifyPropertyChanged).PropertyChanged, AddressOf OnItemNotifyPropertyChanged
+            Next
+        End If
         list.Clear()
         OnCleared()
     End Sub
