@@ -54,10 +54,10 @@ Public Class Luminance
     ''' </summary>
     Public Property LumensPerSF() As Double
         Set(ByVal value As Double)
-            cdm2 = ValrefenUnitConversion.ToSquareMeters(value) / Math.PI
+            cdm2 = ValrefenUnitConversion.ToSquareFeet(value) / Math.PI
         End Set
         Get
-            Return ValrefenUnitConversion.ToSquareFeet(cdm2) * Math.PI
+            Return ValrefenUnitConversion.ToSquareMeters(cdm2) * Math.PI
         End Get
     End Property
     ''' <summary>
@@ -65,10 +65,10 @@ Public Class Luminance
     ''' </summary>
     Public Property LumensPerLF(ByVal width As Double) As Double
         Set(ByVal value As Double)
-            cdm2 = (ValrefenUnitConversion.ToMeters(value, ValrefenUnitType.Feet) / Math.PI) * width
+            cdm2 = (ValrefenUnitConversion.ToFeet(value, ValrefenUnitType.Meters) / Math.PI) * width
         End Set
         Get
-            Return (ValrefenUnitConversion.ToFeet(cdm2, ValrefenUnitType.Meters) * Math.PI) / width
+            Return (ValrefenUnitConversion.ToMeters(cdm2, ValrefenUnitType.Feet) * Math.PI) / width
         End Get
     End Property
 End Class
