@@ -116,6 +116,6 @@ Public Module MiscellaneousExtensions
 
         'Determine if the point of the mouse relative to the control falls within the bounds of the control
         Return (mouseLocal.X >= 0) AndAlso (mouseLocal.Y >= 0) _
-            AndAlso (mouseLocal.X <= c.Width) AndAlso (mouseLocal.Y <= c.Height)
+            AndAlso (mouseLocal.X < c.Width) AndAlso (mouseLocal.Y < c.Height)
     End Function
 End Module
