@@ -219,8 +219,8 @@ Public NotInheritable Class NetTopologySuite
         ' Converted coordinates all have Z = 0, so the region is given the +Z normal.
         Dim region As New Region3(Vector3.UnitZ())
 
-        ' Only polygonal results are accepted. A GeometryCollection, for example a line or point
-        ' left over from an overlay, throws here for every caller, not only for buffering.
+        ' Only polygonal parts are kept. A line or point left over from an overlay, for example in
+        ' a GeometryCollection, is dropped, and a result with no polygonal part gives Nothing.
         Select Case geometry.GeometryType
             ' Intended for buffering.
             Case "Polygon"
@@ -236,7 +236,11 @@ Public NotInheritable Class NetTopologySuite
                 Next
 
             Case Else
-                Throw New Exception("Unexpected geometry result from region buffer operation.")
+                For Each polygon As IPolygon In PolygonExtracter.GetPolygons(geometry)
+                    Dim surface As Surface3 = CreateValrefenSurfaceFromNtsPolygon(polygon)
+                    If surface IsNot Nothing Then region.Surfaces.Add(surface)
+                Next
+                If region.Surfaces.Count = 0 Then Return Nothing
         End Select
 
         Return region
