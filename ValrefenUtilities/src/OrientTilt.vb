@@ -32,10 +32,9 @@ Public Class OrientTilt
                 If .Z > 0 Then Me.Tilt = 180 Else Me.Tilt = 0
             Else
                 Me.Orient = ValrefenUnitConversion.ToDegrees(Math.Atan2(.Y, .X))
-                ' Atan, not Atan2, keeps Tilt within -90..90. A horizontal vector divides by a
-                ' zero Z and gets ±90 through infinity. Example: (1, 0, -1) gives Orient 0,
-                ' Tilt 45.
-                Me.Tilt = ValrefenUnitConversion.ToDegrees(Math.Atan(Math.Sqrt(.X * .X + .Y * .Y) / -.Z))
+                ' Atan2 keeps Tilt within 0..180, and a horizontal vector gets 90. Example: (1, 0, -1)
+                ' gives Orient 0, Tilt 45.
+                Me.Tilt = ValrefenUnitConversion.ToDegrees(Math.Atan2(Math.Sqrt(.X * .X + .Y * .Y), -.Z))
             End If
         End With
     End Sub
@@ -93,7 +92,7 @@ Public Class OrientTiltBackWards
                 ' The arguments are swapped relative to OrientTilt, so Orient runs from +Y
                 ' toward +X. Example: (1, 0, -1) gives Orient 90, Tilt 45.
                 Me.Orient = ValrefenUnitConversion.ToDegrees(Math.Atan2(.X, .Y))
-                Me.Tilt = ValrefenUnitConversion.ToDegrees(Math.Atan(Math.Sqrt(.X * .X + .Y * .Y) / -.Z))
+                Me.Tilt = ValrefenUnitConversion.ToDegrees(Math.Atan2(Math.Sqrt(.X * .X + .Y * .Y), -.Z))
             End If
         End With
     End Sub
