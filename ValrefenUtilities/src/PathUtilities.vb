@@ -35,9 +35,9 @@ Public NotInheritable Class PathUtilities
 
         For Each d As DriveInfo In drives
             ' GetPathRoot gives a form like "C:\", which matches DriveInfo.Name, and the
-            ' comparison is case-sensitive. Relative and network share paths match no drive and
+            ' comparison ignores case. Relative and network share paths match no drive and
             ' return False.
-            If d.Name = checkDrive Then
+            If String.Equals(d.Name, checkDrive, StringComparison.OrdinalIgnoreCase) Then
                 Return (d.DriveType = DriveType.Fixed)
             End If
         Next
