@@ -72,8 +72,9 @@ Public Class Polygon3
         Set(ByVal value As C5.HashedArrayList(Of Vector3))
             ' The existing list is refilled rather than replaced, so the CollectionChanged handler
             ' stays attached to the same instance.
+            Dim Items As Vector3() = value.ToArray()
             _Nodes.Clear()
-            For Each Node In value
+            For Each Node In Items
                 _Nodes.Add(Node)
             Next
             Invalidate()
@@ -309,8 +310,11 @@ Public Class Polygon3
 
     'Transform the polygon
     Public Sub Transform(ByVal transformation As Transform3)
-        For Each Node In Nodes
+        Dim Items As Vector3() = Nodes.ToArray()
+        _Nodes.Clear()
+        For Each Node In Items
             Node.Transform(transformation)
+            _Nodes.Add(Node)
         Next
         ' The list itself is not added to or removed from here, so the caches are cleared
         ' explicitly.
@@ -433,7 +437,7 @@ Public Class Polygon3
         Next
 
         'Test if last point is too small
-        If (Poly.Nodes.Last - Poly.Nodes.First).Magnitude < minimumEdgeLength Then Poly.Nodes.RemoveLast()
+        If Poly.Nodes.Count > 1 AndAlso (Poly.Nodes.Last - Poly.Nodes.First).Magnitude < minimumEdgeLength Then Poly.Nodes.RemoveLast()
 
         Return Poly
 
