@@ -22,9 +22,12 @@ Public Class RecentHistory(Of T)
         Set(value As Int32)
             Me._Capacity = value
             'Remove excess items.
-            Do Until Me.Items.Count <= Me._Capacity
-                Items.RemoveAt(Items.Count - 1)
-            Loop
+            If Me._Capacity > 0 Then
+                Do Until Me.Items.Count <= Me._Capacity
+                    Items.RemoveAt(Items.Count - 1)
+                Loop
+            End If
+            Me.Index = Math.Min(Me.Index, Math.Max(Me.Items.Count - 1, 0))
         End Set
     End Property
     Private Index As Int32
