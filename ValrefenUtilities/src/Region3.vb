@@ -125,7 +125,7 @@ Partial Public Class Region3
 		End Get
 		Set(value As Vector3)
 			' The setter keeps its own normalized instance instead of holding the caller's vector.
-			Me._UnitNormal = New Vector3(value)
+			Me._UnitNormal = If(value Is Nothing, Nothing, New Vector3(value))
 			If Me._UnitNormal IsNot Nothing Then
 				Me._UnitNormal.Normalize()
 			End If
