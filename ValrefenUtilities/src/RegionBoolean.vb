@@ -135,8 +135,8 @@ Public NotInheritable Class RegionBoolean
     Private Shared Function MergeSurfacesPolyBoolean(ByVal a As RegionType, ByVal b As RegionType, ByVal operation As SurfaceBooleanOperation, _
             ByVal selfMergeBeforeOperation As Boolean, ByVal surfaceOpeningsMayLieOutsideTheirSurfaceBoundaries As Boolean) As RegionType
         ' Self merge the two surfaces and create PolyBooleanRegion objects from them
-        Dim pbA As PolyBooleanRegion = SelfMergeInternalPolyBoolean(a, surfaceOpeningsMayLieOutsideTheirSurfaceBoundaries)
-        Dim pbB As PolyBooleanRegion = SelfMergeInternalPolyBoolean(b, surfaceOpeningsMayLieOutsideTheirSurfaceBoundaries)
+        Dim pbA As PolyBooleanRegion = If(selfMergeBeforeOperation, SelfMergeInternalPolyBoolean(a, surfaceOpeningsMayLieOutsideTheirSurfaceBoundaries), CreatePolyBooleanRegion(a, True, True, False))
+        Dim pbB As PolyBooleanRegion = If(selfMergeBeforeOperation, SelfMergeInternalPolyBoolean(b, surfaceOpeningsMayLieOutsideTheirSurfaceBoundaries), CreatePolyBooleanRegion(b, True, True, False))
 
         ' Carry out operation
         Dim pbResult As PolyBooleanRegion = DoBooleanOperation(pbA, pbB, operation)
@@ -184,8 +184,8 @@ Public NotInheritable Class RegionBoolean
 
     Private Shared Function MergeSurfacesNetTopologySuite(ByVal a As RegionType, ByVal b As RegionType, ByVal operation As SurfaceBooleanOperation, _
             ByVal selfMergeBeforeOperation As Boolean, ByVal surfaceOpeningsMayLieOutsideTheirSurfaceBoundaries As Boolean) As RegionType
-        Dim selfMergedRegionA As RegionType = SelfMergeInternalNetTopologySuite(a, surfaceOpeningsMayLieOutsideTheirSurfaceBoundaries)
-        Dim selfMergedRegionB As RegionType = SelfMergeInternalNetTopologySuite(b, surfaceOpeningsMayLieOutsideTheirSurfaceBoundaries)
+        Dim selfMergedRegionA As RegionType = If(selfMergeBeforeOperation, SelfMergeInternalNetTopologySuite(a, surfaceOpeningsMayLieOutsideTheirSurfaceBoundaries), a)
+        Dim selfMergedRegionB As RegionType = If(selfMergeBeforeOperation, SelfMergeInternalNetTopologySuite(b, surfaceOpeningsMayLieOutsideTheirSurfaceBoundaries), b)
         Dim result As RegionType = MergeSurfacesNetTopologySuite(selfMergedRegionA, selfMergedRegionB, operation)
         Return result
     End Function
