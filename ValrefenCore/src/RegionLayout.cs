@@ -831,7 +831,7 @@ namespace Valrefen.Core
                     // Item validity is checked against the boundary in the same local frame the
                     // positions were generated in.
                     var itemIsValid = ItemIsValid(geometry, position, itemExtents, boundary);
-                    var item = new RegionLayoutItem(geometry, position, rotation, shape, w, h, itemIsValid);
+                    var item = new RegionLayoutItem(geometry, position, rotation, shape, h, w, itemIsValid);
                     items.Add(item);
                 }
             }

@@ -533,8 +533,8 @@ Partial Public Class RegionLayout
                         .Position = New Vector3(posX + staggerX, posY, 0)
                         .Rotation = Me.ItemRotation
                         .Cell = Polygon3.CreateRectangle(itemSizeX, itemSizeY, .Position)
-                        .Row = x
-                        .Column = y
+                        .Row = y
+                        .Column = x
                         .Geometry = New Region3(Me.ItemShape)
                         Dim geometryTransform As New Transform3
                         geometryTransform.Translate(.Position)
