@@ -41,8 +41,10 @@ Partial Public Class RegionLayout
             Dim maxX As Double = origin.X + ValrefenMath.ValrefenMath.CeilingNearest(Boundary.Maximum.X - origin.X, GridSize.X)
             Dim minY As Double = origin.Y - ValrefenMath.ValrefenMath.CeilingNearest(origin.Y - Boundary.Minimum.Y, GridSize.Y)
             Dim maxY As Double = origin.Y + ValrefenMath.ValrefenMath.CeilingNearest(Boundary.Maximum.Y - origin.Y, GridSize.Y)
-            For cellX As Double = minX To maxX Step GridSize.X
-                For cellY As Double = minY To maxY Step GridSize.Y
+            For i As Integer = 0 To CInt(Math.Round((maxX - minX) / GridSize.X))
+                Dim cellX As Double = minX + i * GridSize.X
+                For j As Integer = 0 To CInt(Math.Round((maxY - minY) / GridSize.Y))
+                    Dim cellY As Double = minY + j * GridSize.Y
                     Dim cell As New Region3(New Surface3(Polygon3.CreateRectangle(GridSize.X, GridSize.Y, New Vector3(cellX, cellY, 0))))
                     Dim relation As GeometrySpatialRelationship(Of Region3, Region3) = Boundary.Relate(cell)
                     If relation.Intersects Then
