@@ -32,7 +32,7 @@ Public Module StringExtensions
         ' EndsWith compares with the current culture here. Only one trailing occurrence is
         ' removed.
         If str.EndsWith(text) Then
-            Return str.Remove(str.Length - text.Length)
+            Return str.Substring(0, str.Length - text.Length)
         Else
             Return str
         End If
@@ -80,8 +80,9 @@ Public Module StringExtensions
     <Extension>
     Public Function RemoveInvalidFilePathAndFileNameCharacters(ByVal filepath As String) As String
         ' Each part is cleaned with its own rule set, then the parts are rejoined.
-        Return IO.Path.Combine(RemoveInvalidFilePathCharacters(Path.GetDirectoryName(filepath)), _
-                               RemoveInvalidFileNameCharacters(Path.GetFileName(filepath)))
+        Dim cleanPath As String = RemoveInvalidFilePathCharacters(filepath)
+        Return IO.Path.Combine(RemoveInvalidFilePathCharacters(Path.GetDirectoryName(cleanPath)), _
+                               RemoveInvalidFileNameCharacters(Path.GetFileName(cleanPath)))
     End Function
     ''' <summary>
     ''' Get the path of filepath relative to basepath
