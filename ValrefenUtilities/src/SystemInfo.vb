@@ -79,77 +79,79 @@ Public Class ValrefenSystemInfo
         Try
             ' groupName is concatenated straight into the WQL query. Pass only the fixed class
             ' names above.
-            Dim query As System.Management.ManagementObjectSearcher = New System.Management.ManagementObjectSearcher("Select * from " & groupName)
-            Dim queryCollection As ManagementObjectCollection = query.Get()
+            Using query As System.Management.ManagementObjectSearcher = New System.Management.ManagementObjectSearcher("Select * from " & groupName)
+                Using queryCollection As ManagementObjectCollection = query.Get()
 
-            ' For Win32_Processor, each returned instance overwrites the same fields, so the last
-            ' instance's values remain.
-            For Each mo As ManagementObject In queryCollection
-                Try
-                    Select Case groupName
-                        Case "Win32_ComputerSystem"
-                            ' GetItemObject returns Nothing for a missing value, and CInt(Nothing)
-                            ' gives 0, so a missing count reads as zero.
-                            Me.Processor.ProcessorCount = CInt(GetItemObject(mo, groupName, "NumberOfProcessors"))
-                        Case "Win32_Processor"
-                            ' Calling ToString on Nothing throws, which the inner Catch reports.
-                            ' Any assignments after that point for this object are skipped, so
-                            ' their order decides what gets filled.
-                            Me.Processor.Name = GetItemObject(mo, groupName, "Name").ToString
-                            Me.Processor.Version = GetItemObject(mo, groupName, "Version").ToString
-                            ' Example: AddressWidth 64 becomes "64 bit".
-                            Me.Processor.AddressWidth = GetItemObject(mo, groupName, "AddressWidth").ToString & " bit"
-                            Me.Processor.CoreCount = CInt(GetItemObject(mo, groupName, "NumberOfCores"))
-                            Me.Processor.LogicalProcessorCount = CInt(GetItemObject(mo, groupName, "NumberOfLogicalProcessors"))
-                            ' Codes not listed leave Architecture unchanged.
-                            Select Case GetItemObject(mo, groupName, "Architecture").ToString
-                                Case "0" : Me.Processor.Architecture = "x86"
-                                Case "1" : Me.Processor.Architecture = "MIPS"
-                                Case "2" : Me.Processor.Architecture = "Alpha"
-                                Case "3" : Me.Processor.Architecture = "PowerPC"
-                                Case "6" : Me.Processor.Architecture = "Itanium-based systems"
-                                Case "9" : Me.Processor.Architecture = "x64"
+                    ' For Win32_Processor, each returned instance overwrites the same fields, so the last
+                    ' instance's values remain.
+                    For Each mo As ManagementObject In queryCollection
+                        Try
+                            Select Case groupName
+                                Case "Win32_ComputerSystem"
+                                    ' GetItemObject returns Nothing for a missing value, and CInt(Nothing)
+                                    ' gives 0, so a missing count reads as zero.
+                                    Me.Processor.ProcessorCount = CInt(GetItemObject(mo, groupName, "NumberOfProcessors"))
+                                Case "Win32_Processor"
+                                    ' Calling ToString on Nothing throws, which the inner Catch reports.
+                                    ' Any assignments after that point for this object are skipped, so
+                                    ' their order decides what gets filled.
+                                    Me.Processor.Name = GetItemObject(mo, groupName, "Name").ToString
+                                    Me.Processor.Version = GetItemObject(mo, groupName, "Version").ToString
+                                    ' Example: AddressWidth 64 becomes "64 bit".
+                                    Me.Processor.AddressWidth = GetItemObject(mo, groupName, "AddressWidth").ToString & " bit"
+                                    Me.Processor.CoreCount = CInt(GetItemObject(mo, groupName, "NumberOfCores"))
+                                    Me.Processor.LogicalProcessorCount = CInt(GetItemObject(mo, groupName, "NumberOfLogicalProcessors"))
+                                    ' Codes not listed leave Architecture unchanged.
+                                    Select Case GetItemObject(mo, groupName, "Architecture").ToString
+                                        Case "0" : Me.Processor.Architecture = "x86"
+                                        Case "1" : Me.Processor.Architecture = "MIPS"
+                                        Case "2" : Me.Processor.Architecture = "Alpha"
+                                        Case "3" : Me.Processor.Architecture = "PowerPC"
+                                        Case "6" : Me.Processor.Architecture = "Itanium-based systems"
+                                        Case "9" : Me.Processor.Architecture = "x64"
+                                    End Select
+                                Case "Win32_OperatingSystem"
+                                    Me.OperatingSystem.OSName = GetItemObject(mo, groupName, "Name").ToString
+                                    Me.OperatingSystem.OSVersion = GetItemObject(mo, groupName, "Version").ToString
+                                    Me.OperatingSystem.CSDVersion = Convert.ToString(GetItemObject(mo, groupName, "CSDVersion"))
+                                    Me.OperatingSystem.BuildNumber = GetItemObject(mo, groupName, "BuildNumber").ToString
+                                    ' WMI reports these four memory values in kilobytes, hence the unit
+                                    ' passed. A missing value becomes CDbl(Nothing) = 0, not an error.
+                                    Me.OperatingSystem.TotalVisibleMemorySize = CDbl(GetItemObject(mo, groupName, "TotalVisibleMemorySize")).ToByteString(ValrefenUnitType.Kilobytes)
+                                    Me.OperatingSystem.FreePhysicalMemory = CDbl(GetItemObject(mo, groupName, "FreePhysicalMemory")).ToByteString(ValrefenUnitType.Kilobytes)
+                                    Me.OperatingSystem.TotalVirtualMemorySize = CDbl(GetItemObject(mo, groupName, "TotalVirtualMemorySize")).ToByteString(ValrefenUnitType.Kilobytes)
+                                    Me.OperatingSystem.FreeVirtualMemory = CDbl(GetItemObject(mo, groupName, "FreeVirtualMemory")).ToByteString(ValrefenUnitType.Kilobytes)
+                                Case "Win32_LogicalDisk"
+                                    'Obtain in this part drives information.
+                                    If GetItemObject(mo, groupName, "DriveType").ToString = "3" Then
+
+                                        Dim disk As New LogicalDiskInfo
+                                        disk.Name = GetItemObject(mo, groupName, "Name").ToString
+                                        disk.FreeSpace = CDbl(GetItemObject(mo, groupName, "FreeSpace")).ToByteString
+                                        ' The disk is added only after all its fields are read, so a
+                                        ' failure drops the whole disk rather than adding a partial one.
+                                        Me.LogicalDisks.Add(disk)
+                                    End If
+                                Case "Win32_VideoController"
+                                    ' DriverDate is kept as the raw WMI datetime string. A missing
+                                    ' AdapterRAM becomes 0. A missing string field drops the controller,
+                                    ' because the Add comes last.
+                                    Dim vc As New VideoControllerInfo
+                                    vc.DeviceId = GetItemObject(mo, groupName, "DeviceID").ToString
+                                    vc.Name = GetItemObject(mo, groupName, "Name").ToString
+                                    vc.VideoModeDescription = GetItemObject(mo, groupName, "VideoModeDescription").ToString
+                                    vc.AdapterRam = CDbl(GetItemObject(mo, groupName, "AdapterRAM")).ToByteString
+                                    vc.DriverDate = GetItemObject(mo, groupName, "DriverDate").ToString
+                                    vc.DriverVersion = GetItemObject(mo, groupName, "DriverVersion").ToString
+                                    Me.VideoControllers.Add(vc)
                             End Select
-                        Case "Win32_OperatingSystem"
-                            Me.OperatingSystem.OSName = GetItemObject(mo, groupName, "Name").ToString
-                            Me.OperatingSystem.OSVersion = GetItemObject(mo, groupName, "Version").ToString
-                            Me.OperatingSystem.CSDVersion = GetItemObject(mo, groupName, "CSDVersion").ToString
-                            Me.OperatingSystem.BuildNumber = GetItemObject(mo, groupName, "BuildNumber").ToString
-                            ' WMI reports these four memory values in kilobytes, hence the unit
-                            ' passed. A missing value becomes CDbl(Nothing) = 0, not an error.
-                            Me.OperatingSystem.TotalVisibleMemorySize = CDbl(GetItemObject(mo, groupName, "TotalVisibleMemorySize")).ToByteString(ValrefenUnitType.Kilobytes)
-                            Me.OperatingSystem.FreePhysicalMemory = CDbl(GetItemObject(mo, groupName, "FreePhysicalMemory")).ToByteString(ValrefenUnitType.Kilobytes)
-                            Me.OperatingSystem.TotalVirtualMemorySize = CDbl(GetItemObject(mo, groupName, "TotalVirtualMemorySize")).ToByteString(ValrefenUnitType.Kilobytes)
-                            Me.OperatingSystem.FreeVirtualMemory = CDbl(GetItemObject(mo, groupName, "FreeVirtualMemory")).ToByteString(ValrefenUnitType.Kilobytes)
-                        Case "Win32_LogicalDisk"
-                            'Obtain in this part drives information.
-                            If GetItemObject(mo, groupName, "DriveType").ToString = "3" Then
-
-                                Dim disk As New LogicalDiskInfo
-                                disk.Name = GetItemObject(mo, groupName, "Name").ToString
-                                disk.FreeSpace = CDbl(GetItemObject(mo, groupName, "FreeSpace")).ToByteString
-                                ' The disk is added only after all its fields are read, so a
-                                ' failure drops the whole disk rather than adding a partial one.
-                                Me.LogicalDisks.Add(disk)
-                            End If
-                        Case "Win32_VideoController"
-                            ' DriverDate is kept as the raw WMI datetime string. A missing
-                            ' AdapterRAM becomes 0. A missing string field drops the controller,
-                            ' because the Add comes last.
-                            Dim vc As New VideoControllerInfo
-                            vc.DeviceId = GetItemObject(mo, groupName, "DeviceID").ToString
-                            vc.Name = GetItemObject(mo, groupName, "Name").ToString
-                            vc.VideoModeDescription = GetItemObject(mo, groupName, "VideoModeDescription").ToString
-                            vc.AdapterRam = CDbl(GetItemObject(mo, groupName, "AdapterRAM")).ToByteString
-                            vc.DriverDate = GetItemObject(mo, groupName, "DriverDate").ToString
-                            vc.DriverVersion = GetItemObject(mo, groupName, "DriverVersion").ToString
-                            Me.VideoControllers.Add(vc)
-                    End Select
-                Catch ex As Exception
-                    ' A failure on one instance is reported and the loop continues with the next.
-                    ex.ReportException("Error getting system information:  {0}", groupName)
-                End Try
-            Next
+                        Catch ex As Exception
+                            ' A failure on one instance is reported and the loop continues with the next.
+                            ex.ReportException("Error getting system information:  {0}", groupName)
+                        End Try
+                    Next
+                End Using
+            End Using
 
         Catch ex As Exception
             ' This catches failures in creating or running the query itself. No items of this
