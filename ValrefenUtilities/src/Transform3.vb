@@ -411,6 +411,7 @@ Imports System.Runtime.Serialization
             axis = Vector3.UnitX
         Else
             axis = Vector3.CrossProduct(v, Vector3.UnitZ)
+            axis.Normalize()
         End If
 
         Me.RotateAxis(axis, angle)
