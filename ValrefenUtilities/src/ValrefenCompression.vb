@@ -143,8 +143,8 @@ Public NotInheritable Class ValrefenCompression
     End Sub
 
     Private Shared Sub CompressOrDecompressFile(ByVal inputFileName As String, ByVal outputFileName As String, ByVal compress As Boolean)
+        Dim overwrite As Boolean = False
         Try
-            Dim overwrite As Boolean = False
             ' When input and output are the same path, FileMode.Create would empty the input
             ' before it is read. Output goes to a temp file instead and is copied back afterwards.
             If inputFileName = outputFileName Then
@@ -176,6 +176,13 @@ Public NotInheritable Class ValrefenCompression
                 File.Delete(outputFileName)
             End If
         Catch ex As Exception
+            If overwrite = True Then
+                Try
+                    File.Delete(outputFileName)
+                Catch
+                End Try
+            End If
+
             ' The message names the input file, even when output went to a temp file.
             If compress = True Then
                 ex.ShowException("Could not compress file:  " & vbCrLf & inputFileName)
