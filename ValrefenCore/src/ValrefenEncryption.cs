@@ -110,7 +110,7 @@ namespace Valrefen.Core
                         {
                             totalRead += read;
                         }
-                        return ConvertToString(toEncrypt);
+                        return Encoding.GetString(toEncrypt, 0, totalRead);
                     }
                 }
             }
@@ -161,11 +161,21 @@ namespace Valrefen.Core
 
                 if (encrypt)
                 {
-                    EncryptToFile(outputFileName, text);
+                    if (!EncryptToFile(outputFileName, text))
+                    {
+                        if (sameFileForOutput) File.Delete(outputFileName);
+                        return;
+                    }
                 }
                 else
                 {
-                    File.WriteAllText(outputFileName, Decrypt(text));
+                    var decrypted = Decrypt(text);
+                    if (decrypted is null)
+                    {
+                        if (sameFileForOutput) File.Delete(outputFileName);
+                        return;
+                    }
+                    File.WriteAllText(outputFileName, decrypted);
                 }
 
                 if (sameFileForOutput)

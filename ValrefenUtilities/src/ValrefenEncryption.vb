@@ -98,8 +98,13 @@ Public Class ValrefenEncryption
             Using _Mem As New IO.MemoryStream(data)
                 Using Crypto As New CryptoStream(_Mem, _TDESProvider.CreateDecryptor(_TDESProvider.Key, _TDESProvider.IV), CryptoStreamMode.Read)
                     Dim DecryptedData(0 To data.Length - 1) As Byte
-                    Crypto.Read(DecryptedData, 0, data.Length)
-                    Return ConvertToString(DecryptedData)
+                    Dim Total As Integer = 0
+                    Dim Count As Integer = Crypto.Read(DecryptedData, 0, data.Length)
+                    While Count > 0
+                        Total += Count
+                        Count = Crypto.Read(DecryptedData, Total, data.Length - Total)
+                    End While
+                    Return MyEncoding.GetString(DecryptedData, 0, Total)
                 End Using
             End Using
         Catch ex As Exception
@@ -158,9 +163,17 @@ Public Class ValrefenEncryption
             If _SameFile Then outputFileName = IO.Path.GetTempFileName()
             Dim _Data As String = IO.File.ReadAllText(inputFileName)
             If encrypt Then
-                EncryptToFile(outputFileName, _Data)
+                If Not EncryptToFile(outputFileName, _Data) Then
+                    If _SameFile Then IO.File.Delete(outputFileName)
+                    Exit Sub
+                End If
             Else
-                IO.File.WriteAllText(outputFileName, Decrypt(_Data))
+                Dim _Result As String = Decrypt(_Data)
+                If _Result Is Nothing Then
+                    If _SameFile Then IO.File.Delete(outputFileName)
+                    Exit Sub
+                End If
+                IO.File.WriteAllText(outputFileName, _Result)
             End If
             If _SameFile Then
                 IO.File.Copy(outputFileName, inputFileName, True)
