@@ -42,7 +42,8 @@ Public Class ValrefenProfiler
         Dim ticks As Long = Watch.ElapsedTicks
         ' The parent is paused at the same tick as the child starts. The child's time then counts
         ' in the parent's TimeWithChildren but not in its Time.
-        If Stack.Count > 0 Then
+        ' A record started again inside itself is not paused.
+        If Stack.Count > 0 AndAlso Stack.Peek() IsNot record Then
             Dim r2 = Stack.Peek()
             r2.Pause(ticks)
         End If
@@ -60,7 +61,7 @@ Public Class ValrefenProfiler
             Dim ticks As Long = Watch.ElapsedTicks
             Dim r As ValrefenProfilerRecord = Stack.Pop()
             r.Stop(ticks)
-            If Stack.Count > 0 Then
+            If Stack.Count > 0 AndAlso Stack.Peek() IsNot r Then
                 Dim r2 = Stack.Peek()
                 r2.Resume(ticks)
             End If
@@ -120,6 +121,7 @@ Public Class ValrefenProfiler
         Private Paused As Long
         Private StartCount As Long
         Private StopCount As Long
+        Private Depth As Long
 
         Public ReadOnly Property Time() As Double
             Get
@@ -159,14 +161,17 @@ Public Class ValrefenProfiler
         End Sub
 
         Public Sub Start(ByVal ticks As Long)
-            ' A Start while already running is ignored, keeping the first tick and count.
+            ' A Start while already running keeps the first tick and count and only adds a level.
             If Me.Started = 0 Then
                 Me.Started = ticks
                 Me.StartCount += 1
             End If
+            Me.Depth += 1
         End Sub
 
         Public Sub [Stop](ByVal ticks As Long)
+            Me.Depth -= 1
+            If Me.Depth > 0 Then Return
             Me.TotalTicks += ticks - Me.Started
             Me.StopCount += 1
             Me.Started = 0
