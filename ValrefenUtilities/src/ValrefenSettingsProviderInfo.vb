@@ -125,7 +125,7 @@ Public Class ValrefenSettingsProviderInfo
             ' Build the file path for the version.  Check
             ' to see if the new version is returned, in which
             ' case we have no prior version.
-            If path = New Version Then
+            If path Is Nothing OrElse path = New Version Then
                 Return Nothing
             Else
                 Return BuildFullPath(path)
