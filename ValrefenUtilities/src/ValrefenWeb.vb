@@ -27,24 +27,27 @@ Public Class ValrefenWeb
 			request.Method = "POST"
 			request.ContentType = "text/xml"
 
-			' With data Nothing, no request body is written, so a POST is still sent.
-			If data IsNot Nothing Then
-				Dim writer = New System.IO.StreamWriter(request.GetRequestStream())
-				writer.Write(data)
-				writer.Close()
-			End If
-
 			If url.Contains("https") Then
 				System.Net.ServicePointManager.ServerCertificateValidationCallback = AddressOf ValidateServerCertificate
 			End If
 
-			Dim response = DirectCast(request.GetResponse(), System.Net.HttpWebResponse)
-			Dim reader = New System.IO.StreamReader(response.GetResponseStream())
-			Dim returnValue = reader.ReadToEnd()
+			' With data Nothing, no request body is written, so a POST is still sent.
+			If data IsNot Nothing Then
+				Using writer = New System.IO.StreamWriter(request.GetRequestStream())
+					writer.Write(data)
+					writer.Close()
+				End Using
+			End If
 
-			reader.Close()
+			Using response = DirectCast(request.GetResponse(), System.Net.HttpWebResponse)
+				Using reader = New System.IO.StreamReader(response.GetResponseStream())
+					Dim returnValue = reader.ReadToEnd()
 
-			result = returnValue.Trim()
+					reader.Close()
+
+					result = returnValue.Trim()
+				End Using
+			End Using
 
 		Catch ex As Exception
 			If Not ignoreErrors Then ex.ShowException("Error posting web request:  " & url)
