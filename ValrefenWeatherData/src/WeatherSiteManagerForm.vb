@@ -316,11 +316,13 @@ Public Class WeatherSiteManagerForm
         Else
             ' The hidden Index column is the lookup key, searched from the first row.
             Dim i As Integer = GridView1.LocateByValue(0, colSiteIndex, SelectedSite.Index)
-            ' Focusing row 0 first makes the next assignment a real change even when i is already
-            ' focused. FocusedRowChanged then fires, and SelectedSite is re-read from the freshly
-            ' loaded list instead of pointing at an object from the old one.
+            ' Focusing row 0 first makes the next assignment a real change when i is another row.
+            ' A site found in the grid is then re-read from the freshly loaded list instead of
+            ' pointing at an object from the old one, also when i is row 0 and no focus change
+            ' fires. A site not in the list stays as the caller gave it.
             GridView1.FocusedRowHandle = 0
             GridView1.FocusedRowHandle = i
+            If i >= 0 Then UpdateSelectedSiteFromSelectedRow()
         End If
 
     End Sub
