@@ -222,6 +222,11 @@ Namespace Valrefen.WeatherData
         ''' </summary>
         Public Property WeatherData As New List(Of WeatherData)
 
+        <OnDeserializing()>
+        Private Sub InitializeOnDeserializing(context As StreamingContext)
+            WeatherData = New List(Of WeatherData)
+        End Sub
+
         ''' <summary>
         '''     Gets the records usable for daylighting (ValidData = 1), in the order of the year:
         '''     month, day, hour and minute.
