@@ -366,6 +366,11 @@ Public Class WeatherSiteManagerForm
         If WeatherDb.UsingBeginCommitTransactions Then WeatherDb.RollbackTransaction()
     End Sub
 
+    Private Sub WeatherSiteManagerForm_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        ' The title bar close box undoes the changes as Cancel does.
+        If WeatherDb IsNot Nothing AndAlso WeatherDb.UsingBeginCommitTransactions Then WeatherDb.RollbackTransaction()
+    End Sub
+
     Private Sub WeatherSiteManagerForm_Load(sender As Object, e As EventArgs) Handles Me.Load
 
     End Sub

@@ -136,7 +136,7 @@ Public Class WeatherStationManagerForm
             Me.SelectedStation = Me.WeatherDb.GetStation(CStr(Me.WeatherDb.LastStationIndex))
         End If
 
-        UpdateSelectedStationFromSelectedRow()
+        UpdateSelectedRowFromSelectedStation()
     End Sub
 
     Private Sub btnDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelete.Click
@@ -238,6 +238,7 @@ Public Class WeatherStationManagerForm
 
         If MyUsingBeginCommitTransactions Then
             Me.WeatherDb.RollbackTransaction()
+            Me.MyUsingBeginCommitTransactions = False
         End If
     End Sub
 
@@ -251,10 +252,18 @@ Public Class WeatherStationManagerForm
         ' A transaction opened by the caller is left for the caller to commit.
         If MyUsingBeginCommitTransactions Then
             Me.WeatherDb.CommitTransaction()
+            Me.MyUsingBeginCommitTransactions = False
         End If
 
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
+    End Sub
+
+    Private Sub WeatherStationManagerForm_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+        If MyUsingBeginCommitTransactions Then
+            Me.WeatherDb.RollbackTransaction()
+            Me.MyUsingBeginCommitTransactions = False
+        End If
     End Sub
 
     Private Sub GridView1_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles GridView1.GotFocus

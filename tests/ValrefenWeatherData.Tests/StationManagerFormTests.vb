@@ -100,6 +100,20 @@ Public Class StationManagerFormTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ClosedByTheCloseBox_LaterChangesAreStored()
+        Directory.CreateDirectory(folder)
+        Dim db As New WeatherDatabase(Path.Combine(folder, "Sites.db"), Path.Combine(folder, "Weather.db")) With {.Verbose = False}
+        Using form As New WeatherStationManagerForm(db, New ValrefenSettingsProviderInfo(company, "Tests", New Version(1, 0), "WeatherStationManagerForm.xml", False), New ValrefenHelpTopicProvider())
+            form.Show()
+            Application.DoEvents()
+            Send(form, &H10, 0) ' WM_CLOSE
+        End Using
+        db.AddSite(New WeatherSite("Office", 41, 76))
+        db.CloseConnection()
+        Assert.Equal("Office", Assert.Single(New WeatherDatabase(db.SiteDatabasePath, db.WeatherDatabasePath).GetSites()).Name)
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         If Directory.Exists(folder) Then Directory.Delete(folder, True)
         Dim settings = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData), company)
