@@ -797,12 +797,12 @@ Partial Module Module1
         Else
             LogLum80 = Math.Log(Lum80)
         End If
-        If LumRatio <= 0 Then
+        If LumRatio <= 1 Then
             LogLumRatio = 0
         Else
             LogLumRatio = Math.Log(LumRatio)
         End If
-        SpecificLumIndex = -((3.31 * LogLum80)) + (1.3 * Math.Sqrt(LogLumRatio)) - (0.08 * LogLumRatio) _
+        SpecificLumIndex = -((3.31 * LogLum80)) + (1.3 * Math.Sqrt(0.434295 * LogLumRatio) / 0.434295) - (0.08 * LogLumRatio) _
                             + (1.29 * Math.Log(FlashArea))
         ' 0.434295 is 1/ln 10, turning the natural logs above into base-10 logs.
         SpecificLumIndex = 13.84 + 0.434295 * SpecificLumIndex + ColorConst
