@@ -208,7 +208,11 @@ Partial Module Module1
         End If
     End Function
     Public Function gfnACos(ByRef Val1 As Double) As Double
-        If Abs(Val1) <> 1 Then
+        If Val1 >= 1 Then
+            gfnACos = 0
+        ElseIf Val1 <= -1 Then
+            gfnACos = 180
+        Else
             ' atan(−x/√(1−x²)) + 90 is acos in degrees; for example, 0.5 gives −30 + 90 = 60. The
             ' ±1 check keeps the zero square root out of the divisor.
             gfnACos = Atan(-Val1 / Sqrt(-(Val1 * Val1) + 1)) * agiDegrees + 90
