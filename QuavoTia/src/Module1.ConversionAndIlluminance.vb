@@ -113,6 +113,7 @@ Partial Module Module1
             Loop Until TempVariable > ValuesArray2(Index1)
 
         Next
+        NumberofHorSteps = TempArray1
 
         'get vertical angles
 
@@ -151,6 +152,7 @@ Partial Module Module1
                 TempVariable = gfnRoundSysResOverloadS(TempVariable + IncrArray1(Index1))
             Loop Until TempVariable > ValuesArray1a(Index1)
         Next
+        NumberofVertSteps = TempArray1
 
         PtNos = NumberofVertSteps * NumberofHorSteps
 

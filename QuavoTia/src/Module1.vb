@@ -867,8 +867,8 @@ Partial Module Module1
         ctr3 = 0
         For ctr1 = 1 To NumConvertPts
             ' The array is sized from that formula but filled by stepping until past the end, so
-            ' each range must span a whole number of steps. The loop always stores the start value
-            ' at least once.
+            ' the count is taken from the angles stored. The loop always stores the start value at
+            ' least once.
             TmpH0 = gfnRoundSysResOverloadS(TmpLatConv1(ctr1))
             Do
                 ctr3 = ctr3 + 1
@@ -876,6 +876,7 @@ Partial Module Module1
                 TmpH0 = gfnRoundSysResOverloadS(TmpH0 + TmpLatConv3(ctr1))
             Loop Until TmpH0 > TmpLatConv2(ctr1)
         Next ctr1
+        Bins = ctr3
 
         Call gsbBreakup(VertConvert, TmpConvert, TmpConvert2)
         NumConvertPts = CInt(TmpConvert2 / 3)
@@ -902,6 +903,7 @@ Partial Module Module1
                 TmpH0 = gfnRoundSysResOverloadS(TmpH0 + TmpVertConv3(ctr1))
             Loop Until TmpH0 > TmpVertConv2(ctr1)
         Next ctr1
+        NumVertPts = ctr3
 
         NumVertCalcPts = (NumVertPts * Bins)
 
