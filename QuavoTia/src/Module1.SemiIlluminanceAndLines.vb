@@ -357,8 +357,9 @@ Partial Module Module1
         CandelaValue = dbLumAvgHeight
 
         ' Semicylindrical form I·(1 + cos α)·cos²γ·sin γ / (π·h²). Here γ is the angle from
-        ' straight down and h is only the vertical difference, not the full distance.
-        dbptorient = dbLumAvgHeight * (1 + Cos(dbAngBetween3)) * (dbPerpendicular_Value3 ^ 2) * Sin(dbAngBetween2) / (PiValue * (dbLumToSurfaceRelZ * dbLumToSurfaceRelZ))
+        ' straight down and h = d·cos γ, so cos²γ / h² is taken as 1 / d² with d the full
+        ' distance, which also holds for a point level with the luminaire.
+        dbptorient = dbLumAvgHeight * (1 + Cos(dbAngBetween3)) * Sin(dbAngBetween2) / (PiValue * (dbLumToSurfaceZ * dbLumToSurfaceZ))
 
         If NoRounding Then
             gfnCalcPtxPtSemiIllum = dbptorient
@@ -552,7 +553,7 @@ Partial Module Module1
             'subtract the offset amount, to make the path dist shorter in order that pts land on the start & end pts
             'original start & end point gone; recalc the original pt to start the loop next
 
-            If bArrayFlaggedtoComplete Then
+            If bArrayFlaggedtoComplete And ArrayValue <> 1 Then
                 ' On a closed loop one spacing is dropped from the total so the last point stops
                 ' short of the first. A 40-long square with 4 points gives 40 − 10 = 30, spacing
                 ' 30 / 3 = 10, points at 0, 10, 20 and 30. An open 30-long line with 4 points is
@@ -560,7 +561,11 @@ Partial Module Module1
                 snTotalLength = snTotalLength - (snTotalLength / ArrayValue)
             End If
             Dim dbTotalLessFirstPtOffset As Double = snTotalLength - FirstPtOffset
-            dbSpaceBetweenPoints = gfnRoundSysResOverloadD(dbTotalLessFirstPtOffset) / (ArrayValue - 1)
+            If ArrayValue = 1 Then
+                dbSpaceBetweenPoints = gfnRoundSysResOverloadD(snTotalLength)
+            Else
+                dbSpaceBetweenPoints = gfnRoundSysResOverloadD(dbTotalLessFirstPtOffset) / (ArrayValue - 1)
+            End If
 
 
         ElseIf ArrayType = 2 Then
