@@ -340,7 +340,9 @@ Partial Module Module1
                     Next intLoopOuter
                 Next intLoopInner
 
-                ' This uses the orientation of the last segment read in the corner loop.
+                ' This uses the orientation of the last segment.
+                blnNoOrientation = False
+                gsbCalcOrientTilt(dbLine2X, dbLine2Y, dbLine2Z, dbLine2X2, dbLine2Y2, dbLine2Z2, sngLine2Orientation, sngLine2Tilt, sngLine2Length, sngLine2Height, blnNoOrientation)
                 If OffsetDirection = 0 Then
                     sngOffsetAngle = sngLine2Orientation - 90
                 Else
@@ -430,6 +432,7 @@ Partial Module Module1
 			' On any failure, the message is returned in RtnErrMsg.
 			gfnDumpFormattedPhotofile = False
 			RtnErrMsg = Err.Description
+			FileClose(PhotoFile)
 		End Try
 
 	End Function
@@ -590,7 +593,7 @@ Partial Module Module1
 
 	Public Function gfnRoundSysResOverloadS(ByRef Value As Single) As Single
 
-		If Val(CStr(Value)) = 0 Then
+		If Value = 0 Then
 			gfnRoundSysResOverloadS = 0
 		Else
 			gfnRoundSysResOverloadS = Int((Value * 1000) + 0.5) / 1000
@@ -600,7 +603,7 @@ Partial Module Module1
 
 	Public Function gfnRoundSysResOverloadD(ByRef Value As Double) As Double
 
-		If Val(CStr(Value)) = 0 Then
+		If Value = 0 Then
 			gfnRoundSysResOverloadD = 0
 		Else
 			' Rounds half up to 0.001. Equality tests here compare these buckets, so 0.9996 and

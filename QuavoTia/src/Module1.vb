@@ -693,12 +693,12 @@ Partial Module Module1
 #Region "Routine which rounds a value to the nearest agiSysResCalcPts decimal place"
     ''' <summary>
     ''' Rounds to 1/10000, so 1.23456 gives 1.2346. Int floors, so halves round toward positive
-    ''' infinity. A value whose string form reads as 0 returns 0.
+    ''' infinity. Zero returns 0.
     ''' </summary>
     Public Function gfnRoundSysResCalcPts(ByRef Value As Double) As Single
         'Rounds a value to the nearest agiSysResCalcPts decimal place.
         '-------------------------------------------------------------
-        If Val(CStr(Value)) Then
+        If Value <> 0 Then
             gfnRoundSysResCalcPts = CSng(Int(Value * agiSysResCalcPts + 0.5) / agiSysResCalcPts)
         Else
             gfnRoundSysResCalcPts = 0
