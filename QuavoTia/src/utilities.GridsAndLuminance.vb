@@ -650,8 +650,8 @@ Partial Public Class utilities
 		'ie. a negative width means that the secondary point is somewhere along the primary width
 		LDType = 0
 		' The tests run in order and the first match wins. Any positive width with positive length
-		' becomes 2 or 3, and a negative width with positive length becomes 11 whatever the
-		' height. LDType stays 0 when nothing matches.
+		' becomes 2 or 3, and a negative width with positive length becomes 12 when the height is
+		' negative and 11 otherwise. LDType stays 0 when nothing matches.
 		If ActWidth = 0 And ActLength = 0 And ActHeight = 0 Then
 			'point source
 			LDType = 1
@@ -682,10 +682,10 @@ Partial Public Class utilities
 		ElseIf ActWidth > 0 And (ActLength = 0 Or ActLength = ActHeight) And ActHeight < 0 Then
 			'negative vertical cylinder (dish) 
 			LDType = 10
-		ElseIf ActWidth < 0 And ActLength > 0 Then
+		ElseIf ActWidth < 0 And ActLength > 0 And ActHeight >= 0 Then
 			'rectangular with cylindrical ends
 			LDType = 11
-		ElseIf ActWidth > 0 And ActLength < 0 Then
+		ElseIf ActWidth > 0 And ActLength < 0 And ActHeight >= 0 Then
 			'rectangular with cylindrical ends (same deal but assigned incorrectly)
 			LDType = 11
 		ElseIf ActWidth < 0 And ActLength > 0 And ActHeight < 0 Then
