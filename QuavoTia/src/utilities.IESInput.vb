@@ -485,8 +485,8 @@ BottomOfCode:
 
         ' Routine to calculate LCS ratings
 
+        Dim FileInput As Int16
         Try
-            Dim FileInput As Int16
             Dim IESTypeKeyword As Boolean
             Dim NumZones As Int32
             Dim Zone As Int32
@@ -643,6 +643,10 @@ BottomOfCode:
             CalcBUGRating = True
 
         Catch ex As Exception
+            If FileInput <> 0 Then
+                FileClose(FileInput)
+                LCSRating.RatingDesc = ""
+            End If
             CalcBUGRating = False
             ErrMsg = "Unable to calculate LCS Rating - An error occurred while attempting to read the LCSRating.txt file: " & Microsoft.VisualBasic.Err.Description & ". Please contact PelbeZo for assistance."
 
