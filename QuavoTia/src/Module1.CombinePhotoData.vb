@@ -73,9 +73,9 @@ Partial Module Module1
         ' values.
         For I = 1 To ginNumberofHorAngles
             For J = 1 To ginNumberofVertAngles
-                ' Option Strict Off converts the Double to its string form here. The digits after
-                ' "." are counted, so 12.345 gives 3.
-                CurrVal = gdbCandela(I, J)
+                ' The digits after "." in the Double's invariant string form are counted, so
+                ' 12.345 gives 3.
+                CurrVal = gdbCandela(I, J).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 pos = InStr(CurrVal, ".")
                 If pos > 0 Then
                     decimals = (Len(CurrVal) - pos)

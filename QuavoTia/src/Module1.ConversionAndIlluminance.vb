@@ -59,7 +59,7 @@ Partial Module Module1
         For ixCount = 1 To ginNumberofHorAngles
             For iyCount = 1 To ginNumberofVertAngles
 
-                XString = CStr(gdbCandela(ixCount, iyCount))
+                XString = gdbCandela(ixCount, iyCount).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 DecPointPosX = CShort(InStr(XString, "."))
                 If DecPointPosX > 0 Then
                     ActualNumOfDecPlaces = CShort(Len(XString) - DecPointPosX)

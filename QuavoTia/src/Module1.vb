@@ -827,7 +827,7 @@ Partial Module Module1
         'First determine the maximum amount of decimal places in the candela values
         For ctr1 = 1 To ginNumberofHorAngles
             For ctr2 = 1 To ginNumberofVertAngles
-                CalcDecimals = CStr(gdbCandela(ctr1, ctr2))
+                CalcDecimals = gdbCandela(ctr1, ctr2).ToString(System.Globalization.CultureInfo.InvariantCulture)
                 iPosition = InStr(CalcDecimals, ".")
                 If iPosition > 0 Then
                     TmpNumDecimalPlaces = Len(CalcDecimals) - iPosition

@@ -386,7 +386,7 @@ Partial Public Class utilities
                         AtLeastOneNonzeroData = True
                     End If
                     'Count the decimal places of the value read
-                    temp = CandelaValue
+                    temp = CandelaValue.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     PeriodLocation = InStr(temp, ".")
                     If PeriodLocation > 0 Then
                         HoldLen = Len(temp) - PeriodLocation

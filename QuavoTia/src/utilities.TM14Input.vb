@@ -227,11 +227,15 @@ Partial Public Class utilities
                 'just check that angles are not less than -90 or greater than 90
                 If HorAngles(1) < -90.0# Then RtnErrMsg = RtnErrMsg & agiPhotoErr37
                 If HorAngles(NumHorAngles) > 90.0# Then RtnErrMsg = RtnErrMsg & agiPhotoErr38
-                ' The 90 plane added later for this case is left at zero candela, because only 270
-                ' and 360 copy the first plane.
+                ' A zero-candela first plane is inserted later for this case: -90 if the data
+                ' starts below zero, 0 if above.
                 If HorAngles(1) <> 0 And HorAngles(1) <> (-90.0#) Then
-                    NeedToArrangeTypeChorz = True
-                    OrigDesignAngle = 90.0#
+                    NeedToShiftTypeChorz = True
+                    If HorAngles(1) < 0.0# Then
+                        UseHorAngle = -90.0#
+                    Else
+                        UseHorAngle = 0.0#
+                    End If
                 End If
             End If
             'ok, check for data errors at poles
@@ -245,7 +249,7 @@ Partial Public Class utilities
                     End If
                     Input(i, cd)
                     'round to entry's # of decimals
-                    Temp = CStr(cd)
+                    Temp = cd.ToString(System.Globalization.CultureInfo.InvariantCulture)
                     LenDecPoint = CShort(InStr(Temp, "."))
                     If LenDecPoint > 0 Then
                         LenDecPoint = CShort((Len(Temp) - LenDecPoint))
@@ -336,6 +340,8 @@ alldone:
                         End If
                     Next j
                 Next m
+                MaxCdHorAngle = 450.0# - MaxCdHorAngle
+                If MaxCdHorAngle >= 360.0# Then MaxCdHorAngle = MaxCdHorAngle - 360.0#
                 ' After remapping, a set ending between 180 and 360 gets a closing 360 plane
                 ' copied from the first plane. The 90 to 270 half set is the exception.
                 If HorAngles(NumHorAngles) > 180.0# And HorAngles(NumHorAngles) < 360.0# Then
@@ -465,7 +471,7 @@ alldone:
                     Next k
                 Next j
                 ' Only closing planes at 270 or 360 copy the first plane, since those meet it
-                ' again around the circle. A 90 plane stays at zero.
+                ' again around the circle.
                 HorAngles(NumHorAngles) = OrigDesignAngle
                 If OrigDesignAngle = 270.0# Or OrigDesignAngle = 360.0# Then
                     For k = 1 To NumVertAngles
