@@ -525,11 +525,15 @@ Partial Public Class utilities
             CurrentColor = ColorTranslator.FromWin32(PlotColor(iArrayCount))
             ' Y is flipped (ImageSize - Y) so plot coordinates grow upward from the bottom edge.
             ' Parts of lines outside 0 to ImageSize are clipped.
-            g.DrawLine(New Pen(CurrentColor), PlotX1(iArrayCount), ImageSize - PlotY1(iArrayCount), PlotX2(iArrayCount), ImageSize - PlotY2(iArrayCount))
+            Using LinePen As New Pen(CurrentColor)
+                g.DrawLine(LinePen, PlotX1(iArrayCount), ImageSize - PlotY1(iArrayCount), PlotX2(iArrayCount), ImageSize - PlotY2(iArrayCount))
+            End Using
         Next
+        g.Dispose()
 
 
-        Return BmptoByte(PlotImage)
+        BuildPlotImage = BmptoByte(PlotImage)
+        PlotImage.Dispose()
 
 
     End Function
