@@ -192,10 +192,10 @@ Partial Module Module1
             Exit Sub
         End If
 
-        ' When the lamp lumens differ, the shared candela grid and gsnTotalLumens are scaled in
-        ' place for this calculation and restored at the end from SaveCd. An exception in between
-        ' leaves them scaled.
-        If Not (CurLampLumens = OrigLampLumens) Then
+        ' When the lamp lumens differ from nonzero original lumens, the shared candela grid and
+        ' gsnTotalLumens are scaled in place for this calculation and restored at the end from
+        ' SaveCd. An exception in between leaves them scaled.
+        If Not (CurLampLumens = OrigLampLumens) And OrigLampLumens <> 0 Then
             SaveGridSmall = True
             Dim LampLumens As Single, CurMultiplier As Single, CurWatts As Single
             Dim Scalar As Single

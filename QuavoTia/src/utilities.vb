@@ -92,9 +92,9 @@ Imports System.Drawing.Imaging
         'set new max candela to existing max candela
         NewMaxCd = gdbLumMaxCd
 
-        ' When the current lamp differs from the original, the shared candela table and total
+        ' When the current lamp differs from a nonzero original, the shared candela table and total
         ' lumens are scaled only for this calculation and restored at the end.
-        If CurLampLumens <> OrigLampLumens Then
+        If CurLampLumens <> OrigLampLumens And OrigLampLumens <> 0 Then
 
             bolDistribChanged = True
 
@@ -230,12 +230,12 @@ Imports System.Drawing.Imaging
         Dim n As Short
         Dim m As Short
         Dim VLSum As Double
-        Dim numCells As Short
+        Dim numCells As Integer
 
         numRows = CShort(UBound(VL, 1))
         numCols = CShort(UBound(VL, 2))
 
-        numCells = numRows * numCols
+        numCells = CInt(numRows) * numCols
 
         ' An array with no cells past index 0 returns 0.
         If numCells > 0 Then
@@ -248,7 +248,7 @@ Imports System.Drawing.Imaging
 
             Next
 
-            X = VLSum / (numCols * numRows)
+            X = VLSum / numCells
 
             ' When X is zero, the result stays at its default of 0.
             If X <> 0 Then CalcSTV = CSng(-10 * (Math.Log(X) / Math.Log(10)))
@@ -311,7 +311,7 @@ Imports System.Drawing.Imaging
             Exit Function
         End If
 
-        Sv = Math.Atan((TargetSize / DistToTarget) * 180 / 3.14159) * 60 'minutes of arc
+        Sv = Math.Atan(TargetSize / DistToTarget) * 180 / 3.14159 * 60 'minutes of arc
 
 
         Select Case Le
