@@ -164,10 +164,10 @@ Partial Public Class utilities
          End If
 
          ' lsnTiltRad holds a horizontal distance, not an angle: height drop times tan(tilt), with
-         ' 0.0174532925 converting degrees to radians. Example: luminaire at Z 10, aim Z 0, tilt
+         ' agiRadians converting degrees to radians. Example: luminaire at Z 10, aim Z 0, tilt
          ' 45 and orient 0 give AimX = LumX + 10.
-         lsnTiltRad = CSng((ldbLumZ - ldbAimZ) * Math.Tan(lsnTilt * 0.0174532925))
-         lsnOrientRad = CSng(lsnOrient * 0.0174532925)
+         lsnTiltRad = CSng((ldbLumZ - ldbAimZ) * Math.Tan(lsnTilt * agiRadians))
+         lsnOrientRad = CSng(lsnOrient * agiRadians)
 
          ldbAimX = gfnRoundSysResOverloadD(ldbLumX + Math.Cos(lsnOrientRad) * lsnTiltRad)
          ldbAimY = gfnRoundSysResOverloadD(ldbLumY + Math.Sin(lsnOrientRad) * lsnTiltRad)
@@ -182,15 +182,15 @@ Partial Public Class utilities
             ldbAimZ = ldbLumZ * 2.0#
          End If
 
-         lsnTiltRad = CSng((ldbLumZ - ldbAimZ) * Math.Tan(lsnTilt * 0.0174532925))
-         lsnOrientRad = CSng(lsnOrient * 0.0174532925)
+         lsnTiltRad = CSng((ldbLumZ - ldbAimZ) * Math.Tan(lsnTilt * agiRadians))
+         lsnOrientRad = CSng(lsnOrient * agiRadians)
 
          ldbAimX = gfnRoundSysResOverloadD(ldbLumX + Math.Cos(lsnOrientRad) * lsnTiltRad)
          ldbAimY = gfnRoundSysResOverloadD(ldbLumY + Math.Sin(lsnOrientRad) * lsnTiltRad)
 
       Else
          'Tilt = 90,-90,270,-270,
-         lsnOrientRad = CSng(lsnOrient * 0.0174532925)
+         lsnOrientRad = CSng(lsnOrient * agiRadians)
          ' This is also reached for any tilt at or beyond +/-270, not only exact +/-90. The aim
          ' stays at luminaire height, offset by VectorLength. With the default of 0, the aim point
          ' equals the luminaire position.

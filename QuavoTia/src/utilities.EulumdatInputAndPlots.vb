@@ -706,7 +706,7 @@ Exitstatement:
                 ' Degrees to radians. 0 degrees lies on the vertical through the center and
                 ' positive angles go to the +X side. Example: 90 degrees puts the point at
                 ' (XRadius + distance, YRadius).
-                XDe = Theta * 0.0174532925
+                XDe = Theta * agiRadians
                 'MaxCD is the radius of the plot, so the candela value is scaled by the ratio of the
                 'plot radius to MaxCD to get the distance from the center.
                 Dim PhotoCurrentWidth As Single
@@ -769,7 +769,7 @@ Exitstatement:
                 ' branch above.
                 Call gsbGetCDValue(OtherAngle, CurrentAngle, HoldMaxCD)
 
-                XDe = Theta * 0.0174532925
+                XDe = Theta * agiRadians
 
                 Dim PhotoCurrentWidth As Single
                 PhotoCurrentWidth = (HoldMaxCD) * (XRadius / MaxCD)

@@ -84,10 +84,10 @@ Partial Public Class utilities
 			Case 0 To 45
 				ldbDelx = System.Math.Abs(actX4 - x3)
 				actX4 = x3 - ldbDelx
-				' 0.0174532925 is pi/180 and turns degrees into radians. At 30 degrees with x3 =
+				' agiRadians is pi/180 and turns degrees into radians. At 30 degrees with x3 =
 				' 10 and an incoming actX4 of 14, ldbDelx is 4. actX4 becomes 6 and actY4 becomes
 				' Y3 - tan(30)*4, about Y3 - 2.31.
-				actY4 = Y3 - System.Math.Tan(BaselineOrient * 0.0174532925) * ldbDelx
+				actY4 = Y3 - System.Math.Tan(BaselineOrient * agiRadians) * ldbDelx
 				actZ4 = z3
 
 				If z3 = z2 Then
@@ -113,7 +113,7 @@ Partial Public Class utilities
 				ldbDely = System.Math.Abs(actY4 - Y3)
 				' Each 45-degree range switches between tan and 1/tan so the multiplier stays
 				' between 0 and 1. This keeps the offset finite as the angle nears 90, 180 or 270.
-				actX4 = x3 - (ldbDely / System.Math.Tan(BaselineOrient * 0.0174532925))
+				actX4 = x3 - (ldbDely / System.Math.Tan(BaselineOrient * agiRadians))
 				actY4 = Y3 - ldbDely
 				actZ4 = z3
 				If z3 = z2 Then
@@ -134,7 +134,7 @@ Partial Public Class utilities
 
 			Case 90 To 135
 				ldbDely = System.Math.Abs(actY4 - Y3)
-				actX4 = x3 + ldbDely * System.Math.Tan((BaselineOrient - 90) * 0.0174532925)
+				actX4 = x3 + ldbDely * System.Math.Tan((BaselineOrient - 90) * agiRadians)
 				actY4 = Y3 - ldbDely
 				actZ4 = z3
 				If z3 = z2 Then
@@ -156,7 +156,7 @@ Partial Public Class utilities
 			Case 135 To 180
 				ldbDelx = System.Math.Abs(actX4 - x3)
 				actX4 = x3 + ldbDelx
-				actY4 = Y3 - (ldbDelx / System.Math.Tan((BaselineOrient - 90) * 0.0174532925))
+				actY4 = Y3 - (ldbDelx / System.Math.Tan((BaselineOrient - 90) * agiRadians))
 				actZ4 = z3
 				If z3 = z2 Then
 					Call gsbCalcOrientTilt(X2, Y2, z2, x3, Y3, z3, dirOrient, dirTilt, dirAngle, dirMag, False)
@@ -177,7 +177,7 @@ Partial Public Class utilities
 			Case 180 To 225
 				ldbDelx = System.Math.Abs(actX4 - x3)
 				actX4 = x3 + ldbDelx
-				actY4 = Y3 + ldbDelx * System.Math.Tan((BaselineOrient - 180) * 0.0174532925)
+				actY4 = Y3 + ldbDelx * System.Math.Tan((BaselineOrient - 180) * agiRadians)
 				actZ4 = z3
 				If z3 = z2 Then
 					Call gsbCalcOrientTilt(X2, Y2, z2, x3, Y3, z3, dirOrient, dirTilt, dirAngle, dirMag, False)
@@ -197,7 +197,7 @@ Partial Public Class utilities
 
 			Case 225 To 270
 				ldbDely = System.Math.Abs(actY4 - Y3)
-				actX4 = x3 + (ldbDely / System.Math.Tan((BaselineOrient - 180) * 0.0174532925))
+				actX4 = x3 + (ldbDely / System.Math.Tan((BaselineOrient - 180) * agiRadians))
 				actY4 = Y3 + ldbDely
 				actZ4 = z3
 				If z3 = z2 Then
@@ -218,7 +218,7 @@ Partial Public Class utilities
 
 			Case 270 To 315
 				ldbDely = System.Math.Abs(actY4 - Y3)
-				actX4 = x3 - ldbDely * System.Math.Tan((BaselineOrient - 270) * 0.0174532925)
+				actX4 = x3 - ldbDely * System.Math.Tan((BaselineOrient - 270) * agiRadians)
 				actY4 = Y3 + ldbDely
 				actZ4 = z3
 				If z3 = z2 Then
@@ -240,7 +240,7 @@ Partial Public Class utilities
 			Case 315 To 360
 				ldbDelx = System.Math.Abs(actX4 - x3)
 				actX4 = x3 - ldbDelx
-				actY4 = Y3 + (ldbDelx / System.Math.Tan((BaselineOrient - 270) * 0.0174532925))
+				actY4 = Y3 + (ldbDelx / System.Math.Tan((BaselineOrient - 270) * agiRadians))
 				actZ4 = z3
 				If z3 = z2 Then
 					Call gsbCalcOrientTilt(X2, Y2, z2, x3, Y3, z3, dirOrient, dirTilt, dirAngle, dirMag, False)
@@ -424,10 +424,10 @@ Partial Public Class utilities
 					' angle off the baseline. With sngDeltaZA 10 and a = 40, tmpRadius is about
 					' 7.66. At BaselineOrient 30, X2 then moves by about 6.63 and Y2 by about
 					' 3.83.
-					tmpRadius = (sngDeltaZA * System.Math.Sin((90 - sngAngleA) * 0.0174532925))
+					tmpRadius = (sngDeltaZA * System.Math.Sin((90 - sngAngleA) * agiRadians))
 					' The shift runs along the baseline direction (cos, sin), not across it.
-					sngDeltaXA = tmpRadius * System.Math.Cos(BaselineOrient * 0.0174532925)
-					sngDeltaYA = tmpRadius * System.Math.Sin(BaselineOrient * 0.0174532925)
+					sngDeltaXA = tmpRadius * System.Math.Cos(BaselineOrient * agiRadians)
+					sngDeltaYA = tmpRadius * System.Math.Sin(BaselineOrient * agiRadians)
 
 					'note that X2 holds the side with the shortes height (or just barely greater height)
 					X2 = X2 + sngDeltaXA
@@ -454,9 +454,9 @@ Partial Public Class utilities
 						' This is reached only when side A was not moved or points 3 and 4 differ.
 						' VB evaluates both sides of And/Or, and the test reduces to Not optTPA Or
 						' Not ptSame.
-						tmpRadius = (sngDeltaZB * System.Math.Sin((90 - sngAngleB) * 0.0174532925))
-						sngDeltaXA = tmpRadius * System.Math.Cos(BaselineOrient * 0.0174532925)
-						sngDeltaYA = tmpRadius * System.Math.Sin(BaselineOrient * 0.0174532925)
+						tmpRadius = (sngDeltaZB * System.Math.Sin((90 - sngAngleB) * agiRadians))
+						sngDeltaXA = tmpRadius * System.Math.Cos(BaselineOrient * agiRadians)
+						sngDeltaYA = tmpRadius * System.Math.Sin(BaselineOrient * agiRadians)
 
 						X1 = X1 + sngDeltaXA
 						Y1 = Y1 + sngDeltaYA
@@ -469,13 +469,13 @@ Partial Public Class utilities
 						' cos) is the baseline direction turned 90 degrees, so both far corners
 						' are shifted square to the baseline. At BaselineOrient 0 with tmpDeltaA
 						' 10 and tmpOrientA 30, Deltax is 5, giving actY3 = Y2 + 5 and actX3 = X2.
-						Deltax = tmpDeltaA * System.Math.Sin((tmpOrientA - BaselineOrient) * 0.0174532925)
+						Deltax = tmpDeltaA * System.Math.Sin((tmpOrientA - BaselineOrient) * agiRadians)
 
-						actX3 = X2 + (-System.Math.Sin(BaselineOrient * 0.0174532925) * Deltax)
-						actY3 = Y2 + (System.Math.Cos(BaselineOrient * 0.0174532925) * Deltax)
+						actX3 = X2 + (-System.Math.Sin(BaselineOrient * agiRadians) * Deltax)
+						actY3 = Y2 + (System.Math.Cos(BaselineOrient * agiRadians) * Deltax)
 						actZ3 = z3
-						actX4 = X1 + (-System.Math.Sin(BaselineOrient * 0.0174532925) * Deltax)
-						actY4 = Y1 + (System.Math.Cos(BaselineOrient * 0.0174532925) * Deltax)
+						actX4 = X1 + (-System.Math.Sin(BaselineOrient * agiRadians) * Deltax)
+						actY4 = Y1 + (System.Math.Cos(BaselineOrient * agiRadians) * Deltax)
 						actZ4 = z3
 
 					End If
@@ -489,13 +489,13 @@ Partial Public Class utilities
 					' for this range.
 					Call CalcOrientTilt(X1, Y1, Z1, x3, Y3, Z1, tmpOrientA, sngActZ_Tilt, sngActTiltA, tmpDeltaA, False)
 
-					Deltax = tmpDeltaA * System.Math.Sin((tmpOrientA - BaselineOrient) * 0.0174532925)
+					Deltax = tmpDeltaA * System.Math.Sin((tmpOrientA - BaselineOrient) * agiRadians)
 
-					actX3 = X2 + (-System.Math.Sin(BaselineOrient * 0.0174532925) * Deltax)
-					actY3 = Y2 + (System.Math.Cos(BaselineOrient * 0.0174532925) * Deltax)
+					actX3 = X2 + (-System.Math.Sin(BaselineOrient * agiRadians) * Deltax)
+					actY3 = Y2 + (System.Math.Cos(BaselineOrient * agiRadians) * Deltax)
 					actZ3 = z3
-					actX4 = X1 + (-System.Math.Sin(BaselineOrient * 0.0174532925) * Deltax)
-					actY4 = Y1 + (System.Math.Cos(BaselineOrient * 0.0174532925) * Deltax)
+					actX4 = X1 + (-System.Math.Sin(BaselineOrient * agiRadians) * Deltax)
+					actY4 = Y1 + (System.Math.Cos(BaselineOrient * agiRadians) * Deltax)
 					actZ4 = z3
 				End If
 
@@ -525,9 +525,9 @@ Partial Public Class utilities
 
 
 
-					tmpRadius = (sngDeltaZA * System.Math.Sin((90 - sngAngleA) * 0.0174532925))
-					sngDeltaXA = tmpRadius * System.Math.Cos(BaselineOrient * 0.0174532925)
-					sngDeltaYA = tmpRadius * System.Math.Sin(BaselineOrient * 0.0174532925)
+					tmpRadius = (sngDeltaZA * System.Math.Sin((90 - sngAngleA) * agiRadians))
+					sngDeltaXA = tmpRadius * System.Math.Cos(BaselineOrient * agiRadians)
+					sngDeltaYA = tmpRadius * System.Math.Sin(BaselineOrient * agiRadians)
 
 					'note that X2 holds the side with the shortes height (or just barely greater height)
 					X2 = X2 + sngDeltaXA
@@ -551,9 +551,9 @@ Partial Public Class utilities
 						'this caused a problem when orientA = +-1, the side length approached twice the baseline length .... added the following check (new code 07/06/06)
 						If sngAngleB > 90 Then sngAngleB = 360 - sngAngleB
 
-						tmpRadius = (sngDeltaZB * System.Math.Sin((90 - sngAngleB) * 0.0174532925))
-						sngDeltaXA = tmpRadius * System.Math.Cos(BaselineOrient * 0.0174532925)
-						sngDeltaYA = tmpRadius * System.Math.Sin(BaselineOrient * 0.0174532925)
+						tmpRadius = (sngDeltaZB * System.Math.Sin((90 - sngAngleB) * agiRadians))
+						sngDeltaXA = tmpRadius * System.Math.Cos(BaselineOrient * agiRadians)
+						sngDeltaYA = tmpRadius * System.Math.Sin(BaselineOrient * agiRadians)
 
 						X1 = X1 + sngDeltaXA
 						Y1 = Y1 + sngDeltaYA
@@ -562,13 +562,13 @@ Partial Public Class utilities
 
 						Call CalcOrientTilt(X1, Y1, Z1, x3, Y3, Z1, tmpOrientA, sngActZ_Tilt, sngActTiltA, tmpDeltaA, False)
 
-						Deltax = tmpDeltaA * System.Math.Sin((tmpOrientA - BaselineOrient) * 0.0174532925)
+						Deltax = tmpDeltaA * System.Math.Sin((tmpOrientA - BaselineOrient) * agiRadians)
 
-						actX3 = X2 + (-System.Math.Sin(BaselineOrient * 0.0174532925) * Deltax)
-						actY3 = Y2 + (System.Math.Cos(BaselineOrient * 0.0174532925) * Deltax)
+						actX3 = X2 + (-System.Math.Sin(BaselineOrient * agiRadians) * Deltax)
+						actY3 = Y2 + (System.Math.Cos(BaselineOrient * agiRadians) * Deltax)
 						actZ3 = z3
-						actX4 = X1 + (-System.Math.Sin(BaselineOrient * 0.0174532925) * Deltax)
-						actY4 = Y1 + (System.Math.Cos(BaselineOrient * 0.0174532925) * Deltax)
+						actX4 = X1 + (-System.Math.Sin(BaselineOrient * agiRadians) * Deltax)
+						actY4 = Y1 + (System.Math.Cos(BaselineOrient * agiRadians) * Deltax)
 						actZ4 = z3
 
 					End If
@@ -580,13 +580,13 @@ Partial Public Class utilities
 				If (optTPA = False And optTPB = False) Then
 					Call CalcOrientTilt(X1, Y1, Z1, x3, Y3, Z1, tmpOrientA, sngActZ_Tilt, sngActTiltA, tmpDeltaA, False)
 
-					Deltax = tmpDeltaA * System.Math.Sin((tmpOrientA - BaselineOrient) * 0.0174532925)
+					Deltax = tmpDeltaA * System.Math.Sin((tmpOrientA - BaselineOrient) * agiRadians)
 
-					actX3 = X2 + (-System.Math.Sin(BaselineOrient * 0.0174532925) * Deltax)
-					actY3 = Y2 + (System.Math.Cos(BaselineOrient * 0.0174532925) * Deltax)
+					actX3 = X2 + (-System.Math.Sin(BaselineOrient * agiRadians) * Deltax)
+					actY3 = Y2 + (System.Math.Cos(BaselineOrient * agiRadians) * Deltax)
 					actZ3 = z3
-					actX4 = X1 + (-System.Math.Sin(BaselineOrient * 0.0174532925) * Deltax)
-					actY4 = Y1 + (System.Math.Cos(BaselineOrient * 0.0174532925) * Deltax)
+					actX4 = X1 + (-System.Math.Sin(BaselineOrient * agiRadians) * Deltax)
+					actY4 = Y1 + (System.Math.Cos(BaselineOrient * agiRadians) * Deltax)
 					actZ4 = z3
 
 				End If
@@ -733,8 +733,8 @@ Partial Public Class utilities
 
 		For VertRelAngle = 1 To 3
 			RealVertAngle = VertAngles(VertRelAngle)
-			cosRHR = Math.Cos(RealVertAngle * 0.0174532925)
-			sinRHR = Math.Sin(RealVertAngle * 0.0174532925)
+			cosRHR = Math.Cos(RealVertAngle * agiRadians)
+			sinRHR = Math.Sin(RealVertAngle * agiRadians)
 
 			For HorRelAngle = 1 To 5
 
@@ -744,8 +744,8 @@ Partial Public Class utilities
 				Dim YD As Double
 
 				RealTiltAngle = HorAngles(HorRelAngle)
-				XD = Math.Cos(RealTiltAngle * 0.0174532925)
-				YD = Math.Sin(RealTiltAngle * 0.0174532925)
+				XD = Math.Cos(RealTiltAngle * agiRadians)
+				YD = Math.Sin(RealTiltAngle * agiRadians)
 
 				' Types 0 and 1 match no case, so LumArea keeps its starting 0 and the table stays
 				' zero. Areas are projected square inches: XD (cos of tilt) scales horizontal
@@ -768,7 +768,7 @@ Partial Public Class utilities
 					Case 4 'disk source
 
 						ActLum = ActWidth / 2
-						LumArea = (3.141592654 * (ActLum * ActLum) * XD)
+						LumArea = (PiValue * (ActLum * ActLum) * XD)
 
 					Case 6
 						'sphere
@@ -776,28 +776,28 @@ Partial Public Class utilities
 						ActLum = (ActWidth / 2)
 						' A sphere shows the same projected area from every direction, so this
 						' cell value does not depend on either angle.
-						LumArea = (3.141592654 * (ActLum * ActLum))
+						LumArea = (PiValue * (ActLum * ActLum))
 
 					Case 5 'cylinder face (simple solid)
 
 						ActLum = (ActWidth / 2)
-						LumArea = (3.141592654 * (ActLum * ActLum) * XD) + (2 * ActLum * ActHeight * YD)
+						LumArea = (PiValue * (ActLum * ActLum) * XD) + (2 * ActLum * ActHeight * YD)
 
 					Case 7, 8 'cylinder sides ... 7 for a vertical cylinder
 						ActLum = (ActHeight / 2)
-						LumArea = (2 * ActLum * ActLength * sinRHR) + (3.141592654 * (ActLum * ActLum) * YD * cosRHR)
+						LumArea = (2 * ActLum * ActLength * sinRHR) + (PiValue * (ActLum * ActLum) * YD * cosRHR)
 
 
 					Case 10 'negative cylinder (dish)
 						ActLum = ActHeight / 2
-						LumArea = (2 * ActLum * ActWidth * cosRHR) + (3.141592654 * (ActLum * ActLum) * YD * sinRHR)
+						LumArea = (2 * ActLum * ActWidth * cosRHR) + (PiValue * (ActLum * ActLum) * YD * sinRHR)
 
 
 					Case 11 'elliptical disk ... no world report
-						LumArea = (3.141592654 * ActLength * ActWidth * XD) + (ActLength * ActHeight * YD)
+						LumArea = (PiValue * ActLength * ActWidth * XD) + (ActLength * ActHeight * YD)
 
 					Case 12 'elliptical cylinder (diameter is LumGlobe)
-						LumArea = 3.141592654 * ActLength * ActWidth
+						LumArea = PiValue * ActLength * ActWidth
 
 				End Select
 
@@ -943,7 +943,7 @@ Partial Public Class utilities
 		' This is intensity = Exitance / pi * ZoneSize^2 * cos(angle), with the angle in degrees.
 		' Exitance 100, ZoneSize 2 and an angle of 60 give about 63.66. Beyond 90 degrees the
 		' cosine goes negative, and so does the result.
-		CalcZoneIntensity = (Exitance / 3.141592654) * (ZoneSize * ZoneSize) * System.Math.Cos(MeasuredAngle * 0.0174532925)
+		CalcZoneIntensity = (Exitance / PiValue) * (ZoneSize * ZoneSize) * System.Math.Cos(MeasuredAngle * agiRadians)
 
 	End Function
 

@@ -281,8 +281,8 @@ Partial Public Class utilities
             ' Thirty seven points at 10 degree steps give 36 chords. Since 360 repeats 0, each
             ' ring closes, and the Angle > 0 test keeps the first point from drawing.
             For Angle = 0 To 360 Step 10
-                ' 0.0174532925 converts degrees to radians.
-                Radians = CSng(Angle * 0.0174532925)
+                ' agiRadians converts degrees to radians.
+                Radians = CSng(Angle * agiRadians)
                 X2 = CSng(RingWidth * Ring * Cos(Radians) + BoxMidX)
                 Y2 = CSng(RingWidth * Ring * Sin(Radians) + BoxMidY)
                 If Angle > 0 Then

@@ -160,8 +160,8 @@ Partial Public Class utilities
         Dim AngleDegrees As Integer
         Dim AngleRadians As Single
         For AngleDegrees = 0 To 360 Step 10
-            ' 0.0174532925 is pi / 180, which turns degrees into radians.
-            AngleRadians = AngleDegrees * 0.0174532925
+            ' agiRadians is pi / 180, which turns degrees into radians.
+            AngleRadians = AngleDegrees * agiRadians
             '*** Draw spokes except on very top and bottom
             'CodeTidy - 1-30-09
             If AngleDegrees <> 0 And AngleDegrees <> 90 And AngleDegrees <> 180 _
@@ -187,7 +187,7 @@ Partial Public Class utilities
                 ' 37 points from 0 to 360 make 36 chords, and the point at 360 repeats the one at
                 ' 0, closing the ring. The first point only seeds the from coordinates, so the
                 ' leftover point from the previous ring or spoke is never joined.
-                AngleRadians = I2 * 0.0174532925
+                AngleRadians = I2 * agiRadians
 
                 '*** Draw even concentric rings
                 txcoord = (Diameter * i) * Math.Cos(AngleRadians) + xcenter
@@ -362,7 +362,7 @@ Partial Public Class utilities
                     gsbGetCDValue(WorkAngle, eyecoord, WorkCandela)
 
                     '*** Convert vert angles to radians for calc
-                    PlotRadians = eyecoord * 0.0174532925
+                    PlotRadians = eyecoord * agiRadians
 
                     ' Scales so that MaxCD reaches half the plot size. With PlotSize 100 and MaxCD
                     ' 2000, 1000 cd lands 25 from centre.
@@ -483,7 +483,7 @@ Partial Public Class utilities
                             'CodeTidy - 1-30-09 - 9 lines instead of old 25
                             'Get the candela value at the WorkAngle and HorAngle "on the curve"
                             gsbGetCDValue(LineNum, WorkAngle, WorkCandela)
-                            PlotRadians = PlotAngle * 0.0174532925
+                            PlotRadians = PlotAngle * agiRadians
                             PlotRadius = WorkCandela * (xcenter / MaxCD)
 
                             txcoord = xcenter + (Math.Cos(PlotRadians) * PlotRadius)
@@ -534,7 +534,7 @@ Partial Public Class utilities
                             PlotAngle = LineNum
                             gsbGetCDValue(LineNum, WorkAngle, WorkCandela)
 
-                            PlotRadians = PlotAngle * 0.0174532925
+                            PlotRadians = PlotAngle * agiRadians
                             PlotRadius = WorkCandela * (xcenter / MaxCD)
                             txcoord = xcenter + Math.Cos(PlotRadians) * PlotRadius
                             tycoord = ycenter + Math.Sin(PlotRadians) * PlotRadius
@@ -583,7 +583,7 @@ Partial Public Class utilities
                             PlotAngle = 180.0! - LineNum 'this is NOT typo...180 -
                             gsbGetCDValue(LineNum, WorkAngle, WorkCandela)
 
-                            PlotRadians = PlotAngle * 0.0174532925
+                            PlotRadians = PlotAngle * agiRadians
                             PlotRadius = WorkCandela * (xcenter / MaxCD)
                             txcoord = xcenter + Math.Cos(PlotRadians) * PlotRadius
                             tycoord = ycenter + Math.Sin(PlotRadians) * PlotRadius
@@ -609,7 +609,7 @@ Partial Public Class utilities
                             PlotAngle = LineNum + 180.0!
                             gsbGetCDValue(LineNum, WorkAngle, WorkCandela)
 
-                            PlotRadians = PlotAngle * 0.0174532925
+                            PlotRadians = PlotAngle * agiRadians
                             PlotRadius = WorkCandela * (xcenter / MaxCD)
                             txcoord = xcenter + Math.Cos(PlotRadians) * PlotRadius
                             tycoord = ycenter + Math.Sin(PlotRadians) * PlotRadius
@@ -636,7 +636,7 @@ Partial Public Class utilities
                             PlotAngle = 360.0! - LineNum
                             gsbGetCDValue(LineNum, WorkAngle, WorkCandela)
 
-                            PlotRadians = PlotAngle * 0.0174532925
+                            PlotRadians = PlotAngle * agiRadians
                             PlotRadius = WorkCandela * (xcenter / MaxCD)
                             txcoord = xcenter + Math.Cos(PlotRadians) * PlotRadius
                             tycoord = ycenter + Math.Sin(PlotRadians) * PlotRadius
@@ -664,7 +664,7 @@ Partial Public Class utilities
                             PlotAngle = LineNum
                             gsbGetCDValue(LineNum, WorkAngle, WorkCandela)
 
-                            PlotRadians = PlotAngle * 0.0174532925
+                            PlotRadians = PlotAngle * agiRadians
                             PlotRadius = WorkCandela * (xcenter / MaxCD)
                             txcoord = xcenter + Math.Cos(PlotRadians) * PlotRadius
                             tycoord = ycenter + Math.Sin(PlotRadians) * PlotRadius
@@ -712,7 +712,7 @@ Partial Public Class utilities
                             PlotAngle = 360.0! - LineNum
                             gsbGetCDValue(LineNum, WorkAngle, WorkCandela)
 
-                            PlotRadians = PlotAngle * 0.0174532925
+                            PlotRadians = PlotAngle * agiRadians
                             PlotRadius = WorkCandela * (xcenter / MaxCD)
                             txcoord = xcenter + Math.Cos(PlotRadians) * PlotRadius
                             tycoord = ycenter + Math.Sin(PlotRadians) * PlotRadius
@@ -740,7 +740,7 @@ Partial Public Class utilities
                             PlotAngle = LineNum
                             gsbGetCDValue(LineNum, WorkAngle, WorkCandela)
 
-                            PlotRadians = PlotAngle * 0.0174532925
+                            PlotRadians = PlotAngle * agiRadians
                             PlotRadius = WorkCandela * (xcenter / MaxCD)
                             txcoord = xcenter + Math.Cos(PlotRadians) * PlotRadius
                             tycoord = ycenter + Math.Sin(PlotRadians) * PlotRadius
@@ -771,7 +771,7 @@ Partial Public Class utilities
                             If PlotAngle > 360 Then PlotAngle = PlotAngle - 360
                             gsbGetCDValue(LineNum, WorkAngle, WorkCandela)
 
-                            PlotRadians = PlotAngle * 0.0174532925
+                            PlotRadians = PlotAngle * agiRadians
                             PlotRadius = WorkCandela * (xcenter / MaxCD)
                             txcoord = xcenter + Math.Cos(PlotRadians) * PlotRadius
                             tycoord = ycenter + Math.Sin(PlotRadians) * PlotRadius
@@ -821,7 +821,7 @@ Partial Public Class utilities
                             PlotAngle = LineNum
                             gsbGetCDValue(LineNum, WorkAngle, WorkCandela)
 
-                            PlotRadians = PlotAngle * 0.0174532925
+                            PlotRadians = PlotAngle * agiRadians
                             PlotRadius = WorkCandela * (xcenter / MaxCD)
                             txcoord = xcenter + Math.Cos(PlotRadians) * PlotRadius
                             tycoord = ycenter + Math.Sin(PlotRadians) * PlotRadius

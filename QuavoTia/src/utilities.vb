@@ -504,12 +504,12 @@ Imports System.Drawing.Imaging
                 Call CalcOrientTilt(X1, Y1, Z1, x3, Y3, Z1, sngOrientInit2, sngTiltInit, sngPercTilt, rhyp, False)
 
                 'calc orientation of baseline to point of ref
-                rhypotenuse = rhyp * Math.Sin((sngOrientInit2 - BaselineOrient) * 0.0174532925)
-                actX3 = X2 - (Math.Sin(BaselineOrient * 0.0174532925) * rhypotenuse)
-                actY3 = Y2 + (Math.Cos(BaselineOrient * 0.0174532925) * rhypotenuse)
+                rhypotenuse = rhyp * Math.Sin((sngOrientInit2 - BaselineOrient) * agiRadians)
+                actX3 = X2 - (Math.Sin(BaselineOrient * agiRadians) * rhypotenuse)
+                actY3 = Y2 + (Math.Cos(BaselineOrient * agiRadians) * rhypotenuse)
                 actZ3 = z3
-                actX4 = X1 - (Math.Sin(BaselineOrient * 0.0174532925) * rhypotenuse)
-                actY4 = Y1 + (Math.Cos(BaselineOrient * 0.0174532925) * rhypotenuse)
+                actX4 = X1 - (Math.Sin(BaselineOrient * agiRadians) * rhypotenuse)
+                actY4 = Y1 + (Math.Cos(BaselineOrient * agiRadians) * rhypotenuse)
                 actZ4 = z3
 
                 ' A zero offset gives Direction 0.
@@ -572,7 +572,7 @@ Imports System.Drawing.Imaging
             ElseIf Y1 = Y2 Then
                 Orient = 0
             Else
-                Orient = CSng(Math.Atan((Y2 - Y1) / (x2 - X1)) * 57.2957795131)
+                Orient = CSng(Math.Atan((Y2 - Y1) / (x2 - X1)) * agiDegrees)
             End If
 
             ' Folds the mirror angle into 0 to 180.
@@ -792,7 +792,7 @@ Imports System.Drawing.Imaging
         ElseIf MirY1 = MirY2 Then
             Orient = 0
         Else
-            Orient = CSng(Math.Atan((MirY2 - MirY1) / (MirX2 - MirX1)) * 57.2957795131)
+            Orient = CSng(Math.Atan((MirY2 - MirY1) / (MirX2 - MirX1)) * agiDegrees)
         End If
 
         If Orient < 0 Then Orient = Orient + 180
