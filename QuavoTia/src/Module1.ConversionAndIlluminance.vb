@@ -281,7 +281,7 @@ Partial Module Module1
         Index3 = 1
         For Index2 = 1 To NumberofHorAngles
             For Index1 = 1 To NumberofVertAngles
-                Candela(Index2, Index1) = CDbl(gfnRoundOverloadD(Candela1DArray(Index3), MaxDecimals))
+                Candela(Index2, Index1) = gfnRoundOverloadD(Candela1DArray(Index3), MaxDecimals)
                 Index3 = Index3 + 1
             Next
         Next
@@ -359,9 +359,9 @@ Partial Module Module1
                 UnitVectZ = gdbCurZVect
             End If
 
-            VectorX = CDbl(DeltaX / Distance)
-            VectorY = CDbl(DeltaY / Distance)
-            VectorZ = CDbl(DeltaZ / Distance)
+            VectorX = DeltaX / Distance
+            VectorY = DeltaY / Distance
+            VectorZ = DeltaZ / Distance
 
             DotProduct = (UnitVectX * VectorX + UnitVectY * VectorY + UnitVectZ * VectorZ)
             ' Points on or behind the meter plane get zero.
@@ -380,7 +380,7 @@ Partial Module Module1
         ' DotProduct / gsnLimitVal. With factor 100, limit 1 and DotProduct 1, anything past 10
         ' units returns 0.
         If gsnLimitVal > 0.0 Then
-            If Distance * Distance > CDbl(gdbLumLimitFactor * DotProduct / gsnLimitVal) Then
+            If Distance * Distance > gdbLumLimitFactor * DotProduct / gsnLimitVal Then
                 CandelaValue = 0.0
                 gfnCalcPtxPtNoCosCorrection = 0.0
                 Exit Function
@@ -695,9 +695,9 @@ Partial Module Module1
                 UnitVectZ = gdbCurZVect
             End If
 
-            VectorX = CDbl(DeltaX / Distance)
-            VectorY = CDbl(DeltaY / Distance)
-            VectorZ = CDbl(DeltaZ / Distance)
+            VectorX = DeltaX / Distance
+            VectorY = DeltaY / Distance
+            VectorZ = DeltaZ / Distance
 
             DotProduct = (UnitVectX * VectorX + UnitVectY * VectorY + UnitVectZ * VectorZ)
             If DotProduct <= 0.0 Then
@@ -709,7 +709,7 @@ Partial Module Module1
         ' Unlike gfnCalcPtxPtNoCosCorrection, DotProduct here is the real meter cosine, so the
         ' allowed distance shrinks as the meter turns away.
         If gsnLimitVal > 0.0 Then
-            If Distance * Distance > CDbl(gdbLumLimitFactor * DotProduct / gsnLimitVal) Then
+            If Distance * Distance > gdbLumLimitFactor * DotProduct / gsnLimitVal Then
                 CandelaValue = 0.0
                 gfnCalcPtxPtHemiIllum = 0.0
                 Exit Function

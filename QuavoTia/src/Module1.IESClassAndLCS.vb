@@ -52,7 +52,7 @@ Partial Module Module1
 
         ' Eleven orientations from low to high inclusive. The extra half step in the limit keeps
         ' Single rounding from dropping the last one.
-        IncrBetwnOrientations = CSng((CdOnAvenueHOfOrien - CdOnAvenueLOfOrien) / 10)
+        IncrBetwnOrientations = (CdOnAvenueHOfOrien - CdOnAvenueLOfOrien) / 10
         For X = CdOnAvenueLOfOrien To CdOnAvenueHOfOrien + ((IncrBetwnOrientations / 2)) Step IncrBetwnOrientations
             ' An orientation equal to a tabulated plane uses that plane. One lying between two
             ' planes is interpolated from them further down.
@@ -257,8 +257,8 @@ Partial Module Module1
                 For isnNHoriz = 3 To ginNumberofHorAngles
                     rightHandValue = gsnHorAngles(isnNHoriz) - gsnHorAngles(isnNHoriz - 1)
                     If gfnRoundSysResOverloadS(rightHandValue) <> NewAZ Then
-                        If NuHoriz <> "" Then NuHoriz = CStr(NuHoriz & ",")
-                        NuHoriz = CStr(NuHoriz & Str(leftHandHorValue) & "," & Str(curHandHorValue) & "," & Str(NewAZ))
+                        If NuHoriz <> "" Then NuHoriz = NuHoriz & ","
+                        NuHoriz = NuHoriz & Str(leftHandHorValue) & "," & Str(curHandHorValue) & "," & Str(NewAZ)
                         '
                         If isnNHoriz + 1 <= ginNumberofHorAngles Then
                             leftHandHorValue = gsnHorAngles(isnNHoriz)
@@ -277,8 +277,8 @@ Partial Module Module1
                     End If
                 Next isnNHoriz
                 If NewAZ <> 0 Then
-                    If NuHoriz <> "" Then NuHoriz = CStr(NuHoriz & ",")
-                    NuHoriz = CStr(NuHoriz & Str(leftHandHorValue) & "," & Str(curHandHorValue) & "," & Str(NewAZ))
+                    If NuHoriz <> "" Then NuHoriz = NuHoriz & ","
+                    NuHoriz = NuHoriz & Str(leftHandHorValue) & "," & Str(curHandHorValue) & "," & Str(NewAZ)
                 End If
             End If
 
@@ -335,7 +335,7 @@ Partial Module Module1
                 rightHandValue = CurAngles(y) - CurAngles(y - 1)
                 If gfnRoundSysResOverloadS(rightHandValue) <> CurAZ Then
                     If NuVert <> "" Then NuVert = NuVert & ","
-                    NuVert = CStr(NuVert & Str(leftHandHorValue) & "," & Str(curHandHorValue) & "," & Str(CurAZ))
+                    NuVert = NuVert & Str(leftHandHorValue) & "," & Str(curHandHorValue) & "," & Str(CurAZ)
                     If y + 1 <= CurNValue Then
                         leftHandHorValue = CurAngles(y)
                         rightHandValue = CurAngles(y + 1) - CurAngles(y)
@@ -351,7 +351,7 @@ Partial Module Module1
             Next y
             If CurAZ <> 0 Then
                 If NuVert <> "" Then NuVert = NuVert & ","
-                NuVert = CStr(NuVert & Str(leftHandHorValue) & "," & Str(curHandHorValue) & "," & Str(CurAZ))
+                NuVert = NuVert & Str(leftHandHorValue) & "," & Str(curHandHorValue) & "," & Str(CurAZ)
             End If
 
             ' Debug.Print output appears only in debug builds.
@@ -592,8 +592,8 @@ Partial Module Module1
                 PlotY2, PlotColor, X0, Y0, X1, Y1)
             End If
             If Val1 = Angle2 Then Exit Do
-            X0 = CSng(X1)
-            Y0 = CSng(Y1)
+            X0 = X1
+            Y0 = Y1
             Diff = 5
             Val1 = Val1 + Diff
             If Val1 > Angle2 Then Val1 = Angle2
@@ -611,8 +611,8 @@ Partial Module Module1
                 PlotY2, PlotColor, X0, Y0, X1, Y1)
             End If
             If Val1 = Angle2 Then Exit Do
-            X0 = CSng(X1)
-            Y0 = CSng(Y1)
+            X0 = X1
+            Y0 = Y1
             Diff = 5
             Val1 = Val1 + Diff
             If Val1 > Angle2 Then Val1 = Angle2

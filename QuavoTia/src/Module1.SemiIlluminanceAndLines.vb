@@ -547,7 +547,6 @@ Partial Module Module1
                 InputB = LineY2(LineIndex, i)
                 InputC = LineZ2(LineIndex, i)
                 snTotalLength = snTotalLength + Sqrt(((snEndPointX - InputA) * (snEndPointX - InputA)) + ((snEndPointY - InputB) * (snEndPointY - InputB)) + ((snEndPointZ - InputC) * (snEndPointZ - InputC)))
-                snTotalLength = snTotalLength
             Next
 
             'subtract the offset amount, to make the path dist shorter in order that pts land on the start & end pts

@@ -588,9 +588,9 @@ Partial Module Module1
                 For j = snAxialHorAngleNo To ginNumberofHorAngles
                     shtK = CShort(shtK - 1)
                     For k = 1 To ginNumberofVertAngles
-                        TotalLumensFor(j, k) = CSng((TotalLumensFor(j, k) + TotalLumensFor(shtK, k)) / 2)
-                        BeamLumensFor(j, k) = CSng((BeamLumensFor(j, k) + BeamLumensFor(shtK, k)) / 2)
-                        FieldLumensFor(j, k) = CSng((FieldLumensFor(j, k) + FieldLumensFor(shtK, k)) / 2)
+                        TotalLumensFor(j, k) = (TotalLumensFor(j, k) + TotalLumensFor(shtK, k)) / 2
+                        BeamLumensFor(j, k) = (BeamLumensFor(j, k) + BeamLumensFor(shtK, k)) / 2
+                        FieldLumensFor(j, k) = (FieldLumensFor(j, k) + FieldLumensFor(shtK, k)) / 2
                     Next
                 Next
             End If
@@ -717,7 +717,7 @@ Partial Module Module1
 
         Debug.Print("***" & intNumberofCol & intNumberofVert)
 
-        intNumberofPoints = CInt(intNumberofCol * intNumberofVert)
+        intNumberofPoints = intNumberofCol * intNumberofVert
         ReDim sngHorizontalAngle(intNumberofPoints), sngVerticalAngle(intNumberofPoints)
         ReDim rz(intNumberofPoints), rx(intNumberofPoints)
         shtColumn = 1

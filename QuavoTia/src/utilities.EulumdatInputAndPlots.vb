@@ -286,7 +286,6 @@ Partial Public Class utilities
 
             Select Case HoldIESType
                 Case 0
-                    NumHorAngles = NumHorAngles
                 Case 1
                     NumHorAngles = 1
                     ' The angle line was already consumed above, so discarding it here keeps the

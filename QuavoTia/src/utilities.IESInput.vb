@@ -158,9 +158,7 @@ Partial Public Class utilities
 
             Input(FileInput, RecObject)
             WorkInt2 = CShort(RecObject)
-            If WorkInt2 = 1 Then WorkInt2 = 1
-            If WorkInt2 = 2 Then WorkInt2 = 2
-            PhotoType = CShort(WorkInt2)
+            PhotoType = WorkInt2
 
             If Not (PhotoType = 1) And Not (PhotoType = 2) Then
                 RtnErrMsg = RtnErrMsg & agiPhotoErr6 ' Photometric Type incorrectly specified

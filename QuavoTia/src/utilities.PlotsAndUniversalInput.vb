@@ -214,7 +214,7 @@ Partial Public Class utilities
                 fycoord = ycenter + Diameter * i
 
                 '*** Define Plot Line Label
-                LabelStr = Trim(Str(gfnRoundOverloadD(MaxCD * CDbl(i / NumberPolarRings), 0)))
+                LabelStr = Trim(Str(gfnRoundOverloadD(MaxCD * (i / NumberPolarRings), 0)))
 
                 ' LabelStr above is this ring's candela, MaxCD * i / NumberPolarRings rounded to
                 ' whole numbers; with MaxCD 1000 and 4 rings, ring 2 reads 500. Str puts a leading
@@ -505,7 +505,7 @@ Partial Public Class utilities
                                 ' The label goes on the first horizontal angle past AngleIndex *
                                 ' 20. With 10 degree steps, plane 1 is labelled at 30 and plane 2
                                 ' at 50, spreading the labels round the curves.
-                                If LineNum > CInt(AngleIndex * 20) Then
+                                If LineNum > AngleIndex * 20 Then
                                     If LabelColor = -1 Then
                                         TypeCLabelColor = AngleColor(AngleIndex)
                                     Else
@@ -558,7 +558,7 @@ Partial Public Class utilities
                             '   set the "TO" point as the "FROM" point for the next time
                             '  do we add Type C Labels
                             If InclLabels = True And LabelPlotted = False Then
-                                If LineNum > CInt(AngleIndex * 20) Then
+                                If LineNum > AngleIndex * 20 Then
                                     If LabelColor = -1 Then
                                         TypeCLabelColor = AngleColor(AngleIndex)
                                     Else
@@ -688,7 +688,7 @@ Partial Public Class utilities
                             '   set the "TO" point as the "FROM" point for the next time
                             '  do we add Type C Labels
                             If InclLabels = True And LabelPlotted = False Then
-                                If LineNum > CInt(AngleIndex * 20) Then
+                                If LineNum > AngleIndex * 20 Then
                                     If LabelColor = -1 Then
                                         TypeCLabelColor = AngleColor(AngleIndex)
                                     Else
@@ -795,7 +795,7 @@ Partial Public Class utilities
                             '   set the "TO" point as the "FROM" point for the next time
                             '  do we add Type C Labels
                             If InclLabels = True And LabelPlotted = False Then
-                                If LineNum > CInt(AngleIndex * 20) Then
+                                If LineNum > AngleIndex * 20 Then
                                     If LabelColor = -1 Then
                                         TypeCLabelColor = AngleColor(AngleIndex)
                                     Else
@@ -845,7 +845,7 @@ Partial Public Class utilities
                             '   set the "TO" point as the "FROM" point for the next time
                             '  do we add Type C Labels
                             If InclLabels = True And LabelPlotted = False Then
-                                If LineNum > CInt(AngleIndex * 20) Then
+                                If LineNum > AngleIndex * 20 Then
                                     If LabelColor = -1 Then
                                         TypeCLabelColor = AngleColor(AngleIndex)
                                     Else
