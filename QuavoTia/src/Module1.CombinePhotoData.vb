@@ -254,10 +254,10 @@ Partial Module Module1
         ginNumberofHorAngles = CandCount
         ' A ConvertType other than 0 or 1 leaves ginPhotoType unchanged.
         Select Case ConvertType
-            Case 1
-                ginPhotoType = 2
-            Case 0
-                ginPhotoType = 1
+            Case agiConvertCB
+                ginPhotoType = agiTypeB
+            Case agiConvertBC
+                ginPhotoType = agiTypeC
         End Select
 
         'Store the new angles

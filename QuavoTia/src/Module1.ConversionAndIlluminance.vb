@@ -567,7 +567,7 @@ Partial Module Module1
                 If gsnVertAngles(GammaIndex) > Gamma1 Then
                     ' Type 1 with a 0 angle above gamma takes the first table value directly. It
                     ' still gets the factors applied at label 100.
-                    If ginPhotoType = 1 And gsnVertAngles(GammaIndex) = 0.0 Then
+                    If ginPhotoType = agiTypeC And gsnVertAngles(GammaIndex) = 0.0 Then
                         Candela = gdbCandela(1, 1)
                         GoTo 100
                     End If
@@ -863,7 +863,7 @@ Partial Module Module1
             ThetaIndex2 = ginNumberofVertAngles
             For GammaIndex = 1 To ginNumberofVertAngles
                 If gsnVertAngles(GammaIndex) > Gamma1 Then
-                    If ginPhotoType = 1 And gsnVertAngles(GammaIndex) = 0.0 Then
+                    If ginPhotoType = agiTypeC And gsnVertAngles(GammaIndex) = 0.0 Then
                         Candela = gdbCandela(1, 1)
                         GoTo 100
                     End If

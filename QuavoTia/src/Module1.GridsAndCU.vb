@@ -687,7 +687,7 @@ Partial Module Module1
             If gsnVertAngles(LoopNo) > VertAngle Then
                 ' Only a vertical angle below 0, with data starting at 0, reaches this branch, and
                 ' it returns gdbCandela(1, 1).
-                If ginPhotoType = 1 And gsnVertAngles(LoopNo) = 0 Then
+                If ginPhotoType = agiTypeC And gsnVertAngles(LoopNo) = 0 Then
                     'full symmetry return cbpmcal if below zero for
                     'cbpm -- this is why angle is normalized above
                     gfnCandelaValue = gdbCandela(1, 1)

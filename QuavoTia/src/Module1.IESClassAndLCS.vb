@@ -178,7 +178,7 @@ Partial Module Module1
 
         ' For ginPhotoType 2, or gsnTotalLumens of -1, every zone is returned as 0 before any
         ' scaling, so nothing needs restoring.
-        If ginPhotoType = 2 Or gsnTotalLumens = -1 Then
+        If ginPhotoType = agiTypeB Or gsnTotalLumens = -1 Then
             FL = 0
             FM = 0
             FH = 0

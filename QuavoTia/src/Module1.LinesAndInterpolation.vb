@@ -755,7 +755,7 @@ Partial Module Module1
 			If gsnVertAngles(intLoop) > CurVertAngle Then
 				' A negative vertical angle in a type 1 table starting at 0 returns gdbCandela(1,
 				' 1) with no horizontal lookup.
-				If ginPhotoType = 1 And gsnVertAngles(intLoop) = 0 Then
+				If ginPhotoType = agiTypeC And gsnVertAngles(intLoop) = 0 Then
 					CDValue = gdbCandela(1, 1)
 					Exit Sub
 				End If

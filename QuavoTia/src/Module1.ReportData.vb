@@ -149,7 +149,7 @@ Partial Module Module1
         Dim BeamAngle1 As Single, BeamAngle2 As Single
         Dim Found1 As Boolean, Found2 As Boolean
         ' Photometric type 1 returns N.A. Any optional angle arguments keep the caller's values.
-        If ginPhotoType = 1 Then 'if photometric type = CIE
+        If ginPhotoType = agiTypeC Then 'if photometric type = CIE
             NemaTypeH = "N.A."
             NemaTypeV = "N.A."
             Exit Sub
@@ -408,7 +408,7 @@ Partial Module Module1
             CurAngle2 As Single, CurCandela2 As Double,
             TargetAngle As Single
         'First calculate the maximum candlepower and intensity at 80 degrees
-        If ginPhotoType = 2 Then  'CIE
+        If ginPhotoType = agiTypeB Then  'CIE
             ' In this routine photometric type 2 is the one reported as N.A. The optional maxima
             ' keep the caller's values.
             IESClass = "N.A."
@@ -683,7 +683,7 @@ Partial Module Module1
             HorAngle As Single
         ' Exits with N.A. on photometric type 2 or a lumens value of -1. gstCIEType is still
         ' updated so the road routine sees N.A.
-        If ginPhotoType = 2 Or gsnTotalLumens = -1 Then 'CIE
+        If ginPhotoType = agiTypeB Or gsnTotalLumens = -1 Then 'CIE
             CIEType = "N.A."
             gstCIEType = CIEType
             Exit Sub

@@ -301,7 +301,7 @@ Partial Module Module1
                     ' For vertical photometry, a table angle of 0 above the target means the
                     ' target is below zero. In that case the first candela value is used and
                     ' interpolation is skipped.
-                    If ginPhotoType = 1 And gsnVertAngles(sniAngle) = 0 Then
+                    If ginPhotoType = agiTypeC And gsnVertAngles(sniAngle) = 0 Then
                         dbLumAvgHeight = gdbCandela(1, 1)
                         bCandelaFound = True
                     ElseIf sniAngle = 1 Then 'added 3/6

@@ -1119,7 +1119,7 @@ gsbRValueErr:
                 ' within 0.1 of the lower entry uses that single entry.
                 For i = 1 To ginNumberofVertAngles
                     If gsnVertAngles(i) > lsnVertAngle Then
-                        If ginPhotoType = 1 And gsnVertAngles(i) = 0 Then
+                        If ginPhotoType = agiTypeC And gsnVertAngles(i) = 0 Then
                             ldbCandela = gdbCandela(1, 1)
                             lbnFirstCd = True
                             Exit For

@@ -255,7 +255,7 @@ Partial Public Class utilities
             BallastFactor = 1.0
             TiltInclude = False
             'the variable PhotoType is used later in the program so needs to be set here.
-            PhotoType = 1
+            PhotoType = agiTypeC
 
             'Read in Direct Ratios data
             Dim Holdcounter As Integer

@@ -160,7 +160,7 @@ Partial Public Class utilities
             WorkInt2 = CShort(RecObject)
             PhotoType = WorkInt2
 
-            If Not (PhotoType = 1) And Not (PhotoType = 2) Then
+            If Not (PhotoType = agiTypeC) And Not (PhotoType = agiTypeB) Then
                 RtnErrMsg = RtnErrMsg & agiPhotoErr6 ' Photometric Type incorrectly specified
             End If
 
@@ -222,7 +222,7 @@ Partial Public Class utilities
                     End If
                 End If
             Next m
-            If PhotoType = 1 Then
+            If PhotoType = agiTypeC Then
                 ' PhotoHalf is the index of the pole column where all horizontal planes meet.
                 ' Vertical angles 90..180 give NumVert, the 180 entry. Angles starting at 0 give
                 ' 1, the 0 entry.
@@ -237,7 +237,7 @@ Partial Public Class utilities
                 If Not (VertAngles(NumVert) = 90) And Not (VertAngles(NumVert) = 180) Then
                     RtnErrMsg = RtnErrMsg & agiPhotoErr11
                 End If
-            ElseIf PhotoType = 2 Then
+            ElseIf PhotoType = agiTypeB Then
                 If Not (VertAngles(1) = 0) And Not (VertAngles(1) = -90) Then
                     RtnErrMsg = RtnErrMsg & agiPhotoErr12
                 End If
@@ -266,7 +266,7 @@ Partial Public Class utilities
                 End If
             Next m
             ' Now check if the first horizontal angle = 0 or 90 for Type C
-            If PhotoType = 1 Then
+            If PhotoType = agiTypeC Then
                 If Not (HorAngles(1) = 0) And Not (HorAngles(1) = 90) Then
                     RtnErrMsg = RtnErrMsg & agiPhotoErr16
                 End If
@@ -283,7 +283,7 @@ Partial Public Class utilities
                         RtnErrMsg = RtnErrMsg & agiPhotoErr18
                     End If
                 End If
-            ElseIf PhotoType = 2 Then
+            ElseIf PhotoType = agiTypeB Then
                 If Not (HorAngles(1) = 0) And Not (HorAngles(1) = -90) Then
                     RtnErrMsg = RtnErrMsg & agiPhotoErr25
                 End If
@@ -342,7 +342,7 @@ Partial Public Class utilities
                         End If
                     End If
                     'Check for first zero value...if found and not first time through flag it.
-                    If PhotoType = 1 Then
+                    If PhotoType = agiTypeC Then
                         ' For Type C every plane must give the same candela at the pole column as
                         ' the first plane. Any difference sets ZeroCdFound and adds |22 after the
                         ' loop.
@@ -434,7 +434,7 @@ BottomOfCode:
 
         ' Type C data with no rotation is used as stored. Anything else is first converted over
         ' horizontal 0 to 360 and vertical 0 to 180, as written in the two range strings.
-        If ginPhotoType = 1 And Tilt = 0 And Roll = 0 And Spin = 0 Then
+        If ginPhotoType = agiTypeC And Tilt = 0 And Roll = 0 And Spin = 0 Then
             'Do nothing just use present photometrics
         Else
             TiltFactor = 0 'inits the Tilt Factor

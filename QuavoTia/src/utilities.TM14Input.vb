@@ -169,7 +169,7 @@ Partial Public Class utilities
             Next j
             ' m is the vertical index of the pole. All horizontal planes must agree there. A grid
             ' starting at 90 has its pole at the last index.
-            If PhotoType = 1 Then
+            If PhotoType = agiTypeC Then
                 'check first and last vert angles
                 If VertAngles(1) = 90.0# Then
                     m = NumVertAngles
@@ -182,7 +182,7 @@ Partial Public Class utilities
                 If VertAngles(NumVertAngles) <> 90.0# And VertAngles(NumVertAngles) <> 180.0# Then
                     RtnErrMsg = RtnErrMsg & agiPhotoErr11
                 End If
-            ElseIf PhotoType = 2 Then
+            ElseIf PhotoType = agiTypeB Then
                 'just check that angles are not less than -90 or greater than 90
                 If VertAngles(1) < -90.0# Then RtnErrMsg = RtnErrMsg & agiPhotoErr34
                 If VertAngles(NumVertAngles) > 90.0# Then RtnErrMsg = RtnErrMsg & agiPhotoErr35
@@ -212,7 +212,7 @@ Partial Public Class utilities
                 End If
                 Input(i, HorAngles(j))
             Next j
-            If PhotoType = 1 Then
+            If PhotoType = agiTypeC Then
                 'check horiz angles
                 If HorAngles(1) <> 0.0# And HorAngles(1) <> 90.0# And HorAngles(1) <> 270.0# Then
                     RtnErrMsg = RtnErrMsg & agiPhotoErr36
@@ -223,7 +223,7 @@ Partial Public Class utilities
                 If HorAngles(1) = 270.0# Then
                     Typ46kludge = True
                 End If
-            ElseIf PhotoType = 2 Then
+            ElseIf PhotoType = agiTypeB Then
                 'just check that angles are not less than -90 or greater than 90
                 If HorAngles(1) < -90.0# Then RtnErrMsg = RtnErrMsg & agiPhotoErr37
                 If HorAngles(NumHorAngles) > 90.0# Then RtnErrMsg = RtnErrMsg & agiPhotoErr38
@@ -276,7 +276,7 @@ Partial Public Class utilities
                     End If
                     ' The first plane's value at the pole is kept as the reference. Any other
                     ' plane that differs sets the warning.
-                    If PhotoType = 1 Then
+                    If PhotoType = agiTypeC Then
                         If j = 1 And k = m Then
                             AdjacentVert = Candela(j, k)
                         ElseIf k = m Then
@@ -480,7 +480,7 @@ alldone:
                 End If
             End If
 
-            If PhotoType = 1 Then
+            If PhotoType = agiTypeC Then
                 ' A Type 1 set from 0 that stops short of 360, e.g. 0..345 in 15 degree steps,
                 ' gets a 360 plane copied from 0. That gives 25 planes.
                 If HorAngles(1) = 0 And HorAngles(NumHorAngles) >= 270.0# Then
