@@ -1035,7 +1035,6 @@ Partial Public Class ColorWheel
         ' wheel region, but a drag may wander out, so the marker is snapped to the rim at the
         ' same angle.
         If currentState = ColorChooserMouseState.DragInColor AndAlso ratio > 1 Then
-            ratio = 1
             ' user has dragged outside of color hue ring i.e. may have crossed over the saturation region
             newColorPoint = GetPoint(degrees, radius, centerPoint)
         End If
