@@ -665,27 +665,27 @@ Partial Public Class WeatherDatabase
             ' InvalidFieldToRead.
             Select Case currentLine(0)
                 Case "LOCATION"
-                    If currentLine(5) = "" Then Return DbTransactionStatus.MissingData
+                    If currentLine(WeatherStationElementType.StationIndex) = "" Then Return DbTransactionStatus.MissingData
                     ' The station number in field 5 becomes the station index, the primary key and
                     ' the weather table name. Text that CInt cannot convert aborts the load
                     ' through the catch below.
-                    epwData.Index = CInt(currentLine(5))
-                    If currentLine(1) = "" Then Return DbTransactionStatus.MissingData
-                    epwData.City = currentLine(1)
-                    If currentLine(2) = "" Then Return DbTransactionStatus.MissingData
-                    epwData.State = currentLine(2)
-                    If currentLine(3) = "" Then Return DbTransactionStatus.MissingData
-                    epwData.Country = currentLine(3)
-                    If currentLine(6) = "" Then Return DbTransactionStatus.MissingData
-                    epwData.Latitude = CDbl(currentLine(6))
-                    If currentLine(7) = "" Then Return DbTransactionStatus.MissingData
+                    epwData.Index = CInt(currentLine(WeatherStationElementType.StationIndex))
+                    If currentLine(WeatherStationElementType.City) = "" Then Return DbTransactionStatus.MissingData
+                    epwData.City = currentLine(WeatherStationElementType.City)
+                    If currentLine(WeatherStationElementType.State) = "" Then Return DbTransactionStatus.MissingData
+                    epwData.State = currentLine(WeatherStationElementType.State)
+                    If currentLine(WeatherStationElementType.Country) = "" Then Return DbTransactionStatus.MissingData
+                    epwData.Country = currentLine(WeatherStationElementType.Country)
+                    If currentLine(WeatherStationElementType.Latitude) = "" Then Return DbTransactionStatus.MissingData
+                    epwData.Latitude = CDbl(currentLine(WeatherStationElementType.Latitude))
+                    If currentLine(WeatherStationElementType.Longitude) = "" Then Return DbTransactionStatus.MissingData
                     ' EPW longitudes are positive east, so stored longitudes are positive west:
                     ' −71.0 in the file is stored as 71.0.
-                    epwData.Longitude = -(CDbl(currentLine(7))) 'Reverse the sign to be consistent with other formats.
-                    If currentLine(8) = "" Then Return DbTransactionStatus.MissingData
+                    epwData.Longitude = -(CDbl(currentLine(WeatherStationElementType.Longitude))) 'Reverse the sign to be consistent with other formats.
+                    If currentLine(WeatherStationElementType.TimeZone) = "" Then Return DbTransactionStatus.MissingData
                     ' CInt rounds a fractional time zone to a whole hour using banker's rounding:
                     ' 5.5 becomes 6 and 4.5 becomes 4.
-                    epwData.TimeZone = CInt(currentLine(8))
+                    epwData.TimeZone = CInt(currentLine(WeatherStationElementType.TimeZone))
                 Case "DESIGN CONDITIONS",
                      "TYPICAL/EXTREME PERIODS",
                      "GROUND TEMPERATURES",
@@ -697,7 +697,7 @@ Partial Public Class WeatherDatabase
                 Case Else
 
                     'WeatherData Line
-                    If currentLine(0) = "" OrElse currentLine(1) = "" OrElse currentLine(2) = "" OrElse currentLine(3) = "" OrElse currentLine(4) = "" OrElse currentLine(7) = "" OrElse currentLine(14) = "" OrElse currentLine(15) = "" Then
+                    If currentLine(WeatherDataElementType.DateYear) = "" OrElse currentLine(WeatherDataElementType.DateMonth) = "" OrElse currentLine(WeatherDataElementType.DateDay) = "" OrElse currentLine(WeatherDataElementType.DateHour) = "" OrElse currentLine(WeatherDataElementType.DateMinute) = "" OrElse currentLine(WeatherDataElementType.DewPointTemp) = "" OrElse currentLine(WeatherDataElementType.DirectNormalIrradiance) = "" OrElse currentLine(WeatherDataElementType.DiffuseHorizontalIrradiance) = "" Then
                         ' Any blank required column fails the whole file, unlike bad irradiance,
                         ' which only flags the record.
                         Return DbTransactionStatus.MissingData
@@ -707,7 +707,7 @@ Partial Public Class WeatherDatabase
                     ' point, direct normal and diffuse horizontal. The file's hours run 1 to 24,
                     ' so hour 14 becomes 13, and minute 60 becomes 0: a line for hour 14, minute
                     ' 60 is kept as 13:00. The 0 and 1 are the starting SearchIndex and ValidData.
-                    Dim newWeatherDataObj As New WeatherData(CInt(currentLine(0)), CInt(currentLine(1)), CInt(currentLine(2)), CInt(currentLine(3)) - 1, CInt(currentLine(4)) Mod 60, 0, 1, CSng(currentLine(7)), CSng(currentLine(14)), CSng(currentLine(15)))
+                    Dim newWeatherDataObj As New WeatherData(CInt(currentLine(WeatherDataElementType.DateYear)), CInt(currentLine(WeatherDataElementType.DateMonth)), CInt(currentLine(WeatherDataElementType.DateDay)), CInt(currentLine(WeatherDataElementType.DateHour)) - 1, CInt(currentLine(WeatherDataElementType.DateMinute)) Mod 60, 0, 1, CSng(currentLine(WeatherDataElementType.DewPointTemp)), CSng(currentLine(WeatherDataElementType.DirectNormalIrradiance)), CSng(currentLine(WeatherDataElementType.DiffuseHorizontalIrradiance)))
                     ' Records with unusable irradiance are kept but stored with ValidData = 0,
                     ' which hides them from the date lookups in GetStation. They still count
                     ' toward WeatherDataRecordsCount.
