@@ -683,10 +683,10 @@ Partial Module Module1
     ''' The result is in radians. For 1 or -1 the ratio becomes infinite and Atan returns plus or
     ''' minus pi/2; beyond that range Sqrt yields NaN.
     ''' </summary>
-    Public Function gfnArcSin(ByRef Val_Renamed As Double) As Double
+    Public Function gfnArcSin(ByRef Value As Double) As Double
         'Returns the arc sin of a value.
         '-------------------------------
-        gfnArcSin = Atan(Val_Renamed / Sqrt(-Val_Renamed * Val_Renamed + 1))
+        gfnArcSin = Atan(Value / Sqrt(-Value * Value + 1))
     End Function
 #End Region
 

@@ -38,7 +38,7 @@ Partial Public Class utilities
         Dim Recline As String
 
         Dim Keyword As Boolean
-        Dim Solidus As Int16
+        Dim BracketPosition As Int16
         Dim WorkInput As Int32
 
         Dim WorkStr As String
@@ -64,13 +64,13 @@ Partial Public Class utilities
                 Recline = LineInput(FileInput)
 
                 ' Check for ending bracket in Recline, if present then a Keyword
-                Solidus = InStr(Recline, "]")
+                BracketPosition = InStr(Recline, "]")
                 ' A "]" marks a keyword line. Text after the bracket is trimmed and stripped of
                 ' "|", the character that begins every error code in RtnErrMsg.
-                If Solidus > 0 Then
-                    WorkStr1 = Trim(Mid$(Recline, Solidus + 1, 255))
+                If BracketPosition > 0 Then
+                    WorkStr1 = Trim(Mid$(Recline, BracketPosition + 1, 255))
                     WorkStr1 = gfnRemoveChr(WorkStr1, "|", "", "")
-                    WorkStr = Mid$(Recline, 1, Solidus)
+                    WorkStr = Mid$(Recline, 1, BracketPosition)
                     WorkInput = WorkInput + 1
                     ' Keywords is 1-based and grows by one slot per header line; index 0 is never
                     ' filled.
