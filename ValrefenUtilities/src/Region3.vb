@@ -425,7 +425,7 @@ Partial Public Class Region3
 	End Function
 
 	''' <summary>
-	''' Determine containment between 3d netucture polygon and another.
+	''' Determine containment between this 3d polygon and another.
 	''' </summary>
 	Public Function Relate(ByVal region As Region3) As GeometrySpatialRelationship(Of Region3, Region3)
 		Return NetTopologySuite.RelateRegions(Me, region)

@@ -12,7 +12,7 @@ Public Class CalcPointSet
     <DataMember>
     Public Property Points As New CalcPointsList
 
-    ' The serialiser for DataMeterfs will choke on mixes of properties and
+    ' The serialiser for DataContracts will choke on mixes of properties and
     ' data members, so make sure they don't return or set either
     ' the same member or another member that writes thru to the same member.
     <DataMember>
@@ -92,7 +92,7 @@ Public Class CalcPointSet3(Of T As ICalcPoint)
     <DataMember>
     Public Property Points As New List(Of T)
 
-    ' The serialiser for DataMeterfs will choke on mixes of properties and
+    ' The serialiser for DataContracts will choke on mixes of properties and
     ' data members, so make sure they don't return or set either
     ' the same member or another member that writes thru to the same member.
     <DataMember>
