@@ -197,12 +197,6 @@ namespace Valrefen.Core
             }
         }
 
-        private string ConvertToString(byte[] data)
-        {
-            var decoded = Encoding.GetString(data);
-            return decoded.Substring(0, decoded.IndexOf(System.Convert.ToChar(0)));
-        }
-
         #region  IDisposable Support
         #region  FIELDS
 

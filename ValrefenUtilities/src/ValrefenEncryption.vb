@@ -187,9 +187,4 @@ Public Class ValrefenEncryption
             End If
         End Try
     End Sub
-
-    Private Function ConvertToString(ByVal data() As Byte) As String
-        Dim str As String = MyEncoding.GetString(data)
-        Return str.Substring(0, str.IndexOf(ChrW(0)))
-    End Function
 End Class
