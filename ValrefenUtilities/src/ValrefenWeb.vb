@@ -35,15 +35,12 @@ Public Class ValrefenWeb
 			If data IsNot Nothing Then
 				Using writer = New System.IO.StreamWriter(request.GetRequestStream())
 					writer.Write(data)
-					writer.Close()
 				End Using
 			End If
 
 			Using response = DirectCast(request.GetResponse(), System.Net.HttpWebResponse)
 				Using reader = New System.IO.StreamReader(response.GetResponseStream())
 					Dim returnValue = reader.ReadToEnd()
-
-					reader.Close()
 
 					result = returnValue.Trim()
 				End Using
