@@ -4,6 +4,7 @@ using Autodesk.Revit.DB.Analysis;
 using Autodesk.Revit.UI;
 using System;
 using System.Collections.Generic;
+using Valrefen.Core;
 using Valrefen.Revit;
 
 namespace ElumTools;
@@ -75,7 +76,7 @@ public class PDFExportModelPreparationHandler
             if (originalTextType != null)
             {
                 // Create a copy of the text type
-                var newTextType = originalTextType.Duplicate(originalTextType.Name + "_PDFExport");
+                var newTextType = originalTextType.Duplicate((originalTextType.Name + "_PDFExport").GetUniqueName(new FilteredElementCollector(doc).OfClass(typeof(TextNoteType)).Select(x => x.Name)));
 
                 var textTypeElement = doc.GetElement(newTextType.Id) as TextNoteType;
 

@@ -254,6 +254,33 @@ public class ResultsJobsTests(RevitSession revit)
     }
 
     [Fact]
+    public void PrintResultPreparesTwoPlansThatShowResultsInOneDisplayStyle()
+    {
+        var doc = CalcPointsWithResults().Instance.Document;
+        foreach (var id in new[] { 4003L, 4002L })
+        {
+            revit.UIApp.ActiveUIDocument.ActiveView = (View)doc.GetElement(new ElementId(id));
+            Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ViewCalculationResultsCommand()));
+        }
+        var folder = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+        void Export(Form form)
+        {
+            form.Controls.Find("txtFolder", true).Single().Text = folder;
+            ((System.Windows.Forms.CheckBox)form.Controls.Find("chkOpenFile", true).Single()).Checked = false;
+            var views = (System.Windows.Forms.CheckedListBox)form.Controls.Find("chkListViews", true).Single();
+            views.SetItemChecked(views.Items.IndexOf("Level 1 Ceiling"), true);
+            Press(form, "btnOk");
+        }
+        // Each plan's copy of the style's text type, made small for printing, takes a name of its own.
+        var copies = new List<string>();
+        void Copied(object sender, Autodesk.Revit.DB.Events.DocumentChangedEventArgs e) => copies.AddRange(e.GetAddedElementIds().Select(doc.GetElement).OfType<TextNoteType>().Select(t => t.Name));
+        doc.Application.DocumentChanged += Copied;
+        try { RevitSession.Answering(Export, () => Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new PrintResultCommand()))); }
+        finally { doc.Application.DocumentChanged -= Copied; }
+        Assert.Equal(2, copies.Distinct().Count());
+    }
+
+    [Fact]
     public void ViewRenderingHandsThePickedRoomsRenderingAndCalcPointsToTheViewer()
     {
         var instance = CalcPointsWithResults();

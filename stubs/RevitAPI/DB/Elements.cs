@@ -138,6 +138,7 @@ namespace Autodesk.Revit.DB
         public string FamilyName { get; internal set; } = "";
         public virtual ElementType Duplicate(string name)
         {
+            if (Document.Elements.OfType<ElementType>().Any(t => t.GetType() == GetType() && t.FamilyName == FamilyName && t.Name == name)) throw new Exceptions.ArgumentException("The name is already in use for this element type.");
             var copy = (ElementType)Document.CopyElement(this);
             copy.Name = name;
             return copy;
