@@ -75,11 +75,9 @@ namespace ElumTools
                         parameterMgr.RemoveAllProjectParameters(enhancer);
                     }
 
+                    Doc.DeleteWorkingView(ElumToolsWorkingView.RenderPreview);
                     //  Important to keep this last
                     ElumToolsDocumentInfo.Remove(Doc);
-                    // The render preview view is deleted after the document info is removed, at
-                    // the very end, in keeping with the ordering note above.
-                    Doc.DeleteWorkingView(ElumToolsWorkingView.RenderPreview);
 
                     return ConfirmCompletion();
                 }
