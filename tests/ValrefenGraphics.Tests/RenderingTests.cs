@@ -1,5 +1,6 @@
 using System.Drawing;
 using Valrefen.Core;
+using Valrefen.Core.CalcPoints;
 using Valrefen.Graphics.OpenGL;
 using Xunit;
 
@@ -88,5 +89,18 @@ public class RenderingTests
         int top = Enumerable.Range(0, 100).First(y => Enumerable.Range(0, 200).Any(x => image.GetPixel(x, y) is { R: > 200, G: < 80, B: < 80 }));
         bool labels = Enumerable.Range(0, 200).Any(x => Enumerable.Range(0, top).Any(y => image.GetPixel(x, y).GetBrightness() < 0.3f));
         Assert.True(labels, "no dark label pixels above the bar");
+    }
+
+    [Fact]
+    public void ObserverMarkerStandsAtTheObserverAndPointsItsWay()
+    {
+        var renderer = new Renderer("Scene");
+        var observer = Observer.Static("o1", new Vector3(10, 20, 0), Vector3.UnitY);
+        var series = new Series("s1", "d1", Metric.Illuminance, [], MeterAiming.Variable, [], null, [observer]);
+        new CalcPointsAndContoursRenderer(renderer, new CalcPointsDisplayStyle()).Draw(new SimpleDefinition("Floor", "d1", null, Metric.Illuminance, null, null), series, null);
+
+        // The direction arrow's barbs stand 2*sqrt(2) from the observer along its direction, one either side.
+        foreach (var barb in new[] { new Vector3(9, 20 + 2 * Math.Sqrt(2), 0), new Vector3(11, 20 + 2 * Math.Sqrt(2), 0) })
+            Assert.Contains(renderer.Nodes(), n => (n - barb).Magnitude() < 1e-6);
     }
 }

@@ -424,7 +424,10 @@ public class CalcPointsAndContoursRenderer
             var pTemp = Polygon3.CreateArrow(ls, ls.Length, size / 2, 0);
             lines.Add(pTemp.ToLineString());
         }
-        lines = lines.TransformValrefen(this.Transform).ToList();
+        // The marker is turned from +X to the observer's direction, moved to its position and then
+        // given the same transform as the regions.
+        var t = Transform3.CreateRotation(Vector3.UnitX, observer.Direction ?? Vector3.UnitX).Translate(observer.Position).PreMultiply(this.Transform);
+        lines = lines.TransformValrefen(t).ToList();
         this.Renderer.AddLines(lines);
         if (rd != null)
         {
