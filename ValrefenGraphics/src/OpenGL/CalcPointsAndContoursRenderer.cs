@@ -210,7 +210,7 @@ public class CalcPointsAndContoursRenderer
         var d = definition as SimpleDefinition;
         if (d == null)
         {
-            d = (definition as ProjectedDefinition).SimpleDefinition;
+            d = (definition as ProjectedDefinition)?.SimpleDefinition;
             if (d?.GetSeriesGeometry(series.Id) is Region3 r)
             {
                 clippingRegion = SpatialMapCreator.MergePatches(d, series, r.Transform2D);
