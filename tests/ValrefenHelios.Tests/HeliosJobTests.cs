@@ -217,6 +217,29 @@ namespace ValrefenHelios.Tests
         }
 
         [Fact]
+        public void DisplayDataFileGivesItsTrianglesWithTheirColours()
+        {
+            // A header (386 bytes) of one opaque surface, then that surface: one white triangle.
+            var path = Path.Combine(Folder, "Room.rendering.ddf");
+            using (var writer = new BinaryWriter(File.Create(path)))
+            {
+                writer.Write("DDF1".PadRight(10, '\0').ToCharArray());
+                writer.Write(new byte[6 * 8]);
+                writer.Write(1u);
+                writer.Write(new byte[11 * 4 + 5 * 4 + 2 * 2 + 128 * 2]);
+                writer.Write(new byte[33 + 1 + 2 + 2]);
+                foreach (var n in new uint[] { 3, 3, 0, 1, 2 }) writer.Write(n);
+                foreach (var f in new float[] { 0, 0, 0, 1, 0, 0, 0, 1, 0, 1, 1, 1, 1, 1, 1, 1, 1, 1 }) writer.Write(f);
+            }
+
+            var data = new Valrefen.Helios.DisplayData.DisplayData();
+            data.Parse(path);
+            var triangle = Assert.Single(data.Polygons);
+            Assert.Equal(new[] { Vector3.Origin, Vector3.UnitX, Vector3.UnitY }, triangle.Nodes);
+            Assert.All(triangle.Colors, c => Assert.Equal(new Color4(1, 1, 1, 1), c));
+        }
+
+        [Fact]
         public void RaytraceFillsTheImageAndSavesItAsHdr()
         {
             var helios = CalculateWorld();

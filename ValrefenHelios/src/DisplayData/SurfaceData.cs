@@ -117,7 +117,8 @@ namespace Valrefen.Helios.DisplayData
             for (var i = 0; i < Indices.Count; i += 3)
             {
                 var p = new Vector3[] { Positions[Indices[i]], Positions[Indices[i + 1]], Positions[Indices[i + 2]] };
-                var v = new double[] { Values[Indices[i]], Values[Indices[i + 1]], Values[Indices[i + 2]] };
+                // The surface record holds no vertex values, so Values stays empty and the triangles take none.
+                var v = Values.Count > 0 ? new double[] { Values[Indices[i]], Values[Indices[i + 1]], Values[Indices[i + 2]] } : null;
                 var c = new Color4[] { Colors[Indices[i]], Colors[Indices[i + 1]], Colors[Indices[i + 2]] };
                 var t = TextureId > 0 ? new Vector2[] { TextureCoordinates[Indices[i]], TextureCoordinates[Indices[i + 1]], TextureCoordinates[Indices[i + 2]] } : null;
                 polygons.Add(new Polygon3(p, v, t, c, false));
