@@ -183,15 +183,6 @@ Partial Public Class WeatherDatabase
                     MessageBox.Show(ex.ToString)
                 End Try
                 conn.Close()
-
-            Else
-                If IO.File.Exists(SiteDatabasePath & "-journal") Then
-                    Try
-                        IO.File.Delete(SiteDatabasePath & "-journal")
-                    Catch ex As Exception
-
-                    End Try
-                End If
             End If
         Catch ex As Exception
             MessageBox.Show("SiteDatabase: " & Me.GetErrorMessage(DbTransactionStatus.FailedToCreateDB) & vbCrLf & vbCrLf & ex.ToString)
@@ -227,15 +218,6 @@ Partial Public Class WeatherDatabase
                     MessageBox.Show(ex.ToString)
                 End Try
                 conn.Close()
-
-            Else
-                If IO.File.Exists(WeatherDatabasePath & "-journal") Then
-                    Try
-                        IO.File.Delete(WeatherDatabasePath & "-journal")
-                    Catch ex As Exception
-
-                    End Try
-                End If
             End If
         Catch ex As Exception
             MessageBox.Show("WeatherDatabase: " & Me.GetErrorMessage(DbTransactionStatus.FailedToCreateDB) & vbCrLf & vbCrLf & ex.ToString)

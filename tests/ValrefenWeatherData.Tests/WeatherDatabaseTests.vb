@@ -95,6 +95,26 @@ Public Class WeatherDatabaseTests
         Assert.Null(WeatherStation.Site)
     End Sub
 
+    <Fact>
+    Public Sub Restart_RollsBackAWriteCutShortByACrash()
+        db.AddSite(New WeatherSite("Office", 41.5, 74.25))
+        db.AddSite(New WeatherSite(New String("y"c, 3000), 0, 0))
+        db.AddSite(New WeatherSite(New String("y"c, 3000), 0, 0))
+        ' Adding a site too big for the page cache writes the renamed first site to the file before
+        ' the commit; the files copied then are what a crash leaves: the database and its journal.
+        db.BeginTransaction()
+        db.ModifySite(New WeatherSite("Moved", 0, 0) With {.Index = 1})
+        db.AddSite(New WeatherSite(New String("x"c, 4000000), 0, 0))
+        Dim crash = Directory.CreateDirectory(Path.Combine(folder, "Crash")).FullName
+        File.Copy(db.SiteDatabasePath, Path.Combine(crash, "Sites.db"))
+        File.Copy(db.SiteDatabasePath & "-journal", Path.Combine(crash, "Sites.db-journal"))
+        db.RollbackTransaction()
+
+        Dim restarted As New WeatherDatabase(Path.Combine(crash, "Sites.db"), Path.Combine(crash, "Weather.db")) With {.Verbose = False}
+        Assert.Equal("Office", restarted.GetSite(1).Name)
+        restarted.CloseConnection()
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         db.CloseConnection()
         Directory.Delete(folder, True)
