@@ -193,8 +193,8 @@ Namespace PolyBoolean
                         Exit For ' Get new polygon (if not ends) and contour 0.
                     End If
                 Next
-                If iPolygon < 0 Then
-                    Exit For ' Get new polygon (if any).
+                If iPolygon >= Polygons.Count - 1 Then
+                    Exit For ' No polygon left: the loop's end was taken before any removal.
                 End If
             Next
             Return True
