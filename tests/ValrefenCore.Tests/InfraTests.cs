@@ -25,6 +25,16 @@ public class InfraTests
     }
 
     [Fact]
+    public void SerializerCreatesOnlyTheProgramsOwnTypesNamedInJson()
+    {
+        var style = new TextStyle(new FontSettings("Arial", 12), new Color4(0.5, 0.25, 0, 1), TextMode.DoubleSided);
+        var serializer = new ValrefenDataContractSerializer<object> { SerializationMode = Mode.JsonDotNetJson };
+
+        Assert.Equal(style, serializer.Deserialize(serializer.Serialize(new Version(2, 1), style)).DataObject);
+        Assert.Null(serializer.Deserialize("{\"DataVersion\":\"2.1\",\"DataObject\":{\"$type\":\"System.Text.StringBuilder, mscorlib\"}}"));
+    }
+
+    [Fact]
     public void SettingsProviderLoadsSavedSettingsAndSavingNullRemovesThem()
     {
         var path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".xml");

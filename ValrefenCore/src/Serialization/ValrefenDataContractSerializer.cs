@@ -557,6 +557,7 @@ namespace Valrefen.Core.Serialization
                 },
 
                 TypeNameHandling = TypeNameHandling.Auto,
+                SerializationBinder = OwnTypesBinder.Instance,
                 ObjectCreationHandling = ObjectCreationHandling.Replace,
             };
             return settings;
@@ -574,6 +575,7 @@ namespace Valrefen.Core.Serialization
                 },
 
                 TypeNameHandling = TypeNameHandling.Auto,
+                SerializationBinder = OwnTypesBinder.Instance,
                 ObjectCreationHandling = ObjectCreationHandling.Replace,
 
                 ReferenceLoopHandling = ReferenceLoopHandling.Ignore,
@@ -600,6 +602,38 @@ namespace Valrefen.Core.Serialization
                 ".json" => Path.ChangeExtension(filepath, ".xml"),
                 _ => filepath
             };
+        }
+
+        /// <summary>
+        /// Lets the type names in JSON content name only the program's own types (of the Valrefen,
+        /// ElumTools and QuavoTia assemblies), basic and collection types of the framework, and
+        /// arrays and generic types made of these, so content cannot have any other type created.
+        /// </summary>
+        private sealed class OwnTypesBinder : Newtonsoft.Json.Serialization.DefaultSerializationBinder
+        {
+            public static readonly OwnTypesBinder Instance = new();
+
+            public override Type BindToType(string? assemblyName, string typeName)
+            {
+                var type = base.BindToType(assemblyName, typeName);
+                return IsOwnType(type) ? type : throw new JsonSerializationException($"Type {typeName} is not allowed in the content.");
+            }
+
+            private static bool IsOwnType(Type type)
+            {
+                if (type.HasElementType)
+                {
+                    return IsOwnType(type.GetElementType()!);
+                }
+                if (type.IsGenericType && !type.IsGenericTypeDefinition)
+                {
+                    return IsOwnType(type.GetGenericTypeDefinition()) && type.GetGenericArguments().All(IsOwnType);
+                }
+                var assemblyName = type.Assembly.GetName().Name;
+                return assemblyName.StartsWith("Valrefen.") || assemblyName.StartsWith("ElumTools") || assemblyName.StartsWith("QuavoTia")
+                    || type.IsPrimitive || type == typeof(string) || type == typeof(object)
+                    || type.Namespace is "System.Collections.Generic" or "System.Collections.Immutable" or "System.Collections.ObjectModel";
+            }
         }
     }
 }
