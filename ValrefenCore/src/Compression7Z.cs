@@ -307,8 +307,8 @@ public static partial class Compression7Z
 
 	/// <summary>
 	/// Arguments are joined with spaces, so callers must quote paths themselves. -mmt enables
-	/// multithreading and -y answers all prompts yes. Failures are only logged, and the exit code
-	/// is never checked.
+	/// multithreading and -y answers all prompts yes. Failures, a nonzero exit code among them, are
+	/// logged and thrown, so the caller does not put the temporary file in place.
 	/// </summary>
 	private static void RunProcess(string command, IEnumerable<string> switches, string archiveFilePath, string workingDirectoryPath, IEnumerable<string> arguments)
 	{
@@ -332,6 +332,11 @@ public static partial class Compression7Z
 				process.Start();
 
 				process.WaitForExit();
+
+				if (process.ExitCode != 0)
+				{
+					throw new InvalidOperationException($"Exit code {process.ExitCode}");
+				}
 			}
 			catch (Exception e)
 			{
@@ -342,6 +347,7 @@ public static partial class Compression7Z
 					process.StartInfo.Arguments
 				});
 				e.Log(message);
+				throw;
 			}
 		}
 	}

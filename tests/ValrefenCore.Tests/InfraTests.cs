@@ -80,6 +80,8 @@ public class InfraTests
         try
         {
             Assert.ThrowsAny<Exception>(() => Compression7Z.Decompress(new byte[] { 1, 2, 3 }, new FileInfo(path)));
+            // So does an update of that file that the command-line tool could not make.
+            Assert.ThrowsAny<Exception>(() => Compression7Z.Update(folder, new FileInfo(path), Compression7Z.Options.Normal));
         }
         finally
         {
