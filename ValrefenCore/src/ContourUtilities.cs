@@ -553,25 +553,40 @@ namespace Valrefen.Core
 
             switch (relation)
             {
-                // Single-node touches, fully flat EEE and one-node-equal-with-others-straddling
-                // cases give null; the last are sliver cases handled by the neighbouring cut
-                // through the equal node is not traced here.
+                // Single-node touches and the fully flat EEE case give null.
                 case Relation.BBB:
                 case Relation.AAA:
                 case Relation.EEE:
                 case Relation.EAA:
                 case Relation.EBB:
-                case Relation.EAB:
-                case Relation.EBA:
                 case Relation.AEA:
                 case Relation.BEB:
-                case Relation.AEB:
-                case Relation.BEA:
                 case Relation.AAE:
                 case Relation.BBE:
+                    return null;
+                // One node lies on the level and the other two straddle it, so the line runs from
+                // that node to the crossing on the opposite edge.
+                case Relation.EAB:
+                case Relation.EBA:
+                    return new LineString3(new[]
+                    {
+                        triangle.Nodes[0],
+                        ContourUtilities.InterpolatePosition(triangle.Edge(1), value, valueB, valueC)
+                    });
+                case Relation.AEB:
+                case Relation.BEA:
+                    return new LineString3(new[]
+                    {
+                        triangle.Nodes[1],
+                        ContourUtilities.InterpolatePosition(triangle.Edge(2), value, valueC, valueA)
+                    });
                 case Relation.ABE:
                 case Relation.BAE:
-                    return null;
+                    return new LineString3(new[]
+                    {
+                        triangle.Nodes[2],
+                        ContourUtilities.InterpolatePosition(triangle.Edge(0), value, valueA, valueB)
+                    });
                 // Two nodes lie exactly on the level and the third is off it, so the isoline is
                 // the shared edge itself.
                 case Relation.EEA:

@@ -189,6 +189,18 @@ public class GeometryTests
     }
 
     [Fact]
+    public void IsolineRunsFromANodeOnTheLevelToTheOppositeEdge()
+    {
+        var triangle = new Polygon3(new Vector3(0, 0, 0), new Vector3(2, 0, 0), new Vector3(0, 2, 0)).WithValues(new double[] { 1, 2, 0 });
+
+        var line = ContourUtilities.CreateIsoline(triangle, 1);
+
+        Assert.NotNull(line);
+        AssertClose(new Vector3(0, 0, 0), line.Nodes[0]);
+        AssertClose(new Vector3(1, 1, 0), line.Nodes[1]);
+    }
+
+    [Fact]
     public void ColorMapInterpolatesInRgbAndTheLongWayRoundTheHue()
     {
         var values = new[] { 0d, 100d };
