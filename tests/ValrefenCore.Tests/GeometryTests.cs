@@ -201,6 +201,17 @@ public class GeometryTests
     }
 
     [Fact]
+    public void RecommendedSpacingFollowsTheGeometryOfACopy()
+    {
+        var definition = new SimpleDefinition("Floor", "1", null, Metric.Illuminance, new SimpleGeometry(new Region3(new Surface3(Polygon3.CreateRectangle(10, 10, Vector3.Origin)))), null);
+        Assert.Equal(1.43, definition.MaximumRecommendedCalcPointSpacing, 2);
+
+        var copy = definition.WithGeometry(new SimpleGeometry(new Region3(new Surface3(Polygon3.CreateRectangle(100, 100, Vector3.Origin)))));
+
+        Assert.Equal(7.15, copy.MaximumRecommendedCalcPointSpacing, 2);
+    }
+
+    [Fact]
     public void ColorMapInterpolatesInRgbAndTheLongWayRoundTheHue()
     {
         var values = new[] { 0d, 100d };

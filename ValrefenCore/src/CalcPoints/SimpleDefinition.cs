@@ -79,9 +79,10 @@ namespace Valrefen.Core.CalcPoints
         /// </summary>
         private SimpleDefinition ShallowCopyWith(Action<SimpleDefinition> action)
         {
-            // The copy keeps the cached recommended spacing, so changing geometry or options
-            // through a With method does not recompute it.
+            // The copy drops the cached recommended spacing, so it is computed for the copy's own
+            // geometry.
             SimpleDefinition copy = (SimpleDefinition)MemberwiseClone();
+            copy._MaximumRecommendedCalcPointSpacing = 0;
             action(copy);
             return copy;
         }
