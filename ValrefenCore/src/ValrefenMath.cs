@@ -347,18 +347,17 @@ namespace Valrefen.Core
         #region Interpolation
 
         /// <summary>
-        /// Returns the fraction of position between the two ends. The early returns give the end
-        /// value itself, not 0 or 1, so they match the fraction only for 0 and 1.
+        /// Returns the fraction of position between the two ends: 0 at the first end, 1 at the second.
         /// </summary>
         public static double InterpolateLinear(double position, double position1, double position2)
         {
             if (position == position1)
             {
-                return position1;
+                return 0;
             }
             if (position == position2)
             {
-                return position2;
+                return 1;
             }
             return (position - position1) / (position2 - position1);
         }

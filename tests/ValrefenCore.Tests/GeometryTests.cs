@@ -212,6 +212,13 @@ public class GeometryTests
     }
 
     [Fact]
+    public void InterpolationGivesTheFractionAtTheEnds()
+    {
+        Assert.Equal(0, ValrefenMath.InterpolateLinear(5, 5, 10));
+        Assert.Equal(1, ValrefenMath.InterpolateLinear(10, 5, 10));
+    }
+
+    [Fact]
     public void ColorMapInterpolatesInRgbAndTheLongWayRoundTheHue()
     {
         var values = new[] { 0d, 100d };
