@@ -109,11 +109,13 @@ public class CalculationTaskManager
 
             if (task.Status == CalculationTaskStatus.Completed)
             {
-                // Removes every file whose name holds the calculation id, not just the task file,
-                // so a completed calculation leaves nothing behind.
+                // Once its task file is deleted above, removes every file whose name holds the
+                // calculation id, so a completed calculation leaves nothing behind; an untracked
+                // one kept for four hours keeps its files too.
                 var filesAssoiciatedWithTask = taskFolder.GetFiles().Where(x => x.Name.Contains(task.CalculationId));
-                foreach (var taskFile in filesAssoiciatedWithTask)
-                    DeleteTaskFile(taskFile);
+                if (!File.Exists(file.FullName))
+                    foreach (var taskFile in filesAssoiciatedWithTask)
+                        DeleteTaskFile(taskFile);
             }
             else
             {

@@ -2,6 +2,8 @@ using Autodesk.Revit.ApplicationServices;
 using Autodesk.Revit.DB;
 using Autodesk.Revit.DB.ExtensibleStorage;
 using Valrefen.Core;
+using Valrefen.Core.Serialization;
+using Valrefen.Helios;
 using Valrefen.Revit;
 using Xunit;
 using Material = Autodesk.Revit.DB.Material;
@@ -132,5 +134,22 @@ public class ValrefenRevitTests
         // The set's export is blocked (the recommended answer), so it no longer runs the calculation.
         doc.InvokeTransaction(() => ElementTransformUtils.MoveElement(doc, office.Id, new XYZ(1, 0, 0)), "Move office");
         Assert.Equal("", Assert.Single(doc.ProjectInformation.CalculationSets).ActiveCalculationId);
+    }
+
+    [Fact]
+    public void CalculationTaskManager_KeepsTheFilesOfAnUntrackedTaskCompletedWithinFourHours()
+    {
+        StartAddIn();
+        // A temporary folder of its own, apart from the one the start cleans up in the background.
+        ApplicationData.Settings = new ApplicationSettings { FileSystem = new FileSystemSettings { UserLocalTemporaryFolderPath = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString()) } };
+        // The viewer finished a calculation of an earlier session: its task file and results are fresh.
+        var folder = ApplicationData.FileSystem.UserLocalTemporaryCalculationTasksFolder;
+        var task = new CalculationTask("calc-9", "", "", "Office.env", folder.FullName);
+        task.End(true);
+        new ValrefenDataContractSerializer<CalculationTask>().SaveFile(new Version(1, 0), task, task.TaskUpdateFilePath);
+        File.WriteAllText(Path.Combine(folder.FullName, "Office.calc-9.calcInfo"), "{}");
+
+        Assert.Empty(new CalculationTaskManager().GetActiveTasks());
+        Assert.Equal(2, folder.GetFiles().Count(f => f.Name.Contains("calc-9")));
     }
 }
