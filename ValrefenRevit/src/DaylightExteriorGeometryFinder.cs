@@ -76,9 +76,6 @@ public class DaylightExteriorGeometryFinder
     private void Find(IEnumerable<LineSegment3> rays)
     {
         Profiler.Toggle("Intersector.Total");
-        // Clearing here means duplicates are only removed within one portal's rays, so an element
-        // seen by two portals is added twice.
-        ElementIdsByDocument = new Dictionary<ElementId, HashSet<ElementId>>();
 
         foreach (LineSegment3 line in rays)
         {

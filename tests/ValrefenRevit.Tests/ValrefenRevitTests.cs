@@ -152,4 +152,28 @@ public class ValrefenRevitTests
         Assert.Empty(new CalculationTaskManager().GetActiveTasks());
         Assert.Equal(2, folder.GetFiles().Count(f => f.Name.Contains("calc-9")));
     }
+
+    [Fact]
+    public void DaylightExteriorGeometryFinder_ListsAnElementSeenThroughTwoWindowsOnce()
+    {
+        StartAddIn();
+        var doc = OpenSample();
+        var window = (FamilyInstance)Get(doc, 94006);
+        // A second window in the same wall: both look onto the wall across the room.
+        FamilyInstance second = null;
+        doc.InvokeTransaction(() =>
+        {
+            window.Symbol.Activate();
+            second = doc.Create.NewFamilyInstance(new XYZ(20, 0, 7), window.Symbol, window.Host, Autodesk.Revit.DB.Structure.StructuralType.NonStructural);
+        }, "Add window");
+        var portals = new[] { window, second }.Select(w => DaylightPortal.Create(w, MaterialMap.GetMaterialMaps(doc)));
+
+        // The finder reports its timings in a message box, closed here.
+        EventHandler close = (_, _) => System.Windows.Forms.Application.OpenForms.Cast<System.Windows.Forms.Form>().ToList().ForEach(f => f.Close());
+        System.Windows.Forms.Application.Idle += close;
+        var found = new DaylightExteriorGeometryFinder((View3D)Get(doc, 4001), new SphericalRayCreator(15)).Find(portals).Select(e => e.Id.Value).ToList();
+        System.Windows.Forms.Application.Idle -= close;
+        Assert.Contains(2003, found);
+        Assert.Equal(found.Distinct(), found);
+    }
 }
