@@ -268,7 +268,7 @@ namespace Valrefen.Revit
         /// <param name="SharedParameter">The Shared Parameter itself. This contains the parameter definition retrieval logic.</param>
         /// <param name="parameterGroup">The group to place the parameter under in the parameters list.</param>
         /// <param name="categories">Categories to bind to.</param>
-        protected void BindParameter(DefinitionGroup definitionGroup, bool instanceBinding, SharedParameter SharedParameter, ForgeTypeId parameterGroup, params BuiltInCategory[] categories)
+        protected internal void BindParameter(DefinitionGroup definitionGroup, bool instanceBinding, SharedParameter SharedParameter, ForgeTypeId parameterGroup, params BuiltInCategory[] categories)
         {
             // These checks return before any call into the document, so a missing piece is logged
             // once per parameter and does not throw.

@@ -593,7 +593,8 @@ public class SharedParametersEnhancer : ParameterManagerBase, IDisposable
     /// <summary>
     /// A parameter with a TM32 equivalent is moved there: its GUID is removed from the main file,
     /// and the equivalent's definition is fetched from the TM32 creator under the equivalent's
-    /// group. All other parameters are looked up in the main file under groupName.
+    /// group. All other parameters are looked up in the TM32 file under groupName. The fetched
+    /// definition is then bound to the project from the TM32 file.
     /// </summary>
     private void UpdateParameterInternal(
         string groupName,
@@ -682,9 +683,9 @@ public class SharedParametersEnhancer : ParameterManagerBase, IDisposable
             {
                 try
                 {
-                    if (MainParametersCreator != null)
+                    if (SharedParameterTM32FileCreator != null)
                     {
-                        parameterDefinition = GetParameterDefinition(MainParametersCreator, groupName, parameter);
+                        parameterDefinition = GetParameterDefinition(SharedParameterTM32FileCreator, groupName, parameter);
                         if (parameterDefinition == null)
                         {
                             $"SharedParametersEnhancer.UpdateParameterInternal: GetParameterDefinition returned null for parameter '{parameter}', group '{groupName}'".Log();
@@ -692,13 +693,22 @@ public class SharedParametersEnhancer : ParameterManagerBase, IDisposable
                     }
                     else
                     {
-                        $"SharedParametersEnhancer.UpdateParameterInternal: MainParametersCreator is null for parameter '{parameter}'".Log();
+                        $"SharedParametersEnhancer.UpdateParameterInternal: SharedParameterTM32FileCreator is null for parameter '{parameter}'".Log();
                     }
                 }
                 catch (Exception ex)
                 {
                     ex.Log($"SharedParametersEnhancer.UpdateParameterInternal: Exception getting definition for parameter '{parameter}', group '{groupName}'");
                 }
+            }
+
+            // Binds the fetched definition to the project with the binding kind, properties group
+            // and categories asked for; the binding skips remove mode and obsolete parameters.
+            if (parameterDefinition != null)
+            {
+                Document.Application.SharedParametersFilename = Manager.TM32SharedParameterPath;
+                var definitionGroup = Document.Application.OpenSharedParameterFile()?.Groups.get_Item(parameterDefinitionTM?.Item2 ?? groupName);
+                new SharedParameterInitializer(Document, Manager).BindParameter(definitionGroup, instanceBinding, parameterDefinitionTM?.Item1 ?? parameter, parameterGroup, categories);
             }
         }
         catch (Exception ex)

@@ -176,4 +176,19 @@ public class ValrefenRevitTests
         Assert.Contains(2003, found);
         Assert.Equal(found.Distinct(), found);
     }
+
+    [Fact]
+    public void SharedParameterManager_BindsTheOptionalLuminaireParametersWhenTheSettingsAskForThem()
+    {
+        StartAddIn();
+        ApplicationData.Settings.Calculation.Luminaires.ParameterMode = LuminaireParameterMode.RequiredAndOptional;
+        var doc = OpenSample();
+        var parameters = new SharedParameterManager(doc);
+        doc.InvokeTransaction(() => parameters.SetupSharedParametersFile(), "Update Project Parameters");
+
+        var type = Get(doc, 1202);
+        Assert.NotNull(type.SharedParameter(SharedParameter.Depth));
+        Assert.NotNull(type.SharedParameter(SharedParameter.HousingColor));
+        Assert.Null(Get(doc, 3101).SharedParameter(SharedParameter.Depth));
+    }
 }
