@@ -112,10 +112,12 @@ public class CalculationTaskManager
                 // Once its task file is deleted above, removes every file whose name holds the
                 // calculation id, so a completed calculation leaves nothing behind; an untracked
                 // one kept for four hours keeps its files too.
-                var filesAssoiciatedWithTask = taskFolder.GetFiles().Where(x => x.Name.Contains(task.CalculationId));
                 if (!File.Exists(file.FullName))
+                {
+                    var filesAssoiciatedWithTask = taskFolder.GetFiles().Where(x => x.Name.Contains(task.CalculationId));
                     foreach (var taskFile in filesAssoiciatedWithTask)
                         DeleteTaskFile(taskFile);
+                }
             }
             else
             {
