@@ -212,6 +212,22 @@ public class GeometryTests
     }
 
     [Fact]
+    public void RoadwayLaneShorterThanItsMinimumCountStillGetsTheMinimumPointsAlong()
+    {
+        // A 20 m lane with points at most 3 m apart, half a spacing from each end, at least ten
+        // along; 3 m apart only seven fit. Across the 3.5 m lane three rows fit 1 m apart.
+        var along = new AlongRoadwayCalcPointsOptions(AlongRoadwayPointsSpacingMode.PerLuminaireCycle, null, new RoadwayDynamicSpacingOptions(10, 3, 0.5, 0.5));
+        var across = new AcrossRoadwayCalcPointsOptions(AcrossRoadwayPointsSpacingMode.PerLane, AcrossRoadwayPointsSpacingPerLaneMode.Dynamic, null, null, new RoadwayDynamicSpacingOptions(3, 1, 0.5, 0.5));
+        var options = new RoadwayOptions(new RoadwayCalcPointsOptions(across, along), new RoadwayObserverOptions(ObserverRoadwayLocationType.None, 1.5, null, null));
+        var standard = new RoadwayStandard("Lane", null, new Dictionary<Metric, RoadwayOptions> { [Metric.Illuminance] = options }, null);
+        var roadway = new RoadwaySection(BaselineType.Right, new LineSegment3(Vector3.Origin, new Vector3(20, 0, 0)), false, new[] { new LaneSection(LaneType.PrimaryDirection, 3.5) });
+
+        var series = Assert.Single(new RoadwayDefinition(roadway, standard).CreateCalcPoints());
+
+        Assert.True(series.CalcPointsCount >= 3 * 10, $"{series.CalcPointsCount} points");
+    }
+
+    [Fact]
     public void InterpolationGivesTheFractionAtTheEnds()
     {
         Assert.Equal(0, ValrefenMath.InterpolateLinear(5, 5, 10));

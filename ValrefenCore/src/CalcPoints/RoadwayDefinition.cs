@@ -219,9 +219,6 @@ namespace Valrefen.Core.CalcPoints
             var totalEndBuffer = endBuffer + endSpacingBufferFactor * spacing;
             // Prepare
             var totalDistance = endDistance - startDistance - totalStartBuffer - totalEndBuffer;
-            // Fence-post count of the unadjusted span, used as the divisor when the spacing must
-            // shrink.
-            var totalPointsCount = Math.Floor(totalDistance / spacing) + 1;
             var remainderDistance = totalDistance % spacing;
             // Distances
             var offset = center ? remainderDistance * 0.5 : 0;
@@ -243,9 +240,10 @@ namespace Valrefen.Core.CalcPoints
             var adjustedTotalPointsCount = Math.Floor(adjustedTotalDistance / spacing) + 1;
             if (adjustedTotalPointsCount < minimumPointsCount)
             {
-                // Retries once with a smaller spacing and a minimum count of 0, which ends the
-                // recursion.
-                return CalculateSpacingDistances(adjustedTotalDistance / totalPointsCount, startDistance, endDistance, center, startOffset, minimumStartSpacingOffsetFactor, maximumStartSpacingOffsetFactor, startBuffer, endBuffer, startSpacingBufferFactor, endSpacingBufferFactor, 0);
+                // Retries once with a minimum count of 0, which ends the recursion, and the spacing
+                // whose span between the buffers holds the minimum count of spacings, so at least
+                // that many points fit.
+                return CalculateSpacingDistances((endDistance - startDistance - startBuffer - endBuffer - startOffset) / (minimumPointsCount + startSpacingBufferFactor + endSpacingBufferFactor), startDistance, endDistance, center, startOffset, minimumStartSpacingOffsetFactor, maximumStartSpacingOffsetFactor, startBuffer, endBuffer, startSpacingBufferFactor, endSpacingBufferFactor, 0);
             }
 
             // Results
