@@ -220,14 +220,19 @@ public class SignedDistanceFieldCreator
                             if (dx == 0 && dy == 0) continue;
                             if (IsInside(image[destX, destY])) continue;
                             var distance = Math.Sqrt(CalcuateSquareDistance(0, 0, dx, dy));
-                            grid[x, y] = Math.Min(grid[x, y], distance);
-                            // X and Y minima are taken independently, so the pair need not be one
-                            // real neighbour's offset.
-                            xOffset[x, y] = Math.Min(xOffset[x, y], dx);
-                            yOffset[x, y] = Math.Min(yOffset[x, y], dy);
-                            grid[destX, destY] = Math.Max(grid[destX, destY], -distance);
-                            xOffset[destX, destY] = Math.Max(xOffset[destX, destY], -dx);
-                            yOffset[destX, destY] = Math.Max(yOffset[destX, destY], -dy);
+                            // Each pixel keeps the offset of the nearest pixel of the other kind.
+                            if (distance <= grid[x, y])
+                            {
+                                grid[x, y] = distance;
+                                xOffset[x, y] = dx;
+                                yOffset[x, y] = dy;
+                            }
+                            if (-distance >= grid[destX, destY])
+                            {
+                                grid[destX, destY] = -distance;
+                                xOffset[destX, destY] = -dx;
+                                yOffset[destX, destY] = -dy;
+                            }
                         }
                     }
                 }

@@ -228,6 +228,27 @@ public class GeometryTests
     }
 
     [Fact]
+    public void SignedDistanceField2DPointsToTheNearestEdge()
+    {
+        // One row: outside, outside, inside, inside, outside. The second inside pixel's nearest
+        // outside pixel lies one to its right, and so does the second outside pixel's nearest
+        // inside pixel; red carries the x offset, -3 to 3 onto 0 to 1.
+        var image = new SixLabors.ImageSharp.Image<SixLabors.ImageSharp.PixelFormats.Rgba32>(5, 1);
+        image[2, 0] = image[3, 0] = new SixLabors.ImageSharp.PixelFormats.Rgba32(255, 255, 255, 255);
+        SixLabors.ImageSharp.Image<SixLabors.ImageSharp.PixelFormats.Rgba32> field;
+
+        // The creator shows its timing report in a message box, closed as it opens.
+        EventHandler close = (sender, e) => System.Windows.Forms.Application.OpenForms.Cast<System.Windows.Forms.Form>().ToList().ForEach(form => form.Close());
+        System.Windows.Forms.Application.Idle += close;
+        try { field = new SignedDistanceFieldCreator(3).Create2D(image); }
+        finally { System.Windows.Forms.Application.Idle -= close; }
+
+        var oneToTheRight = new SixLabors.ImageSharp.PixelFormats.Rgba32(2 / 3f, 0.5f, 0, 1);
+        Assert.Equal(oneToTheRight, field[3, 0]);
+        Assert.Equal(oneToTheRight, field[1, 0]);
+    }
+
+    [Fact]
     public void InterpolationGivesTheFractionAtTheEnds()
     {
         Assert.Equal(0, ValrefenMath.InterpolateLinear(5, 5, 10));
