@@ -22,8 +22,13 @@ namespace Valrefen.Core.IESTM33
 		public Luminaire Luminaire { get; set; }
 		[DataMember]
 		public Equipment Equipment { get; set; }
+		/// <summary>
+		/// A luminaire may have several emitters (Luminaire.NumEmitter); XmlSerializer reads every
+		/// Emitter element into this list.
+		/// </summary>
 		[DataMember(IsRequired = true)]
-		public Emitter Emitter { get; set; }
+		[XmlElement(ElementName = "Emitter")]
+		public List<Emitter> Emitter { get; set; }
 		[DataMember]
 		public CustomData CustomData { get; set; }
 	}
@@ -75,7 +80,7 @@ namespace Valrefen.Core.IESTM33
 		[DataMember]
 		public string Shape { get; set; }
 		/// <summary>
-		/// Nothing ties this count to the single Emitter held by IESTM33.
+		/// Nothing checks this count against the Emitter elements read into IESTM33.
 		/// </summary>
 		[DataMember(IsRequired = true)]
 		public int NumEmitter { get; set; }

@@ -131,7 +131,7 @@ public partial class PhotometricData {
 
     /// <summary>
     /// Reads IES TM-33 XML documents into <see cref="TM33.IESTM33"/>, whatever XML namespace the
-    /// document uses, and takes the luminous intensity data of its emitter.
+    /// document uses, and takes the luminous intensity data of its first emitter.
     /// </summary>
     public static class FileParserTM33 {
         public static PhotometricFile Parse( string filePath ) {
@@ -157,7 +157,7 @@ public partial class PhotometricData {
         }
 
         private static PhotometricData? Convert( string fileName, TM33.IESTM33 tm33, List<string> errors ) {
-            var emitter   = tm33.Emitter;
+            var emitter   = tm33.Emitter?.FirstOrDefault();
             var intensity = emitter?.LuminousData?.LuminousIntensity;
             if ( intensity?.IntensityData is not { Count: > 0 } points ) {
                 errors.Add( FileParseErrors.AgiPhotoErr20 );
