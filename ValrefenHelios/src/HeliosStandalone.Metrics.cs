@@ -25,7 +25,7 @@ namespace Valrefen.Helios
                     if (seriesItem.Metrics.HasFlag(metric) && !seriesSpecificResults.Any(r => r.Metric == metric))
                     {
                         var metricResults = CalculateSeriesMetric(seriesItem, metric, definition.CalculationParameters, seriesSpecificResults);
-                        seriesSpecificResults.AddValrefen(metricResults);
+                        seriesSpecificResults.AddValrefen(metricResults.WhereNotNullValrefen());
                     }
                 }
 
@@ -59,7 +59,7 @@ namespace Valrefen.Helios
                 {
                     case Metric.Illuminance:
                     {
-                        results.AddValrefen(CalculateIlluminance(series, parameters));
+                        results.AddValrefen(CalculateIlluminance(series, parameters).EmptyIfNullValrefen());
                         break;
                     }
 
@@ -95,7 +95,10 @@ namespace Valrefen.Helios
                             // Only the Illuminance result is kept; the direct and interreflected
                             // results of this extra run are dropped, so the daylight factor comes
                             // out but no illuminance is added for the series.
-                            horizontalIlluminanceResult = CalculateIlluminance(series, parameters).Where(result => result.Metric == Metric.Illuminance).SingleOrDefaultIfMultiple();
+                            horizontalIlluminanceResult = CalculateIlluminance(series, parameters)?.Where(result => result.Metric == Metric.Illuminance).SingleOrDefaultIfMultiple();
+                            // A canceled illuminance run gives no daylight factor either.
+                            if (horizontalIlluminanceResult is null)
+                                break;
                         }
 
                         results.Add(CalculateDaylightFactor(series, horizontalIlluminanceResult, parameters));
@@ -104,7 +107,7 @@ namespace Valrefen.Helios
 
                     case Metric.PhotosyntheticPhotonFluxDensity:
                     {
-                        results.AddValrefen(CalculatePhotosyntheticPhotonFluxDensity(series, parameters));
+                        results.AddValrefen(CalculatePhotosyntheticPhotonFluxDensity(series, parameters).EmptyIfNullValrefen());
                         break;
                     }
 
@@ -241,8 +244,8 @@ namespace Valrefen.Helios
 
                 if (Calculation.CalcPointsCanceled)
                 {
-                    // A cancel returns null instead of a partial list. Callers that add this
-                    // result or call First on it get null.
+                    // A cancel returns null instead of a partial list; callers add nothing for
+                    // it.
                     return null;
                 }
             }
@@ -351,6 +354,9 @@ namespace Valrefen.Helios
             if (exitance is null)
             {
                 exitance = CalculateExitance(series);
+                // A canceled exitance run gives no luminance either.
+                if (exitance is null)
+                    return null;
                 // If exitance was calculated here, its loop already reported the points, so zero
                 // is reported to avoid counting them twice. If not, the full point count is
                 // reported here.

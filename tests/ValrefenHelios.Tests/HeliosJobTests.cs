@@ -175,6 +175,24 @@ namespace ValrefenHelios.Tests
             helios.CloseEnvironment();
         }
 
+        [Theory]
+        [InlineData(Metric.Illuminance)]
+        [InlineData(Metric.Exitance)]
+        [InlineData(Metric.LuminanceDiffuse)]
+        public void CalcPointsCanceledAtTheFirstProgressEndWithoutResults(Metric metric)
+        {
+            var helios = new HeliosStandalone { EnableOpenGL = false };
+            Assert.True(helios.OpenOrLoadEnvironment(WriteWorld(), false));
+            helios.CalcPointsDefinitions = new DefinitionGroup(new[] { new SimpleDefinition("Floor", "d1", null, metric, null, null) });
+            helios.CalcPointsSeries = new SeriesGroup(new[] { new Series("s1", "d1", metric, new[] { new Vector3(1, 1, 0), new Vector3(2, 1, 0) }, new[] { Vector3.UnitZ, Vector3.UnitZ }) });
+            helios.CalculationProgress += () => helios.CancelCalculation();
+
+            helios.CalculateCalcPoints();
+
+            Assert.Null(helios.CalcPointsResults);
+            helios.CloseEnvironment();
+        }
+
         [Fact]
         public void AnnualDaylightMetersTakeEachWeatherRecord()
         {
