@@ -522,6 +522,9 @@ namespace Valrefen.Helios
             {
                 // Carry out the calculation to the Illuminance Series
                 var illuminanceResults = CalculateIlluminance(seriesItem, parameters, Metric.CylindricalIlluminance, Metric.None, Metric.None);
+                // A canceled sub-series gives no cylindrical result.
+                if (illuminanceResults is null)
+                    return null;
 
                 // Add the total illuminance result to our collection.
                 cylindricalIlluminance.Add(illuminanceResults.First());
@@ -557,12 +560,15 @@ namespace Valrefen.Helios
         {
             // In the event there are no previous metrics to draw from, we need to calculate both here.
             if (horizontalIlluminanceSeries is null)
-                horizontalIlluminanceSeries = CalculateIlluminance(series, parameters).First();
+                horizontalIlluminanceSeries = CalculateIlluminance(series, parameters)?.First();
 
             // A fresh cylindrical calculation here reports its own points again through the
             // illuminance loops.
             if (cylindricalIlluminanceSeries is null)
                 cylindricalIlluminanceSeries = CalculateCylindricalIlluminance(series, CylindricalIlluminanceUtilities.CylindricalResolution, parameters);
+            // Either run canceled gives no ratio.
+            if (horizontalIlluminanceSeries is null || cylindricalIlluminanceSeries is null)
+                return null;
 
             // Now we have the required values we can use the generated values.
             var cylindricalIlluminanceValues = cylindricalIlluminanceSeries.Values;

@@ -179,6 +179,8 @@ namespace ValrefenHelios.Tests
         [InlineData(Metric.Illuminance)]
         [InlineData(Metric.Exitance)]
         [InlineData(Metric.LuminanceDiffuse)]
+        [InlineData(Metric.CylindricalIlluminance)]
+        [InlineData(Metric.CylindricalIlluminanceToIlluminance)]
         public void CalcPointsCanceledAtTheFirstProgressEndWithoutResults(Metric metric)
         {
             var helios = new HeliosStandalone { EnableOpenGL = false };
