@@ -92,6 +92,21 @@ public class RenderingTests
     }
 
     [Fact]
+    public void ColourMapLegendStandsOnItsBackgroundColour()
+    {
+        var map = new ValueColorMap([0, 100], [new Color4(1, 0, 0, 1), new Color4(0, 0, 1, 1)]);
+        Overlay legend = ColorMapLegend.CreateOverlay(["Illuminance (lx)"], new TextStyle(new FontSettings("DejaVu Sans", 1)), map,
+            DisplayPrecisionMode.SignificantFigures, 2, true, new Color4(1, 1, 0, 1));
+        ViewRenderer view = CreateView(null);
+        view.AddOverlay(legend);
+
+        using Bitmap image = Render(view);
+
+        int yellow = Enumerable.Range(0, 200).Sum(x => Enumerable.Range(0, 100).Count(y => image.GetPixel(x, y) is { R: > 200, G: > 200, B: < 80 }));
+        Assert.True(yellow > 100, $"{yellow} yellow pixels");
+    }
+
+    [Fact]
     public void ObserverMarkerStandsAtTheObserverAndPointsItsWay()
     {
         var renderer = new Renderer("Scene");

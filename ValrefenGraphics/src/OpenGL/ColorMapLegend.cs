@@ -43,15 +43,13 @@ namespace Valrefen.Graphics.OpenGL
         public static Overlay CreateOverlay(IList<string> textLines, TextStyle textStyle, ValueColorMap? map,
             DisplayPrecisionMode precisionMode, int precision, bool equalSpacing, Color4 backgroundColor)
         {
-            // The background colour is not passed on here, so it has no effect on the overlay
-            // built below.
-            var renderer = CreateRenderer(textLines, textStyle, map, precisionMode, precision, equalSpacing);
+            var renderer = CreateRenderer(textLines, textStyle, map, precisionMode, precision, equalSpacing, backgroundColor);
 
             return new Overlay(renderer);
         }
 
         private static Renderer CreateRenderer(IList<string> textLines, TextStyle textStyle, ValueColorMap? map,
-            DisplayPrecisionMode precisionMode, int precision, bool equalSpacing)
+            DisplayPrecisionMode precisionMode, int precision, bool equalSpacing, Color4 backgroundColor)
         {
             // Content is laid out in a unit box one unit wide; the overlay scale factor and
             // viewport sizing decide its size on screen.
@@ -183,6 +181,12 @@ namespace Valrefen.Graphics.OpenGL
 
                     drawable.AddText(text);
             }
+
+            // The background spans the bar's width from its foot to the last text line, inside the
+            // legend's box so the legend keeps its size, and lies just behind the bar and the text.
+            var background = Polygon3.CreateRectangle(new Vector3(0.0, 0.0, -scaleBarHeight),
+                size, baseOfText + lineSpacing * textLines.Count);
+            drawable.AddSurfaces(new Surface3(background), "Background", new SurfaceStyle(backgroundColor));
 
             return drawable;
         }
