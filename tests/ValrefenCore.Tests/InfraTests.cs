@@ -148,6 +148,25 @@ public class InfraTests
     }
 
     [Fact]
+    public void PolyBooleanMergeTakesARegionWhoseOpeningCoversItAsEmpty()
+    {
+        var previous = RegionBoolean.Mode;
+        RegionBoolean.Mode = RegionBoolean.RegionBooleanMode.PolyBoolean;
+        try
+        {
+            // Self-merged, a's opening takes its whole boundary, so no vertex is left of a.
+            var a = new Region3(new Surface3(Polygon3.CreateRectangle(2, 2, Vector3.Origin), new[] { Polygon3.CreateRectangle(4, 4, Vector3.Origin).Reverse() }));
+            var b = new Region3(new Surface3(Polygon3.CreateRectangle(2, 2, new Vector3(1, 0, 0))));
+
+            Assert.Equal(4, Region3.Merge(a, b, GeometryBooleanOperation.Or, true, true).Area, 4);
+        }
+        finally
+        {
+            RegionBoolean.Mode = previous;
+        }
+    }
+
+    [Fact]
     public void TriangulationKeepsHolesAndCarriesValues()
     {
         var square = Polygon3.CreateRectangle(4, 4, Vector3.Origin);

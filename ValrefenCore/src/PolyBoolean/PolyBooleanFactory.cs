@@ -37,11 +37,12 @@ namespace Valrefen.Core.PolyBoolean
         }
 
         /// <summary>
-        /// Checks both corners of the region's extent against both bounds, so a region whose Min is
-        /// above its Max still widens the bounds correctly.
+        /// Checks both corners of the region's extent against both bounds. A region with no
+        /// vertices keeps its Min above its Max and leaves the bounds as they are.
         /// </summary>
         private void AdjustBoundsByRegion(PolyBooleanRegion region)
         {
+            if (region.Min.X > region.Max.X) return;
             if (region.Min.X < BoundsMin.X)
                 BoundsMin.X = region.Min.X;
             if (region.Min.X > BoundsMax.X)

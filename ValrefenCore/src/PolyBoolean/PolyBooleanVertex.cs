@@ -111,6 +111,7 @@ internal class PolyBooleanRegion {
         // Inverted bounds, so the first vertex seen sets both min and max.
         Min = new PolyBooleanVertex(Double.MaxValue, Double.MaxValue);
         Max = new PolyBooleanVertex(Double.MinValue, Double.MinValue);
+        Polygons = new List<PolyBooleanPolygon>();
     }
 
     /// <summary>

@@ -90,7 +90,7 @@ Namespace PolyBoolean
     ''' vertices keeps Double.MaxValue and Double.MinValue.
     ''' </summary>
     Friend Class PolyBooleanRegion
-        Public Polygons As List(Of PolyBooleanPolygon) = Nothing
+        Public Polygons As New List(Of PolyBooleanPolygon)
         Public Triangles As List(Of PolyBooleanTriangle) = Nothing
         Public Min As New PolyBooleanVertex(Double.MaxValue, Double.MaxValue)
         Public Max As New PolyBooleanVertex(Double.MinValue, Double.MinValue)
@@ -312,9 +312,10 @@ Namespace PolyBoolean
 
         ''' <summary>
         ''' Both Min and Max of the region are tested against both bounds. A region with no vertices
-        ''' widens the bounds to Double.MaxValue and Double.MinValue.
+        ''' keeps its Min above its Max and leaves the bounds as they are.
         ''' </summary>
         Private Sub AdjustBoundsByRegion(ByVal region As PolyBooleanRegion)
+            If region.Min.X > region.Max.X Then Return
             If region.Min.X < BoundsMin.X Then
                 BoundsMin.X = region.Min.X
             End If
