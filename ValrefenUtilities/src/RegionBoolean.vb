@@ -44,8 +44,10 @@ Public NotInheritable Class RegionBoolean
     ''' <returns>The resulting surface. Can return Nothing if the two surfaces do not lie in parallel planes.</returns>
     ''' <remarks></remarks>
     Friend Shared Function Merge(ByVal a As RegionType, ByVal b As RegionType, ByVal operation As SurfaceBooleanOperation) As RegionType
-        ' Both a and b are moved onto the xy plane here, since the engines use only x and y. The
-        ' result is built in that plane and is mapped back by the inverse into a's plane.
+        ' Copies of a and b are moved onto the xy plane here, since the engines use only x and y,
+        ' so the caller's regions stay as they are. The result is built in that plane and is
+        ' mapped back by the inverse into a's plane.
+        a = New RegionType(a) : b = New RegionType(b)
         Dim transform = TransformToXYPlane(a, b) : If transform Is Nothing Then Return Nothing
         Dim result As RegionType
         Select Case Mode
@@ -74,6 +76,7 @@ Public NotInheritable Class RegionBoolean
     ''' <remarks></remarks>
     Friend Shared Function Merge(ByVal a As RegionType, ByVal b As RegionType, ByVal operation As SurfaceBooleanOperation, _
             ByVal selfMergeBeforeOperation As Boolean, ByVal surfaceOpeningsMayLieOutsideTheirSurfaceBoundaries As Boolean) As RegionType
+        a = New RegionType(a) : b = New RegionType(b)
         Dim transform = TransformToXYPlane(a, b) : If transform Is Nothing Then Return Nothing
         Dim result As RegionType
         Select Case Mode
@@ -99,6 +102,7 @@ Public NotInheritable Class RegionBoolean
         ' An empty region returns Nothing before TransformToXYPlane, which reads the normal of the
         ' first region.
         If region.Surfaces.Count = 0 Then Return Nothing
+        region = New RegionType(region)
         Dim transform = TransformToXYPlane(New RegionType() {region}) : If transform Is Nothing Then Return Nothing
         Dim result As RegionType
         Select Case Mode
@@ -262,8 +266,8 @@ Public NotInheritable Class RegionBoolean
             ElseIf normal <> region.UnitNormal Then
                 Return Nothing
             End If
-            ' The caller's regions are rotated in place, including the first one, and they are not
-            ' rotated back here; only the merged result is mapped back by the callers.
+            ' The regions are rotated in place, including the first one, and they are not rotated
+            ' back here, so the callers pass copies; only the merged result is mapped back.
             If Not result.IsIdentity Then region.Transform(result)
         Next
 
