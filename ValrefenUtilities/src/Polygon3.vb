@@ -24,6 +24,7 @@ Public Class Polygon3
     Private _Maximum As Vector3
     Private _IsConvex As Boolean?
     Private _IsPlanar As Boolean?
+    Private _IsPlanarToleranceAngleCosine As Double
     Private _LongestEdge As Edge3
     Private _ShortestEdge As Edge3
 #End Region
@@ -232,10 +233,11 @@ Public Class Polygon3
 
     Default Public ReadOnly Property IsPlanar(ByVal PlanarToleranceAngleCosine As Double) As Boolean
         Get
-            ' The result is cached from the first call, so a later call with another tolerance
-            ' returns the cached value until Invalidate runs.
-            If Not _IsPlanar.HasValue Then
+            ' The result is cached with its tolerance until Invalidate runs; a call with another
+            ' tolerance calculates it again.
+            If Not _IsPlanar.HasValue OrElse PlanarToleranceAngleCosine <> _IsPlanarToleranceAngleCosine Then
                 _IsPlanar = CalculatePlanar(PlanarToleranceAngleCosine)
+                _IsPlanarToleranceAngleCosine = PlanarToleranceAngleCosine
             End If
             Return CBool(_IsPlanar)
         End Get
