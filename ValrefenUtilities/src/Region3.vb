@@ -148,15 +148,15 @@ Partial Public Class Region3
 	''' </summary>
 	Public Function ValidateUnitNormal() As Boolean
 		' The first surface whose normal equals the region normal, or its opposite, decides the
-		' result. The other surfaces are not checked.
+		' region normal. The result is True only if every surface has that normal.
 		If Me.Surfaces.Count > 0 Then
 			For Each surface In Me.Surfaces
-				If surface.Boundary.UnitNormal = Me.UnitNormal Then Return True
+				If surface.Boundary.UnitNormal = Me.UnitNormal Then Return Me.Surfaces.All(Function(x) x.Boundary.UnitNormal = Me.UnitNormal)
 				If surface.Boundary.UnitNormal = -Me.UnitNormal Then
 					' This flips the region normal in place. The surfaces themselves are not
 					' reversed.
 					Me.UnitNormal.Reverse()
-					Return True
+					Return Me.Surfaces.All(Function(x) x.Boundary.UnitNormal = Me.UnitNormal)
 				End If
 			Next
 			' No surface matched, so the normal is reset from the largest surface, but the result
