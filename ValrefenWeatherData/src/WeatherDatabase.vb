@@ -548,10 +548,11 @@ Partial Public Class WeatherDatabase
         filename = Path.GetFileName(uri)
         filename = Path.ChangeExtension(filename, ".epw")
 
-        '' Create temporary file and get its path + filename
+        '' Get the temporary file's path + filename
         Dim tempPath As String
-        ' GetTempFileName creates an empty file right away, and the download then fills it.
-        tempPath = Path.GetTempFileName()
+        ' Named after the address, since the zip loader looks the .epw entry up under the
+        ' archive's own name.
+        tempPath = Path.Combine(Path.GetTempPath(), Path.ChangeExtension(filename, ".zip"))
 
         Me.DownloadProgressBar = progressBar
 
