@@ -111,7 +111,7 @@ Partial Module Module1
             Temp = gfnRoundSysResOverloadS(LatStart(I))
             ' The start angle is always stored once, even if it lies past the end. Rounding after
             ' each step keeps float drift from skipping the end value, giving 0, 22.5, 45, 67.5,
-            ' 90.
+            ' 90. The count is taken from the angles stored.
             Do
                 k = k + 1
                 Latitude(k) = Temp
@@ -119,6 +119,7 @@ Partial Module Module1
                 Temp = gfnRoundSysResOverloadS(Temp)
             Loop Until Temp > LatEnd(I)
         Next I
+        CandCount = k
 
         'Get the Vert angle
         VertI = 0
@@ -145,6 +146,7 @@ Partial Module Module1
                 Temp = gfnRoundSysResOverloadS(Temp)
             Loop Until Temp > vertEnd(I)
         Next I
+        VertI = k
         'Now calc total candelas and store data
         z = VertI * CandCount
         ReDim DistX(z), DistY(z), DistZ(z), VangleDeg(z)
