@@ -317,6 +317,8 @@ Partial Module Module1
 
         Dim GammaIndex As Short
         Dim ThetaIndex1, ThetaIndex2, Index3, Index4 As Short
+        Dim LuminaireFactor As Single = gsnLuminaireFactor
+        Dim TiltFactor As Single = gsnTiltFactor
 
         DeltaX = PtX - LuminaireX
         DeltaY = PtY - LuminaireY
@@ -387,12 +389,12 @@ Partial Module Module1
             End If
         End If
 
-        ' A caller-supplied candela bypasses the table lookup. The luminaire and tilt factors are
-        ' set to 1 in the globals and stay that way for later calls.
+        ' A caller-supplied candela bypasses the table lookup and, for this call only, the
+        ' luminaire and tilt factors.
         If CdValSet = True Then
             Candela = CandelaValue
-            gsnLuminaireFactor = 1.0
-            gsnTiltFactor = 1.0
+            LuminaireFactor = 1.0
+            TiltFactor = 1.0
         Else
             ' The luminaire-to-point vector is projected onto the luminaire's own axes to get its
             ' photometric angles.
@@ -619,9 +621,9 @@ Partial Module Module1
         End If
 
 100:
-        ' Every looked-up or supplied candela is scaled by the luminaire, tilt and units factors.
-        ' CandelaValue hands the scaled value back to the caller.
-        Candela = Candela * gsnLuminaireFactor * gsnTiltFactor * gsnUnitsFactor
+        ' Every looked-up candela is scaled by the luminaire, tilt and units factors, a supplied
+        ' one by the units factor. CandelaValue hands the scaled value back to the caller.
+        Candela = Candela * LuminaireFactor * TiltFactor * gsnUnitsFactor
         CandelaValue = Candela
 
         ' This is the inverse square law: 1000 cd at distance 2 gives 250.
@@ -660,6 +662,8 @@ Partial Module Module1
 
         Dim GammaIndex As Short
         Dim ThetaIndex1, ThetaIndex2, Index3, Index4 As Short
+        Dim LuminaireFactor As Single = gsnLuminaireFactor
+        Dim TiltFactor As Single = gsnTiltFactor
 
         DeltaX = PtX - LuminaireX
         DeltaY = PtY - LuminaireY
@@ -718,8 +722,8 @@ Partial Module Module1
 
         If CdValSet = True Then
             Candela = CandelaValue
-            gsnLuminaireFactor = 1.0
-            gsnTiltFactor = 1.0
+            LuminaireFactor = 1.0
+            TiltFactor = 1.0
         Else
             DotProductX = DeltaX * (XAxisXc) + DeltaY * (XAxisYc) + DeltaZ * (XAxisZc)
             DotProductY = DeltaX * (YAxisXc) + DeltaY * (YAxisYc) + DeltaZ * (YAxisZc)
@@ -912,7 +916,7 @@ Partial Module Module1
         End If
 
 100:
-        Candela = Candela * gsnLuminaireFactor * gsnTiltFactor * gsnUnitsFactor
+        Candela = Candela * LuminaireFactor * TiltFactor * gsnUnitsFactor
         CandelaValue = Candela
 
         ' Hemispherical form, divided by the vertical offset rather than the full distance.

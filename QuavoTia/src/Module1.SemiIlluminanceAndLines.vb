@@ -45,6 +45,8 @@ Partial Module Module1
 
         Dim dbLumToSurfaceZ As Double
         Dim bCandelaFound As Boolean = False
+        Dim snLuminaireFactor As Single = gsnLuminaireFactor
+        Dim snTiltFactor As Single = gsnTiltFactor
 
 
         dbLumToSurfaceRelX = PtX - LuminaireX
@@ -130,8 +132,8 @@ Partial Module Module1
         'dot product between x & point vect; y vect & z vect; z vect & z vect
         If CdValSet = True Then
             dbLumAvgHeight = CandelaValue
-            gsnLuminaireFactor = 1
-            gsnTiltFactor = 1
+            snLuminaireFactor = 1
+            snTiltFactor = 1
         Else
 
             ' Re-express the luminaire-to-point vector in the luminaire's own axes. The XAxis,
@@ -351,8 +353,8 @@ Partial Module Module1
 
 
         ' CandelaValue returns the value after the luminaire, tilt and units factors have been
-        ' applied.
-        dbLumAvgHeight = dbLumAvgHeight * gsnLuminaireFactor * gsnTiltFactor * gsnUnitsFactor
+        ' applied; a supplied candela takes the units factor alone.
+        dbLumAvgHeight = dbLumAvgHeight * snLuminaireFactor * snTiltFactor * gsnUnitsFactor
 
         CandelaValue = dbLumAvgHeight
 

@@ -908,6 +908,8 @@ gsbRValueErr:
         Dim ldbMtrTiltRad As Double
         Dim ldbPointValue As Double
         Dim lbnFirstCd As Boolean
+        Dim lsnLuminaireFactor As Single = gsnLuminaireFactor
+        Dim lsnTiltFactor As Single = gsnTiltFactor
 
         'Calculate the vector from the luminaire to the test point.
         ldbDeltaX = PtX - LuminaireX
@@ -970,13 +972,12 @@ gsbRValueErr:
                 End If
             End If
 
-            ' A caller-supplied candela bypasses the table. gsnLuminaireFactor and gsnTiltFactor
-            ' stay at 1 in module state for later calls until gsbPhotometricData or
-            ' gsbLuminaireLocation sets them again. gsnUnitsFactor is still applied below.
+            ' A caller-supplied candela bypasses the table and, for this call only, the luminaire
+            ' and tilt factors. gsnUnitsFactor is still applied below.
             If CdValSet Then
                 ldbCandela = CandelaValue
-                gsnLuminaireFactor = 1
-                gsnTiltFactor = 1
+                lsnLuminaireFactor = 1
+                lsnTiltFactor = 1
             Else
                 'Rotate the vector into the luminaire reference system.
                 ldbXprime = ldbDeltaX * XAxisXc + ldbDeltaY * XAxisYc + ldbDeltaZ * XAxisZc
@@ -1170,7 +1171,7 @@ gsbRValueErr:
             ' Illuminance is candela times cos of incidence over distance squared. Example: 1000
             ' cd, cos 0.5 and 5 units give 1000 * 0.5 / 25 = 20. CandelaValue returns the scaled
             ' candela, not the illuminance.
-            ldbCandela = ldbCandela * gsnLuminaireFactor * gsnTiltFactor * gsnUnitsFactor
+            ldbCandela = ldbCandela * lsnLuminaireFactor * lsnTiltFactor * gsnUnitsFactor
             CandelaValue = ldbCandela
             ldbPointValue = ldbCandela * ldbCosIncidence / (ldbDistance * ldbDistance)
             If NoRounding Then
