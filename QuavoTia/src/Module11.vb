@@ -865,8 +865,8 @@ gsbRValueErr:
 
         gsnTiltFactor = TiltFactor
         ' The upper bound on scaled candela used by the limit test. It takes gdbLumMaxCd from
-        ' gsbPhotometricData, so that call must come first.
-        gdbLumLimitFactor = gdbLumMaxCd * gsnTiltFactor * gsnLuminaireFactor
+        ' gsbPhotometricData and gsnUnitsFactor from gsbInitPTxPt, so those calls must come first.
+        gdbLumLimitFactor = gdbLumMaxCd * gsnTiltFactor * gsnLuminaireFactor * gsnUnitsFactor
     End Sub
 
     '----- End of gsbLuminaireLocation -----
