@@ -670,7 +670,7 @@ Partial Public Class utilities
 		ElseIf ActWidth < 0 And (ActLength = 0 Or ActLength = ActWidth) And ActHeight = 0 Then
 			'disk source
 			LDType = 4
-		ElseIf ActWidth < 0 And (ActLength = 0 Or ActLength = ActWidth) And ActHeight < 0 Then
+		ElseIf ActWidth < 0 And (ActLength = 0 Or ActLength = ActWidth) And ActHeight < 0 And Not (ActLength = 0 And ActHeight = ActWidth) Then
 			'sphere
 			LDType = 6
 		ElseIf ActWidth < 0 And (ActLength = 0 Or ActLength = ActWidth) And ActHeight > 0 Then

@@ -956,7 +956,7 @@ Imports System.Drawing.Imaging
             LumBoxY2 = bwidth / 2
             LumBoxZ2 = 0
 
-        ElseIf bwidth < 0 And (blength = 0 Or blength = bwidth) And bheight < 0 Then
+        ElseIf bwidth < 0 And (blength = 0 Or blength = bwidth) And bheight < 0 And Not (blength = 0 And bheight = bwidth) Then
             'Sphere
             LDType = 6 'Sphere with diameter
 
