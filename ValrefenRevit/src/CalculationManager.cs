@@ -208,7 +208,7 @@ public class CalculationManager
 
     public List<CalculationInfo> FindAllCalculationsWithRendering()
     {
-        return this.FindAllCalculations().Values.Where(q => q.RadiositySolutionFileInfo is not null).ToList();
+        return this.FindAllCalculations().Values.Where(q => q?.RadiositySolutionFileInfo is not null).ToList();
     }
 
     /// <summary>
@@ -221,7 +221,7 @@ public class CalculationManager
         // matches.
         foreach (Element element in this.FindAllCalculationInfoElements())
         {
-            if (element.CalculationInfo.Id == calculationId)
+            if (element.CalculationInfo is { } info && info.Id == calculationId)
             {
                 return element;
             }
@@ -233,7 +233,7 @@ public class CalculationManager
     {
         foreach (var info in this.FindAllCalculationInfoElements().Select(e => e.CalculationInfo))
         {
-            if (info.Id == calculationId)
+            if (info?.Id == calculationId)
             {
                 return info;
             }
@@ -251,7 +251,7 @@ public class CalculationManager
     {
         // A calculation is included when the element is any of its originating elements, its calc
         // point instances or its included elements. The mode must also match.
-        return this.FindAllCalculations().Where(c => c.Value.Mode == mode && this.CalculationContainsDependency(c.Value, dependency)).ToList();
+        return this.FindAllCalculations().Where(c => c.Value?.Mode == mode && this.CalculationContainsDependency(c.Value, dependency)).ToList();
     }
 
     private bool CalculationContainsDependency(CalculationInfo calculation, Element dependency)
@@ -419,7 +419,7 @@ public class CalculationManager
     {
         // get all similar calculations
         var similar = this.FindAllCalculations().Select(x => x.Value)
-            .Where(y => y.Mode == calculation.Mode)
+            .Where(y => y?.Mode == calculation.Mode)
             .Where(x => x.DependencyInfo.OriginatingElementIds.Count == calculation.DependencyInfo.OriginatingElementIds.Count
             && x.DependencyInfo.OriginatingElementIds.All(y => calculation.DependencyInfo.OriginatingElementIds.Contains(y)));
 
@@ -703,7 +703,7 @@ public class CalculationManager
         var links = Doc.GetLoadedLinkedDocuments();
 
         // update all dependencies
-        calculations.Values.ForEachValrefen(c => c.DependencyInfo.UpdateIncludedElementIds(Doc, links));
+        calculations.Values.ForEachValrefen(c => c?.DependencyInfo.UpdateIncludedElementIds(Doc, links));
 
         // get invalidcalcualtions
         var invalidCalculations = this.GetInvalidCalculations(invalidDependencies, calculations);
@@ -723,14 +723,14 @@ public class CalculationManager
             foreach (var dependency in invalidDependencies)
             {
                 // Check using element ids
-                if (dependency.UniqueId.IsNullOrEmpty() is false && calc.Value.DependencyInfo.OriginatingElementIds.Contains(dependency.UniqueId))
+                if (dependency.UniqueId.IsNullOrEmpty() is false && calc.Value?.DependencyInfo.OriginatingElementIds.Contains(dependency.UniqueId) is true)
                 {
                     invalidCalculations.Add(calc);
                     break;
                 }
 
                 // Check using the included element dependencies
-                if (calc.Value.DependencyInfo.IncludedElementIds.Contains(dependency))
+                if (calc.Value?.DependencyInfo.IncludedElementIds.Contains(dependency) is true)
                 {
                     invalidCalculations.Add(calc);
                     break;
@@ -860,7 +860,7 @@ public class CalculationManager
         {
             // The old id is replaced only in records that contained it, and only those records are
             // written back. The return value counts those records.
-            if (cInfo.Value.DependencyInfo.CalcPointsInstanceIds.Remove(oldId))
+            if (cInfo.Value?.DependencyInfo.CalcPointsInstanceIds.Remove(oldId) is true)
             {
                 cInfo.Value.DependencyInfo.CalcPointsInstanceIds.Add(newId);
                 Doc.GetElement(cInfo.Key).CalculationInfo = cInfo.Value;

@@ -47,6 +47,32 @@ public class ValrefenRevitTests
     }
 
     [Fact]
+    public void CalculationManager_SavesAndFindsACalculationBesideARecordThatCannotBeRead()
+    {
+        StartAddIn();
+        var doc = OpenSample();
+        var manager = new CalculationManager(doc);
+        // A calculation storage element whose record holds nothing readable.
+        doc.InvokeTransaction(() => DataStorage.Create(doc).SetEntity(new Entity(ExtensibleStorage.CalculationInfoSchema)), "Add storage");
+
+        // Each read of that record reports it in a dialog, closed here.
+        EventHandler close = (_, _) => System.Windows.Forms.Application.OpenForms.Cast<System.Windows.Forms.Form>().ToList().ForEach(f => f.Close());
+        System.Windows.Forms.Application.Idle += close;
+        var saved = doc.InvokeTransaction(() => manager.SaveCalculation(new CalculationInfo { Id = "calc-1", Name = "Office", Mode = CalculationMode.Default }, false), "Save calculation");
+        var found = manager.FindCalculationInfo("calc-1")?.Name;
+        // A change to the office checks the calculations that depend on it; a renamed calc points instance is carried over.
+        var invalidated = doc.InvokeTransaction(() => manager.InvalidateDependencies([new ElumToolsElementId(Get(doc, 3001))]), "Invalidate");
+        var renamed = manager.UpdateCalcPointsInstanceId("old", "new");
+        var deleted = doc.InvokeTransaction(() => manager.DeleteCalculation("calc-1", false), "Delete calculation");
+        System.Windows.Forms.Application.Idle -= close;
+        Assert.True(saved);
+        Assert.Equal("Office", found);
+        Assert.True(invalidated);
+        Assert.Equal(0, renamed);
+        Assert.True(deleted);
+    }
+
+    [Fact]
     public void MaterialMapInfo_TakesRevitColourAndWritesTransmittanceBack()
     {
         var doc = OpenSample();
