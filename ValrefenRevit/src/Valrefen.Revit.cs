@@ -543,8 +543,8 @@ public sealed class ViewResults
         }
 
         // No legend location is passed here, so a toggle saves the info without the previously
-        // stored placement.
-        ViewResultsInfo v = new(view.UniqueId, true, visibleCalcPoints);
+        // stored placement. With no set left shown, the view's results are saved as hidden.
+        ViewResultsInfo v = new(view.UniqueId, visibleCalcPoints.Count > 0, visibleCalcPoints);
 
         CalcPointsPersistentDisplayManager.Save(view.Document, v);
     }

@@ -64,6 +64,12 @@ public class ResultsJobsTests(RevitSession revit)
         Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ToggleResultsSelectCommand()));
         Assert.NotEmpty(doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, instance).Primitives);
         Assert.Contains(instance.CalcPointsDefinition.Id, CalcPointsPersistentDisplayManager.FindViewResultsInfo(doc, doc.ActiveView.UniqueId).EnabledCalcPointInstanceIds);
+
+        // Toggled off again, the view's only shown set stays off when the view's metric is changed.
+        UIHost.Picks.Enqueue([instance.Instance.Id.ToString()]);
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ToggleResultsSelectCommand()));
+        Assert.Equal(Result.Succeeded, revit.RunBehindLicence(new ChangeMetricIlluminanceCommand()));
+        Assert.Null(doc.ElumToolsInfo().CalcPointsResultsDisplay.GetInfo(doc.ActiveView, instance));
     }
 
     [Fact]
