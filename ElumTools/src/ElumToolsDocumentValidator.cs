@@ -953,7 +953,7 @@ namespace ElumTools
 
 				foreach (var calc in calculations)
 				{
-					if ((calc.Value.Id ?? "") == (dependencySet.CalculationId ?? ""))
+					if (calc.Value is not null && (calc.Value.Id ?? "") == (dependencySet.CalculationId ?? ""))
 					{
 						// Fix for versions with the wrong data type. It is important this match by Id and Mode so 
 						// Calculations that would be in the old data structure twice match properly.
