@@ -18,13 +18,15 @@ namespace Valrefen.Core
         }
 
         /// <summary>
-        /// Initializes a new instance of the ValrefenEncryption class.
+        /// Initializes a new instance of the ValrefenEncryption class. The IV is taken from the key
+        /// too, so a new instance built from the same key decrypts what this one encrypted.
         /// </summary>
         /// <param name="key">Encryption key.</param>
         public ValrefenEncryption(string key)
         {
             var md5 = new MD5CryptoServiceProvider();
-            Provider = new TripleDESCryptoServiceProvider { Key = md5.ComputeHash(Encoding.ASCII.GetBytes(key)) };
+            var keyHash = md5.ComputeHash(Encoding.ASCII.GetBytes(key));
+            Provider = new TripleDESCryptoServiceProvider { Key = keyHash, IV = md5.ComputeHash(keyHash).Take(8).ToArray() };
         }
         /// <summary>
         /// Initializes a new instance of the ValrefenEncryption class.

@@ -15,12 +15,13 @@ Public Class ValrefenEncryption
     End Sub
 
     ''' <summary> 
-    ''' If we have a key on hand (Generated previously) then use it with random IV 
+    ''' If we have a key on hand (Generated previously) then use it with an IV taken from it, so a new instance with the same key decrypts what this one encrypted 
     ''' </summary> 
     Public Sub New(ByVal Key As String)
         Dim MD5 As New MD5CryptoServiceProvider
         _TDESProvider = New TripleDESCryptoServiceProvider()
         _TDESProvider.Key = MD5.ComputeHash(System.Text.Encoding.ASCII.GetBytes(Key))
+        _TDESProvider.IV = MD5.ComputeHash(_TDESProvider.Key).Take(8).ToArray()
     End Sub
 
     ''' <summary> 

@@ -35,6 +35,20 @@ public class InfraTests
     }
 
     [Fact]
+    public void SerializerLoadsAFileEncryptedUnderTheSameKeyThroughAnotherEncryptionObject()
+    {
+        var style = new TextStyle(new FontSettings("Arial", 12), new Color4(0.5, 0.25, 0, 1), TextMode.DoubleSided);
+        var path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".xml");
+        var serializer = new ValrefenDataContractSerializer<TextStyle> { PropagateExceptions = true };
+
+        using (var encryption = new ValrefenEncryption("settings key"))
+            Assert.True(serializer.SaveFile(new Version(2, 1), style, path, encryption));
+        using (var encryption = new ValrefenEncryption("settings key"))
+            Assert.Equal(style, serializer.LoadFile(path, encryption).DataObject);
+        File.Delete(path);
+    }
+
+    [Fact]
     public void SettingsProviderLoadsSavedSettingsAndSavingNullRemovesThem()
     {
         var path = Path.Combine(Path.GetTempPath(), Guid.NewGuid() + ".xml");

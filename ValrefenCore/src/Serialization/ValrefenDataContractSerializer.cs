@@ -144,7 +144,7 @@ namespace Valrefen.Core.Serialization
         /// Loads a file and returns a <see cref="ValrefenDataContractSerializationObject{T}"/> containing the deserialized data of type <see cref="T"/>.
         /// </summary>
         /// <param name="filepath">The filepath.</param>
-        /// <param name="valrefenEncryption">The optional <see cref="ValrefenEncryption"/> object. If provided, the file is expected to be encrypted using the same encryption object.</param>
+        /// <param name="valrefenEncryption">The optional <see cref="ValrefenEncryption"/> object. If provided, the file is expected to be encrypted by an encryption object built from the same key (and IV, where one is given).</param>
         /// <returns>The deserialized data.</returns>
         public ValrefenDataContractSerializationObject<T>? LoadFile(string filepath, ValrefenEncryption? valrefenEncryption = null)
         {
