@@ -155,10 +155,11 @@ namespace Valrefen.Core
          // are never evaluated.
          var childrenByOperator = this.Children.ToLookup(c => c.Operator);
          bool orMet = childrenByOperator[CriterionOperator.Or].Any(c => c.IsMet(value, valueUnits));
-         bool andMet = childrenByOperator[CriterionOperator.And].All(c => c.IsMet(value, valueUnits));
-         // The rule passes if any Or child passes or all And children pass. With no And children,
-         // All returns true, so a criterion with no children, or with only Or children, always
-         // passes here.
+         bool andMet = (childrenByOperator.Contains(CriterionOperator.And) || !childrenByOperator.Contains(CriterionOperator.Or))
+            && childrenByOperator[CriterionOperator.And].All(c => c.IsMet(value, valueUnits));
+         // The rule passes if any Or child passes or all And children pass. An empty And group
+         // passes only where there are no Or children either, so a criterion with no children
+         // passes here and one with only Or children needs one of them to pass.
          return orMet || andMet;
       }
 

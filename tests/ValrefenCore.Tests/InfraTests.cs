@@ -227,6 +227,21 @@ public class InfraTests
     private static SourceDefinition Downlight() => new SourceDefinition(Valrefen.Core.Photometry.PhotometricFile.Parse("downlight.ies", DownlightIes).Data);
 
     [Fact]
+    public void CriterionWithOnlyOrChildrenIsMetOnlyWhereOneOfThemIsMet()
+    {
+        Criterion Or(double target, CriterionMode mode) => new Criterion(target, mode, StatisticType.Average, Metric.Illuminance, Units.Footcandles,
+            DisplayPrecisionMode.None, 0, 0, VarianceMode.None, CriterionOperator.Or);
+        // At least 10 fc, and either at most 20 or at least 50.
+        var criterion = new Criterion(10, CriterionMode.MinimumInclusive, StatisticType.Average, Metric.Illuminance, Units.Footcandles,
+            DisplayPrecisionMode.None, 0, 0, VarianceMode.None, CriterionOperator.None, [Or(20, CriterionMode.MaximumInclusive), Or(50, CriterionMode.MinimumInclusive)]);
+
+        Assert.True(criterion.IsMet(15, Units.Footcandles));
+        Assert.True(criterion.IsMet(60, Units.Footcandles));
+        Assert.False(criterion.IsMet(30, Units.Footcandles));
+        Assert.False(criterion.IsMet(5, Units.Footcandles));
+    }
+
+    [Fact]
     public void ZonalCavityLayoutMeetsTheIlluminanceTarget()
     {
         var criterion = new Criterion(30, CriterionMode.MinimumInclusive, StatisticType.Average, Metric.Illuminance, Units.Footcandles);
