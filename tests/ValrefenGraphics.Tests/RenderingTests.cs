@@ -70,6 +70,21 @@ public class RenderingTests
     }
 
     [Fact]
+    public void CalcPointsAddedAfterAClearDrawInTheirRegisteredStyle()
+    {
+        var renderer = new Renderer("Scene");
+        renderer.AddCalcPointsStyle("Red points", new CalcPointsDisplayStyle(new TextStyle(new FontSettings("DejaVu Sans", 8)), new SurfaceStyle(new Color4(1, 0, 0, 1)), valuesVisible: false));
+        renderer.Clear();
+        renderer.AddCalcPoints([Vector3.Origin], [Vector3.UnitZ], null, "Red points");
+
+        using Bitmap image = Render(CreateView(renderer));
+
+        // The cross at the origin is 2 wide and a quarter thick, so it covers the middle of the image.
+        Color middle = image.GetPixel(100, 50);
+        Assert.True(middle.R > 200 && middle.G < 60 && middle.B < 60, $"point {middle}");
+    }
+
+    [Fact]
     public void ColourMapLegendRunsFromTheLowColourToTheHighColourUnderItsLabels()
     {
         var map = new ValueColorMap([0, 50, 100], [new Color4(1, 0, 0, 1), new Color4(0, 1, 0, 1), new Color4(0, 0, 1, 1)]);

@@ -146,8 +146,8 @@ namespace Valrefen.Graphics.OpenGL
         public void Clear()
         {
             // Only geometry and styles are cleared here; GL objects are released by
-            // CleanUpResources. Registered calc point styles are kept, and geometry is rebuilt on
-            // the next Draw.
+            // CleanUpResources. Registered calc point styles are kept, with the point, indicator
+            // and text styles stored under their ids, and geometry is rebuilt on the next Draw.
             Renderers.Clear();
             Surfaces.Clear();
             LineStrings.Clear();
@@ -155,6 +155,7 @@ namespace Valrefen.Graphics.OpenGL
             SurfaceMaterials.Clear();
             LineStyles.Clear();
             TextStyles.Clear();
+            CalcPointStyles.ToList().ForEach(s => AddCalcPointsStyle(s.Key, s.Value));
             _BoundingBox = null;
             InvalidateGeometry();
         }
