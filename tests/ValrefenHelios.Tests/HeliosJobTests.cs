@@ -181,10 +181,13 @@ namespace ValrefenHelios.Tests
         [InlineData(Metric.LuminanceDiffuse)]
         [InlineData(Metric.CylindricalIlluminance)]
         [InlineData(Metric.CylindricalIlluminanceToIlluminance)]
+        [InlineData(Metric.DaylightFactor)]
         public void CalcPointsCanceledAtTheFirstProgressEndWithoutResults(Metric metric)
         {
             var helios = new HeliosStandalone { EnableOpenGL = false };
             Assert.True(helios.OpenOrLoadEnvironment(WriteWorld(), false));
+            // The user's option that allows the daylight factor under any sky.
+            helios.Radiosity.IgnoreDaylightFactorConventions = true;
             helios.CalcPointsDefinitions = new DefinitionGroup(new[] { new SimpleDefinition("Floor", "d1", null, metric, null, null) });
             helios.CalcPointsSeries = new SeriesGroup(new[] { new Series("s1", "d1", metric, new[] { new Vector3(1, 1, 0), new Vector3(2, 1, 0) }, new[] { Vector3.UnitZ, Vector3.UnitZ }) });
             helios.CalculationProgress += () => helios.CancelCalculation();
