@@ -45,8 +45,19 @@ namespace Valrefen.Helios
         public double InputWatts => _InputWatts;
         public LuminaireLayoutAssistantLuminaireDefinition WithInputWatts(double value) => ShallowCopyWith(copy => copy._InputWatts = value);
 
+        /// <summary>
+        /// The serializer does not run the constructor, so absent color factors are made an empty
+        /// array after deserialization.
+        /// </summary>
         [DataMember(Name = nameof(SourceColorFactors))]
         private ImmutableArray<Color4> _SourceColorFactors;
+
+        [OnDeserialized]
+        private void OnDeserialized(StreamingContext context)
+        {
+            _SourceColorFactors = _SourceColorFactors.IsDefault ? ImmutableArray<Color4>.Empty : _SourceColorFactors;
+        }
+
         public ImmutableArray<Color4> SourceColorFactors => _SourceColorFactors;
         /// <summary>
         /// Stores the value unchanged. A default ImmutableArray passed here throws when enumerated.

@@ -86,6 +86,23 @@ namespace ValrefenHelios.Tests
         }
 
         [Fact]
+        public void LayoutAssistantSavedWithoutColourFactorsWritesItsLayoutWorld()
+        {
+            // A saved assistant in XML whose luminaire has no colour factors.
+            var env = WriteWorld();
+            var file = Path.ChangeExtension(env, ".layoutassistant");
+            File.WriteAllText(file, "<ValrefenDataContractSerializationObject_Of_LuminaireLayoutAssistant><DataObject><Info><EnvironmentFilePath>" + env
+                + "</EnvironmentFilePath><Luminaire><InputWatts>40</InputWatts></Luminaire><LuminaireEntityFileName>Troffer_0.ent</LuminaireEntityFileName></Info></DataObject></ValrefenDataContractSerializationObject_Of_LuminaireLayoutAssistant>");
+            var layout = LuminaireLayoutAssistant.Test(env).LayoutSettings;
+
+            new ValrefenDataContractSerializer<LuminaireLayoutAssistant>().LoadFile(file).DataObject.WithLayoutSettings(layout).Calculate(layout.Result);
+
+            var world = HeliosWorld.ParseFile(Path.ChangeExtension(env, ".layout0.wld"));
+            Assert.NotEmpty(layout.Result.ValidItems);
+            Assert.Equal(1 + layout.Result.ValidItems.Count, world.Entities.Count(e => e.FileName == "Troffer_0.ent"));
+        }
+
+        [Fact]
         public void SavedCalculationSettingsKeepTheRadiosityDefaults()
         {
             var env = WriteWorld();
