@@ -283,8 +283,8 @@ public class CalculationManager
 
         ids.Add(storageBearer.Id);
 
-        // The rendering is removed together with the record in the same transaction. The
-        // point-results element referenced by CalculationPointsFileInfo is not added here.
+        // The rendering and the point-results element referenced by CalculationPointsFileInfo are
+        // removed together with the record in the same transaction.
         if (preserveRendering == false)
         {
             var calculation = storageBearer.CalculationInfo;
@@ -292,6 +292,12 @@ public class CalculationManager
             if (renderingElement is not null)
             {
                 ids.Add(renderingElement.Id);
+            }
+
+            var pointsElement = this.GetCalculationPointsElement(calculation);
+            if (pointsElement is not null)
+            {
+                ids.Add(pointsElement.Id);
             }
         }
 

@@ -73,6 +73,25 @@ public class ValrefenRevitTests
     }
 
     [Fact]
+    public void CalculationManager_ResavingACalculationWithItsPointResultsLeavesOnePointResultsElement()
+    {
+        StartAddIn();
+        var doc = OpenSample();
+        var manager = new CalculationManager(doc);
+        // As a completed calculation is stored, twice: its rendering with the point results beside it.
+        var folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"))).FullName;
+        var rendering = Path.Combine(folder, "Office.rsf");
+        File.WriteAllText(rendering, "radiosity solution");
+        File.WriteAllText(Path.Combine(folder, "CalcPointsResults.pts"), "{}");
+        var info = new CalculationInfo { Id = "calc-1", Name = "Office", Mode = CalculationMode.Default };
+        doc.InvokeTransaction(() => manager.SaveCalculation(info, rendering), "Save calculation");
+        doc.InvokeTransaction(() => manager.SaveCalculation(info, rendering), "Save calculation");
+
+        using var points = new FilteredElementCollector(doc).OfClass(typeof(DataStorage)).WherePasses(new ExtensibleStorageFilter(ExtensibleStorage.CalculationPointsFileSchema!.GUID));
+        Assert.Equal(manager.FindCalculationInfo("calc-1")!.CalculationPointsFileInfo.Id, Assert.Single(points.ToList()).UniqueId);
+    }
+
+    [Fact]
     public void MaterialMapInfo_TakesRevitColourAndWritesTransmittanceBack()
     {
         var doc = OpenSample();
