@@ -322,11 +322,10 @@ Partial Public Class WeatherDatabase
         End If
 
         Try
-            ' Changes counts the rows changed by the most recent INSERT, UPDATE or DELETE on this
-            ' connection, not by the whole transaction. When it is zero, no COMMIT is sent, and
-            ' closing the connection below rolls back whatever the transaction holds.
-            If Me.SiteDbConnection IsNot Nothing AndAlso Me.SiteDbConnection.State = ConnectionState.Open AndAlso Me.SiteDbConnection.Changes > 0 Then
-                'The SQLiteConnection is available and we have made changes to it.
+            ' COMMIT is sent whatever the last statement changed, since earlier statements of the
+            ' transaction may have changed rows; closing the connection below would discard them.
+            If Me.SiteDbConnection IsNot Nothing AndAlso Me.SiteDbConnection.State = ConnectionState.Open Then
+                'The SQLiteConnection is available.
                 Dim cmd As New SQLiteCommand("COMMIT TRANSACTION", Me.SiteDbConnection)
                 Call cmd.ExecuteNonQuery()
             End If
@@ -337,8 +336,8 @@ Partial Public Class WeatherDatabase
             Return DbTransactionStatus.FailedToCommitTrans
         End Try
         Try
-            If Me.WeatherDbConnection IsNot Nothing AndAlso Me.WeatherDbConnection.State = ConnectionState.Open AndAlso Me.WeatherDbConnection.Changes > 0 Then
-                'The SQLiteConnection is available and we have made changes to it.
+            If Me.WeatherDbConnection IsNot Nothing AndAlso Me.WeatherDbConnection.State = ConnectionState.Open Then
+                'The SQLiteConnection is available.
                 Dim cmd As New SQLiteCommand("COMMIT TRANSACTION", Me.WeatherDbConnection)
                 Call cmd.ExecuteNonQuery()
             End If
@@ -364,17 +363,17 @@ Partial Public Class WeatherDatabase
         End If
 
         Try
-            ' END TRANSACTION is SQLite's alias for COMMIT. The ElseIf uses it only when the
-            ' change count is zero.
+            ' Changes counts only the rows of the most recent statement, so a count of zero still
+            ' rolls back: earlier statements of the transaction may have changed rows.
             If Me.SiteDbConnection IsNot Nothing AndAlso Me.SiteDbConnection.State = ConnectionState.Open AndAlso Me.SiteDbConnection.Changes > 0 Then
                 'The SQLiteConnection is available and we HAVE MADE changes to it.
                 'So revert.
                 Dim cmd As New SQLiteCommand("ROLLBACK TRANSACTION", Me.SiteDbConnection)
                 Call cmd.ExecuteNonQuery()
             ElseIf Me.SiteDbConnection IsNot Nothing AndAlso Me.SiteDbConnection.Changes = 0 Then
-                'The SQLiteConnection is available and we HAVE NOT made changes to it.
-                'So just end the transaction.
-                Dim cmd As New SQLiteCommand("END TRANSACTION", Me.SiteDbConnection)
+                'The last statement changed no rows, but earlier ones may have.
+                'So revert as well.
+                Dim cmd As New SQLiteCommand("ROLLBACK TRANSACTION", Me.SiteDbConnection)
                 Call cmd.ExecuteNonQuery()
             End If
         Catch ex As Exception
@@ -390,9 +389,9 @@ Partial Public Class WeatherDatabase
                 Dim cmd As New SQLiteCommand("ROLLBACK TRANSACTION", Me.WeatherDbConnection)
                 Call cmd.ExecuteNonQuery()
             ElseIf Me.WeatherDbConnection IsNot Nothing AndAlso Me.WeatherDbConnection.Changes = 0 Then
-                'The SQLiteConnection is available and we HAVE NOT made changes to it.
-                'So just end the transaction..
-                Dim cmd As New SQLiteCommand("END TRANSACTION", Me.WeatherDbConnection)
+                'The last statement changed no rows, but earlier ones may have.
+                'So revert as well.
+                Dim cmd As New SQLiteCommand("ROLLBACK TRANSACTION", Me.WeatherDbConnection)
                 Call cmd.ExecuteNonQuery()
             End If
         Catch ex As Exception

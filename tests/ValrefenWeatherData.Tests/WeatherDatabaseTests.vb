@@ -115,6 +115,26 @@ Public Class WeatherDatabaseTests
         restarted.CloseConnection()
     End Sub
 
+    <Fact>
+    Public Sub Transaction_RollbackUndoesAndCommitKeepsEveryChange()
+        ' Deleting the station ends each transaction with a statement that changes no site: no
+        ' site uses the station.
+        db.LoadEnergyPlusWeatherFile(EpwFile("Testville_TMY3"), Nothing)
+        db.BeginTransaction()
+        db.AddSite(New WeatherSite("Office", 41.5, 74.25))
+        db.DeleteStation(StationIndex)
+        Assert.Equal(DbTransactionStatus.Ok, db.RollbackTransaction())
+        Assert.Empty(db.GetSites())
+        Assert.NotNull(db.GetStation(StationIndex, False))
+
+        db.BeginTransaction()
+        db.AddSite(New WeatherSite("Office", 41.5, 74.25))
+        db.DeleteStation(StationIndex)
+        Assert.Equal(DbTransactionStatus.Ok, db.CommitTransaction())
+        Assert.Equal("Office", Assert.Single(db.GetSites()).Name)
+        Assert.Null(db.GetStation(StationIndex, False))
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         db.CloseConnection()
         Directory.Delete(folder, True)
