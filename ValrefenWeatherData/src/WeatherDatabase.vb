@@ -871,6 +871,11 @@ Partial Public Class WeatherDatabase
                     Application.DoEvents()
                 End If
             Catch ex As Exception
+                ' A bulk load ends the transaction it began, so the records inserted before the
+                ' failure are rolled back, not left pending.
+                If inBulk Then
+                    RollbackTransaction()
+                End If
                 If Me.Verbose Then
                     MessageBox.Show(GetErrorMessage(DbTransactionStatus.FailedToInsertRecord) & vbCrLf & vbCrLf & ex.ToString)
                 End If
