@@ -903,7 +903,7 @@ Partial Public Class WeatherDatabase
             Try
                 ' SiteIndex is assigned by AUTOINCREMENT and is not copied back, so site.Index
                 ' keeps its old value until the site is read again.
-                Dim cmd As New SQLiteCommand(String.Format("INSERT INTO SiteInformation (Name, Latitude, Longitude, WeatherStationIndex) VALUES (@Name, '{0}', '{1}', '{2}')", site.Latitude, site.Longitude, site.WeatherStationIndex), Me.SiteDbConnection)
+                Dim cmd As New SQLiteCommand(String.Format(Globalization.CultureInfo.InvariantCulture, "INSERT INTO SiteInformation (Name, Latitude, Longitude, WeatherStationIndex) VALUES (@Name, '{0}', '{1}', '{2}')", site.Latitude, site.Longitude, site.WeatherStationIndex), Me.SiteDbConnection)
                 cmd.Parameters.AddWithValue("@Name", site.Name)
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
@@ -1038,7 +1038,7 @@ Partial Public Class WeatherDatabase
             ' As in AddSite, the placeholder also changes the caller's object.
             If String.IsNullOrEmpty(site.Name) Then site.Name = "<_New_Site_Name_>"
             Try
-                Dim cmd As New SQLiteCommand(String.Format("UPDATE SiteInformation SET Name = @Name, Latitude = {0}, Longitude = {1}, WeatherStationIndex = {2} WHERE SiteIndex = {3}", site.Latitude, site.Longitude, site.WeatherStationIndex, site.Index), Me.SiteDbConnection)
+                Dim cmd As New SQLiteCommand(String.Format(Globalization.CultureInfo.InvariantCulture, "UPDATE SiteInformation SET Name = @Name, Latitude = {0}, Longitude = {1}, WeatherStationIndex = {2} WHERE SiteIndex = {3}", site.Latitude, site.Longitude, site.WeatherStationIndex, site.Index), Me.SiteDbConnection)
                 cmd.Parameters.AddWithValue("@Name", site.Name)
                 cmd.ExecuteNonQuery()
             Catch ex As Exception
@@ -1173,13 +1173,13 @@ Partial Public Class WeatherDatabase
                     Case WeatherSiteElementType.Latitude
                         ' The coordinate must equal the stored value exactly, as it appears once
                         ' formatted into the SQL text.
-                        cmd = New SQLiteCommand(String.Format("SELECT SiteIndex, Name, Latitude, Longitude, WeatherStationIndex FROM SiteInformation WHERE Latitude = {0}", siteInfo.Latitude), Me.SiteDbConnection)
+                        cmd = New SQLiteCommand(String.Format(Globalization.CultureInfo.InvariantCulture, "SELECT SiteIndex, Name, Latitude, Longitude, WeatherStationIndex FROM SiteInformation WHERE Latitude = {0}", siteInfo.Latitude), Me.SiteDbConnection)
                     Case WeatherSiteElementType.Longitude
-                        cmd = New SQLiteCommand(String.Format("SELECT SiteIndex, Name, Latitude, Longitude, WeatherStationIndex FROM SiteInformation WHERE Longitude = {0}", siteInfo.Longitude), Me.SiteDbConnection)
+                        cmd = New SQLiteCommand(String.Format(Globalization.CultureInfo.InvariantCulture, "SELECT SiteIndex, Name, Latitude, Longitude, WeatherStationIndex FROM SiteInformation WHERE Longitude = {0}", siteInfo.Longitude), Me.SiteDbConnection)
                     Case WeatherSiteElementType.WeatherStationIndex
                         cmd = New SQLiteCommand(String.Format("SELECT SiteIndex, Name, Latitude, Longitude, WeatherStationIndex FROM SiteInformation WHERE WeatherStationIndex = {0}", siteInfo.WeatherStationIndex), Me.SiteDbConnection)
                     Case WeatherSiteElementType.LatitudeAndLongitude
-                        cmd = New SQLiteCommand(String.Format("SELECT SiteIndex, Name, Latitude, Longitude, WeatherStationIndex FROM SiteInformation WHERE Latitude = {0} and Longitude = {1}", siteInfo.Latitude, siteInfo.Longitude), Me.SiteDbConnection)
+                        cmd = New SQLiteCommand(String.Format(Globalization.CultureInfo.InvariantCulture, "SELECT SiteIndex, Name, Latitude, Longitude, WeatherStationIndex FROM SiteInformation WHERE Latitude = {0} and Longitude = {1}", siteInfo.Latitude, siteInfo.Longitude), Me.SiteDbConnection)
                     Case Else
 
                         If Me.Verbose Then

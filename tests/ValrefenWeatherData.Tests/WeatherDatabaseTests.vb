@@ -135,6 +135,24 @@ Public Class WeatherDatabaseTests
         Assert.Null(db.GetStation(StationIndex, False))
     End Sub
 
+    <Fact>
+    Public Sub DecimalCommaCulture_SitesKeepTheirFractionalCoordinates()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Equal(DbTransactionStatus.Ok, db.AddSite(New WeatherSite("Office", 41.5, 74.25)))
+            Dim site = Assert.Single(db.GetSites())
+            Assert.Equal(41.5, site.Latitude)
+            site.Longitude = 73.75
+            Assert.Equal(DbTransactionStatus.Ok, db.ModifySite(site))
+            Assert.Equal(73.75, Assert.Single(db.GetSites()).Longitude)
+            Dim flag As SearchResultFlag
+            Assert.Equal("Office", db.GetSite(WeatherSiteElementType.LatitudeAndLongitude, site, flag).Name)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
     Public Sub Dispose() Implements IDisposable.Dispose
         db.CloseConnection()
         Directory.Delete(folder, True)
