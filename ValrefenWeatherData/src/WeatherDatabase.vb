@@ -181,6 +181,11 @@ Partial Public Class WeatherDatabase
                     cmd.ExecuteNonQuery()
                 Catch ex As Exception
                     MessageBox.Show(ex.ToString)
+                    ' Without the file or its table the database can't be used, so the failure is
+                    ' returned, as below.
+                    If conn IsNot Nothing Then conn.Close()
+                    Me._SiteDatabaseStatus = DbTransactionStatus.FailedToCreateDB
+                    Return Me.SiteDatabaseStatus
                 End Try
                 conn.Close()
             End If
@@ -216,6 +221,11 @@ Partial Public Class WeatherDatabase
                     cmd.ExecuteNonQuery()
                 Catch ex As Exception
                     MessageBox.Show(ex.ToString)
+                    ' Without the file or its table the database can't be used, so the failure is
+                    ' returned, as below.
+                    If conn IsNot Nothing Then conn.Close()
+                    Me._WeatherDatabaseStatus = DbTransactionStatus.FailedToCreateDB
+                    Return Me.WeatherDatabaseStatus
                 End Try
                 conn.Close()
             End If
