@@ -1388,15 +1388,15 @@ Partial Public Class WeatherDatabase
                 If Not reader Is Nothing Then reader.Close()
 
                 Dim tableName As String = "WeatherData_" & stationIndex.ToString
-                ' DateHour holds the file's hour, 1 to 24, so sample hour h matches here the row
-                ' whose SearchIndex is h − 1, while the search below compares SearchIndex
-                ' directly. The year is never compared, so a sample from any year finds the same
-                ' month, day and hour. Rows with ValidData = 0 are never returned by these
-                ' lookups.
+                ' DateHour holds the file's hour, 1 to 24, one more than the hour of SearchIndex
+                ' that the search below compares, so sample hour h matches here DateHour h + 1, the
+                ' row whose SearchIndex is h. The year is never compared, so a sample from any year
+                ' finds the same month, day and hour. Rows with ValidData = 0 are never returned by
+                ' these lookups.
                 If minute = 0 Then
-                    cmd = New SQLiteCommand(String.Format("SELECT WeatherStationIndex, DateYear, DateMonth, DateDay, DateHour, DateMinute, SearchIndex, ValidData, DewPointTemp, DirectNormalIrradiance, DiffuseHorizontalIrradiance FROM {0} WHERE WeatherStationIndex = {1} and DateMonth = {2} and DateDay = {3} and DateHour = {4} and (DateMinute = {5} or DateMinute = 60) and ValidData = 1", tableName, stationIndex, month, day, hour, minute), WeatherDbConnection)
+                    cmd = New SQLiteCommand(String.Format("SELECT WeatherStationIndex, DateYear, DateMonth, DateDay, DateHour, DateMinute, SearchIndex, ValidData, DewPointTemp, DirectNormalIrradiance, DiffuseHorizontalIrradiance FROM {0} WHERE WeatherStationIndex = {1} and DateMonth = {2} and DateDay = {3} and DateHour = {4} and (DateMinute = {5} or DateMinute = 60) and ValidData = 1", tableName, stationIndex, month, day, hour + 1, minute), WeatherDbConnection)
                 Else
-                    cmd = New SQLiteCommand(String.Format("SELECT WeatherStationIndex, DateYear, DateMonth, DateDay, DateHour, DateMinute, SearchIndex, ValidData, DewPointTemp, DirectNormalIrradiance, DiffuseHorizontalIrradiance FROM {0} WHERE WeatherStationIndex = {1} and DateMonth = {2} and DateDay = {3} and DateHour = {4} and DateMinute = {5} and ValidData = 1", tableName, stationIndex, month, day, hour, minute), WeatherDbConnection)
+                    cmd = New SQLiteCommand(String.Format("SELECT WeatherStationIndex, DateYear, DateMonth, DateDay, DateHour, DateMinute, SearchIndex, ValidData, DewPointTemp, DirectNormalIrradiance, DiffuseHorizontalIrradiance FROM {0} WHERE WeatherStationIndex = {1} and DateMonth = {2} and DateDay = {3} and DateHour = {4} and DateMinute = {5} and ValidData = 1", tableName, stationIndex, month, day, hour + 1, minute), WeatherDbConnection)
                 End If
 
                 reader = cmd.ExecuteReader()

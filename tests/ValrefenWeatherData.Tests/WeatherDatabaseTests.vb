@@ -66,13 +66,16 @@ Public Class WeatherDatabaseTests
         db.LoadEnergyPlusWeatherFile(EpwFile("Testville_TMY3"), Nothing)
         Dim flag As SearchResultFlag
 
+        ' 13:00 finds the record whose SearchIndex is 13, the file's hour 14, as the closest and
+        ' interpolated searches do; the record read back carries the file's hour.
         Dim exact = db.GetStation(StationIndex, New Date(2024, 6, 21, 13, 0, 0), WeatherDataMatchFlag.Exact, flag)
         Assert.Equal(SearchResultFlag.MatchFound, flag)
-        Assert.Equal(795, exact.WeatherData(0).DirectNormalIrradiance)
-        Assert.Equal(New Date(1999, 6, 21, 13, 0, 0), exact.WeatherData(0).PerezSample)
+        Assert.Equal(755, exact.WeatherData(0).DirectNormalIrradiance)
+        Assert.Equal(13.0, exact.WeatherData(0).SearchIndex)
+        Assert.Equal(New Date(1999, 6, 21, 14, 0, 0), exact.WeatherData(0).PerezSample)
 
-        ' Hour 15 has no irradiance, so an exact lookup finds nothing.
-        Assert.Null(db.GetStation(StationIndex, New Date(2024, 6, 21, 15, 0, 0), WeatherDataMatchFlag.Exact, flag).WeatherData)
+        ' The file's hour 15, the record of 14:00, has no irradiance, so an exact lookup finds nothing.
+        Assert.Null(db.GetStation(StationIndex, New Date(2024, 6, 21, 14, 0, 0), WeatherDataMatchFlag.Exact, flag).WeatherData)
         Assert.Equal(SearchResultFlag.MatchNotFound, flag)
 
         Dim interpolated = db.GetStation(StationIndex, New Date(2024, 6, 21, 12, 30, 0), WeatherDataMatchFlag.Interpolated, flag)
