@@ -669,15 +669,15 @@ Partial Public Class WeatherDatabase
                     If currentLine(WeatherStationElementType.Country) = "" Then Return DbTransactionStatus.MissingData
                     epwData.Country = currentLine(WeatherStationElementType.Country)
                     If currentLine(WeatherStationElementType.Latitude) = "" Then Return DbTransactionStatus.MissingData
-                    epwData.Latitude = CDbl(currentLine(WeatherStationElementType.Latitude))
+                    epwData.Latitude = Double.Parse(currentLine(WeatherStationElementType.Latitude), Globalization.CultureInfo.InvariantCulture)
                     If currentLine(WeatherStationElementType.Longitude) = "" Then Return DbTransactionStatus.MissingData
                     ' EPW longitudes are positive east, so stored longitudes are positive west:
                     ' −71.0 in the file is stored as 71.0.
-                    epwData.Longitude = -(CDbl(currentLine(WeatherStationElementType.Longitude))) 'Reverse the sign to be consistent with other formats.
+                    epwData.Longitude = -(Double.Parse(currentLine(WeatherStationElementType.Longitude), Globalization.CultureInfo.InvariantCulture)) 'Reverse the sign to be consistent with other formats.
                     If currentLine(WeatherStationElementType.TimeZone) = "" Then Return DbTransactionStatus.MissingData
                     ' CInt rounds a fractional time zone to a whole hour using banker's rounding:
                     ' 5.5 becomes 6 and 4.5 becomes 4.
-                    epwData.TimeZone = CInt(currentLine(WeatherStationElementType.TimeZone))
+                    epwData.TimeZone = CInt(Double.Parse(currentLine(WeatherStationElementType.TimeZone), Globalization.CultureInfo.InvariantCulture))
                 Case "DESIGN CONDITIONS",
                      "TYPICAL/EXTREME PERIODS",
                      "GROUND TEMPERATURES",
@@ -699,7 +699,7 @@ Partial Public Class WeatherDatabase
                     ' point, direct normal and diffuse horizontal. The file's hours run 1 to 24,
                     ' so hour 14 becomes 13, and minute 60 becomes 0: a line for hour 14, minute
                     ' 60 is kept as 13:00. The 0 and 1 are the starting SearchIndex and ValidData.
-                    Dim newWeatherDataObj As New WeatherData(CInt(currentLine(WeatherDataElementType.DateYear)), CInt(currentLine(WeatherDataElementType.DateMonth)), CInt(currentLine(WeatherDataElementType.DateDay)), CInt(currentLine(WeatherDataElementType.DateHour)) - 1, CInt(currentLine(WeatherDataElementType.DateMinute)) Mod 60, 0, 1, CSng(currentLine(WeatherDataElementType.DewPointTemp)), CSng(currentLine(WeatherDataElementType.DirectNormalIrradiance)), CSng(currentLine(WeatherDataElementType.DiffuseHorizontalIrradiance)))
+                    Dim newWeatherDataObj As New WeatherData(CInt(currentLine(WeatherDataElementType.DateYear)), CInt(currentLine(WeatherDataElementType.DateMonth)), CInt(currentLine(WeatherDataElementType.DateDay)), CInt(currentLine(WeatherDataElementType.DateHour)) - 1, CInt(currentLine(WeatherDataElementType.DateMinute)) Mod 60, 0, 1, Single.Parse(currentLine(WeatherDataElementType.DewPointTemp), Globalization.CultureInfo.InvariantCulture), Single.Parse(currentLine(WeatherDataElementType.DirectNormalIrradiance), Globalization.CultureInfo.InvariantCulture), Single.Parse(currentLine(WeatherDataElementType.DiffuseHorizontalIrradiance), Globalization.CultureInfo.InvariantCulture))
                     ' Records with unusable irradiance are kept but stored with ValidData = 0,
                     ' which hides them from the date lookups in GetStation. They still count
                     ' toward WeatherDataRecordsCount.
@@ -821,7 +821,7 @@ Partial Public Class WeatherDatabase
                 ' WeatherStationIndex is an INTEGER PRIMARY KEY without AUTOINCREMENT, so the
                 ' file's own station number becomes the row id. The quoted numbers still store as
                 ' numbers because the INTEGER and REAL column affinities convert numeric text.
-                cmd = New SQLiteCommand(String.Format("INSERT INTO WeatherStation (WeatherStationIndex, FileName, Description, Country, State, City, Latitude, Longitude, TimeZone) VALUES ('{0}', @FileName, @Description, @Country, @State, @City, '{1}', '{2}', '{3}')", station.Index, station.Latitude, station.Longitude, station.TimeZone), WeatherDbConnection)
+                cmd = New SQLiteCommand(String.Format(Globalization.CultureInfo.InvariantCulture, "INSERT INTO WeatherStation (WeatherStationIndex, FileName, Description, Country, State, City, Latitude, Longitude, TimeZone) VALUES ('{0}', @FileName, @Description, @Country, @State, @City, '{1}', '{2}', '{3}')", station.Index, station.Latitude, station.Longitude, station.TimeZone), WeatherDbConnection)
                 ' Nothing becomes an empty string here because the readers convert these columns
                 ' with CStr, which throws on DBNull.
                 cmd.Parameters.AddWithValue("@FileName", If(station.FileName, String.Empty))
@@ -867,7 +867,7 @@ Partial Public Class WeatherDatabase
                     End If
                     ' Hour is stored plus one, back to the file's 1–24 range, while SearchIndex
                     ' keeps the 0–23 hour. For example, 13.50 is stored with DateHour 14.
-                    cmd = New SQLiteCommand(String.Format("INSERT INTO " & WeatherDataTableName & " (WeatherStationIndex, DateYear, DateMonth, DateDay, DateHour, DateMinute, SearchIndex, ValidData, DewPointTemp, DirectNormalIrradiance, DiffuseHorizontalIrradiance) VALUES ('{0}', '{1}', '{2}', '{3}', '{4}', '{5}', '{6}', '{7}', '{8}', '{9}', '{10}')", station.Index, obj.Year, obj.Month, obj.Day, obj.Hour + 1, obj.Minute, obj.SearchIndex, obj.ValidData, obj.DewPointTemperature, obj.DirectNormalIrradiance, obj.DiffuseHorizontalIrradiance), WeatherDbConnection)
+                    cmd = New SQLiteCommand(String.Format(Globalization.CultureInfo.InvariantCulture, "INSERT INTO " & WeatherDataTableName & " (WeatherStationIndex, DateYear, DateMonth, DateDay, DateHour, DateMinute, SearchIndex, ValidData, DewPointTemp, DirectNormalIrradiance, DiffuseHorizontalIrradiance) VALUES ('{0}', '{1}', '{2}', '{3}', '{4}', '{5}', '{6}', '{7}', '{8}', '{9}', '{10}')", station.Index, obj.Year, obj.Month, obj.Day, obj.Hour + 1, obj.Minute, obj.SearchIndex, obj.ValidData, obj.DewPointTemperature, obj.DirectNormalIrradiance, obj.DiffuseHorizontalIrradiance), WeatherDbConnection)
                     cmd.ExecuteNonQuery()
                 Next
 
@@ -1420,7 +1420,7 @@ Partial Public Class WeatherDatabase
                     ' This uses the same formatting as the stored SearchIndex, so the comparisons
                     ' below line up. For example, 10:20 gives 10 + 20/60 = 10.333…, written as
                     ' "10.33".
-                    Dim sampleTimeSearchIndex As String = String.Format("{0:F2}", minute / 60 + hour)
+                    Dim sampleTimeSearchIndex As String = String.Format(Globalization.CultureInfo.InvariantCulture, "{0:F2}", minute / 60 + hour)
 
                     If Not reader Is Nothing Then reader.Close()
                     ' Fills stationBefore with the earliest valid record that is strictly later
@@ -1469,8 +1469,8 @@ Partial Public Class WeatherDatabase
                             ' sample 10.25 with records at 10.00 and 11.00, the distances are 0.25
                             ' and 0.75, so the earlier record wins. A tie goes to the later
                             ' record.
-                            Dim timeDiffTotalBefore As Double = CDbl(sampleTimeSearchIndex) - stationAfter.WeatherData(0).SearchIndex
-                            Dim timeDiffTotalAfter As Double = stationBefore.WeatherData(0).SearchIndex - CDbl(sampleTimeSearchIndex)
+                            Dim timeDiffTotalBefore As Double = Double.Parse(sampleTimeSearchIndex, Globalization.CultureInfo.InvariantCulture) - stationAfter.WeatherData(0).SearchIndex
+                            Dim timeDiffTotalAfter As Double = stationBefore.WeatherData(0).SearchIndex - Double.Parse(sampleTimeSearchIndex, Globalization.CultureInfo.InvariantCulture)
                             If timeDiffTotalBefore < timeDiffTotalAfter Then
                                 station.WeatherData = stationAfter.WeatherData
                             Else

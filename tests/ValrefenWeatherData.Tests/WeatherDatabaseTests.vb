@@ -139,7 +139,7 @@ Public Class WeatherDatabaseTests
     End Sub
 
     <Fact>
-    Public Sub DecimalCommaCulture_SitesKeepTheirFractionalCoordinates()
+    Public Sub DecimalCommaCulture_SitesAndEpwFilesKeepTheirFractionalNumbers()
         Dim culture = Threading.Thread.CurrentThread.CurrentCulture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Try
@@ -151,6 +151,15 @@ Public Class WeatherDatabaseTests
             Assert.Equal(73.75, Assert.Single(db.GetSites()).Longitude)
             Dim flag As SearchResultFlag
             Assert.Equal("Office", db.GetSite(WeatherSiteElementType.LatitudeAndLongitude, site, flag).Name)
+
+            ' The file writes its numbers with a decimal point whatever the culture.
+            Assert.Equal(DbTransactionStatus.Ok, db.LoadEnergyPlusWeatherFile(EpwFile("Testville_TMY3"), Nothing))
+            Dim station = db.GetStation(StationIndex, False)
+            Assert.Equal({40.0, 75.0, -5.0}, {station.Latitude, station.Longitude, station.TimeZone})
+            Dim closest = db.GetStation(StationIndex, New Date(2024, 6, 21, 13, 20, 0), WeatherDataMatchFlag.Closest, flag)
+            Assert.Equal(SearchResultFlag.Closest, flag)
+            Assert.Equal(13.0, closest.WeatherData(0).SearchIndex)
+            Assert.Equal(11.4, closest.WeatherData(0).DewPointTemperature, 5)
         Finally
             Threading.Thread.CurrentThread.CurrentCulture = culture
         End Try
