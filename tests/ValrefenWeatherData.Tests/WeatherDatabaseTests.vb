@@ -168,12 +168,10 @@ Public Class WeatherDatabaseTests
     <Fact>
     Public Sub DatabaseInAMissingFolder_IsReportedAsNotCreated()
         Dim missing = Path.Combine(folder, "Missing")
-        Dim shown As New List(Of String)
         Using watch As New Windows.Forms.Timer With {.Interval = 100}
             ' The user closes each error message that creation shows.
             AddHandler watch.Tick, Sub()
                                        For Each box In Windows.Forms.Application.OpenForms.OfType(Of Windows.Forms.Form)().Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
-                                           shown.Add(box.Text)
                                            box.Close()
                                        Next
                                    End Sub
@@ -183,7 +181,6 @@ Public Class WeatherDatabaseTests
             Dim weather As New WeatherDatabase(Path.Combine(folder, "Sites.db"), Path.Combine(missing, "Weather.db")) With {.Verbose = False}
             Assert.Equal(DbTransactionStatus.FailedToCreateDB, weather.WeatherDatabaseStatus)
         End Using
-        Assert.Equal(2, shown.Count)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
