@@ -1420,7 +1420,7 @@ Partial Public Class WeatherDatabase
                     ' This uses the same formatting as the stored SearchIndex, so the comparisons
                     ' below line up. For example, 10:20 gives 10 + 20/60 = 10.333…, written as
                     ' "10.33".
-                    Dim sampleTimeSearchIndex As String = String.Format(Globalization.CultureInfo.InvariantCulture, "{0:F2}", minute / 60 + hour)
+                    Dim sampleTimeSearchIndex As String = (minute / 60 + hour).ToInvariantString("F2")
 
                     If Not reader Is Nothing Then reader.Close()
                     ' Fills stationBefore with the earliest valid record that is strictly later
